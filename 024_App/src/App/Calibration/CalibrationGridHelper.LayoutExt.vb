@@ -123,14 +123,13 @@ Partial Module CalibrationGridHelper
       'indice_punto_dati è 0 based ovvero 0 , 1 ....
       Indice_punto_dati2 = 0
       ' Indice_punto_dati2 is 0 here, so the values start right at QByte and take 2 bytes each:
-      ' with QByte = 40 the reads go to 40, 42, 44 ... The read result is not checked, so the loop
-      ' goes on and uses addr as it stands after the call.
+      ' with QByte = 40 the reads go to 40, 42, 44 ... A failed read shows 0 for that point.
       For Indice_punto_dati As Integer = 0 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count - 1
 
 
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
-
+          addr = 0
         End If
         ' The value row is scaled with the format of riga(2), the same row the caption name comes
         ' from.
@@ -139,10 +138,9 @@ Partial Module CalibrationGridHelper
             CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
 
         ' The raw addr goes into the content arrays, not the scaled dvalue, and displayed and
-        ' default copies start equal. CInt throws OverflowException for raw values above
-        ' 2147483647.
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
+        ' default copies start equal. The low 32 bits of the raw value are kept.
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
 
         SetCellDisplayValue(eIndiceTabella, 1, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 2)
       Next
@@ -344,7 +342,7 @@ Partial Module CalibrationGridHelper
 
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + Indice_punto_dati * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
-
+          addr = 0
         End If
 
         ' Breakpoints come first in the device block, 2 bytes each from QByte, and are scaled with
@@ -353,10 +351,10 @@ Partial Module CalibrationGridHelper
               .OGGETTI_ARRAY(mIndiceOggetto).riga(3),
             CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
 
-        ' Same as the value row: raw value stored twice, scaled value only shown, CInt overflow
-        ' above 2147483647.
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(addr)
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(addr)
+        ' Same as the value row: raw value stored twice as its low 32 bits, scaled value only
+        ' shown.
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
 
         SetCellDisplayValue(eIndiceTabella, 0, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 3)
       Next
@@ -372,14 +370,14 @@ Partial Module CalibrationGridHelper
 
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
-
+          addr = 0
         End If
         dvalue = ConvertRawValue(addr,
                .OGGETTI_ARRAY(mIndiceOggetto).riga(2),
             CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
 
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
 
 
         SetCellDisplayValue(eIndiceTabella, 1, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 2)
