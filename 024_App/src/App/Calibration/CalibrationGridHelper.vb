@@ -83,10 +83,10 @@ Partial Module CalibrationGridHelper
                 ' used.
                 If AppState.CalibrationGlobals.Calibrations(calIndex).ECTCommObj.DevIDVAR(deviceKey).LSBMSB Then
                     first = 0
-                    last = CType(descriptor, OggettoDescrittoreClass).BytesSingolaVar - 1
+                    last = byteCount - 1
                     direction = 1
                 Else
-                    first = CType(descriptor, OggettoDescrittoreClass).BytesSingolaVar - 1
+                    first = byteCount - 1
                     last = 0
                     direction = -1
                 End If
@@ -407,6 +407,7 @@ Partial Module CalibrationGridHelper
         targetNode.NodesColumns("ccomparison").Width.AutoSize = False
         targetNode.NodesColumns("ccomparison").Width.Absolute = 20
         ' Sorting cells under this node is handled by the menu object of this calibration.
+        RemoveHandler targetNode.NodesColumns.SortCells, AddressOf AppState.CalibrationGlobals.CalibrationMenus(calIndex).Treenodecellsorted
         AddHandler targetNode.NodesColumns.SortCells, AddressOf AppState.CalibrationGlobals.CalibrationMenus(calIndex).Treenodecellsorted
 
 
