@@ -357,7 +357,7 @@ Partial Module CalibrationLoader
                         ' for language 2. Str puts a leading space on positive numbers, which Trim
                         ' removes. A missing column gives an empty description.
                         If dataset_temp.Tables("MemoryMap").Columns.Contains("DescL" & Trim(Str(AppState.CurrentLanguage))) Then
-                            AppState.GridStates(e).CalibrationDescription1Based(i) = row_download(i - 1)("DescL" & Trim(Str(AppState.CurrentLanguage)))
+                            AppState.GridStates(e).CalibrationDescription1Based(i) = CalneZa.StringModule.StringaNonNull(row_download(i - 1), "DescL" & Trim(Str(AppState.CurrentLanguage)))
                         Else
                             AppState.GridStates(e).CalibrationDescription1Based(i) = ""
                         End If
@@ -476,6 +476,7 @@ Partial Module CalibrationLoader
                                     End If
                                 Else
                                     file_specific_caption = ""
+                                    semaphore_label = ""
                                 End If
 
 
