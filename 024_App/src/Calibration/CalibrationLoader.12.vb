@@ -96,7 +96,7 @@ Partial Module CalibrationLoader
                                     ' If the memory map has no description column for the current
                                     ' language, the descriptions are left blank.
                                     If MemoryMapDataSet.Tables("MemoryMap").Columns.Contains("DescL" & Trim(Str(AppContext.AppState.LanguageIndex))) Then
-                                        AppContext.AppState.GridStates(e).CalibrationDescription1Based(ia) = drUpload(ia - 1)("DescL" & Trim(Str(AppContext.AppState.LanguageIndex)))
+                                        AppContext.AppState.GridStates(e).CalibrationDescription1Based(ia) = CalneZa.StringModule.StringaNonNull(drUpload(ia - 1), "DescL" & Trim(Str(AppContext.AppState.LanguageIndex)))
                                     Else
                                         AppContext.AppState.GridStates(e).CalibrationDescription1Based(ia) = ""
                                     End If
@@ -144,6 +144,7 @@ Partial Module CalibrationLoader
                                         Dim drUploadcorr As DataRow = drUpload(tablenumerogenerico - 1)
 
                                         Dim myscelta As String = ""
+                                        DatoScritto = ""
 
                                         If drUploadcorr("Editable") Then
                                             SplitTableName(tablenumerogenerico, myscelta, ID_istruzione, datoTabella, DatoScritto)
