@@ -102,7 +102,7 @@ Partial Module CalibrationLoader
                         ' the space, so LanguageIndex 2 reads "DescL2". If the column is missing,
                         ' the description is left empty rather than raising an error.
                         If m_xmlTDS.Tables("MemoryMap").Columns.Contains("DescL" & Trim(Str(LanguageIndex))) Then
-                            GridStates(IndiceGruppo).CalibrationDescription1Based(Ibx) = CStr(dataRow_Calibration(Ibx - 1)("DescL" & Trim(Str(LanguageIndex))))
+                            GridStates(IndiceGruppo).CalibrationDescription1Based(Ibx) = CalneZa.StringModule.StringaNonNull(dataRow_Calibration(Ibx - 1), "DescL" & Trim(Str(LanguageIndex)))
                         Else
                             GridStates(IndiceGruppo).CalibrationDescription1Based(Ibx) = ""
                         End If
