@@ -97,7 +97,7 @@ Partial Module CalibrationLoader
         Ndim1 = 0
         ' The same rule applies to axis 1, and also when tipondim is 1. With Bp1Count 4 and Ndim1
         ' 1, rows 1 to 4 are visited.
-        If (oDescrittoreCorrente.tipondim = 1) Or (oDescrittoreCorrente.ArrayConAssiCondivisi) Or (oDescrittoreCorrente.Equispaziato) Or (oDescrittoreCorrente.BpVirtuali) Then
+        If (oDescrittoreCorrente.tipondim = 1) Or (oDescrittoreCorrente.AsseCondiviso) Or (oDescrittoreCorrente.ArrayConAssiCondivisi) Or (oDescrittoreCorrente.Equispaziato) Or (oDescrittoreCorrente.BpVirtuali) Then
             Ndim1 = 1
         End If
 
