@@ -293,16 +293,17 @@ Partial Module CalibrationLoader
 
                 Dim valore As ULong
                 ' Address steps by the element size: start 40, 2 bytes per value, row 3 reads from
-                ' 46. The return value is not acted on, and the row is filled either way.
+                ' 46. A failed read leaves that row unfilled.
                 If Not ReadUnsignedValue(pIndiceWnd, oggettoAssiCondivisi, oggettoAssiCondivisi.byte_inizio.QByte + rowindex * (oggettoAssiCondivisi.BytesSingolaVar), GridStates(pIndiceWnd).Base.Devicename, GridStates(pIndiceWnd).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, valore, indDaUtente) Then
+                    Continue For
                 End If
 
                 valoreReale = ConvertRawToValue(valore, oggettoAssiCondivisi.riga(3), oggettoAssiCondivisi.BytesSingolaVar, oggettoAssiCondivisi.Signed)
 
                 ' inizializza vettore visualizzato con default
 
-                vettore_visualizzato(pIndiceWnd, 0, rowindex + 1) = CInt(valore)
-                vettore_default(pIndiceWnd, 0, rowindex + 1) = CInt(valore)
+                vettore_visualizzato(pIndiceWnd, 0, rowindex + 1) = BitConverter.ToInt32(BitConverter.GetBytes(valore), 0)
+                vettore_default(pIndiceWnd, 0, rowindex + 1) = BitConverter.ToInt32(BitConverter.GetBytes(valore), 0)
 
                 WriteRangeCell(pIndiceWnd, 0, rowindex + 1, valoreReale, pIndiceFromZoom, 3)
 
@@ -389,10 +390,10 @@ Partial Module CalibrationLoader
 
         Dim txt As String
         txt = oggettoAssiCondivisi.riga(3).StatTabOFactoryName
-        ' VB Or/And do not short-circuit, so servernodeslist.item(0) and StoElfNameValidoRigido
-        ' are evaluated even when TabelType is 0.
-        If GridStates(pIndiceWnd).Base.TabelType = 0 Or _
-         (GridStates(pIndiceWnd).Base.TabelType = 1 And CalibEditors(pIndiceWnd).servernodeslist.item(0).ECTCommObj.StoElfNameValidoRigido(GridStates(pIndiceWnd).CanaliAnimazioni(1).DbMisBasePuro_get, txt) = True) Then
+        ' OrElse/AndAlso short-circuit, so servernodeslist.item(0) and StoElfNameValidoRigido
+        ' are evaluated only when TabelType is 1.
+        If GridStates(pIndiceWnd).Base.TabelType = 0 OrElse _
+         (GridStates(pIndiceWnd).Base.TabelType = 1 AndAlso CalibEditors(pIndiceWnd).servernodeslist.item(0).ECTCommObj.StoElfNameValidoRigido(GridStates(pIndiceWnd).CanaliAnimazioni(1).DbMisBasePuro_get, txt) = True) Then
 
             ' This replaces row 3 of the current table's descriptor with the shared axis's row 3,
             ' and later code that reads CalibrationParams sees the replaced row.
