@@ -453,12 +453,15 @@ Namespace Calibration
                 dValoreTemp = (Valore * Lin_Qvalue - Lin_q) _
                                 / (Lin_m - Valore * Lin_PValue)
                 ' CInt rounds halves to even, so 2.5 becomes 2 and 3.5 becomes 4. Values outside
-                ' 0..RangeBit are clamped, never wrapped.
-                If dValoreTemp >= 0 And dValoreTemp <= RangeBit Then
+                ' dMinimo..RangeBit are clamped, never wrapped; dMinimo is negative only when
+                ' signed with NBytes above 1.
+                Dim dMinimo As Double = 0
+                If NBytes > 1 And Signed Then dMinimo = -((RangeBit + 1) \ 2)
+                If dValoreTemp >= dMinimo And dValoreTemp <= RangeBit Then
                     u8dValoreTemp = CInt(dValoreTemp)
                 Else
-                    If dValoreTemp < 0 Then
-                        u8dValoreTemp = 0
+                    If dValoreTemp < dMinimo Then
+                        u8dValoreTemp = dMinimo
                     Else
                         u8dValoreTemp = RangeBit
                     End If
