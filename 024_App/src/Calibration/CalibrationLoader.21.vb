@@ -95,17 +95,16 @@ Partial Module CalibrationLoader
                                      AppContext.AppState.GridStates(indice_chart).Base.Devicename,
                                      AppContext.AppState.GridStates(indice_chart).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                      vettoreLettoX, flg_read_required) Then
-
+                vettoreLettoX = 0
             End If
 
             valore_letto = CDbl(ConvertRawToValue(vettoreLettoX,
                                 oggetto_corrente.riga(3),
                                 oggetto_corrente.BytesSingolaVar, oggetto_corrente.Signed))
 
-            ' CInt on the raw ULong throws OverflowException above Integer.MaxValue. The displayed
-            ' and default copies both start from the same raw value.
-            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, 0, k + 1, CInt(vettoreLettoX))
-            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, 0, k + 1, CInt(vettoreLettoX))
+            ' The displayed and default copies both start from the same raw value, its low 32 bits.
+            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, 0, k + 1, RawToInt32(vettoreLettoX))
+            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, 0, k + 1, RawToInt32(vettoreLettoX))
 
             WriteRangeCell(indice_chart, 0, k + 1, valore_letto, Bp2_selezionata, 3)
 
@@ -122,15 +121,15 @@ Partial Module CalibrationLoader
                                      AppContext.AppState.GridStates(indice_chart).Base.Devicename,
                                      AppContext.AppState.GridStates(indice_chart).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                      vettoreLettoY, flg_read_required) Then
-
+                vettoreLettoY = 0
             End If
 
             valore_letto = CDbl(ConvertRawToValue(vettoreLettoY,
                                 oggetto_corrente.riga(4),
                                 oggetto_corrente.BytesSingolaVar, oggetto_corrente.Signed))
 
-            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, k + 1, 0, CInt(vettoreLettoY))
-            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, k + 1, 0, CInt(vettoreLettoY))
+            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, k + 1, 0, RawToInt32(vettoreLettoY))
+            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, k + 1, 0, RawToInt32(vettoreLettoY))
 
             WriteRangeCell(indice_chart, k + 1, 0, valore_letto, Bp2_selezionata, 4)
 
@@ -166,8 +165,8 @@ Partial Module CalibrationLoader
                                 oggetto_corrente.riga(2),
                                 oggetto_corrente.BytesSingolaVar, oggetto_corrente.Signed))
 
-                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, k1, k, CInt(vettoreLetto))
-                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, k1, k, CInt(vettoreLetto))
+                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(indice_chart, k1, k, RawToInt32(vettoreLetto))
+                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(indice_chart, k1, k, RawToInt32(vettoreLetto))
 
                 WriteRangeCell(indice_chart, k1, k, valore_letto, Bp2_selezionata, 2)
 
