@@ -80,14 +80,15 @@ Partial Module CalibrationLoader
 
                 'calcola indirizzo relativo inizio misura
                 If (Not ((ReadUnsignedValue(EcuIndex, riga1, riga1.byte_inizio.QByte + i * riga1.BytesSingolaVar, AppContext.AppState.GridStates(EcuIndex).Base.Devicename, AppContext.AppState.GridStates(EcuIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), valBp1, leggiDaEcu)))) Then
+                    Continue For
                 End If
 
                 ' Axis values are converted with the shared object's riga(3). Cells below use the
                 ' parent's riga(2).
                 valoreReale = ConvertRawToValue(valBp1, riga1.riga(3), riga1.BytesSingolaVar, riga1.Signed)
 
-                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, 0, i + 1, CInt(valBp1))
-                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, 0, i + 1, CInt(valBp1))
+                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, 0, i + 1, RawToInt32(valBp1))
+                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, 0, i + 1, RawToInt32(valBp1))
                 Call WriteRangeCell(EcuIndex, 0, i + 1, valoreReale, indice_parent, 3)
 
             Next
@@ -101,12 +102,13 @@ Partial Module CalibrationLoader
 
                 'calcola indirizzo relativo inizio misura
                 If (Not ((ReadUnsignedValue(EcuIndex, riga2, riga2.byte_inizio.QByte + i * riga2.BytesSingolaVar, AppContext.AppState.GridStates(EcuIndex).Base.Devicename, AppContext.AppState.GridStates(EcuIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), valBp2, leggiDaEcu)))) Then
+                    Continue For
                 End If
 
                 valoreReale = ConvertRawToValue(valBp2, riga2.riga(3), riga2.BytesSingolaVar, riga2.Signed)
 
-                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, i + 1, 0, CInt(valBp2))
-                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, i + 1, 0, CInt(valBp2))
+                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, i + 1, 0, RawToInt32(valBp2))
+                Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, i + 1, 0, RawToInt32(valBp2))
                 Call WriteRangeCell(EcuIndex, i + 1, 0, valoreReale, indice_parent, 4)
 
             Next
@@ -135,10 +137,9 @@ Partial Module CalibrationLoader
 
                     valoreReale = ConvertRawToValue(Value, .riga(2), .BytesSingolaVar, .Signed)
 
-                    ' CInt on a UInt64 throws OverflowException above Int32.MaxValue, and nothing
-                    ' here catches it. Raw values must fit in an Int32.
-                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, x, y, CInt(Value))
-                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, x, y, CInt(Value))
+                    ' Raw values are passed to the display as their low 32 bits.
+                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, x, y, RawToInt32(Value))
+                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, x, y, RawToInt32(Value))
                     Call WriteRangeCell(EcuIndex, x, y, valoreReale, indice_parent, 2)
 
                 Next
@@ -369,9 +370,9 @@ Partial Module CalibrationLoader
                     End Try
 
                     valoreReale = ConvertRawToValue(Value, .riga(2), .BytesSingolaVar, .Signed)
-                    ' Raw values must fit in an Int32 here too, or CInt throws.
-                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, x, y, CInt(Value))
-                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, x, y, CInt(Value))
+                    ' Raw values are passed to the display as their low 32 bits.
+                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(EcuIndex, x, y, RawToInt32(Value))
+                    Call AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_default(EcuIndex, x, y, RawToInt32(Value))
                     Call WriteRangeCell(EcuIndex, x, y, valoreReale, indice_parent, 2)
 
                 Next
@@ -464,6 +465,11 @@ Partial Module CalibrationLoader
         End If
 
     End Sub
+
+    ' Reinterpreta i 32 bit bassi del valore grezzo come Integer.
+    Private Function RawToInt32(ByVal v As UInt64) As Integer
+        Return BitConverter.ToInt32(BitConverter.GetBytes(CUInt(v And &HFFFFFFFFUL)), 0)
+    End Function
 
 #End Region
 
