@@ -17,7 +17,7 @@ Partial Module CalibrationLoader
         'Attributi dependenti dal tool
         strXml = strXml.Replace("{creator_version}", MainApp.AppShell.Application.Info.Version.ToString)
         strXml = strXml.Replace("{creator}", MainApp.AppShell.Application.Info.ProductName)
-        strXml = strXml.Replace("{name}", CalName)
+        strXml = strXml.Replace("{name}", System.Security.SecurityElement.Escape(CalName))
         strXml = strXml.Replace("{system_short_name}", "information-not-available")
         strXml = strXml.Replace("{instance_tree_short_name}", "")
         strXml = strXml.Replace("{a2l_file_name}", "")
@@ -40,8 +40,8 @@ Partial Module CalibrationLoader
         Dim TmpFilename As String = System.IO.Path.GetTempFileName
         'Salvataggio della calibrazione in xml compatto
         CalibrationFileExporter.FileCalibrazione.SalvaCalibrazioneXml(indice, TmpFilename, "", True, False, False, True, True, True, True, False, Nothing, -1, Nothing, True, True)
-        ' If any step below throws, building stops there. The temp file is still deleted, and the
-        ' template is written with only the instances appended so far.
+        ' If any step below throws, building stops there. The temp file is still deleted, the
+        ' error is shown, and no file is written.
         Try
             ' Ten-space indent prefixed to every generated line, so the blocks sit at the
             ' template's nesting depth.
@@ -103,7 +103,7 @@ Partial Module CalibrationLoader
                         ' Every character becomes a numeric reference, so padding spaces and
                         ' markup characters reach the file literally. For example, "AB " becomes
                         ' "&#65;&#66;&#32;".
-                        strCodes = strCodes & "&#" & Asc(strname.Substring(j, 1)).ToString.Trim & ";"
+                        strCodes = strCodes & "&#" & AscW(strname.Substring(j, 1)).ToString.Trim & ";"
 
                     Next
 
@@ -144,10 +144,10 @@ Partial Module CalibrationLoader
 
                 StrXMLImpl.Append(Environment.NewLine)
                 StrXMLImpl.Append(strPad & "<SW-INSTANCE>" & Environment.NewLine)
-                StrXMLImpl.Append(strPad & vbTab & "<SHORT-NAME>" & calnome & "</SHORT-NAME>" & Environment.NewLine)
+                StrXMLImpl.Append(strPad & vbTab & "<SHORT-NAME>" & System.Security.SecurityElement.Escape(calnome) & "</SHORT-NAME>" & Environment.NewLine)
                 StrXMLImpl.Append(strPad & vbTab & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
                 StrXMLImpl.Append(strPad & vbTab & "<SW-VALUE-CONT>" & Environment.NewLine)
-                StrXMLImpl.Append(strPad & vbTab & vbTab & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & Convert.ToString(irow("Var_Unit")) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                StrXMLImpl.Append(strPad & vbTab & vbTab & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & System.Security.SecurityElement.Escape(Convert.ToString(irow("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
                 StrXMLImpl.Append(strPad & vbTab & vbTab & "<SW-VALUES-PHYS>" & Environment.NewLine)
 
                 Select Case calvltype
@@ -158,7 +158,7 @@ Partial Module CalibrationLoader
                         StrXMLImpl.Append(strPad & vbTab & vbTab & vbTab & "<VT xml:space="" preserve"">" & CalneZa.StringModule.PULISCI_STRINGA_PER_XML(Convert.ToString(irow("Var_Value"))) & "</VT>" & Environment.NewLine)
 
                     Case Else
-                        StrXMLImpl.Append(strPad & vbTab & vbTab & vbTab & "<V>" & Convert.ToString(irow("Var_Value")) & "</V>" & Environment.NewLine)
+                        StrXMLImpl.Append(strPad & vbTab & vbTab & vbTab & "<V>" & System.Security.SecurityElement.Escape(Convert.ToString(irow("Var_Value"))) & "</V>" & Environment.NewLine)
 
                 End Select
 
@@ -427,13 +427,14 @@ Partial Module CalibrationLoader
             Next
 
         Catch ex As Exception
-
+            If System.IO.File.Exists(TmpFilename) Then System.IO.File.Delete(TmpFilename)
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Exit Sub
         End Try
 
         'Salvataggio su disco
         If System.IO.File.Exists(TmpFilename) Then System.IO.File.Delete(TmpFilename)
-        ' The instances are inserted after the temp file is gone, so they are inserted even when
-        ' building stopped early.
+        ' The instances are inserted after the temp file is gone.
         strXml = strXml.Replace("{instances}", StrXMLImpl.ToString)
 
         Try
