@@ -22,7 +22,7 @@ Partial Module CalibrationLoader
       Dim addr As ULong
       Dim err As Boolean, t As Double, cnt As Integer
       Dim Bufferinviato() As Byte
-      Dim GiàAvvisatoUpdateMappe As Boolean = True
+      Dim GiàAvvisatoUpdateMappe As Boolean = False
 
       ' Chunks are capped at 8 bytes. When the whole buffer fits in one chunk, it is sent with a
       ' single write call.
@@ -147,7 +147,7 @@ Partial Module CalibrationLoader
                                  ' Resetting t after a map reload restarts the 500 ms window, so
                                  ' the loop can run longer than 500 ms in total.
                                  t = My.Computer.Clock.TickCount
-                                 GiàAvvisatoUpdateMappe = False
+                                 GiàAvvisatoUpdateMappe = True
                               End If
                            End If
                         End If
@@ -235,19 +235,21 @@ Partial Module CalibrationLoader
 
    Public Function TryReadBufferByte(ByVal tIndex As Integer, ByVal RTDuploadIndex As Long, ByRef vByte As Byte) As Boolean
 
-      ' An index equal to num_bytes_tabella passes this check.
-      If RTDuploadIndex > AppContext.AppState.GridStates(tIndex).Base.num_bytes_tabella Then
+      ' Indices from num_bytes_tabella upward are rejected.
+      If RTDuploadIndex >= AppContext.AppState.GridStates(tIndex).Base.num_bytes_tabella Then
          TryReadBufferByte = False
          Exit Function
       End If
 
-      ' An exception from the buffer access is logged and swallowed. The function still returns
-      ' True, with vByte set to 0.
+      ' An exception from the buffer access is logged, and the function returns False with vByte
+      ' set to 0.
       Try
          vByte = AppContext.AppState.DeviceRuntimeBuff(tIndex, RTDuploadIndex)
       Catch ex As Exception
          SuperDebugPrint(ex.Message)
          vByte = 0
+         TryReadBufferByte = False
+         Exit Function
       End Try
 
       TryReadBufferByte = True
@@ -284,9 +286,11 @@ Partial Module CalibrationLoader
       DownloadTableRange = DownloadInChunks(tindex, AppContext.AppState.GridStates(tindex).Base.Devicename, addr, lunghezza, BlockSizePerGROUP, True, buf)
 
       ' buf is 1-based: buf(j) goes to offset AddressStartGet + j - 1.
-      For j = 1 To UBound(buf)
-         AppContext.AppState.DeviceRuntimeBuff(tindex, AddressStartGet + j - 1) = buf(j)
-      Next j
+      If DownloadTableRange Then
+         For j = 1 To UBound(buf)
+            AppContext.AppState.DeviceRuntimeBuff(tindex, AddressStartGet + j - 1) = buf(j)
+         Next j
+      End If
    End Function
 
    ''' <summary>
