@@ -479,7 +479,8 @@ Partial Module CalibrationLoader
 
                     ' Leaving here returns False. No S-record or HEX file is written when the
                     ' range selection is cancelled or fails.
-                    Exit Function
+                    ris = True
+                    Exit Select
 
                 End If
 
@@ -523,6 +524,10 @@ Partial Module CalibrationLoader
                         ris = True
 
                     End If
+
+                Else
+
+                    ris = True
 
                 End If
 
