@@ -129,6 +129,13 @@ Partial Module CalibrationLoader
                 Dim insiemeRowsExportabili() As DataRow = New DataRow() {}
                 AppState.CalibEditors(CalIndex).CalibECTDevicesXMLClassObj.ricavaInsiemi_download_upload_editable_exportable(SelRowsSingleIndex, 1, insiemeCaricamentoDownload, insiemeCaricamentoUpload, insiemeRowsEditabili, insiemeRowsExportabili)
 
+                If insiemeRowsEditabili.Length = 0 Then
+                    DeviceHelper.AnnullaCalibrazione(AppState.CalibEditors(CalIndex))
+                    DataSetSingleIndex.Dispose()
+                    TableSession.ResetTable(CalIndex)
+                    Exit Sub
+                End If
+
                 ' Provisional values from the first editable row. They are replaced at 163 by
                 ' those of the selected row.
                 AppState.GridStates(CalIndex).Base.DD_PageSize = AppState.CalibEditors(CalIndex).servernodeslist(0).ECTCommObj.PageSizeFromOpenedDatabase(insiemeRowsEditabili(0), "", PausaFlag_Y)
