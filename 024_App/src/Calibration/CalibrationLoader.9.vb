@@ -292,7 +292,7 @@ Partial Module CalibrationLoader
                             IsolaPartiNomeTabella(costante, nome_tabella, DATA_tabella, ora_tabella)
                         Else
                             CalibrationCleanup.DeviceHelper.ResetEditor(AppContext.AppState.CalibEditors(indice_canale))
-                            Dim devicenamelst() As String = {Str(AppContext.AppState.GridStates(indice_canale).Base.Devicename)}
+                            Dim devicenamelst() As String = {CStr(AppContext.AppState.GridStates(indice_canale).Base.Devicename)}
                             MessageModule.MessageBoxHelper.ShowMessage(MainApp.AppShell.MainWindowHolder.frmMDI,
                                                                        AppConstants.VectorDisplayHost.MessageTitle,
                                                                        AppConstants.VectorDisplayHost.CasVarBin,
