@@ -71,6 +71,14 @@ Partial Module CalibrationLoader
         End If
         Dim ReadCorrectly As Boolean = DownloadInChunks(indice_form, AppContext.AppState.GridStates(indice_form).Base.Devicename,
                Address_in_bytes_1based, num_bytes_lunghezza_area_memoria, dimensione_pacchetto, True, bytes_nvramVAR_1based)
+        If Not ReadCorrectly Then
+            AppContext.AppState.CalibEditors(indice_form).servernodeslist(0).ECTCommObj.MessaggioProblemaComunicazione(AppContext.AppState.GridStates(indice_form).Base.Devicename,
+                                AppConstants.VectorDisplayHost.MenuDatabase, AppContext.AppState.SelectedLanguage,
+                                EvneZa.VoceDiDatabaseMenu(AppConstants.VectorDisplayHost.MenuDatabase, "CommunicationErrorMessages",
+                                "DETAILED_ERROR_CalibrationVariable",
+                                AppContext.AppState.MenuLanguageColumn, Nothing), False)
+            Return False
+        End If
         Dim CorrispondentEqual As Boolean = True
         Dim i As Integer
         For i = 1 To num_bytes_lunghezza_area_memoria Step 1
@@ -94,6 +102,7 @@ Partial Module CalibrationLoader
         End If
         Dim ReadCorrectly As Boolean = DownloadInChunks(indice_form, AppContext.AppState.GridStates(indice_form).Base.Devicename, _
                Address_in_bytes_1based, num_bytes_lunghezza_area_memoria, dimensione_pacchetto, True, bytes_nvramVAR_1based)
+        If Not ReadCorrectly Then Exit Sub
 
         Dim CorrispondentEqual As Boolean = True
         Dim i As Integer
