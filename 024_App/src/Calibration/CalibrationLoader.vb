@@ -292,10 +292,10 @@ Partial Module CalibrationLoader
             ' ReadCachedByte.
             If AppContext.AppState.CalibEditors(indice_master_ecu).servernodeslist(0).ECTCommObj.DevIDVAR(nome_dispositivo).LSBMSB = True Then
                 indicei_inizio = 0
-                indicei_fine = (objdesc.BytesSingolaVar - 1)
+                indicei_fine = (bytes - 1)
                 indicei_passo = +1
             Else
-                indicei_inizio = (objdesc.BytesSingolaVar - 1)
+                indicei_inizio = (bytes - 1)
                 indicei_fine = 0
                 indicei_passo = -1
             End If
