@@ -420,9 +420,9 @@ Partial Module ComparisonHelpers
 
                         '*************************************************************
                         If valuesOk Then
-                            ' Set only when an iteration lands on lastOffset with every read so
-                            ' far successful; both objects are then marked.
-                            If byteOffset = lastOffset Then
+                            ' Set only on the last step of the loop with every read so far
+                            ' successful; both objects are then marked.
+                            If byteOffset + varStep > lastOffset Then
                                 AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).GiaLetto = True
                                 AppState.CalibrationGlobals.Calibrations(compareIndex).OGGETTI_ARRAY(foundIndex).GiaLetto = True
                             End If
