@@ -75,6 +75,7 @@ Partial Module ComparisonHelpers
             ' matches none of the branches.
             AppForms.AppRoot.MainForms.MainWindow.Compare2.ToolTipText = AppForms.AppRoot.MainForms.MainWindow.StatusBar.Items(2).Text
 
+            AppForms.AppRoot.MainForms.MainWindow.StatusBar.Items(2).Visible = True
             AppForms.AppRoot.MainForms.MainWindow.Compare2.Visible = True
 
         End If
