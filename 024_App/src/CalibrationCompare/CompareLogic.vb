@@ -413,7 +413,7 @@ Partial Module CompareLogic
                 ' forzaAspetto is True only when an earlier pass coloured the tree and compare is
                 ' now off, so rows under collapsed groups are reset too. ClearDirtyCompare then
                 ' drops the flag, and UpdateComparisonColumns sets it again on every pass.
-                UpdateComparisonColumns(indice_calibrazione, CalibEditors(indice_calibrazione).ElencoGruppiEOggettiTreeDEV.Nodes.Item(0), If(GridStates(indice_calibrazione).confronto_sporcato And (GridStates(indice_calibrazione).finestra_confronto = -1 Or GridStates(indice_calibrazione).memberCompareMode <> 0), True, False))
+                UpdateComparisonColumns(indice_calibrazione, CalibEditors(indice_calibrazione).ElencoGruppiEOggettiTreeDEV.Nodes.Item(0), If(GridStates(indice_calibrazione).confronto_sporcato And (GridStates(indice_calibrazione).finestra_confronto = -1 Or GridStates(indice_calibrazione).memberCompareMode = 0), True, False))
                 ClearDirtyCompare(indice_calibrazione)
             End If
         End If
@@ -1679,6 +1679,7 @@ Partial Module CompareLogic
                 MainApp.AppShell.MainWindowHolder.frmMDI.Compare2.Image = AppConstants.VectorDisplayHost.CompareImageList.Images(0)
             End If
             MainApp.AppShell.MainWindowHolder.frmMDI.Compare2.ToolTipText = MainApp.AppShell.MainWindowHolder.frmMDI.StatusBar.Items(2).Text
+            MainApp.AppShell.MainWindowHolder.frmMDI.StatusBar.Items(2).Visible = True
             MainApp.AppShell.MainWindowHolder.frmMDI.Compare2.Visible = True
         End If
 
@@ -1712,13 +1713,18 @@ Partial Module CompareLogic
 
         Dim ProcediConConfronto As Boolean = True
         ' A TabelType 1 destination is only written after this client gets the lock, write enable
-        ' is on and the table map opens. If any of these steps fails, nothing is copied and only
-        ' the window state is restored.
+        ' is on and the table map opens. If any of these steps fails, nothing is copied, a lock
+        ' already taken is released, and the window state is restored.
         If GridStates(IndiceDestinazione).Base.TabelType = 1 Then
             ProcediConConfronto = False
             If CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj.SCO_Client_LockForMe() = 1 Then
                 CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj.SCO_EnWren()
-                If DeviceAccess.DeviceAccessor.OpenTableMap(IndiceDestinazione, GridStates(IndiceDestinazione).Base.Devicename, GridStates(IndiceDestinazione).Base.Calibration1BasedIndex, GridStates(IndiceDestinazione).Base.ContenutoCampoPerAperturaMappa, GridStates(IndiceDestinazione).Base.IndirizzoAssolutoWwTabSelezionata, MappaRichiesta, False) Then ProcediConConfronto = True
+                If DeviceAccess.DeviceAccessor.OpenTableMap(IndiceDestinazione, GridStates(IndiceDestinazione).Base.Devicename, GridStates(IndiceDestinazione).Base.Calibration1BasedIndex, GridStates(IndiceDestinazione).Base.ContenutoCampoPerAperturaMappa, GridStates(IndiceDestinazione).Base.IndirizzoAssolutoWwTabSelezionata, MappaRichiesta, False) Then
+                    ProcediConConfronto = True
+                Else
+                    CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj.SCO_DisWren()
+                    CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj.SCO_Client_UnLockForMe()
+                End If
             End If
         End If
 
@@ -1771,7 +1777,7 @@ Partial Module CompareLogic
                                     End If
                                 End If
                             Case 1
-                                If VariabiliFormule.ContainsKey(CalibrationParams(IndiceOrigine, k).FactoryName) Then
+                                If VariabiliFormule IsNot Nothing AndAlso VariabiliFormule.ContainsKey(CalibrationParams(IndiceOrigine, k).FactoryName) Then
                                     If Not CompareObjectAt(IndiceOrigine, False, k, IDX_ITEM_TROVATO) Then
                                         If IDX_ITEM_TROVATO > -1 Then
                                             If CanCopyObjectValues(IndiceOrigine, GridStates(IndiceOrigine).finestra_confronto, k, IDX_ITEM_TROVATO) Then
