@@ -349,9 +349,6 @@ Module ApplicationModule
         App.Calibration.CalibrationGridHelper.ShowHiddenNodes = False
         SharedData.Salva_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "Editor_Collector_Groups", "Enabled", "0", , False)
     End Select
-    ' Whatever the stored Editor_Collector_Groups value was, ShowHiddenNodes ends up True after
-    ' this line. The Select above only decides whether the key gets rewritten.
-    App.Calibration.CalibrationGridHelper.ShowHiddenNodes = True
   End Sub
 
 
