@@ -208,13 +208,13 @@ Module CalibrationWorkspace
                                 .AcceptChanges()
                             Else
                                 ' This keeps the list at ten entries. When it holds exactly 10
-                                ' rows, the table is sorted by Date descending and its first row
+                                ' rows, the table is sorted by Date ascending and its first row
                                 ' is deleted before the new row is added. The test is "= 10", so a
                                 ' file that already holds more rows is not trimmed here.
                                 If .Rows.Count = 10 Then
                                     With US_Workspace.Tables("CalibrationContents")
                                         Dim tdt As Data.DataTable = US_Workspace.Tables("CalibrationContents")
-                                        DataSetUtilitiesModule.SortDataTable(tdt, "Date", " DESC")
+                                        DataSetUtilitiesModule.SortDataTable(tdt, "Date", " ASC")
                                         DataSetUtilitiesModule.CopyTables(tdt, US_Workspace.Tables("CalibrationContents"), "")
                                     End With 'US_Workspace.Tables("CalibrationContents")
                                     .Rows(0).Delete()
