@@ -27,6 +27,7 @@ Namespace CalibrationEditor2
       If App.Calibration.CalibrationGridHelper.IsEditingBPs(m) = False Then
         If BpDiCurr_row_index < App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o) Then
           AppState.CalibrationGlobals.CalibrationMenus(m).Grid_Filter.SetCurrentCellCoordinates(o, App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o), BpDiCurr_col_index)
+          BpDiCurr_row_index = App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o)
         End If
         If BpDiCurr_col_index < App.Calibration.CalibrationGridHelper.GetFirstBp1Visible(m, o) Then
           AppState.CalibrationGlobals.CalibrationMenus(m).Grid_Filter.SetCurrentCellCoordinates(o, BpDiCurr_row_index, App.Calibration.CalibrationGridHelper.GetFirstBp1Visible(m, o))
@@ -326,7 +327,7 @@ Namespace CalibrationEditor2
 
             XFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamXIndex), RigaClass).Format
             XVarName = CType(OBJECTNode.riga(ParamXIndex), RigaClass).VarName
-            XImpVar = CType(OBJECTNode.riga(ParamXIndex), RigaClass).VarName
+            XImpVar = CType(OBJECTNode.riga(ParamXIndex), RigaClass).Unita
 
             'ROW AXES
             ReDim XvetConversionOriginal(Math.Abs(Bp1finale - Bp1iniziale))
@@ -372,7 +373,7 @@ Namespace CalibrationEditor2
               myconv_temp_YVar = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex).Scaling.Clone, GallaNor.ScaleConverter)
               YFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex), RigaClass).Format
               YVarName = CType(OBJECTNode.riga(ParamYIndex), RigaClass).VarName
-              YImpVar = CType(OBJECTNode.riga(ParamYIndex), RigaClass).VarName
+              YImpVar = CType(OBJECTNode.riga(ParamYIndex), RigaClass).Unita
 
               ReDim YvetConversionOriginal(Math.Abs(Bp2finale - Bp2iniziale))
 
