@@ -26,7 +26,7 @@ Namespace CalibrationEditor2
                     ' With only the 2D chart shown, StripRC 2 re-enables BUTTON12 and clears the
                     ' 2D flag. Any other StripRC leaves the chart as is, disables BUTTON13 and
                     ' returns.
-                    If CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
+                    If OldI >= 0 AndAlso CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
                         Dim o As ToolStripItem
                         o = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON12")
                         ToolbarItemHelper.SetToolbarItemEnable(o)
@@ -40,7 +40,7 @@ Namespace CalibrationEditor2
                 Else
                     ' With both the grid and the 2D chart shown, StripRC 2 disables BUTTON12 and
                     ' clears the 2D flag before the toggle below runs.
-                    If CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
+                    If OldI >= 0 AndAlso CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
                         Dim o As ToolStripItem
 
                         o = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON12")
@@ -70,9 +70,9 @@ Namespace CalibrationEditor2
 
             ' If the 2D chart is hidden or StripRC is not 3, it is shown with StripRC 3. If it is
             ' shown with StripRC 3, it is hidden and BUTTON04 follows the read-only flag.
-            If Not CalibrationGridHelper.Is2DChartVisible(Form_index) Or CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC <> 3 Then
+            If Not CalibrationGridHelper.Is2DChartVisible(Form_index) OrElse OldI < 0 OrElse CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC <> 3 Then
                 'metto i pulsanti da premuto a premibile, solo se sono nel menù tab a sinistra oppure se il pulsante è disattivato
-                CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 3
+                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 3
                 ChartModeManager.Calib_Form_EnableButton(Form_index)
                 Old = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON11")
                 ToolbarItemHelper.SetToolbarItemEnable(Old)
@@ -395,9 +395,9 @@ Namespace CalibrationEditor2
 
                 CalibrationLoader.ResetCalibrationView(Form_index)
             Catch ex As Exception
-                ' Exceptions are only printed. Err is left as it was, so callers carry on as if
-                ' loading had succeeded.
+                ' Exceptions are printed and Err is set, so callers skip their closing steps.
                 CommonModuleAC.SuperDebugPrint(ex.Message)
+                Err = True
             End Try
         End Sub
 
