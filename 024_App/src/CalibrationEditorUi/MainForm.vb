@@ -176,7 +176,7 @@ Friend Class MainForm
         ' move or resize end. Any open CalibrationCategoryChoiceMenu is closed, and the active
         ' window index is reset to -1.
         WorkspaceStorage.ExportWorkspace()
-        For Each nm In My.Application.OpenForms
+        For Each nm In My.Application.OpenForms.Cast(Of Form)().ToList()
             If nm.Name = "CalibrationCategoryChoiceMenu" Then
                 CalibrationWindowModule.ActiveWindowIndex = -1
                 nm.Close()
@@ -229,6 +229,7 @@ Friend Class MainForm
         If index > -1 Then
             Dim modulo As New DalmeTra.Opener(index)
             modulo.ShowDialog(Me)
+            modulo.Dispose()
         End If
     End Sub
 
@@ -238,6 +239,7 @@ Friend Class MainForm
         If index > -1 Then
             Dim modulo As New DalmeTra.Opener(index)
             modulo.ShowDialog(Me)
+            modulo.Dispose()
         End If
     End Sub
     Private Sub newmaplearnmenu2_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles newmaplearnmenu2.Click
@@ -246,6 +248,7 @@ Friend Class MainForm
         If index > -1 Then
             Dim modulo As New DalmeTra.Opener(index)
             modulo.ShowDialog(Me)
+            modulo.Dispose()
         End If
     End Sub
     Private Sub un_MainKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
