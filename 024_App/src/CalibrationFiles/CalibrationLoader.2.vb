@@ -994,7 +994,7 @@ Partial Module CalibrationLoader
                     Dim testDevBinaryCDFX As String = ""
                     Dim testDescBinaryCDFX As String = ""
 
-                    Select Case System.IO.Path.GetExtension(filecaliba)
+                    Select Case System.IO.Path.GetExtension(filecaliba).ToUpper
 
                         Case ".TABX", ".LRNX", ".ECFX"
                             'cerco device&desc nella lista
@@ -1077,6 +1077,7 @@ Partial Module CalibrationLoader
                                             End If
 
                                             Dim mychoice_IndexZeroBase As Integer = CInt(Val(SearchDialogSecondoUpload.My_Record(0)("AbsoluteIndex")))
+                                            SearchDialogSecondoUpload.Dispose()
 
                                             If mychoice_IndexZeroBase = 0 Then
                                                 ' After a switch, MyCalibrationDataTable is reloaded
