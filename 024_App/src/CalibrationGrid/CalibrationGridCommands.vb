@@ -81,10 +81,11 @@ Namespace CalibrationGrid
             ' KeyJustPushedInEditor calls both routines, so keyboard shortcuts are blocked by it
             ' too.
             If CalibrationLoader.IsTreeLoaded Then Exit Sub
-            CalibrationLoader.IsTreeLoaded = True
 
             Dim Indice_oggetto As Int32 = AppState.GridStates(controlInt32).indice_oggetto
             If Indice_oggetto = 0 Then Exit Sub
+
+            CalibrationLoader.IsTreeLoaded = True
 
             Select Case Name
                 Case "BUTTON01"
@@ -1666,9 +1667,11 @@ Namespace CalibrationGrid
 
                 Try
                     TempfileName = System.IO.Path.GetTempFileName()
+                    Dim FileTemporaneoVuoto As String = TempfileName
                     ' The .RTF name reuses the unique base name that GetTempFileName produced, in
                     ' the same temp directory.
                     TempfileName = System.IO.Path.GetDirectoryName(TempfileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(TempfileName) & ".RTF"
+                    System.IO.File.Delete(FileTemporaneoVuoto)
 
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
@@ -1698,6 +1701,12 @@ Namespace CalibrationGrid
 
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
+                    Finally
+                        Try
+                            System.IO.File.Delete(TempfileName)
+                        Catch ex As Exception
+                            SuperDebugPrint(ex.Message)
+                        End Try
                     End Try
 
                 End If
@@ -2503,6 +2512,9 @@ Namespace CalibrationGrid
             AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = False
             DeviceViewController.vqVsMvJ6Ux(controlInt32)
             AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = StatoMenu
+
+            ' A cancelled close keeps the editor's communication objects and the server open.
+            If Annulla Then Exit Sub
 
             AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.Dispose()
             AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj.Dispose()
