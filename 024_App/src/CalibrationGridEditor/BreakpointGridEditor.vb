@@ -338,14 +338,14 @@ Module BreakpointGridEditor
             ' A step is asked for only when more than one breakpoint is inserted. Otherwise delta
             ' stays 0.
             If nr_nuovi_bp > 1 Then
-                max_delta = fondo_scala_2 - valore_input / (nr_nuovi_bp - 1)
+                max_delta = (fondo_scala_2 - valore_input) / (nr_nuovi_bp - 1)
                 '
                 Do
                     delta = Val(MessageService.ShowInputMessage(AppRoot.MainForms.MainWindow, ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, 18, New String() {" (max = " & StringModule.NUM_to_STRINGA_decimali_significativi(max_delta, CShort(3), ".") & ")"}, "", "1234567890.-", ok_chiuso_delta, False))
                     If ok_chiuso_delta Then
                         Exit Sub
                     End If
-                Loop While (valore_input < fondo_scala_1 Or valore_input > fondo_scala_2)
+                Loop While (valore_input + (nr_nuovi_bp - 1) * delta < fondo_scala_1 Or valore_input + (nr_nuovi_bp - 1) * delta > fondo_scala_2)
             End If
         End If
 
@@ -566,7 +566,7 @@ Module BreakpointGridEditor
             ' alone, and so is the corner cell, since row 0 never equals the first visible row.
             If val_bp1 = indice_parziale_bp2 Then
                 For i = 1 To val_bp1 - 1
-                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp1Count - 1
+                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp1Count
                         ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, val_bp1, j)
                     Next
                 Next
@@ -574,7 +574,7 @@ Module BreakpointGridEditor
         Else ' eliminazione di una colonna (BP2)
             If val_bp2 = indice_parziale_bp1 Then
                 For i = 1 To val_bp2 - 1
-                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp2Count - 1
+                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp2Count
                         ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, j, i) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, j, val_bp2)
                     Next
                 Next
@@ -1391,8 +1391,8 @@ Module BreakpointGridEditor
             nr_colonne = CInt((1 + bp_upper_address - bp_lower_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
             nr_righe = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
         Else                                                      'vettore monodimensionale
-            nr_colonne = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
-            nr_righe = 1
+            nr_colonne = 1
+            nr_righe = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
         End If
 
         'riga
@@ -1749,6 +1749,8 @@ Module BreakpointGridEditor
             End Select
 
         End With
+
+        dgvFromArrayView.Dispose()
 
         Return update_xyz
 
