@@ -241,7 +241,7 @@ Module WorkspaceStorage
                                                     If (.Rows.Count = 10) Then
                                                         Dim datetabella1 As System.Data.DataTable
                                                         datetabella1 = recentSet.Tables("CalibrationContents")
-                                                        SortDataTable(datetabella1, "Date", " DESC")
+                                                        SortDataTable(datetabella1, "Date", " ASC")
                                                         CopyTables(datetabella1, recentSet.Tables("CalibrationContents"))
                                                         ' Delete on a row that has been through
                                                         ' AcceptChanges only marks it deleted; the
@@ -453,8 +453,12 @@ Module WorkspaceStorage
     ''' </summary>
     Public Function AddCalibrationEntry(ByVal Index As Integer, ByVal FileCalibratioName As String, ByVal DeviceName As String, ByVal DeviceDescription As String, ByVal Category As Integer, ByVal Mode As Integer, ByVal CalibrationType As String, ByVal CalibrationIndex As Integer, ByVal CalibrationObjectIndex As Integer) As Boolean
         ApplicationState.CalibrationWindowModule.IsCalibrationLocked = True
-        Dim result As Boolean = LoadCalibrationEntry(Index, FileCalibratioName, DeviceName, DeviceDescription, Category, Mode, CalibrationType, CalibrationIndex, CalibrationObjectIndex)
-        ApplicationState.CalibrationWindowModule.IsCalibrationLocked = False
+        Dim result As Boolean
+        Try
+            result = LoadCalibrationEntry(Index, FileCalibratioName, DeviceName, DeviceDescription, Category, Mode, CalibrationType, CalibrationIndex, CalibrationObjectIndex)
+        Finally
+            ApplicationState.CalibrationWindowModule.IsCalibrationLocked = False
+        End Try
         Return result
     End Function
     ''' <summary>
