@@ -155,9 +155,9 @@ Module ChannelAnimator
                                                 CalibrationGlobals.Calibrations(i).ChartVar_ValidAnimationPoint = True
                                                 ' For 7 and 67 the interval search stores its hit on
                                                 ' the Bp2 (row) axis, so the 2D chart takes the Bp2
-                                                ' values rather than Bp1.
-                                                If CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_Val <> CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp2_Val Then
-                                                    CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_Val = CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp2_Val
+                                                ' breakpoint, while the reading itself is in Bp1.
+                                                If CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_Val <> CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp1_Val Then
+                                                    CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_Val = CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp1_Val
                                                 End If
                                                 If CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_BP <> CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp2_BP Then
                                                     CalibrationGlobals.Calibrations(i).ChartVar_animated_2D_BP = CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp2_BP
@@ -276,7 +276,7 @@ Module ChannelAnimator
                             If CalibrationGlobals.Calibrations(i).FormLoaded Then
 
                                 If CalibrationGlobals.Calibrations(i).extern_animation_activeVar Then
-                                    CalibrationGridHelper.HighlightLastFoundCell(i, tab_obj_ind)
+                                    CalibrationGridHelper.HighlightLastFoundCell(i, CalibrationGlobals.Calibrations(i).indice_oggetto)
                                 End If
 
                                 ' The next successful read turns "no" into "", which forces a
@@ -399,14 +399,14 @@ Module ChannelAnimator
                 If CalibrationGlobals.Calibrations(i).CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(AppRoot.MainForms.MainWindow, ApplicationModule.RemoteDeviceManagement, ApplicationModule.CurrentAlterDevice, ds, device_path, xml_loaded, 0, False, False, 0, 0, Not ApplicationModule.IsDirty, False, False, False) Then
                     CalibrationGlobals.Calibrations(i).CanaliAnimazioni(canale_animazione).VarAddressAndSize.CalcolaIndirizzoASize(CalibrationGlobals.Calibrations(i).ECTCommObj, CalibrationGlobals.Calibrations(i).CanaliAnimazioni(canale_animazione).DbMisBasePuro_get, CalibrationEditorModule.IsOnline, factory_name, 0)
                     Dim dt As DataTable = ds.Tables("Channels")
-                    Dim rows() As DataRow
+                    Dim rows() As DataRow = New DataRow() {}
                     If elf_oriented Then
                         Dim filtro As String = "(FactoryName = '" & factory_name.Replace("'", "''") & "') AND (Address <> '')"
                         If dt.Columns.Contains("Validated") Then filtro &= " AND (Validated=True)"
                         rows = dt.Select(filtro)
                         CommonModuleAC.RiduciRigheInBaseACase2(rows, "FactoryName", factory_name, True)
                     Else
-                        rows = dt.Select("TabAdr = " & factory_name)
+                        If factory_name <> "" Then rows = dt.Select("TabAdr = " & factory_name)
                     End If
                     ' A channel that is not found, or is ambiguous, turns animation off for this
                     ' table. The DataSet is disposed here because Exit Sub skips the Dispose
@@ -718,6 +718,9 @@ Module ChannelAnimator
         Dim start_bp2 As Integer
         Dim start_bp1 As Integer
         Dim refresh_sw As Boolean
+
+        last_bp2 = CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp2_BP
+        last_bp1 = CalibrationGlobals.Calibrations(i).ChartVar_animated_pre_Bp1_BP
 
         If CalibrationGlobals.Calibrations(i).LastDatoX_Grid(1) <> Format(valore_bp1, "########0" & param_string) _
            Or CalibrationGlobals.Calibrations(i).LastDatoX_Grid(2) <> Format(valore_bp2, "########0" & param_string) _
