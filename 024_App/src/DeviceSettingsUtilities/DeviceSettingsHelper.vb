@@ -102,6 +102,16 @@ Module DeviceSettingsHelper
         SharedData.MemorizzaDeviceCompletoInRegistro(System.IO.Path.GetFileNameWithoutExtension(SharedData.GetDevice_PathAndCompleteName(deviceIndex)))
     End Sub
 
+    Private CachedToastFont As Font
+
+    Private Function GetToastFont() As Font
+        Dim size As Single = GetCustomFontSize
+        If CachedToastFont Is Nothing OrElse CachedToastFont.Size <> size Then
+            CachedToastFont = New Font("Microsoft Sans Serif", size)
+        End If
+        Return CachedToastFont
+    End Function
+
     Public Sub ShowSuccessToast(ByVal message As String)
         ' Comparing with "" also catches Nothing, so no toast appears for a missing message.
         If message = "" Then Exit Sub
@@ -111,7 +121,7 @@ Module DeviceSettingsHelper
         Dim eg As eToastGlowColor = eToastGlowColor.Green
 
 
-        Dim EA As New Font("Microsoft Sans Serif", GetCustomFontSize)
+        Dim EA As Font = GetToastFont()
 
         ToastNotification.ToastBackColor = Color.LightGreen
         ToastNotification.ToastForeColor = Color.Black
@@ -135,7 +145,7 @@ Module DeviceSettingsHelper
         Dim eg As eToastGlowColor = eToastGlowColor.Green
 
 
-        Dim EA As New Font("Microsoft Sans Serif", GetCustomFontSize)
+        Dim EA As Font = GetToastFont()
 
         ToastNotification.ToastBackColor = Color.Orange
         ToastNotification.ToastForeColor = Color.DarkBlue
@@ -158,7 +168,7 @@ Module DeviceSettingsHelper
         Dim eg As eToastGlowColor = eToastGlowColor.Green
 
 
-        Dim EA As New Font("Microsoft Sans Serif", GetCustomFontSize)
+        Dim EA As Font = GetToastFont()
 
         ToastNotification.ToastBackColor = Color.Orange
         ToastNotification.ToastForeColor = Color.DarkBlue
