@@ -10,6 +10,7 @@ Partial Module Chart3DModule
     Dim RedColour As Color = Color.FromArgb(255, 0, 0)
 
     Dim SpareIndex As Integer
+    Dim InAfterPaint As Boolean
 
 
     ''' <summary>
@@ -288,7 +289,7 @@ Partial Module Chart3DModule
             End If
 
 
-            AppContext.AppState.CalibEditors(IndexWindows).Chart3d.Refresh()
+            If Not InAfterPaint Then AppContext.AppState.CalibEditors(IndexWindows).Chart3d.Refresh()
         End With
     End Sub
 
@@ -465,6 +466,7 @@ Partial Module Chart3DModule
             End If
 
             penna.Dispose()
+            brushI.Dispose()
             g.Dispose()
         End With
     End Sub
@@ -551,6 +553,7 @@ Partial Module Chart3DModule
 
         Dim brushI As Brush = New SolidBrush(Color.FromArgb(255, 255, 255, 255))
         g.FillPolygon(brushI, GetCrossPoints(New RectangleF(0, 0, BitmapSize - 1, BitmapSize - 1), spess + 1))
+        brushI.Dispose()
 
         brushI = New SolidBrush(fillColour)
         g.FillPolygon(brushI, GetCrossPoints(New RectangleF(0, 0, BitmapSize - 1, BitmapSize - 1), spess))
@@ -608,7 +611,12 @@ Partial Module Chart3DModule
             Dim IndexWindows As Integer = ownerForm.myWindowIndex
             Dim index_ogg As Integer = AppContext.AppState.GridStates(IndexWindows).indice_oggetto
 
-            UpdateChartLabels(IndexWindows)
+            InAfterPaint = True
+            Try
+                UpdateChartLabels(IndexWindows)
+            Finally
+                InAfterPaint = False
+            End Try
 
             UpdateWatermarks(IndexWindows, index_ogg)
 
