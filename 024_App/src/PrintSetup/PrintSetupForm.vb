@@ -73,15 +73,16 @@ Namespace PrintSetup
                 Count = Count + 1
             End While
 
-            ' Line is still set only when the loop stopped because the page was full, so a
-            ' non-Nothing Line means text remains for another page.
-            If Not Line Is Nothing Then
+            ' Line is still set only when the loop stopped because the page was full; another
+            ' page is needed only if the reader still has text after that.
+            If Not Line Is Nothing AndAlso PrintReader.Peek() >= 0 Then
                 e.HasMorePages = True
             Else
                 e.HasMorePages = False
                 ' The reader is reopened at the end of each pass because the preview dialog runs
                 ' the document again when the user prints from it, and that pass must start from
                 ' the first line.
+                PrintReader.Close()
                 PrintReader = New System.IO.StreamReader(TempFileName)
             End If
         End Sub
@@ -774,6 +775,8 @@ Namespace PrintSetup
             Calibration.Utilities.CalibrationUtilities.IsFileDialogOpen = True
             PrintPreviewDialog1.ShowDialog(My.Forms.MainWindow)
             Calibration.Utilities.CalibrationUtilities.IsFileDialogOpen = OldVal
+            PrintReader.Close()
+            System.IO.File.Delete(TempFileName)
         End Sub
 
         ''' <summary>
