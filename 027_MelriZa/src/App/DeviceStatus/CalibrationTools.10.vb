@@ -22,6 +22,7 @@ Namespace App.DeviceStatus
 
 
             Dim ControlGr = ctrl.CreateGraphics
+            ControlGr.Dispose()
 
             srcwidth = ctrl.Width
             srcheight = ctrl.Height
@@ -68,6 +69,9 @@ Namespace App.DeviceStatus
             ' while its HDC is held.
             dest.ReleaseHdc(hdest)
             bmpCtrl.ReleaseHdc(hsrc)
+            dest.Dispose()
+            bmpCtrl.Dispose()
+            bmpimage.Dispose()
 
 
             Return True
@@ -142,6 +146,7 @@ Namespace App.DeviceStatus
             If RKey Is Nothing Then Return (False)
 
             RVal = CStr(RKey.GetValue("", Nothing))
+            RKey.Close()
             If RVal Is Nothing Then Return (False)
 
             ' A CurVer value such as "Excel.Application.16" splits into three parts, and the third
@@ -219,8 +224,8 @@ Namespace App.DeviceStatus
 
                 ' The first three characters include the dot, so ".mdb" and ".mdx" match on ".md".
                 ' The comparison is case-sensitive, which is why callers upper-case both paths. An
-                ' extension shorter than three characters makes Substring throw.
-                If System.IO.Path.GetExtension(path1).Substring(0, 3) = System.IO.Path.GetExtension(path2).Substring(0, 3) Then
+                ' extension shorter than three characters is compared whole.
+                If Left(System.IO.Path.GetExtension(path1), 3) = Left(System.IO.Path.GetExtension(path2), 3) Then
                     IsSameDatabaseFile = True
                 End If
             End If
