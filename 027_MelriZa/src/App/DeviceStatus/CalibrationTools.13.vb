@@ -231,7 +231,7 @@ Partial Friend Module CalibrationTools
                 ' scaledtype. For Type 1283 (0x0503), scaledtype is 5, which the Select below
                 ' formats as hex in device byte order.
                 Dim selected_type As Integer = CInt(Val(q_selected_rows_brdcom(0)("Type"))) And 255
-                scaledtype = CInt(Val(q_selected_rows_brdcom(0)("Type")) / 256) And 255
+                scaledtype = (CInt(Val(q_selected_rows_brdcom(0)("Type"))) \ 256) And 255
                 CalneZa.EvneZa.GetScalingParameters(q_selected_rows_brdcom(0), sQrowDR.DataSet.Tables("CalibrationScalings"), "Channel_ScalingID", ScaleConv)
                 output_format = CStr(q_selected_rows_brdcom(0)("Format"))
 
@@ -489,27 +489,27 @@ Partial Friend Module CalibrationTools
 
                     If m_var_selected_channel_is_log = True And m_var_selected_channel_is_link_Log = True Then
                         Dim q As Bitmap = My.Resources.display_lock_log
-                        ' Icon.FromHandle does not take ownership of the handle GetHicon creates,
-                        ' so disposing the returned icon does not release that handle.
-                        waux = Drawing.Icon.FromHandle(q.GetHicon)
+                        ' The returned icon owns a copy of the handle GetHicon creates, so
+                        ' disposing the returned icon releases that copy.
+                        waux = OwnedIconFromBitmap(q)
                     ElseIf m_var_selected_channel_is_log = True And m_var_selected_channel_is_link_Log = False Then
                         Dim t As Bitmap = My.Resources.display_lock
 
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     ElseIf m_var_selected_channel_is_log = False And m_var_selected_channel_is_link_Log = True Then
 
                         Dim s As Bitmap = My.Resources.display_log
-                        waux = Drawing.Icon.FromHandle(s.GetHicon)
+                        waux = OwnedIconFromBitmap(s)
 
                     Else
                         Dim s As Bitmap = My.Resources.display
-                        waux = Drawing.Icon.FromHandle(s.GetHicon)
+                        waux = OwnedIconFromBitmap(s)
                     End If
 
                 Else
                     Dim q As Bitmap = My.Resources.display
-                    waux = Drawing.Icon.FromHandle(q.GetHicon)
+                    waux = OwnedIconFromBitmap(q)
                 End If
             Case Else
         End Select
@@ -529,25 +529,25 @@ Partial Friend Module CalibrationTools
                     If m_var_selected_channel_is_log_liked = True And m_var_selected_channel_is_link_Log_liked = True Then
 
                         Dim q As Bitmap = My.Resources.display_lock_log_link
-                        waux = Drawing.Icon.FromHandle(q.GetHicon)
+                        waux = OwnedIconFromBitmap(q)
 
                     ElseIf m_var_selected_channel_is_log_liked = True And m_var_selected_channel_is_link_Log_liked = False Then
                         Dim t As Bitmap = My.Resources.display_lock_link
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     ElseIf m_var_selected_channel_is_log_liked = False And m_var_selected_channel_is_link_Log_liked = True Then
                         Dim t As Bitmap = My.Resources.display_log_link
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     Else
                         Dim t As Bitmap = My.Resources.display_link
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     End If
 
                 Else
                     Dim ww As Bitmap = My.Resources.display_link
-                    waux = Drawing.Icon.FromHandle(ww.GetHicon)
+                    waux = OwnedIconFromBitmap(ww)
 
                 End If
 
@@ -566,28 +566,28 @@ Partial Friend Module CalibrationTools
                     If m_var_selected_channel_is_log = True And m_var_selected_channel_is_link_Log = True Then
 
                         Dim q As Bitmap = My.Resources.calibrazione_lock_log
-                        waux = Drawing.Icon.FromHandle(q.GetHicon)
+                        waux = OwnedIconFromBitmap(q)
 
                     ElseIf m_var_selected_channel_is_log = True And m_var_selected_channel_is_link_Log = False Then
 
                         Dim t As Bitmap = My.Resources.calibrazione_lock
 
 
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
                     ElseIf m_var_selected_channel_is_log = False And m_var_selected_channel_is_link_Log = True Then
                         Dim t As Bitmap = My.Resources.calibrazione_log
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     Else
                         Dim qq As Bitmap = My.Resources.calibrazione
 
-                        waux = Drawing.Icon.FromHandle(qq.GetHicon)
+                        waux = OwnedIconFromBitmap(qq)
                     End If
 
                 Else
                     Dim t As Bitmap = My.Resources.calibrazione
 
-                    waux = Drawing.Icon.FromHandle(t.GetHicon)
+                    waux = OwnedIconFromBitmap(t)
 
                 End If
             Case Else
@@ -606,27 +606,27 @@ Partial Friend Module CalibrationTools
 
                     If m_var_selected_channel_is_log_liked = True And m_var_selected_channel_is_link_Log_liked = True Then
                         Dim q As Bitmap = My.Resources.calibrazione_lock_log_link
-                        waux = Drawing.Icon.FromHandle(q.GetHicon)
+                        waux = OwnedIconFromBitmap(q)
 
                     ElseIf m_var_selected_channel_is_log_liked = True And m_var_selected_channel_is_link_Log_liked = False Then
                         Dim t As Bitmap = My.Resources.calibrazione_lock_link
 
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     ElseIf m_var_selected_channel_is_log_liked = False And m_var_selected_channel_is_link_Log_liked = True Then
                         Dim t As Bitmap = My.Resources.calibrazione_log_link
 
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
                     Else
                         Dim t As Bitmap = My.Resources.calibrazione_link
 
-                        waux = Drawing.Icon.FromHandle(t.GetHicon)
+                        waux = OwnedIconFromBitmap(t)
 
                     End If
                 Else
                     Dim t As Bitmap = My.Resources.calibrazione_link
 
-                    waux = Drawing.Icon.FromHandle(t.GetHicon)
+                    waux = OwnedIconFromBitmap(t)
 
                 End If
             Case Else
@@ -634,6 +634,23 @@ Partial Friend Module CalibrationTools
         End Select
 
         Return waux
+    End Function
+
+    <System.Runtime.InteropServices.DllImport("user32.dll")>
+    Private Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
+
+    Private Function OwnedIconFromBitmap(ByVal bmp As Bitmap) As System.Drawing.Icon
+        ' bmp is not disposed: My.Resources may hand the same bitmap out again.
+        Dim hIcon As IntPtr = bmp.GetHicon
+        Try
+            Using tmp As System.Drawing.Icon = Drawing.Icon.FromHandle(hIcon)
+                Return CType(tmp.Clone, System.Drawing.Icon)
+            End Using
+        Finally
+            ' DestroyIcon is in user32, which only Windows has.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+        End Try
     End Function
 End Module
 End Namespace
