@@ -34,6 +34,8 @@ Partial Module CalibrationTools
 
                         End Try
 
+                    Else
+                        result = False
                     End If
                     ' LoadDeviceXml sets the DataSet to Nothing when ReadXml fails, so this check
                     ' is needed.
@@ -103,11 +105,11 @@ Partial Module CalibrationTools
         LoadDeviceXml = True
         encrypted = False
 #Region "TRY1 ANTI LOCK"
+        Dim streambiraff As IO.FileStream = Nothing
         Try
             xmlData = New DataSet
 
             Dim xmlErrore As Boolean = False
-            Dim streambiraff As IO.FileStream = Nothing
             Dim inizioContaTempoLettura As Long = My.Computer.Clock.TickCount
 
             ' Retries while TryOpenFileStream returns True. After 5000 ms of ticks it logs and
@@ -199,6 +201,12 @@ Partial Module CalibrationTools
                 Return False
             End Try
         Catch ex As Exception
+            Try
+                If streambiraff IsNot Nothing Then streambiraff.Close()
+            Catch ex1 As Exception
+                SuperDebugPrint("catch: " & ex1.Message)
+                InstantErrorLog("Device XML read - can't close stream:" & fileName, True)
+            End Try
             Return False
         End Try
 #End Region
