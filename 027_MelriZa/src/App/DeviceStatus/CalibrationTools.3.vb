@@ -102,7 +102,7 @@ Partial Module CalibrationTools
                         FormStates(num_form).StatoDatiModificati = True
                         alias_device_main_file_device = Trim(UCase(alias_device_main_file_device))
                         Dim cajetita As NameValuePair
-                        cajetita.Key = UCase(n.DbMisBase_get)
+                        cajetita.Key = UCase(n.DbMisCompleto_get)
                         cajetita.Value = UCase(alias_device_main_file_device)
                         cajetita.Description = vart
                         aliasList.Add(cajetita)
