@@ -69,7 +69,6 @@ Partial Module CalibrationTools
                             ' The dictionary is keyed by ID, so Dictionary.Add throws
                             ' ArgumentException if two components in the window share an ID.
                             oggettiordinati.Add(nuovoobjctrlwin.ID, nuovoobjctrlwin)
-                            nuovoobjctrlwin.Dispose()
                             objctrlwin.sorted = True
                         End If
                     End If
