@@ -48,6 +48,7 @@ Partial Module CalibrationTools
         ritorno = EFIDbModule.EFIDbOpen(d_lm, databasePath, openFlag, "", False, False)
 
         If ritorno Then
+            Try
 
             Dim numrec As Integer = 0
             Dim ATTIVA As Boolean = True
@@ -477,6 +478,7 @@ Partial Module CalibrationTools
                                         ' ControlStep is 0 for types 2, 4, 5 and 6. For types 11
                                         ' and 13 it is 2 when the conversion is signed, otherwise
                                         ' it follows the conversion type.
+                                        passo = 0
                                         Select Case valtipo
                                             Case 2, 4, 5, 6
                                                 passo = 0
@@ -611,7 +613,9 @@ Partial Module CalibrationTools
             ' written only when the open succeeded.
             d_lm.EFIDtbSave()
 
+            Finally
             d_lm.Dispose()
+            End Try
             If windowImage IsNot Nothing Then
                 SaveJpegImage(windowImage, databasePath)
             End If
