@@ -428,6 +428,10 @@ Partial Module CalibrationTools
         Dim sizex_F As Integer = b.Width
         Dim sizey_F As Integer = b.Height
         If sizex_F = 0 Or sizey_F = 0 Then Return False
+        If Not _thumbnailBox Is Nothing Then
+            If Not _thumbnailBox.Image Is Nothing Then _thumbnailBox.Image.Dispose()
+            _thumbnailBox.Dispose()
+        End If
 
         ' The box takes the size of the image, not of the control, so the markers are placed in
         ' image pixels.
@@ -491,8 +495,11 @@ Partial Module CalibrationTools
         For markerIndex = 0 To UBound(_activeHooks)
             _activeHooks(markerIndex).DrawMarker(markerGraphics, False)
         Next
+        markerGraphics.Dispose()
         'rimetto nella picture box la grafica sotto forma di immagine
+        Dim previousImage As Image = b.Image
         b.Image = CType(markerBitmap, Image)
+        If Not previousImage Is Nothing Then previousImage.Dispose()
     End Sub
     ''' <summary>
     ''' Makes a thumbnail of control b into e, fitting the longer side to at most i pixels and
@@ -507,7 +514,10 @@ Partial Module CalibrationTools
         Dim controlHeight As Integer
         controlWidth = b.Width
         controlHeight = b.Height
-        If controlWidth = 0 Or controlHeight = 0 Then Return False 'esce senza aver fatto il lavoro
+        If controlWidth = 0 Or controlHeight = 0 Then
+            controlGraphics.Dispose()
+            Return False 'esce senza aver fatto il lavoro
+        End If
         ' The longer side is capped at i and the shorter side is scaled to match, so the image is
         ' never enlarged. For example, an 800x400 control with i = 200 gives 200x100, and a
         ' 150x400 control with i = 500 keeps 150x400.
@@ -548,6 +558,10 @@ Partial Module CalibrationTools
         '
         thumbGraphics.ReleaseHdc(thumbHdc)
         fullGraphics.ReleaseHdc(fullHdc)
+        thumbGraphics.Dispose()
+        fullGraphics.Dispose()
+        fullBitmap.Dispose()
+        controlGraphics.Dispose()
         Return True
     End Function
 End Module
