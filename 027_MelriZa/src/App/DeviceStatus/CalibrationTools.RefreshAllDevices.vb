@@ -404,6 +404,11 @@ Partial Module CalibrationTools
                                                                     dvw = New DataView(dtb, "", "TabAdr", DataViewRowState.CurrentRows)
                                                                 End If
 
+                                                            Else
+                                                                dtb = Nothing
+                                                                dtbRef = Nothing
+                                                                dvw = Nothing
+                                                                dvwRef = Nothing
                                                             End If
 
                                                             ' The name is remembered even when setCurrentDtb
@@ -414,12 +419,13 @@ Partial Module CalibrationTools
 
                                                         ctr.DbMisBasePuro_set(PrecDbMisBasePuro)
 
-                                                        ' Only controls whose address source matches the
-                                                        ' device kind are looked up: ELF fixed for
-                                                        ' ELF-oriented devices, PRG fixed otherwise. The
-                                                        ' rest keep their Dtb fields and go straight to the
-                                                        ' address recalculation and binding below.
-                                                        If (ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress) Or (Not ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.PRG_fixedAddress) Then
+                                                        ' Only controls whose database loaded and whose
+                                                        ' address source matches the device kind are looked
+                                                        ' up: ELF fixed for ELF-oriented devices, PRG fixed
+                                                        ' otherwise. The rest keep their Dtb fields and go
+                                                        ' straight to the address recalculation and binding
+                                                        ' below.
+                                                        If dvw IsNot Nothing AndAlso ((ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress) Or (Not ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.PRG_fixedAddress)) Then
                                                             With MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso
 
                                                                 Dim dvwSorted() As DataRowView
