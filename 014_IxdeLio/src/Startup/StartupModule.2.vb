@@ -207,12 +207,12 @@ Partial Module StartupModule
         Try
             settingsError = False
             ' The option is True when the stored value converts to 0; Val of an empty string is 0,
-            ' so an empty setting also gives True. If the read throws, "1" is saved and the option
+            ' so an empty setting also gives True. If the read throws, "0" is saved and the option
             ' is set to True.
             SettingsHolder.AppSettings.HtmlExportOption = CInt(Val(SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "HTML", "ExportAllVariables", settingsError))) = 0
         Catch
             settingsError = False
-            SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "ExportAllVariables", "1", settingsError, False)
+            SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "ExportAllVariables", "0", settingsError, False)
             SettingsHolder.AppSettings.HtmlExportOption = True
         End Try
     End Sub
