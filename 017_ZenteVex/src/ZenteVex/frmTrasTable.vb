@@ -169,9 +169,9 @@ Partial Public Class frmTrasTable
                         ' An S19 file is generated only when start address, max size and fill are
                         ' all non-empty and SRecordAutoGen is true. Or does not short-circuit, so
                         ' all four items are read every time.
-                        If ((CStr(memmap(0).Item("SRecordStartAddress")) = "") Or
-                          (CStr(memmap(0).Item("SRecordMaxSize")) = "") Or
-                          (CStr(memmap(0).Item("SRecordFill")) = "") Or
+                        If ((memmap(0).Item("SRecordStartAddress").ToString() = "") Or
+                          (memmap(0).Item("SRecordMaxSize").ToString() = "") Or
+                          (memmap(0).Item("SRecordFill").ToString() = "") Or
                             (CBool(memmap(0).Item("SRecordAutoGen")) = False)
                                     ) Then
                             ' do nothing
@@ -363,9 +363,9 @@ Partial Public Class frmTrasTable
                           (memmap(0).Table.Columns.Contains("SRecordMaxSize")) And
                           (memmap(0).Table.Columns.Contains("SRecordFill")) And
                           (memmap(0).Table.Columns.Contains("SRecordAutoGen"))) Then
-                        If ((CStr(memmap(0).Item("SRecordStartAddress")) = "") Or
-                                  (CStr(memmap(0).Item("SRecordMaxSize")) = "") Or
-                                  (CStr(memmap(0).Item("SRecordFill")) = "") Or
+                        If ((memmap(0).Item("SRecordStartAddress").ToString() = "") Or
+                                  (memmap(0).Item("SRecordMaxSize").ToString() = "") Or
+                                  (memmap(0).Item("SRecordFill").ToString() = "") Or
                                     (CBool(memmap(0).Item("SRecordAutoGen")) = False)
                                             ) Then
                             ' do nothing
