@@ -210,7 +210,9 @@ Partial Public Class GallaDorForm
     Public Sub UpdateFont(ByVal fonte As Font)
         ' Row height is 18 pixels at 96 dpi and scales with the screen. At 144 dpi the factor is
         ' 1.5 and the height is 27.
-        Dim Fattore As Double = Me.CreateGraphics().DpiX / 96
+        Dim GraficaTemp As Graphics = Me.CreateGraphics()
+        Dim Fattore As Double = GraficaTemp.DpiX / 96
+        GraficaTemp.Dispose()
         Dim Altezza As Integer = CInt(18 * Fattore)
         FormAndControlModule.ChangeFont(Me, fonte, Altezza)
     End Sub
