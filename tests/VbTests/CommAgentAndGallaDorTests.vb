@@ -199,6 +199,8 @@ Public Class GallaDorTests
     Public Sub SearchMovesToTheNextMatchingCell()
         Dim pane As GallaDor.GallaDorForm = host.Panes(0)
         OpenThroughMenu(pane, MakeDevice("ENGINE", 1))
+        ' An empty cell on the way is passed over.
+        pane.MyDataSet.Tables("CalibrationScalings").Rows(1)("G1") = DBNull.Value
         Dim search As ToolStripTextBox = CType(PaneItem(pane, "RICERCATO_Testo"), ToolStripTextBox)
         search.Text = "-4#"
         Raise(search.TextBox, "OnKeyDown", New KeyEventArgs(Keys.Enter))
