@@ -181,6 +181,12 @@ Public Class ZenteVexTests
             Assert.Equal(File.ReadAllBytes(first), File.ReadAllBytes(paths(0)))
             Assert.EndsWith("B.CPT", paths(1))
             Assert.Equal("second file", File.ReadAllText(paths(1)))
+            ' A package of an erased flash image (9 MB of FF) is written and read back too.
+            Dim erased As String = Path.Combine(dir, "C.CPT")
+            File.WriteAllBytes(erased, Enumerable.Repeat(CByte(255), 9000000).ToArray())
+            Packaging.PackageFile.WritePackage(devices, {erased}, package)
+            Assert.True(Packaging.PackageFile.ReadPackage(Nothing, package, names, paths, ""))
+            Assert.Equal(File.ReadAllBytes(erased), File.ReadAllBytes(paths(0)))
         Finally
             Directory.Delete(dir, True)
             For Each d As String In devices
