@@ -84,7 +84,7 @@ Partial Module CalibrationGridHelper
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
-
+                buffer_to_read = 0
             End If
             ' Each part has its own descriptor: Item(1) the 3D reference, Item(3) the line
             ' breakpoints, Item(4) the column breakpoints, Item(2) the values.
@@ -123,13 +123,13 @@ Partial Module CalibrationGridHelper
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
-
+                buffer_to_read = 0
             End If
             valore = ConvertRawValue(buffer_to_read, riga.riga(3), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
             'Aggiorno il vettore array locale
-            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, 0, i + 1) = CInt(buffer_to_read)
-            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, 0, i + 1) = CInt(buffer_to_read)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
 
             'Visualizzo il valore convertito del ee Bp1
             SetCellDisplayValue(deviceId, 0, i + 1, valore, mdi_id, 3)
@@ -148,13 +148,13 @@ Partial Module CalibrationGridHelper
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
-
+                buffer_to_read = 0
             End If
             valore = ConvertRawValue(buffer_to_read, riga.riga(4), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
             'Aggiorno il vettore array locale
-            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i + 1, 0) = CInt(buffer_to_read)
-            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, i + 1, 0) = CInt(buffer_to_read)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, i + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
 
             'Visualizzo il valore convertito del ee Bp2
             SetCellDisplayValue(deviceId, i + 1, 0, valore, mdi_id, 4)
@@ -180,13 +180,13 @@ Partial Module CalibrationGridHelper
                                        CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                        buffer_to_read,
                                        visualizza_aree_riscalatura_flag) Then
-
+                    buffer_to_read = 0
                 End If
                 valore = ConvertRawValue(buffer_to_read, riga.riga(2), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
                 'Aggiorno il vettore array locale
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i, j) = CInt(buffer_to_read)
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, i, j) = CInt(buffer_to_read)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i, j) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(deviceId, i, j) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
 
                 'Visualizzo il valore convertito del vettore......****************
                 ' La visualizzazione è ok, ma deve essere fatta in funzione del formato settato
