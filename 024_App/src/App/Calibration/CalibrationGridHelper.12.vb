@@ -439,9 +439,9 @@ Partial Module CalibrationGridHelper
                 byte_default = CByte(ApplicationModule.ContentArray.Vettore_default(MyIndex, BP1_index, BP2_index))
                 valore_default = .riga(indice_riga).Scaling.Bintoing_X(byte_default, .BytesSingolaVar, .Signed)
             Else
-                word_visualizzato = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(MyIndex, BP1_index, BP2_index))
+                word_visualizzato = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(MyIndex, BP1_index, BP2_index) And &HFFFFFFFFL)
                 valore_visualizzato = .riga(indice_riga).Scaling.Bintoing_X(word_visualizzato, .BytesSingolaVar, .Signed)
-                word_default = CULng(ApplicationModule.ContentArray.Vettore_default(MyIndex, BP1_index, BP2_index))
+                word_default = CULng(ApplicationModule.ContentArray.Vettore_default(MyIndex, BP1_index, BP2_index) And &HFFFFFFFFL)
                 valore_default = .riga(indice_riga).Scaling.Bintoing_X(word_default, .BytesSingolaVar, .Signed)
             End If
 
