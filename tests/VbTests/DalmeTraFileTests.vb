@@ -106,6 +106,17 @@ Public Class DalmeTraFileTests
         Assert.Equal({}, Opening("OUT.BIN", opened))
     End Sub
     <Fact>
+    Public Sub ASaveThatCannotWriteItsFileIsNotDone()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        ' A folder that does not exist: the table's bytes can't be written there.
+        Dim cancelled As Boolean
+        Dim saved As Boolean = True
+        DalmeTraDevice.Answered(Sub() saved = App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath(Path.Combine("NO_FOLDER", "OUT.TAB")), False, cancelled))
+        Assert.False(saved)
+    End Sub
+    <Fact>
     Public Sub TheStandInsPermissionKeyAllowsNoEcuPage()
         ' A window on line, its client connected to the ECU stand-in as the line's start connects it.
         With AppState.CalibrationGlobals.Calibrations(2)
