@@ -245,11 +245,11 @@ Partial Module CalibrationLoader
                 ' The shared axis steps by its own element size. For example, with QByte 200 and
                 ' BytesSingolaVar 2, elements are read at 200, 202 and 204.
                 If Not ReadUnsignedValue(le_index, SharedDescriptor, SharedDescriptor.byte_inizio.QByte + (imacrovar * SharedDescriptor.BytesSingolaVar), AppState.GridStates(le_index).Base.Devicename, AppState.GridStates(le_index).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), Chiave, bolla_richiamata) Then
+                    Continue For
                 End If
                 valeu = CDbl(ConvertRawToValue(Chiave, SharedDescriptor.riga(3), SharedDescriptor.BytesSingolaVar, SharedDescriptor.Signed))
-                ' CInt raises OverflowException for a key above Integer.MaxValue.
-                VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(le_index, 0, imacrovar + 1, CInt(Chiave))
-                VectorDisplayHost.VectorDisplayService.set_vettore_default(le_index, 0, imacrovar + 1, CInt(Chiave))
+                VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(le_index, 0, imacrovar + 1, RawToInt32(Chiave))
+                VectorDisplayHost.VectorDisplayService.set_vettore_default(le_index, 0, imacrovar + 1, RawToInt32(Chiave))
                 Call WriteRangeCell(le_index, 0, imacrovar + 1, valeu, px_index, 3)
             Next
             '
