@@ -127,7 +127,7 @@ End If
                             Valore = Bintoing_X(Bin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
                         Else
                             newBin = Ingtobin_X(Valore, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed, False)
-                            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, ROW, COL, CInt(newBin))
+                            AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, ROW, COL, RawToInt32(newBin))
                             Valore = Bintoing_X(newBin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
 
                         End If
@@ -238,7 +238,7 @@ End If
                                     Valore = Bintoing_X(Bin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
                                 Else
                                     newBin = Ingtobin_X(Valore, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed, False)
-                                    AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, index_row_function, COL, CInt(newBin))
+                                    AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, index_row_function, COL, RawToInt32(newBin))
                                     Valore = Bintoing_X(newBin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
 
                                 End If
@@ -302,7 +302,7 @@ End If
                                     Valore = Bintoing_X(Bin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
                                 Else
                                     newBin = Ingtobin_X(Valore, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed, False)
-                                    AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, 0, COL, CInt(newBin))
+                                    AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, 0, COL, RawToInt32(newBin))
                                     Valore = Bintoing_X(newBin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
 
                                 End If
@@ -369,7 +369,7 @@ End If
                                 Valore = Bintoing_X(Bin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
                             Else
                                 newBin = Ingtobin_X(Valore, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed, False)
-                                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, ROW, 0, CInt(newBin))
+                                AppConstants.VectorDisplayHost.VectorDisplayService.set_vettore_visualizzato(Ic, ROW, 0, RawToInt32(newBin))
                                 Valore = Bintoing_X(newBin, .riga(acx).ParaDes1, .riga(acx).ParaDes2, .riga(acx).ParaDes3, .riga(acx).ParaDes4, .BytesSingolaVar, .Signed)
 
                             End If
