@@ -242,6 +242,8 @@ Public Class DalmeTraGridTests
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
         Dim main As CalibrationEditorUi.MainForm = AppForms.AppRoot.MainForms.MainWindow
         Assert.True(main.Compare2.Available)
+        ' The status bar's compare field, hidden while the first window stood alone, shows again.
+        Assert.True(main.StatusBar.Items(2).Available)
         ' Byte by byte, then Off (the menu's first entry): no cell marked; then byte by byte again.
         For Each mode As Integer In {ComparisonModes.COMPARE_TS_BB, ComparisonModes.COMPARE_OFF, ComparisonModes.COMPARE_TS_BB}
             main.Compare2.PerformClick()
