@@ -526,8 +526,8 @@ Partial Module ComparisonHelpers
                 Dim opzione As Boolean
 
                 ' The invalidated comparison is applied to the columns when the window is unpaired
-                ' or has a nonzero compare mode; ResetValidation then clears it after use.
-                If AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).confronto_svalidato And (AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).finestra_confronto = -1 Or AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).memberCompareMode <> 0) Then
+                ' or its compare mode is off; ResetValidation then clears it after use.
+                If AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).confronto_svalidato And (AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).finestra_confronto = -1 Or AppState.CalibrationGlobals.Calibrations(indice_calibrazione_corrente).memberCompareMode = 0) Then
 
                     opzione = True
 
