@@ -33,12 +33,17 @@ Partial Module ComparisonHelpers
         Dim accesso_consentito As Boolean = True
         ' A virtual map (TabelType 1) is copied only if the client lock returns 1 and the
         ' password-checked mapping opens. The lock and write enable are released, in reverse
-        ' order, only at the end of the allowed branch.
+        ' order, at the end of the allowed branch, or at once when the mapping does not open.
         If CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.TabelType = 1 Then
             accesso_consentito = False
             If CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_Client_LockForMe() = 1 Then
                 CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_EnWren()
-                If App.Calibration2.CalibrationAccess.VerifyPasswordAndOpenMapping(chartSaveTo, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Calibration1BasedIndex, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.IndirizzoAssolutoWwTabSelezionata, password_checked, False) Then accesso_consentito = True
+                If App.Calibration2.CalibrationAccess.VerifyPasswordAndOpenMapping(chartSaveTo, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Calibration1BasedIndex, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.IndirizzoAssolutoWwTabSelezionata, password_checked, False) Then
+                    accesso_consentito = True
+                Else
+                    CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_DisWren()
+                    CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_Client_UnLockForMe()
+                End If
             End If
         End If
         If accesso_consentito Then
@@ -116,7 +121,7 @@ Partial Module ComparisonHelpers
                             Case 1
                                 ' The dictionary is filled only when the source descriptor read
                                 ' succeeds.
-                                If IndipendeteList.ContainsKey(DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).FactoryName) Then
+                                If IndipendeteList IsNot Nothing AndAlso IndipendeteList.ContainsKey(DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).FactoryName) Then
                                     If Not CercaOggettoCorrispondente_e_Save_in_temp(chart_to_be_noticed, False, number_selected_object, dummy_number_selected_object) Then
                                         If dummy_number_selected_object > -1 Then
                                             If AreObjectsCompatible(chart_to_be_noticed, CalibrationGlobals.Calibrations(chart_to_be_noticed).finestra_confronto, number_selected_object, dummy_number_selected_object) Then
