@@ -222,6 +222,38 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub BreakpointsInsertedAskTheirStepAgainWhileTheLastLeavesTheAxis()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON04")
+        Click("BUTTON07")
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON07")
+        ' Two breakpoints from 6: a step of 300 would end past the axis' 255, so the step is asked again; 1 typed.
+        Dim answers As String() = {"2", "6", "300", "1"}
+        Dim prompts As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().Where(Function(f) f.Visible).ToList()
+                                        prompts.Add(box.Controls.Find("lbl0", True)(0).Text)
+                                        box.Controls.Find("Testo", True)(0).Text = answers(Math.Min(prompts.Count, answers.Length) - 1)
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        grid.CurrentCell = grid.Rows(0).Cells(3)
+        Click("BUTTON06")
+        answer.Stop()
+        Assert.Equal(4, prompts.Count)
+        Assert.Equal(prompts(2), prompts(3))
+        Assert.Equal("5,6,7;10,10,10;13,13,13", String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value))))))
+        Click("BUTTON09")
+        Click("BUTTON04")
+    End Sub
+
+    <Fact>
     Public Sub RelationsMapShowsTheChosenMap()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)

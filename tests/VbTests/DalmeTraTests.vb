@@ -179,6 +179,45 @@ Public Class DalmeTraTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AFullRecentListDropsItsOldestCalibrationForTheOneOpened()
+        ' Ten recent calibrations, January to October, then MAP.TAB opened and the workspace exported.
+        Dim recent As New DataSet("CalibrationEditorRecentWorkspaces")
+        Dim rows As DataTable = recent.Tables.Add("CalibrationContents")
+        For Each column As String In {"Date", "Category", "DeviceName", "DeviceDescription", "Mode", "CalibrationName", "CalibrationType", "CalibrationIndex", "CalibrationObjectIndex"}
+            rows.Columns.Add(column, If(column = "Date", GetType(Date), If(column = "Category" Or column = "Mode", GetType(Integer), GetType(String))))
+        Next
+        For month As Integer = 1 To 10
+            rows.Rows.Add(New Date(2026, month, 1), 1, "ENGINE", "New device", 0, "M" & month & ".TAB", "MAIN", "0", "0")
+        Next
+        Dim file As String = Path.Combine("USER", "DEFAULT.USR", "Workspace", "CalibrationEditorRecentWorkspaces")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        recent.WriteXml(file, XmlWriteMode.WriteSchema)
+        DalmeTraDevice.UseCalibrationDevice()
+        System.IO.File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Dim loaded As Boolean = AppState.CalibrationGlobals.Calibrations(0).FormLoaded
+        AppState.CalibrationGlobals.Calibrations(0).FormLoaded = True
+        ' The export's folder, as the start makes it (fixed by the process's first call: another test's may be gone).
+        Directory.CreateDirectory(EvneZa.Directory_Workspaces_ECT())
+        ' As the start raises it once the window is open.
+        CalibrationWorkspace.WorkspaceStorage.ExportPending = True
+        Try
+            CalibrationWorkspace.WorkspaceStorage.ExportWorkspace()
+            Dim written As New DataSet
+            written.ReadXml(file)
+            Dim names As String() = written.Tables("CalibrationContents").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CalibrationName"))).ToArray()
+            Assert.Equal(10, names.Length)
+            Assert.DoesNotContain("M1.TAB", names)
+            Assert.Contains("M10.TAB", names)
+            Assert.Contains(names, Function(n) n.EndsWith("MAP.TAB"))
+        Finally
+            AppState.CalibrationGlobals.Calibrations(0).FormLoaded = loaded
+            CalibrationWorkspace.WorkspaceStorage.ExportPending = False
+            System.IO.File.Delete(file)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The notices the editor sent (to the main menu's message window, found as the main menu runs)
     ''' while action ran, handed to the main menu's receiver as its window gets them: WM_COPYDATA,
