@@ -269,7 +269,7 @@ Namespace CalibrationEditor2
 
           X_min = myconv_temp.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         Else
-          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2iniziale, Bp1iniziale))
+          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2iniziale, Bp1iniziale) And &HFFFFFFFFL)
 
           X_min = myconv_temp.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         End If
@@ -280,7 +280,7 @@ Namespace CalibrationEditor2
 
           X_max = myconv_temp.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         Else
-          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2finale, Bp1finale))
+          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2finale, Bp1finale) And &HFFFFFFFFL)
 
           X_max = myconv_temp.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         End If
@@ -354,7 +354,7 @@ Namespace CalibrationEditor2
                   aByteData = CByte(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex))
                   XCount = myconv_temp_XVar.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                 Else
-                  aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex))
+                  aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex) And &HFFFFFFFFL)
                   XCount = myconv_temp_XVar.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                 End If
               End If
@@ -395,7 +395,7 @@ Namespace CalibrationEditor2
                     aByteData = CByte(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0))
                     YCount = myconv_temp_YVar.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                   Else
-                    aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0))
+                    aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0) And &HFFFFFFFFL)
                     YCount = myconv_temp_YVar.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                   End If
 
