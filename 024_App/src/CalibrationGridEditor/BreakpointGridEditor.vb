@@ -285,7 +285,7 @@ Module BreakpointGridEditor
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
-                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
+                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
@@ -324,7 +324,7 @@ Module BreakpointGridEditor
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
-                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
+                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
@@ -1401,7 +1401,7 @@ Module BreakpointGridEditor
             For i = 0 To nr_colonne
                 If ApplicationModule.ContentArray.Vettore_default(IdxDevice, i, j) <> ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) Then
                     ApplicationModule.ContentArray.Vettore_default(IdxDevice, i, j) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j)
-                    Call CalibrationGridHelper.WriteEcuValue(IdxDevice, CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto), CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j)), i, j)
+                    Call CalibrationGridHelper.WriteEcuValue(IdxDevice, CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto), CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) And &HFFFFFFFFL), i, j)
                 End If
             Next
         Next
