@@ -313,9 +313,9 @@ Partial Module CalibrationLoader
                     ValoreVisualizzato_Raw = Valore_Ex
                     ValoreDefault_Raw = Valore_Default
                 Else
-                    Valore_Ex = CULng(AppConstants.VectorDisplayHost.VectorDisplayService.get_vettore_visualizzato(Form_Id, Bp2_Corrente, Bp1_Corrente))
+                    Valore_Ex = CULng(AppConstants.VectorDisplayHost.VectorDisplayService.get_vettore_visualizzato(Form_Id, Bp2_Corrente, Bp1_Corrente) And &HFFFFFFFFL)
                     ValoreVisualizzato = Bintoing_X(Valore_Ex, .riga(Bindimensionalita).ParaDes1, .riga(Bindimensionalita).ParaDes2, .riga(Bindimensionalita).ParaDes3, .riga(Bindimensionalita).ParaDes4, .BytesSingolaVar, .Signed)
-                    Valore_Default = CULng(AppConstants.VectorDisplayHost.VectorDisplayService.get_vettore_default(Form_Id, Bp2_Corrente, Bp1_Corrente))
+                    Valore_Default = CULng(AppConstants.VectorDisplayHost.VectorDisplayService.get_vettore_default(Form_Id, Bp2_Corrente, Bp1_Corrente) And &HFFFFFFFFL)
                     ValoreDefault = Bintoing_X(Valore_Default, .riga(Bindimensionalita).ParaDes1, .riga(Bindimensionalita).ParaDes2, .riga(Bindimensionalita).ParaDes3, .riga(Bindimensionalita).ParaDes4, .BytesSingolaVar, .Signed)
                     ValoreVisualizzato_Raw = Valore_Ex
                     ValoreDefault_Raw = Valore_Default
