@@ -1382,7 +1382,7 @@ Namespace CalibrationGrid
                         dati_byte_Griglia_singolo = CByte(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected))
                         Valore_Primo_Selezionato = Bintoing_X(dati_byte_Griglia_singolo, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     Else
-                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected))
+                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected) And &HFFFFFFFFL)
                         Valore_Primo_Selezionato = Bintoing_X(dati_Griglia, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     End If
 
@@ -1390,7 +1390,7 @@ Namespace CalibrationGrid
                         dati_byte_Griglia_singolo = CByte(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected))
                         Valore_Ultimo_Selezionato = Bintoing_X(dati_byte_Griglia_singolo, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     Else
-                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected))
+                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected) And &HFFFFFFFFL)
                         Valore_Ultimo_Selezionato = Bintoing_X(dati_Griglia, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     End If
 
@@ -1484,7 +1484,7 @@ Namespace CalibrationGrid
                                                        .Signed)
                                     Else
 
-                                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, 0, Selezzionati_Needed_Indx))
+                                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, 0, Selezzionati_Needed_Indx) And &HFFFFFFFFL)
                                         valore_passo_deb = Bintoing_X(dati_Griglia,
                                                        off_min_bp1_CELLA_CONTIGUA_AL_VETTORE,
                                                        off_max_bp1_CELLA_CONTIGUA_AL_VETTORE,
@@ -1542,7 +1542,7 @@ Namespace CalibrationGrid
                                                                           .Signed)
                                         Else
 
-                                            dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Selezzionati_Needed_Indx, 0))
+                                            dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Selezzionati_Needed_Indx, 0) And &HFFFFFFFFL)
                                             valore_passo_deb = Bintoing_X(dati_Griglia,
                                                                           off_min_bp1_riga_zero,
                                                                           off_max_bp1_riga_zero,
