@@ -47,7 +47,7 @@ Partial Module CalibrationGridHelper
 
         fileText = fileText.Replace("{creator_version}", My.Application.Info.Version.ToString)
         fileText = fileText.Replace("{creator}", My.Application.Info.ProductName)
-        fileText = fileText.Replace("{name}", Name)
+        fileText = fileText.Replace("{name}", PULISCI_STRINGA_PER_XML(Name))
         ' This placeholder always gets this fixed text. The SystemShortName argument only reaches
         ' the type-50 string.
         fileText = fileText.Replace("{system_short_name}", "information-not-available")
@@ -133,7 +133,7 @@ Partial Module CalibrationGridHelper
                             Strings_sb.Append(Environment.NewLine)
                             Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
 
                             Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>ASCII</CATEGORY>" & Environment.NewLine)
                             Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
@@ -143,11 +143,9 @@ Partial Module CalibrationGridHelper
                             Dim stringa_finale As String = ""
                             ' Every character, padding spaces included, is written as a numeric
                             ' character reference, so nothing in Name needs escaping. For example,
-                            ' "Ab " becomes "&#65;&#98;&#32;". Asc returns the ANSI code-page
-                            ' value, which equals the Unicode code point only for ASCII
-                            ' characters.
+                            ' "Ab " becomes "&#65;&#98;&#32;", each reference the Unicode code point.
                             For i = 0 To Name_registro.Length - 1
-                                stringa_finale += "&#" & Asc(Name_registro.Substring(i, 1)).ToString.Trim & ";"
+                                stringa_finale += "&#" & AscW(Name_registro.Substring(i, 1)).ToString.Trim & ";"
                             Next
                             LIVELLO_INDENTATURA += 1
                             Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VT xml:space="" preserve"">" & stringa_finale & "</VT>" & Environment.NewLine)
@@ -213,7 +211,7 @@ Partial Module CalibrationGridHelper
                     Strings_sb.Append(Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
                     ' Type 6 is written as escaped text; any other type, including an unmatched
                     ' entry, is written as a number.
                     If tipo_variabile = 6 Then
@@ -289,7 +287,7 @@ Partial Module CalibrationGridHelper
                     Strings_sb.Append(Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
 
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
 
@@ -381,7 +379,7 @@ Partial Module CalibrationGridHelper
                     Strings_sb.Append(Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
 
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
@@ -526,7 +524,7 @@ Partial Module CalibrationGridHelper
                     Strings_sb.Append(Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
                     Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
@@ -681,7 +679,7 @@ Partial Module CalibrationGridHelper
                         Strings_sb.Append(Environment.NewLine)
                         Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                         LIVELLO_INDENTATURA += 1
-                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & PULISCI_STRINGA_PER_XML(nome_usato) & "</SHORT-NAME>" & Environment.NewLine)
 
                         Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
 
