@@ -412,10 +412,10 @@ Partial Module CalibrationGridHelper
 				Case Else
 					If Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB Then
 						start = 0
-						finish = CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar - 1
+						finish = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar) - 1
 						inc = 1
 					Else
-						start = CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar - 1
+						start = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar) - 1
 						finish = 0
 						inc = -1
 					End If
