@@ -37,7 +37,12 @@ Partial Friend Class DisplayController
 
         ' This runs before the Channels and CalibrationScalings tables are read below, and it is
         ' given this control's measure name.
-        Call FormStates(ActiveWindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), DeviceCatalog)
+        ' A device that cannot be read (e.g. deleted) has no row for the channel: result 2.
+        If Not FormStates(ActiveWindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), DeviceCatalog) Then
+            ctrl.CondizioneRispettoADatabase = 2
+            ctrl.AlignToDB = False
+            Exit Sub
+        End If
 
 
         ' nel caso sia misto esterno/interno in database metto condizione canceilabile se trovo corrispondenza
