@@ -174,10 +174,15 @@ Public Class MelriZaEditorObjectsTests
         AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
         Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        ' Gone while the page is open: the device list's reset (the device manager's
+        ' WM_ECTDN_RESET_DEVICE_LIST, run by the main window's cycle) rebinds the page with no
+        ' device to read.
+        Directory.Delete(Path.Combine("DEVICE", "ENGINE.DEV"), True)
+        CalibrationTools.RefreshAllDevices()
+        Assert.True(MelriZaCommonModule.FormStates(slot).Loaded)
         MelriZaDisplayTests.ClosePages()
         MelriZaCommonModule.ControlCache.Clear()
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Directory.Delete(Path.Combine("DEVICE", "ENGINE.DEV"), True)
         Dim opened As Integer
         Dim asked As List(Of String) = DalmeTraDevice.Answered(Sub() opened = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
         Assert.Equal(-1, opened)
