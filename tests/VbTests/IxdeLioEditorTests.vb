@@ -56,5 +56,15 @@ Public Class IxdeLioEditorTests
             Assert.Equal(CLng(symbols("counter")), CLng(elf.ListaVariabiliElfOriginale(elf.VariableMap("counter")).DaDll.Address))
             Assert.Equal(CLng(symbols("table") + 2), CLng(elf.ListaVariabiliElfOriginale(elf.VariableMap("table[1]")).DaDll.Address))
         End Using
+        ' Another ELF read by the same object under the same ID name gives its own ID.
+        Using elf As New IxdeLio.ElfClass()
+            For Each id As String In {"AAAA", "BBBB"}
+                File.WriteAllText(Path.Combine(dir, id & ".c"), "char ident[5] = """ & id & """;" & vbLf & "void _start(void) { for (;;); }" & vbLf)
+                Process.Start(New ProcessStartInfo("gcc", "-m32 -g -gdwarf-4 -nostdlib -static -o " & id & ".elf " & id & ".c") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
+                Dim idValue As String = "", idAddress As Long
+                Assert.True(elf.LoadElfForValidation(True, Path.Combine(dir, id & ".elf"), New List(Of String), False, New List(Of TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange), True, "ident[0]", 4, idValue, idAddress))
+                Assert.Equal(id, idValue)
+            Next
+        End Using
     End Sub
 End Class
