@@ -108,6 +108,10 @@ Public Class IxdeLioEditorSaveTests
                                            box.Text = field(1)
                                            edit.GetType().GetMethod(field(0) & "_KeyDown", AnyMember).Invoke(edit, {box, New KeyEventArgs(Keys.Enter)})
                                        Next
+                                       ' Enter in a limit box while both limits read the same leaves the scaling as typed.
+                                       CType(Member(edit, "ScalingPreviewMin"), TextBox).Text = "5"
+                                       CType(Member(edit, "ScalingPreviewMax"), TextBox).Text = "5"
+                                       edit.GetType().GetMethod("ScalingPreviewMax_KeyDown", AnyMember).Invoke(edit, {Member(edit, "ScalingPreviewMax"), New KeyEventArgs(Keys.Enter)})
                                        MainMenuStart.AnswerNextDialog("RPM_SCALE")
                                        CType(Member(edit, "_cmd_0"), Button).PerformClick()
                                    End Sub)
