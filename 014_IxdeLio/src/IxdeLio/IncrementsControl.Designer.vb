@@ -300,10 +300,10 @@ Partial Class IncrementsControl
         Me.IncrementFormulaLayout.Controls.Add(Me.Panel7, 0, 4)
         Me.IncrementFormulaLayout.Controls.Add(Me.Panel6, 1, 3)
         Me.IncrementFormulaLayout.Controls.Add(Me.Panel3, 0, 3)
-        Me.IncrementFormulaLayout.Controls.Add(Me.Panel34, 0, 1)
+        Me.IncrementFormulaLayout.Controls.Add(Me.Panel34, 1, 1)
         Me.IncrementFormulaLayout.Controls.Add(Me.Panel32, 0, 1)
-        Me.IncrementFormulaLayout.Controls.Add(Me.Panel30, 0, 1)
-        Me.IncrementFormulaLayout.Controls.Add(Me.Panel28, 0, 1)
+        Me.IncrementFormulaLayout.Controls.Add(Me.Panel30, 1, 2)
+        Me.IncrementFormulaLayout.Controls.Add(Me.Panel28, 0, 2)
         Me.IncrementFormulaLayout.Dock = System.Windows.Forms.DockStyle.Fill
         Me.IncrementFormulaLayout.Location = New System.Drawing.Point(0, 0)
         Me.IncrementFormulaLayout.Margin = New System.Windows.Forms.Padding(0)
