@@ -665,20 +665,20 @@ Public Class VirtualChannelsControl
                 ' Columns that the source file lacks then do not stay DBNull.
                 For Each columnMobD As DataColumn In DeviceDataSet.Tables(padr_e).Columns
                     If columnMobD.DataType.Name.Equals("String") Then
-                        If columnMobD.DefaultValue IsNot Nothing Then
+                        If columnMobD.DefaultValue IsNot Nothing AndAlso Not IsDBNull(columnMobD.DefaultValue) Then
                             rowMobD(columnMobD.ColumnName) = columnMobD.DefaultValue
                         Else
                             rowMobD(columnMobD.ColumnName) = ""
                         End If
                     Else
                         If columnMobD.DataType.Name.Equals("Boolean") Then
-                            If columnMobD.DefaultValue IsNot Nothing Then
+                            If columnMobD.DefaultValue IsNot Nothing AndAlso Not IsDBNull(columnMobD.DefaultValue) Then
                                 rowMobD(columnMobD.ColumnName) = columnMobD.DefaultValue
                             Else
                                 rowMobD(columnMobD.ColumnName) = False
                             End If
                         Else
-                            If columnMobD.DefaultValue IsNot Nothing Then
+                            If columnMobD.DefaultValue IsNot Nothing AndAlso Not IsDBNull(columnMobD.DefaultValue) Then
                                 rowMobD(columnMobD.ColumnName) = columnMobD.DefaultValue
                             Else
                                 rowMobD(columnMobD.ColumnName) = 0
@@ -699,8 +699,8 @@ Public Class VirtualChannelsControl
                             Dim T1, O1, T2, O2 As Double
 
                             ' The scaling ID is upper-cased before the lookups. The comparison
-                            ' against the current device below is an exact string match, so an ID
-                            ' stored in lower case there is not recognised.
+                            ' against the current device below ignores case, so an ID stored in
+                            ' lower case there is recognised.
                             scalete = CStr(sorgrgenteVirtualChannels(columnMobD.ColumnName)).ToUpper ' stringa
 
                             Dim filtered_records_Scaling_a As DataRow() = ds.Tables("CalibrationScalings").Select("ID='" & scalete.Replace("'", "''") & "'")
@@ -731,7 +731,7 @@ Public Class VirtualChannelsControl
                             ' own parameters and only the report notes any difference. The first
                             ' row with that ID decides.
                             For Each TabellaGenerica_a As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
-                                If CStr(TabellaGenerica_a.Item("ID")) = scalete Then
+                                If String.Equals(CStr(TabellaGenerica_a.Item("ID")), scalete, StringComparison.OrdinalIgnoreCase) Then
                                     scaleta_esistente = CStr(TabellaGenerica_a.Item("ID"))
                                     If CDbl(TabellaGenerica_a.Item("G1")) = T1 And CDbl(TabellaGenerica_a.Item("O1")) = O1 And CDbl(TabellaGenerica_a.Item("G2")) = T2 And CDbl(TabellaGenerica_a.Item("O2")) = O2 Then
                                         scaleta_identica = True
