@@ -208,6 +208,8 @@ Public Class IxdeLioEditorSaveTests
         CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
         Application.DoEvents()
         Dim channels As Object = CallModule("IxdeLio.EditorPages", "GetChannelsControl")
+        ' Text typed in the filter box while the list is empty, no channel being current, is taken.
+        CType(Member(channels, "FiltratoChannel"), ToolStripTextBox).Text = "R"
         MainMenuStart.AnswerNextDialog("2")
         CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
         Dim grid As DataGridView = CType(Member(channels, "CHANNELS_ALL"), DataGridView)
