@@ -270,10 +270,11 @@ Partial Public Class FrmELFSymbolsCheck
                                 End If
 
                                 ' Without a last element, the symbol itself is the last element,
-                                ' so the span equals one element.
+                                ' so the span equals one element. With one, LastNameAddress is the
+                                ' last element's start: start plus element size times (count - 1).
                                 If ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).LastName IsNot Nothing Then
                                     figliotrovato.LastName = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).LastName
-                                    figliotrovato.LastNameAddress = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
+                                    figliotrovato.LastNameAddress = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address + figliotrovato.Originale.DaDll.byteSize * (figliotrovato.ArrayElementsCount - 1)
                                 Else
                                     figliotrovato.LastName = figliotrovato.NewName
                                     figliotrovato.LastNameAddress = figliotrovato.NewNameAddress
