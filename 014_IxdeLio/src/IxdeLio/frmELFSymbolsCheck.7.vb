@@ -565,9 +565,10 @@ TROVATO:
 
     ''' <summary>
     ''' Sorting changes which record sits at each row position, and the colour states are indexed by
-    ''' position, so they are recomputed.
+    ''' position, so they are recomputed and every row is painted again.
     ''' </summary>
     Private Sub CurrentTableGrid_Sorted(sender As Object, e As EventArgs) Handles CurrentTableGrid.Sorted
+        ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
         AggiornaColoriRighe()
     End Sub
 
