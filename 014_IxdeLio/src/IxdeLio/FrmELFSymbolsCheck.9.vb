@@ -215,6 +215,7 @@ Partial Public Class FrmELFSymbolsCheck
             TYPES_LIST.Enabled = False
             BreakPoint1_Count.Enabled = False
             BreakPoint2_Count.Enabled = False
+            Try
             ' Channels offer no type choice and no dimensions.
             If CurrentTable.TableName = "Channels" Then
                 TYPES_LIST.Visible = False
@@ -296,11 +297,13 @@ Partial Public Class FrmELFSymbolsCheck
                 Catch ex As Exception
                 End Try
             End If
+            Finally
             ' The guard is released here together with the breakpoint counters, which were
-            ' disabled for the same span.
+            ' disabled for the same span, also when the refill throws.
             BreakPoint1_Count.Enabled = True
             BreakPoint2_Count.Enabled = True
             TYPES_LIST.Enabled = True
+            End Try
         End If
     End Sub
     Private Sub AggiornaTipoConElemento()
