@@ -35,7 +35,7 @@ Public Class FrmSpecialFunctions
     ''' in VerificaAttivazioneFunzioniSpeciali is summed from these row heights.
     ''' </summary>
     Public Sub RendiInvisibiliControlliInRigaX(ByVal riga As Integer)
-        For Each c As Control In Me.Controls
+        For Each c As Control In Me.mainLayout.Controls
             If Me.mainLayout.GetCellPosition(c).Row = riga Then
                 c.Visible = False
             End If
@@ -242,6 +242,7 @@ Public Class FrmSpecialFunctions
     ''' throws DuplicateNameException on a duplicate name.
     ''' </summary>
     Public Sub AggiungiTabellaDaXML(ByVal nometabella As String, ByVal nomeXML As String)
+        Dim TabellaAggiunta As Boolean = False
         Try
             Dim ds_new As New DataSet
             ds_new.ReadXml(nomeXML)
@@ -254,6 +255,7 @@ Public Class FrmSpecialFunctions
             new_dt = ds_new.Tables(nometabella).Copy
 
             DeviceDataSet.Tables.Add(new_dt)
+            TabellaAggiunta = True
 
             CopyTables(ds_new.Tables(nometabella), DeviceDataSet.Tables(nometabella), "")
 
@@ -263,7 +265,10 @@ Public Class FrmSpecialFunctions
 
 
         Catch ex As Exception
-
+            If TabellaAggiunta AndAlso DeviceDataSet.Tables.Contains(nometabella) Then
+                DeviceDataSet.Tables.Remove(nometabella)
+            End If
+            MsgBox(nometabella & ": " & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
