@@ -253,6 +253,31 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     <Fact>
+    Public Sub AnIncrementRenamedInItsPanelIsRenamedInTheMapsThatUseIt()
+        Assert.Equal(0, data.Run("/CREATE RAMPS 6"))
+        Dim window As Form = OpenWindow("RAMPS")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageIncrements"), TabPage)
+        Application.DoEvents()
+        Dim increments As Object = CallModule("IxdeLio.EditorPages", "GetIncrementsControl")
+        MainMenuStart.AnswerNextDialog("INC1")
+        CType(Member(increments, "Increments_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' A map whose first axis steps by INC1, then INC1 renamed INC2 (Change name, the name asked).
+        Dim maps As DataTable = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet).Tables("CalibrationMaps")
+        Dim map As DataRow = maps.NewRow()
+        map("FactoryName") = "MAP1"
+        map("BreakPoint1_IncrementID") = "INC1"
+        maps.Rows.Add(map)
+        MainMenuStart.AnswerNextDialog("INC2")
+        CType(Member(increments, "BUTTON_CHANGEIncrementNAME"), Button).PerformClick()
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("RAMPS"), XmlReadMode.InferSchema)
+        Assert.Equal("INC2", saved.Tables("Increments").Rows(0)("ID"))
+        Assert.Equal("INC2", saved.Tables("CalibrationMaps").Select("FactoryName = 'MAP1'").Single()("BreakPoint1_IncrementID"))
+    End Sub
+
+    <Fact>
     Public Sub AGroupAddedInTheGroupsPanelIsShownAndSaved()
         Assert.Equal(0, data.Run("/CREATE VALVE 2"))
         Dim window As Form = OpenWindow("VALVE")
