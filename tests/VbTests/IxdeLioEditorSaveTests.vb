@@ -157,6 +157,24 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     <Fact>
+    Public Sub TheElfSymbolsWindowClosesOverAValueAddedBeforeIt()
+        Assert.Equal(0, data.Run("/CREATE CHECKS 3"))
+        Dim window As Form = OpenWindow("CHECKS")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationValues"), TabPage)
+        Application.DoEvents()
+        CType(Member(CallModule("IxdeLio.EditorPages", "GetCalibrationValuesControl"), "Values_Pulsante_Aggiungi"), ToolStripItem).PerformClick()
+        ' The ELF symbols' window (Complete with device) opened on the values and closed: it closes (it stayed open
+        ' while the new row's missing original version threw) and commits the table's changes.
+        Dim values As DataTable = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet).Tables("CalibrationValues")
+        Assert.NotNull(values.GetChanges())
+        OnDialog("FrmELFSymbolsCheck", Sub(check As Object) check.Close())
+        CallModule("IxdeLio.CommonModule", "ScegliVariabiliElf", "CalibrationValues", window)
+        Assert.Null(values.GetChanges())
+        window.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub ADataLoggerAddedByTheSpecialFunctionsGetsItsPageAndIsSaved()
         Assert.Equal(0, data.Run("/CREATE LOGGER 4"))
         Dim window As Form = OpenWindow("LOGGER")
