@@ -108,6 +108,10 @@ Public Class IxdeLioEditorSaveTests
                                            box.Text = field(1)
                                            edit.GetType().GetMethod(field(0) & "_KeyDown", AnyMember).Invoke(edit, {box, New KeyEventArgs(Keys.Enter)})
                                        Next
+                                       ' Enter in a limit box while both limits read the same leaves the scaling as typed.
+                                       CType(Member(edit, "ScalingPreviewMin"), TextBox).Text = "5"
+                                       CType(Member(edit, "ScalingPreviewMax"), TextBox).Text = "5"
+                                       edit.GetType().GetMethod("ScalingPreviewMax_KeyDown", AnyMember).Invoke(edit, {Member(edit, "ScalingPreviewMax"), New KeyEventArgs(Keys.Enter)})
                                        MainMenuStart.AnswerNextDialog("RPM_SCALE")
                                        CType(Member(edit, "_cmd_0"), Button).PerformClick()
                                    End Sub)
@@ -150,6 +154,24 @@ Public Class IxdeLioEditorSaveTests
         Dim saved As New DataSet
         saved.ReadXml(data.DeviceFile("SENSOR"), XmlReadMode.InferSchema)
         Assert.Equal(1, saved.Tables("CalibrationValues").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheElfSymbolsWindowClosesOverAValueAddedBeforeIt()
+        Assert.Equal(0, data.Run("/CREATE CHECKS 3"))
+        Dim window As Form = OpenWindow("CHECKS")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationValues"), TabPage)
+        Application.DoEvents()
+        CType(Member(CallModule("IxdeLio.EditorPages", "GetCalibrationValuesControl"), "Values_Pulsante_Aggiungi"), ToolStripItem).PerformClick()
+        ' The ELF symbols' window (Complete with device) opened on the values and closed: it closes (it stayed open
+        ' while the new row's missing original version threw) and commits the table's changes.
+        Dim values As DataTable = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet).Tables("CalibrationValues")
+        Assert.NotNull(values.GetChanges())
+        OnDialog("FrmELFSymbolsCheck", Sub(check As Object) check.Close())
+        CallModule("IxdeLio.CommonModule", "ScegliVariabiliElf", "CalibrationValues", window)
+        Assert.Null(values.GetChanges())
+        window.Dispose()
     End Sub
 
     <Fact>
@@ -204,6 +226,8 @@ Public Class IxdeLioEditorSaveTests
         CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
         Application.DoEvents()
         Dim channels As Object = CallModule("IxdeLio.EditorPages", "GetChannelsControl")
+        ' Text typed in the filter box while the list is empty, no channel being current, is taken.
+        CType(Member(channels, "FiltratoChannel"), ToolStripTextBox).Text = "R"
         MainMenuStart.AnswerNextDialog("2")
         CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
         Dim grid As DataGridView = CType(Member(channels, "CHANNELS_ALL"), DataGridView)
@@ -244,6 +268,31 @@ Public Class IxdeLioEditorSaveTests
         Dim saved As New DataSet
         saved.ReadXml(data.DeviceFile("MIXER"), XmlReadMode.InferSchema)
         Assert.Equal("X*2", saved.Tables("CalibrationFormulas").Select("ID = 'F1'").Single()("Formula"))
+    End Sub
+
+    <Fact>
+    Public Sub AnIncrementRenamedInItsPanelIsRenamedInTheMapsThatUseIt()
+        Assert.Equal(0, data.Run("/CREATE RAMPS 6"))
+        Dim window As Form = OpenWindow("RAMPS")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageIncrements"), TabPage)
+        Application.DoEvents()
+        Dim increments As Object = CallModule("IxdeLio.EditorPages", "GetIncrementsControl")
+        MainMenuStart.AnswerNextDialog("INC1")
+        CType(Member(increments, "Increments_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' A map whose first axis steps by INC1, then INC1 renamed INC2 (Change name, the name asked).
+        Dim maps As DataTable = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet).Tables("CalibrationMaps")
+        Dim map As DataRow = maps.NewRow()
+        map("FactoryName") = "MAP1"
+        map("BreakPoint1_IncrementID") = "INC1"
+        maps.Rows.Add(map)
+        MainMenuStart.AnswerNextDialog("INC2")
+        CType(Member(increments, "BUTTON_CHANGEIncrementNAME"), Button).PerformClick()
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("RAMPS"), XmlReadMode.InferSchema)
+        Assert.Equal("INC2", saved.Tables("Increments").Rows(0)("ID"))
+        Assert.Equal("INC2", saved.Tables("CalibrationMaps").Select("FactoryName = 'MAP1'").Single()("BreakPoint1_IncrementID"))
     End Sub
 
     <Fact>

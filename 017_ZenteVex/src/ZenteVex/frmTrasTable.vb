@@ -169,9 +169,9 @@ Partial Public Class frmTrasTable
                         ' An S19 file is generated only when start address, max size and fill are
                         ' all non-empty and SRecordAutoGen is true. Or does not short-circuit, so
                         ' all four items are read every time.
-                        If ((CStr(memmap(0).Item("SRecordStartAddress")) = "") Or
-                          (CStr(memmap(0).Item("SRecordMaxSize")) = "") Or
-                          (CStr(memmap(0).Item("SRecordFill")) = "") Or
+                        If ((memmap(0).Item("SRecordStartAddress").ToString() = "") Or
+                          (memmap(0).Item("SRecordMaxSize").ToString() = "") Or
+                          (memmap(0).Item("SRecordFill").ToString() = "") Or
                             (CBool(memmap(0).Item("SRecordAutoGen")) = False)
                                     ) Then
                             ' do nothing
@@ -358,14 +358,14 @@ Partial Public Class frmTrasTable
                         file_ext = file_ext.Substring(1, file_ext.Length() - 1).ToUpper()
                     End If
                     ' The row lookup and the S19 conditions are the same as in the firmware save.
-                    Dim memmap As DataRow() = ProgrammingConstants.SharedDataSet.Tables("MemoryMap").Select("ID='" + file_ext + "'")
+                    Dim memmap As DataRow() = If(ProgrammingConstants.SharedDataSet IsNot Nothing AndAlso ProgrammingConstants.SharedDataSet.Tables.Contains("MemoryMap"), ProgrammingConstants.SharedDataSet.Tables("MemoryMap").Select("ID='" + file_ext + "'"), New DataRow() {})
                     If (memmap.Length > 0) AndAlso ((memmap(0).Table.Columns.Contains("SRecordStartAddress")) And
                           (memmap(0).Table.Columns.Contains("SRecordMaxSize")) And
                           (memmap(0).Table.Columns.Contains("SRecordFill")) And
                           (memmap(0).Table.Columns.Contains("SRecordAutoGen"))) Then
-                        If ((CStr(memmap(0).Item("SRecordStartAddress")) = "") Or
-                                  (CStr(memmap(0).Item("SRecordMaxSize")) = "") Or
-                                  (CStr(memmap(0).Item("SRecordFill")) = "") Or
+                        If ((memmap(0).Item("SRecordStartAddress").ToString() = "") Or
+                                  (memmap(0).Item("SRecordMaxSize").ToString() = "") Or
+                                  (memmap(0).Item("SRecordFill").ToString() = "") Or
                                     (CBool(memmap(0).Item("SRecordAutoGen")) = False)
                                             ) Then
                             ' do nothing

@@ -27,6 +27,7 @@ Namespace CalibrationEditor2
       If App.Calibration.CalibrationGridHelper.IsEditingBPs(m) = False Then
         If BpDiCurr_row_index < App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o) Then
           AppState.CalibrationGlobals.CalibrationMenus(m).Grid_Filter.SetCurrentCellCoordinates(o, App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o), BpDiCurr_col_index)
+          BpDiCurr_row_index = App.Calibration.CalibrationGridHelper.GetFirstBp2Visible(m, o)
         End If
         If BpDiCurr_col_index < App.Calibration.CalibrationGridHelper.GetFirstBp1Visible(m, o) Then
           AppState.CalibrationGlobals.CalibrationMenus(m).Grid_Filter.SetCurrentCellCoordinates(o, BpDiCurr_row_index, App.Calibration.CalibrationGridHelper.GetFirstBp1Visible(m, o))
@@ -268,7 +269,7 @@ Namespace CalibrationEditor2
 
           X_min = myconv_temp.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         Else
-          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2iniziale, Bp1iniziale))
+          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2iniziale, Bp1iniziale) And &HFFFFFFFFL)
 
           X_min = myconv_temp.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         End If
@@ -279,7 +280,7 @@ Namespace CalibrationEditor2
 
           X_max = myconv_temp.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         Else
-          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2finale, Bp1finale))
+          aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, Bp2finale, Bp1finale) And &HFFFFFFFFL)
 
           X_max = myconv_temp.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
         End If
@@ -326,7 +327,7 @@ Namespace CalibrationEditor2
 
             XFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamXIndex), RigaClass).Format
             XVarName = CType(OBJECTNode.riga(ParamXIndex), RigaClass).VarName
-            XImpVar = CType(OBJECTNode.riga(ParamXIndex), RigaClass).VarName
+            XImpVar = CType(OBJECTNode.riga(ParamXIndex), RigaClass).Unita
 
             'ROW AXES
             ReDim XvetConversionOriginal(Math.Abs(Bp1finale - Bp1iniziale))
@@ -353,7 +354,7 @@ Namespace CalibrationEditor2
                   aByteData = CByte(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex))
                   XCount = myconv_temp_XVar.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                 Else
-                  aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex))
+                  aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, 0, XIndex) And &HFFFFFFFFL)
                   XCount = myconv_temp_XVar.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                 End If
               End If
@@ -372,7 +373,7 @@ Namespace CalibrationEditor2
               myconv_temp_YVar = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex).Scaling.Clone, GallaNor.ScaleConverter)
               YFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex), RigaClass).Format
               YVarName = CType(OBJECTNode.riga(ParamYIndex), RigaClass).VarName
-              YImpVar = CType(OBJECTNode.riga(ParamYIndex), RigaClass).VarName
+              YImpVar = CType(OBJECTNode.riga(ParamYIndex), RigaClass).Unita
 
               ReDim YvetConversionOriginal(Math.Abs(Bp2finale - Bp2iniziale))
 
@@ -394,7 +395,7 @@ Namespace CalibrationEditor2
                     aByteData = CByte(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0))
                     YCount = myconv_temp_YVar.Bintoing_X(aByteData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                   Else
-                    aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0))
+                    aWordData = CULng(CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Index, YIndex, 0) And &HFFFFFFFFL)
                     YCount = myconv_temp_YVar.Bintoing_X(aWordData, Oggetto_tabella_array_Appoggio.BytesSingolaVar, Oggetto_tabella_array_Appoggio.Signed)
                   End If
 

@@ -81,10 +81,11 @@ Namespace CalibrationGrid
             ' KeyJustPushedInEditor calls both routines, so keyboard shortcuts are blocked by it
             ' too.
             If CalibrationLoader.IsTreeLoaded Then Exit Sub
-            CalibrationLoader.IsTreeLoaded = True
 
             Dim Indice_oggetto As Int32 = AppState.GridStates(controlInt32).indice_oggetto
             If Indice_oggetto = 0 Then Exit Sub
+
+            CalibrationLoader.IsTreeLoaded = True
 
             Select Case Name
                 Case "BUTTON01"
@@ -1381,7 +1382,7 @@ Namespace CalibrationGrid
                         dati_byte_Griglia_singolo = CByte(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected))
                         Valore_Primo_Selezionato = Bintoing_X(dati_byte_Griglia_singolo, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     Else
-                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected))
+                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Index_Bp2_is_Selected, Index_Bp1_is_Selected) And &HFFFFFFFFL)
                         Valore_Primo_Selezionato = Bintoing_X(dati_Griglia, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     End If
 
@@ -1389,7 +1390,7 @@ Namespace CalibrationGrid
                         dati_byte_Griglia_singolo = CByte(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected))
                         Valore_Ultimo_Selezionato = Bintoing_X(dati_byte_Griglia_singolo, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     Else
-                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected))
+                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Last_Bp2_is_Selected, Last_Bp1_is_Selected) And &HFFFFFFFFL)
                         Valore_Ultimo_Selezionato = Bintoing_X(dati_Griglia, off_min_bp1_controparte, off_max_bp1_controparte, off_min_bp2_controparte, off_max_bp2_controparte, .BytesSingolaVar, .Signed)
                     End If
 
@@ -1483,7 +1484,7 @@ Namespace CalibrationGrid
                                                        .Signed)
                                     Else
 
-                                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, 0, Selezzionati_Needed_Indx))
+                                        dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, 0, Selezzionati_Needed_Indx) And &HFFFFFFFFL)
                                         valore_passo_deb = Bintoing_X(dati_Griglia,
                                                        off_min_bp1_CELLA_CONTIGUA_AL_VETTORE,
                                                        off_max_bp1_CELLA_CONTIGUA_AL_VETTORE,
@@ -1541,7 +1542,7 @@ Namespace CalibrationGrid
                                                                           .Signed)
                                         Else
 
-                                            dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Selezzionati_Needed_Indx, 0))
+                                            dati_Griglia = CULng(VectorDisplayHost.VectorDisplayService.vettore_visualizzato(controlInt32_tabindex, Selezzionati_Needed_Indx, 0) And &HFFFFFFFFL)
                                             valore_passo_deb = Bintoing_X(dati_Griglia,
                                                                           off_min_bp1_riga_zero,
                                                                           off_max_bp1_riga_zero,
@@ -1666,9 +1667,11 @@ Namespace CalibrationGrid
 
                 Try
                     TempfileName = System.IO.Path.GetTempFileName()
+                    Dim FileTemporaneoVuoto As String = TempfileName
                     ' The .RTF name reuses the unique base name that GetTempFileName produced, in
                     ' the same temp directory.
                     TempfileName = System.IO.Path.GetDirectoryName(TempfileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(TempfileName) & ".RTF"
+                    System.IO.File.Delete(FileTemporaneoVuoto)
 
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
@@ -1698,6 +1701,12 @@ Namespace CalibrationGrid
 
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
+                    Finally
+                        Try
+                            System.IO.File.Delete(TempfileName)
+                        Catch ex As Exception
+                            SuperDebugPrint(ex.Message)
+                        End Try
                     End Try
 
                 End If
@@ -2503,6 +2512,9 @@ Namespace CalibrationGrid
             AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = False
             DeviceViewController.vqVsMvJ6Ux(controlInt32)
             AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = StatoMenu
+
+            ' A cancelled close keeps the editor's communication objects and the server open.
+            If Annulla Then Exit Sub
 
             AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.Dispose()
             AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj.Dispose()

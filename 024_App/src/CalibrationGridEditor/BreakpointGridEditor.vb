@@ -285,7 +285,7 @@ Module BreakpointGridEditor
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
-                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
+                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
@@ -324,7 +324,7 @@ Module BreakpointGridEditor
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
-                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
+                    valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
                     Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
@@ -338,14 +338,14 @@ Module BreakpointGridEditor
             ' A step is asked for only when more than one breakpoint is inserted. Otherwise delta
             ' stays 0.
             If nr_nuovi_bp > 1 Then
-                max_delta = fondo_scala_2 - valore_input / (nr_nuovi_bp - 1)
+                max_delta = (fondo_scala_2 - valore_input) / (nr_nuovi_bp - 1)
                 '
                 Do
                     delta = Val(MessageService.ShowInputMessage(AppRoot.MainForms.MainWindow, ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, 18, New String() {" (max = " & StringModule.NUM_to_STRINGA_decimali_significativi(max_delta, CShort(3), ".") & ")"}, "", "1234567890.-", ok_chiuso_delta, False))
                     If ok_chiuso_delta Then
                         Exit Sub
                     End If
-                Loop While (valore_input < fondo_scala_1 Or valore_input > fondo_scala_2)
+                Loop While (valore_input + (nr_nuovi_bp - 1) * delta < fondo_scala_1 Or valore_input + (nr_nuovi_bp - 1) * delta > fondo_scala_2)
             End If
         End If
 
@@ -566,7 +566,7 @@ Module BreakpointGridEditor
             ' alone, and so is the corner cell, since row 0 never equals the first visible row.
             If val_bp1 = indice_parziale_bp2 Then
                 For i = 1 To val_bp1 - 1
-                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp1Count - 1
+                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp1Count
                         ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, val_bp1, j)
                     Next
                 Next
@@ -574,7 +574,7 @@ Module BreakpointGridEditor
         Else ' eliminazione di una colonna (BP2)
             If val_bp2 = indice_parziale_bp1 Then
                 For i = 1 To val_bp2 - 1
-                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp2Count - 1
+                    For j = 0 To CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr).Bp2Count
                         ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, j, i) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, j, val_bp2)
                     Next
                 Next
@@ -1391,8 +1391,8 @@ Module BreakpointGridEditor
             nr_colonne = CInt((1 + bp_upper_address - bp_lower_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
             nr_righe = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
         Else                                                      'vettore monodimensionale
-            nr_colonne = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
-            nr_righe = 1
+            nr_colonne = 1
+            nr_righe = CInt((1 + bp1_end_address - bp1_start_address) / CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto).BytesSingolaVar)
         End If
 
         'riga
@@ -1401,7 +1401,7 @@ Module BreakpointGridEditor
             For i = 0 To nr_colonne
                 If ApplicationModule.ContentArray.Vettore_default(IdxDevice, i, j) <> ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) Then
                     ApplicationModule.ContentArray.Vettore_default(IdxDevice, i, j) = ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j)
-                    Call CalibrationGridHelper.WriteEcuValue(IdxDevice, CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto), CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j)), i, j)
+                    Call CalibrationGridHelper.WriteEcuValue(IdxDevice, CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(num_oggetto), CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, i, j) And &HFFFFFFFFL), i, j)
                 End If
             Next
         Next
@@ -1749,6 +1749,8 @@ Module BreakpointGridEditor
             End Select
 
         End With
+
+        dgvFromArrayView.Dispose()
 
         Return update_xyz
 
