@@ -1473,12 +1473,6 @@ Module ChannelTableHelper
             ChangeTracker.CalibrationSession.G0EZNNtIdO = True
             ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Unit null"
         End If
-        If IsDBNull(CurRow("NByte")) Then
-            CurRow("NByte") = 0
-            Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByte null"
-        End If
 
         NoAddress = False
         ' In ELF-oriented projects a channel with an empty Address carries no data, so its byte
@@ -1512,12 +1506,6 @@ Module ChannelTableHelper
             Changed = True
             ChangeTracker.CalibrationSession.G0EZNNtIdO = True
             ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " LoggerMaxPer null"
-        End If
-        If IsDBNull(CurRow("LoggerNBytes")) Then
-            CurRow("LoggerNBytes") = 0
-            Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " LoggerNBytes null"
         End If
         If IsDBNull(CurRow("Logger")) Then
             CurRow("Logger") = False
