@@ -115,14 +115,15 @@ Partial Module CalibrationWindowLoader
     Private Sub AddStripChartColumns(ByVal dts As System.Data.DataSet, ByVal nomeTabella As String)
         dts.Tables(nomeTabella).Columns.Add("StripChartRightAxisIsVisible", System.Type.GetType("System.Boolean"))
         dts.Tables(nomeTabella).Columns.Add("StripChartLeftAxisIsVisible", System.Type.GetType("System.Boolean"))
-        dts.Tables(nomeTabella).Columns.Add("StripChartAutoscale", System.Type.GetType("System.Boolean"))
+        dts.Tables(nomeTabella).Columns.Add("StripChartAutomaticMinimum", System.Type.GetType("System.Double"))
+        dts.Tables(nomeTabella).Columns.Add("StripChartAutomaticMaximum", System.Type.GetType("System.Double"))
         dts.Tables(nomeTabella).Columns.Add("StripChartColor", System.Type.GetType("System.Int32"))
     End Sub
     Private Sub ReadStripChart(ByVal dr As DataRow, ByRef obj As CtrlWinClass)
         obj.RightAxisIsVisible = CType(dr.Item("StripChartRightAxisIsVisible"), Boolean)
         obj.LeftAxisIsVisible = CType(dr.Item("StripChartLeftAxisIsVisible"), Boolean)
-        obj.GraphAutomaticMinimum = CType(dr.Item("StripChartGraphAutomaticMinimum"), Boolean)
-        obj.GraphAutomaticMaximum = CType(dr.Item("StripChartGraphAutomaticMaximum"), Boolean)
+        obj.GraphAutomaticMinimum = CType(dr.Item("StripChartAutomaticMinimum"), Boolean)
+        obj.GraphAutomaticMaximum = CType(dr.Item("StripChartAutomaticMaximum"), Boolean)
         obj.GraphColor = CType(dr.Item("StripChartColor"), Integer)
     End Sub
     Private Sub AddLedColumns(ByVal dts As System.Data.DataSet, ByVal nomeTabella As String)
@@ -366,6 +367,7 @@ Partial Module CalibrationWindowLoader
         ' Returning here avoids a division by zero in the resize factors and leaves the control's
         ' background unchanged.
         If ImageReducedWidth = 0 Or ImageReducedHeight = 0 Then
+            TheReducedImage.Dispose()
             Return False
         End If
 
@@ -373,6 +375,7 @@ Partial Module CalibrationWindowLoader
         ControlHeight = mycontrol.Height
 
         If ControlWidth = 0 Or ControlHeight = 0 Then
+            TheReducedImage.Dispose()
             Return False
         End If
 
@@ -390,6 +393,7 @@ Partial Module CalibrationWindowLoader
 
         BuildMosaicCells(_scalingPictureBox, ResizeFactor_X, ResizeFactor_Y)
         DrawMosaicCells(_scalingPictureBox)
+        TheReducedImage.Dispose()
         ' A clone is assigned, so later calls that replace _scalingPictureBox do not affect this
         ' control's background.
         mycontrol.BackgroundImage = CType(_scalingPictureBox.Image.Clone, Image)
@@ -453,6 +457,7 @@ Partial Module CalibrationWindowLoader
             myoggetto = _gridCells(ix)
             myoggetto.Draw(myg, False)
         Next
+        myg.Dispose()
 
         thepictureBox1.Image = CType(TheBitmap, Image)
     End Sub
@@ -476,6 +481,7 @@ Partial Module CalibrationWindowLoader
         ' Returns before TheBitmap is assigned, so on a zero-size control the caller's bitmap
         ' reference stays as it was.
         If width = 0 Or height = 0 Then
+            myg.Dispose()
             Return False
         End If
 
@@ -514,6 +520,10 @@ Partial Module CalibrationWindowLoader
         ' drawing by GDI+ while their contexts are held.
         apppG.ReleaseHdc(appG)
         myoriginaleG.ReleaseHdc(originaleG)
+        apppG.Dispose()
+        myoriginaleG.Dispose()
+        originaleImg.Dispose()
+        myg.Dispose()
 
         Return True
     End Function
@@ -533,6 +543,7 @@ Partial Module CalibrationWindowLoader
         height = mycontrol.Height
 
         If width = 0 Or height = 0 Then
+            myg.Dispose()
             Return False
         End If
 
@@ -568,6 +579,10 @@ Partial Module CalibrationWindowLoader
 
         apppG.ReleaseHdc(appG)
         myoriginaleG.ReleaseHdc(originaleG)
+        apppG.Dispose()
+        myoriginaleG.Dispose()
+        originaleImg.Dispose()
+        myg.Dispose()
 
         Return True
     End Function
@@ -582,9 +597,12 @@ Partial Module CalibrationWindowLoader
 
 
         Db_Connection = New DorroLio.EFITBaseNET
-        EFIDbOpen(Db_Connection, FileName, [ReadOnly], passwd, False, False)
-        Db_Connection.EFIDtbSetNewParola(passwd, nuova_parola_dentro_file_dati)
-        Db_Connection.Dispose()
+        Try
+            EFIDbOpen(Db_Connection, FileName, [ReadOnly], passwd, False, False)
+            Db_Connection.EFIDtbSetNewParola(passwd, nuova_parola_dentro_file_dati)
+        Finally
+            Db_Connection.Dispose()
+        End Try
     End Sub
 
 End Module
