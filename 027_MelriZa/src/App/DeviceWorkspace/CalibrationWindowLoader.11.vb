@@ -57,6 +57,7 @@ Namespace App.DeviceWorkspace
                 Return False
             End If
             Dim value As String = CStr(key.GetValue("", Nothing))
+            key.Close()
             If value Is Nothing Then
                 Return False
             End If
@@ -115,7 +116,7 @@ Namespace App.DeviceWorkspace
             If System.IO.Path.GetDirectoryName(firstPath) = System.IO.Path.GetDirectoryName(secondPath) And System.IO.Path.GetFileNameWithoutExtension(firstPath) = System.IO.Path.GetFileNameWithoutExtension(secondPath) Then
 
                 'if the extension is the same
-                If System.IO.Path.GetExtension(firstPath).Substring(0, 3) = System.IO.Path.GetExtension(secondPath).Substring(0, 3) Then
+                If Left(System.IO.Path.GetExtension(firstPath), 3) = Left(System.IO.Path.GetExtension(secondPath), 3) Then
                     IsSameDatabaseFile = True
                 End If
             End If
