@@ -158,6 +158,7 @@ Partial Module CalibrationWindowLoader
                                                                 MainForm.CommChannels(0).ECTCommObj.DevIDVAR.Add(DEV_ioctrl, new_map)
                                                                 MainForm.CommChannels(0).ECTCommObj.DevIDVAR(DEV_ioctrl).StaticTableStartAddress.Initialize()
                                                             End If
+                                                            dv_all = Nothing
                                                             If ApplicationState.FormStates(dc.windowindex).setCurrentDtb(MainForm.Form1, MainForm.MAIN_RemoteDeviceManagementInterface, dc.DbMisCompleto_get, MainForm.DeviceTable) Then
                                                                 ' SourceName is cleared before the device properties
                                                                 ' are read again.
@@ -211,7 +212,7 @@ Partial Module CalibrationWindowLoader
                                                         ' kind does not match its device skips the lookup.
                                                         ' It keeps its earlier database fields, except
                                                         ' status and byte count, which were zeroed above.
-                                                        If elf_oriented And dc.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ADDRESS_ELF Or Not elf_oriented And dc.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ADDRESS_STATIC_TABLE Then
+                                                        If dv_all IsNot Nothing AndAlso (elf_oriented And dc.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ADDRESS_ELF Or Not elf_oriented And dc.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ADDRESS_STATIC_TABLE) Then
                                                             Dim rows_found() As DataRowView
                                                             If elf_oriented Then
                                                                 Dim filter_elf As String = ""
@@ -542,8 +543,8 @@ Partial Module CalibrationWindowLoader
                                 Dim dev_base As String = ""
                                 Dim dev_complete As String = ""
                                 Dim dev_file As String = ""
-                                Dim idx_base As Integer
-                                Dim idx_full As Integer
+                                Dim idx_base As Integer = -1
+                                Dim idx_full As Integer = -1
                                 MainForm.DeviceTable.GetBaseAndCompletoFromUnknown(ApplicationState.FormStates(i).update_controllo_da_vettore_DbDeviceDiverso.DatabaseName, dev_base, dev_complete, dev_file)
                                 ' Only the file name without extension is kept, so "dir\NAME.ext"
                                 ' gives "NAME".
