@@ -179,7 +179,7 @@ Partial Friend Module CalibrationWindowLoader
             If foundRows.Length = 1 Then
                 ' The display type is the second byte of the Type column. For example, Type 515
                 ' (0x0203) gives 515 / 256 = 2.01, which becomes 2 and selects the 512 case below.
-                displayType = CInt(Val(foundRows(0).Item("Type")) / 256) And &HFF
+                displayType = CInt(Int(Val(foundRows(0).Item("Type")) / 256)) And &HFF
                 CalneZa.EvneZa.GetScalingParameters(foundRows(0), mytable.DataSet.Tables("CalibrationScalings"), "Channel_ScalingID", m, l, n, c332)
                 valueFormat = foundRows(0).Item("Format")
                 If foundRows(0).Table.Columns.Contains("ELFVarType") = True Then
@@ -252,6 +252,7 @@ Partial Friend Module CalibrationWindowLoader
 
             End Select
         Else
+            hexValue = FromOneBasedByteArrayToHexString(ctrlWin.VarAddressAndSize.VarSource.CustomSize(AppData.ApplicationState.ActiveVersion), AppConfig.MainForm.CommDevices(0).ECTCommObj.DevIDVAR(proxyobjectid).LSBMSB, DataReadArray)
             numberValue = "0x" + hexValue
             hexValue = "0x" + hexValue
             textValue = ""
@@ -300,6 +301,20 @@ Partial Friend Module CalibrationWindowLoader
     End Sub
 
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
+    Private Function IconFromBitmap(ByVal bmp As System.Drawing.Bitmap) As System.Drawing.Icon
+        Dim hIcon As IntPtr = bmp.GetHicon()
+        Try
+            Return CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
+        Finally
+            ' bmp is not disposed: My.Resources hands the same bitmap out again. DestroyIcon is in
+            ' user32, which only Windows has.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+        End Try
+    End Function
+
+
     ''' <summary>
     ''' Picks the window icon from the container type and the lock and log flags. Only the four
     ''' channel and calibration types get an icon, and any other type returns Nothing.
@@ -331,25 +346,25 @@ Partial Friend Module CalibrationWindowLoader
                     End If
                     If debugLockActive = True And debugLogLoaded = True Then
                         bmp1 = My.Resources.Display_Lock_Log
-                        resultIcon = Icon.FromHandle(bmp1.GetHicon)
+                        resultIcon = IconFromBitmap(bmp1)
                     Else
                         If debugLockActive = True And debugLogLoaded = False Then
                             bmp2 = My.Resources.Display_Lock
-                            resultIcon = Icon.FromHandle(bmp2.GetHicon)
+                            resultIcon = IconFromBitmap(bmp2)
                         Else
                             If debugLockActive = False And debugLogLoaded = True Then
                                 bmp3 = My.Resources.Display_Log
-                                resultIcon = Icon.FromHandle(bmp3.GetHicon)
+                                resultIcon = IconFromBitmap(bmp3)
                             Else
                                 bmp4 = My.Resources.Display
-                                resultIcon = Icon.FromHandle(bmp4.GetHicon)
+                                resultIcon = IconFromBitmap(bmp4)
                             End If
                         End If
                     End If
 
                 Else
                     bmp5 = My.Resources.Display
-                    resultIcon = Icon.FromHandle(bmp5.GetHicon)
+                    resultIcon = IconFromBitmap(bmp5)
                 End If
 
 
@@ -362,21 +377,21 @@ Partial Friend Module CalibrationWindowLoader
                     If mydebuglockactive = True And mydebuglogloaded = True Then
                         Dim bmp11 As System.Drawing.Bitmap
                         bmp11 = My.Resources.Display_Lock_Log_Link
-                        resultIcon = Icon.FromHandle(bmp11.GetHicon)
+                        resultIcon = IconFromBitmap(bmp11)
                     Else
                         If mydebuglockactive = True And mydebuglogloaded = False Then
                             Dim bmp12 As System.Drawing.Bitmap
                             bmp12 = My.Resources.Display_Lock_Link
-                            resultIcon = Icon.FromHandle(bmp12.GetHicon)
+                            resultIcon = IconFromBitmap(bmp12)
                         Else
                             If mydebuglockactive = False And mydebuglogloaded = True Then
                                 Dim bmp13 As System.Drawing.Bitmap
                                 bmp13 = My.Resources.Display_Log_Link
-                                resultIcon = Icon.FromHandle(bmp13.GetHicon)
+                                resultIcon = IconFromBitmap(bmp13)
                             Else
                                 Dim bmp14 As System.Drawing.Bitmap
                                 bmp14 = My.Resources.Display_Link
-                                resultIcon = Icon.FromHandle(bmp14.GetHicon)
+                                resultIcon = IconFromBitmap(bmp14)
                             End If
                         End If
                     End If
@@ -384,7 +399,7 @@ Partial Friend Module CalibrationWindowLoader
                 Else
                     Dim bmp14 As System.Drawing.Bitmap
                     bmp14 = My.Resources.Display_Link
-                    resultIcon = Icon.FromHandle(bmp14.GetHicon)
+                    resultIcon = IconFromBitmap(bmp14)
                 End If
         End Select
 
@@ -399,21 +414,21 @@ Partial Friend Module CalibrationWindowLoader
                     If debugLockActive = True And debugLogLoaded = True Then
                         Dim bmp6 As System.Drawing.Bitmap
                         bmp6 = My.Resources.Calibrazione_Lock_Log
-                        resultIcon = Icon.FromHandle(bmp6.GetHicon)
+                        resultIcon = IconFromBitmap(bmp6)
                     Else
                         If debugLockActive = True And debugLogLoaded = False Then
                             Dim bmp7 As System.Drawing.Bitmap
                             bmp7 = My.Resources.Calibrazione_Lock
-                            resultIcon = Icon.FromHandle(bmp7.GetHicon)
+                            resultIcon = IconFromBitmap(bmp7)
                         Else
                             If debugLockActive = False And debugLogLoaded = True Then
                                 Dim bmp8 As System.Drawing.Bitmap
                                 bmp8 = My.Resources.Calibrazione_Log
-                                resultIcon = Icon.FromHandle(bmp8.GetHicon)
+                                resultIcon = IconFromBitmap(bmp8)
                             Else
                                 Dim bmp9 As System.Drawing.Bitmap
                                 bmp9 = My.Resources.Calibrazione
-                                resultIcon = Icon.FromHandle(bmp9.GetHicon)
+                                resultIcon = IconFromBitmap(bmp9)
                             End If
                         End If
                     End If
@@ -421,7 +436,7 @@ Partial Friend Module CalibrationWindowLoader
                 Else
                     Dim bmp10 As System.Drawing.Bitmap
                     bmp10 = My.Resources.Calibrazione
-                    resultIcon = Icon.FromHandle(bmp10.GetHicon)
+                    resultIcon = IconFromBitmap(bmp10)
                 End If
 
             Case DisplayFormStateClass.CONTAINER_TYPE.CALIBRATIONITEMS_LINK
@@ -432,28 +447,28 @@ Partial Friend Module CalibrationWindowLoader
                     If mydebuglockactive = True And mydebuglogloaded = True Then
                         Dim bmp11 As System.Drawing.Bitmap
                         bmp11 = My.Resources.Calibrazione_Lock_log_link
-                        resultIcon = Icon.FromHandle(bmp11.GetHicon)
+                        resultIcon = IconFromBitmap(bmp11)
                     Else
                         If mydebuglockactive = True And mydebuglogloaded = False Then
                             Dim bmp12 As System.Drawing.Bitmap
                             bmp12 = My.Resources.Calibrazione_lock_link
-                            resultIcon = Icon.FromHandle(bmp12.GetHicon)
+                            resultIcon = IconFromBitmap(bmp12)
                         Else
                             If mydebuglockactive = False And mydebuglogloaded = True Then
                                 Dim bmp13 As System.Drawing.Bitmap
                                 bmp13 = My.Resources.Calibrazione_log_link
-                                resultIcon = Icon.FromHandle(bmp13.GetHicon)
+                                resultIcon = IconFromBitmap(bmp13)
                             Else
                                 Dim bmp14 As System.Drawing.Bitmap
                                 bmp14 = My.Resources.Calibrazione_link
-                                resultIcon = Icon.FromHandle(bmp14.GetHicon)
+                                resultIcon = IconFromBitmap(bmp14)
                             End If
                         End If
                     End If
                 Else
                     Dim bmp14 As System.Drawing.Bitmap
                     bmp14 = My.Resources.Calibrazione_link
-                    resultIcon = Icon.FromHandle(bmp14.GetHicon)
+                    resultIcon = IconFromBitmap(bmp14)
                 End If
 
         End Select
