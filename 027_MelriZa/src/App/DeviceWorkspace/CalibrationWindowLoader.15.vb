@@ -350,7 +350,7 @@ Namespace App.DeviceWorkspace
                     ds.Dispose()
                 Case Else
                     Try
-                        Using fs As New FileStream(filename, IO.FileMode.Open)
+                        Using fs As New FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                             ' Each flag is read only when the file reaches that offset; a file
                             ' shorter than 43 bytes returns False but keeps any flag already read.
                             Dim posizione As Integer = 38
