@@ -603,10 +603,10 @@ Namespace App.DeviceWorkspace
                 End If
 
                 '=============================================================
+                Dim fileStream As System.IO.FileStream = Nothing
                 Try
                     DtbWin = New DataSet
                     Dim serFlag As Boolean = False
-                    Dim fileStream As System.IO.FileStream = Nothing
                     Dim startTime As Long
                     startTime = Global.Application.AppHost.Computer.Clock.TickCount
                     ' The loop retries for as long as TryOpenFile returns True and gives up once
@@ -703,6 +703,9 @@ Namespace App.DeviceWorkspace
                     End Try
 
                 Catch ex2 As Exception
+                    If fileStream IsNot Nothing Then
+                        fileStream.Close()
+                    End If
                     'risolvo acquisizione paroletta 
                     EditorStates(i_af).StatoDatiModificati = False
                     EditorStates(i_af).Loaded = False
@@ -1079,7 +1082,7 @@ fine:
             UpdateCommandVisibility()
 
 
-            If System.IO.Path.GetExtension(pathdtb_full).ToUpper = ".WDB" Then
+            If System.IO.Path.GetExtension(pathdtb_full).ToUpper = ".CDB" Then
                 x_Dtb.Dispose()
             Else
                 DtbWin = Nothing
