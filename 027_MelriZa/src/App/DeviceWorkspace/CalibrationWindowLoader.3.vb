@@ -316,13 +316,13 @@ Partial Module CalibrationWindowLoader
 
             End If
 
+            Dim lowestStream As FileStream = Nothing
+
             Try
 
                 wds = New DataSet()
 
                 Dim streamProblem As Boolean = False
-
-                Dim lowestStream As FileStream = Nothing
 
                 started = My.Computer.Clock.TickCount
 
@@ -429,6 +429,14 @@ Partial Module CalibrationWindowLoader
             Catch ex As Exception
                 ' Any other failure in this block, such as decryption or the file read, abandons
                 ' the load.
+                If lowestStream IsNot Nothing Then
+                    Try
+                        lowestStream.Close()
+                    Catch ex2 As Exception
+                        CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex2.Message)
+                        CalneZa.EvneZa.InstantErrorLog("Device XML read - can't close stream:" & dbPath, True)
+                    End Try
+                End If
                 ApplicationState.WindowStates(winState).StatoDatiModificati = False
                 ApplicationState.WindowStates(winState).Loaded = False
 
@@ -1695,8 +1703,8 @@ Partial Module CalibrationWindowLoader
                 wGroup.ID = idevice
                 wGroup.SmoothingLevel = smoothingLevel
 
-                ' A row whose device cannot be applied abandons the whole load. Controls already
-                ' added for this window are left in the collection.
+                ' A row whose device cannot be applied abandons the whole load. ApplyDeviceRow has
+                ' then already removed the controls added for this window and marked it unloaded.
                 If ApplyDeviceRow(rControl, wGroup, linkedDevices, loadedDevices, winState, dbg_ActualBase, "Channels") = False Then
                     GoTo ARRIVED_HERE
                 End If
