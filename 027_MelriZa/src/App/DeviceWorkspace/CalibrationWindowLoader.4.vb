@@ -75,7 +75,7 @@ Partial Module CalibrationWindowLoader
             For Each dataPlus As ApplicationState.DatabaseFileEntry In pCollection
                 ' Names are compared trimmed and upper-cased, but the base name must match
                 ' exactly.
-                If Trim(UCase(dataPlus.DbName)) = Trim(UCase(newele.DbMisCompleto_get())) And dataPlus.BaseName = dbstring Then
+                If Trim(UCase(dataPlus.DbName)) = Trim(UCase(newele.DbMisBase_get())) And dataPlus.BaseName = dbstring Then
                     dbPath = UCase(dataPlus.DbPath)
                     Exit For
                 End If
