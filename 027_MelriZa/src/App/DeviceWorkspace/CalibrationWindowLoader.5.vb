@@ -32,7 +32,7 @@ Partial Module CalibrationWindowLoader
 
         nowLenguageIndex = 0
         Do
-            pathApp = ""
+            pathApp = Nothing
             For Each k In AppData.ApplicationState.ControlList
                 If k.windowindex = alreadyConnected Then
                     If k.sorted = False Then
@@ -42,7 +42,7 @@ Partial Module CalibrationWindowLoader
                 End If
             Next
 
-            If pathApp = "" Then
+            If pathApp Is Nothing Then
                 Exit Do
             End If
 
@@ -60,7 +60,6 @@ Partial Module CalibrationWindowLoader
                             mykey = BuildTimestampedId(alreadyConnected, kTemp.ID)
                             kTemp.MyKeyInCollection = mykey
                             tmpCollection.Add(kTemp, mykey)
-                            kTemp.Dispose()
                             k.sorted = True
                         End If
                     End If
@@ -199,6 +198,7 @@ Partial Module CalibrationWindowLoader
 
             bar1.Font = New System.Drawing.Font(bar1.Font.FontFamily, GetCustomFontSize)
 
+            RemoveHandler bar1.DockTabChange, AddressOf OnDockTabChanged
             AddHandler bar1.DockTabChange, AddressOf OnDockTabChanged
             AppData.ApplicationState.WindowHandlers(alreadyConnected).SetCloseTabCallback(New Iqdix2m4s3O1rYgDgZ.WindowHandler.VoidCallback(AddressOf CloseFirstDockTab))
         End If
