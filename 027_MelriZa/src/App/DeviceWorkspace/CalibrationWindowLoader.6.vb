@@ -512,7 +512,7 @@ CloneSave:
                 If Not (Ris = MsgBoxResult.Yes) Then Exit Sub
 
                 ' nome modificato
-                If NewSName <> OrigSName Then
+                If UCase(NewSName) <> UCase(OrigSName) Then
 
                     ' Same folder rule as the clone branch, but it strips Len(OrigExt) instead of
                     ' 4, which gives the same result for the four-character extensions.
