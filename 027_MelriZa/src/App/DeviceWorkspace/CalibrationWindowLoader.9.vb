@@ -51,7 +51,7 @@ Partial Module CalibrationWindowLoader
             flagsMatch = False
         End If
 
-        xml_path = Path.Combine(Path.GetDirectoryName(fileName), Path.GetFileNameWithoutExtension(fileName), ".XML")
+        xml_path = Path.Combine(Path.GetDirectoryName(fileName), Path.GetFileNameWithoutExtension(fileName) & ".XML")
         ' New format, Save the Windows Data with a DataSet:
         o_xml = New DataSet
         o_xml.DataSetName = "DataWindow"
