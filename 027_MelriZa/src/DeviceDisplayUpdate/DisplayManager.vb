@@ -60,14 +60,15 @@ Partial Friend Class DisplayController
             Dim ControlloEsistenzaFieldELFVarType As Boolean
 
             'colonna elfvartype
-            ControlloEsistenzaFieldELFVarType = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("ELFVarType")
+            If FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels") IsNot Nothing Then
+                ControlloEsistenzaFieldELFVarType = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("ELFVarType")
 
-            ControlloEsistenzaField = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Validated")
-            'Valorizzo l'Open con la visibilità dei parametri protetti
-            ControlloEsistenzaFieldOpen = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Open")
+                ControlloEsistenzaField = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Validated")
+                'Valorizzo l'Open con la visibilità dei parametri protetti
+                ControlloEsistenzaFieldOpen = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Open")
+            End If
 
 
-            FILTROROWV = FormStates(ctrl.windowindex).CurrentChannelBaseView(ControlloFiltroELF)
             Dim L() As DataRowView
             Dim FILTROVIEWV As String
             ' An empty array, so when the Channels table is missing L.Length is 0 and the control
@@ -75,6 +76,7 @@ Partial Friend Class DisplayController
             ReDim L(-1)
             'almeno per i campi scalati interrogo la tabella dei canali
             If FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels") IsNot Nothing Then
+                FILTROROWV = FormStates(ctrl.windowindex).CurrentChannelBaseView(ControlloFiltroELF)
                 If ControlloFiltroELF Then
                     FILTROVIEWV = ""
                     ' Potentiometers (tipo 6) match only rows with an odd Type; all other controls
