@@ -306,7 +306,7 @@ Partial Friend Class CalibrationLayout
         End If
         If found Then
           Dim target As New System.Windows.Forms.Control()
-          TryGetControl(clicked.MyKeyInCollection, controlFound, target)
+          TryGetControl(candidate.MyKeyInCollection, controlFound, target)
           If found Then
             If target.Visible Then AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = candidate.ID
           End If
