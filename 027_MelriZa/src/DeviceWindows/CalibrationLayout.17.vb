@@ -468,7 +468,7 @@ Namespace DeviceWindows
             myrectcontrolmove.Y = ect.Top
             myrectcontrolmove.Width = ect.Width
             myrectcontrolmove.Height = ect.Height
-            myrecttextmove.X = ect.MyValue.Right
+            myrecttextmove.X = ect.MyValue.Left
             myrecttextmove.Y = ect.MyValue.Top
             myrecttextmove.Width = ect.MyValue.Width
             myrecttextmove.Height = ect.MyValue.Height
