@@ -152,8 +152,8 @@ Partial Friend Class CalibrationLayout
         _selectionBox.Height = H
         Common.WindowManager.ModoSuperInsOld.posX = mypunto
         Common.WindowManager.ModoSuperInsOld.posY = mywindow
-        Common.WindowManager.ModoSuperInsOld.posXright = mywindow + H
-        Common.WindowManager.ModoSuperInsOld.posYdown = mypunto + w
+        Common.WindowManager.ModoSuperInsOld.posXright = mypunto + w
+        Common.WindowManager.ModoSuperInsOld.posYdown = mywindow + H
         Common.WindowManager.SuperDefinitionFromWindowIndex = WindowIndex
         _selectionBox.SendToBack()
         _selectionBox.Show()
@@ -177,7 +177,7 @@ Partial Friend Class CalibrationLayout
                     If HasCompatibleDevice(win) = True Then
                         ' The undo snapshot is taken before the position changes and the redo
                         ' snapshot after, so each pair holds the state before and after the move.
-                        AddInUndo(win)
+                        If Not done Then AddInUndo(win)
 
                         ' With done set, positions stay as they are; the controls are only shown
                         ' and arranged again, and the selection is then cleared.
@@ -246,8 +246,8 @@ Partial Friend Class CalibrationLayout
         _selectionBox.Height = H
         Common.WindowManager.ModoSuperInsOld.posX = mypunto
         Common.WindowManager.ModoSuperInsOld.posY = mywindow
-        Common.WindowManager.ModoSuperInsOld.posXright = mywindow + H
-        Common.WindowManager.ModoSuperInsOld.posYdown = mypunto + w
+        Common.WindowManager.ModoSuperInsOld.posXright = mypunto + w
+        Common.WindowManager.ModoSuperInsOld.posYdown = mywindow + H
         Common.WindowManager.SuperDefinitionFromWindowIndex = WindowIndex
         _selectionBox.SendToBack()
         _selectionBox.Show()
