@@ -215,10 +215,16 @@ Partial Friend Class CalibrationLayout
             End If
         Next
 
+        ' If no selected control is found, x2 stays Integer.MinValue and X1 stays
+        ' Integer.MaxValue, so the bounds are all returned as 0.
+        If X1 > x2 Then
+            X1 = 0
+            Y1 = 0
+            x2 = 0
+            y2 = 0
+        End If
         xMin = X1
         yMin = Y1
-        ' If no selected control is found, x2 stays Integer.MinValue and X1 stays
-        ' Integer.MaxValue, so this subtraction leaves the Integer range.
         LarghezzaTot = x2 - X1
         AltezzaTot = y2 - Y1
 
