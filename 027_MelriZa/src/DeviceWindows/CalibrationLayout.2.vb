@@ -83,6 +83,7 @@ Namespace DeviceWindows
             Dim readResult As Boolean
             Dim deviceIndex As Integer = AppState.DatiDisp(Me.WindowIndex).Base.IndiceDevice_full
             Dim ds As New DataSet()
+            Try
             If AppContext2.AppContext.SharedData.MyReadXML_device_MACRO(AppContext2.AppContext.MainForm, AppContext2.AppContext.RemoteDevice, ds, deviceIndex, readResult, 0, False, False, 0, 0, True, False, False, False) Then
                 If Not ds.Tables.Contains("CalibrationFormulas") Then
                     result = True
@@ -90,13 +91,18 @@ Namespace DeviceWindows
                     CalneZa.EvneZa.RicavaVariabiliFormule(ds, formulaValues, Trim(objectName))
                     Dim devicePath As String = AppContext2.AppContext.SharedData.GetDevice_PathAndCompleteName(deviceIndex)
                     Dim limits As New ECTLimitsClass(AppContext2.AppContext.Devices(0).ECTCommObj, AppContext2.AppContext.SharedData, AppContext2.AppContext.RemoteDevice, AppContext2.AppContext.DebugOptions, AppContext2.AppContext.LimitSettings, AppState.UserSettings)
+                    Try
                     If limits.leggi_valori_formula_on_line(CType(AppContext2.AppContext.frmMDIMain, Form).Text, CalibrationWriter.DelayHelper.GetDelay(), frm, AppContext2.AppContext.RemoteDevice, devicePath, Trim(objectName), 1, formulaValues) Then
                         result = True
                     End If
-                    limits.Dispose()
+                    Finally
+                        limits.Dispose()
+                    End Try
                 End If
             End If
-            ds.Dispose()
+            Finally
+                ds.Dispose()
+            End Try
             Return result
         End Function
 
