@@ -500,7 +500,8 @@ Partial Friend Class CalibrationLayout
                     Dim IsOk4 As Boolean = False
                     Call DeviceProperties.GetMainDevicePropertiesByDeviceIndex(Devices, DeviceSlots(0).ECTCommObj, CurrentMode, MainVariable, IsOk4, True, True, WindowData(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, WindowData(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, sTemp4, Devices.GetDevice_MainIndex(ChannelSelection.SelectedDeviceFile))
 
-                    Dim IsElf5 As Boolean = DeviceSlots(0).ECTCommObj.DevIDVAR(sTemp4).ElfOriented
+                    Dim IsElf5 As Boolean = False
+                    If sTemp4 <> "" Then IsElf5 = DeviceSlots(0).ECTCommObj.DevIDVAR(sTemp4).ElfOriented
 
                     ' Validity depends on the device kind. ElfOriented devices need a FactoryName.
                     ' Other devices need a CalibrationOffset of 0 or more.
