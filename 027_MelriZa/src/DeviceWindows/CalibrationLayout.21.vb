@@ -178,7 +178,7 @@ Partial Class CalibrationLayout
         ' Tolerance for the limit checks below: the engineering range spread over 2^(8*size)-1 raw
         ' steps. For example, a 2-byte variable divides the range by 65535. A value outside a
         ' limit by less than this is taken as the limit.
-        valore_minimo = (VP_min - VP_max) / (2 ^ (mioctrl.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable) * 8) - 1)
+        valore_minimo = (VP_max - VP_min) / (2 ^ (mioctrl.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable) * 8) - 1)
 
         If IsSigned(mioctrl.CustomConversionANDType) Then
             strtmp = ff
@@ -467,6 +467,7 @@ Partial Class CalibrationLayout
         ' Asynchronous mode is off for the whole write and restored before returning; any new exit
         ' path must restore it as well.
         AppContext2.AppContext.ASINCRONO = False
+        Try
         AddressResolver.AddressResolver.nobusy()
 
         Dim addressariferimento As ULong
@@ -526,9 +527,11 @@ Partial Class CalibrationLayout
             Next
 
         End If
+        Finally
         _bookQueue.RemoveAt(0)
         AppContext2.AppContext.ASINCRONO = oldflagasincrono
         _isLoaded = False
+        End Try
         Return True
     End Function
 #End Region
