@@ -97,6 +97,8 @@ Partial Friend Class CalibrationLayout
                     RigheMax = Common.WindowManager.griU3Biscg(RigheMax)
                 End If
             Next
+        Else
+            LayoutCalibrationControls = False
         End If
 
     End Function
