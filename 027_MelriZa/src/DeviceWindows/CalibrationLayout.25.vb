@@ -649,17 +649,22 @@ Partial Friend Class CalibrationLayout
         If (Not ChildForm Is Nothing) Then
             If Appearance.AppearanceSettings.CustomMetroLookFlag = False Then
                 Dim y As ChildForm_NATIVE = CType(ChildForm, ChildForm_NATIVE)
-                ' Handlers are added here and never removed, so each call to PlaceWindow adds one
-                ' more subscription.
+                ' Handlers are removed before being added, so repeated calls to PlaceWindow keep
+                ' a single subscription.
+                RemoveHandler y.ResizeBegin, AddressOf OnResizeBegin
+                RemoveHandler y.ResizeEnd, AddressOf OnResizeEnd
                 AddHandler y.ResizeBegin, AddressOf OnResizeBegin
                 AddHandler y.ResizeEnd, AddressOf OnResizeEnd
             Else
                 Dim y As ChildForm_METRO = CType(ChildForm, ChildForm_METRO)
+                RemoveHandler y.ResizeBegin, AddressOf OnResizeBegin
+                RemoveHandler y.ResizeEnd, AddressOf OnResizeEnd
                 AddHandler y.ResizeBegin, AddressOf OnResizeBegin
                 AddHandler y.ResizeEnd, AddressOf OnResizeEnd
             End If
         Else
-            ' Without a form, Screen must not be Nothing, or AddHandler throws.
+            ' Without a form, Screen must not be Nothing, or RemoveHandler throws.
+            RemoveHandler Screen.Resize, AddressOf OnScreenResize
             AddHandler Screen.Resize, AddressOf OnScreenResize
         End If
 
