@@ -15,6 +15,8 @@ Namespace DeviceWindows
                     Dim Temp As New Controllo_tipo_misura
                     Temp.TabStop = False
                     Temp.CtrlWinKey = KeyIn
+                    Temp.Left = CInt(TempCtrlWinClass.posx / AppContext2.AppContext.DpiScaleX)
+                    Temp.Top = CInt(TempCtrlWinClass.posy / AppContext2.AppContext.DpiScale)
                     AddHandler Temp.DoubleClick, AddressOf OnMeasureDoubleClick
                     AddHandler Temp.MyTitle.DoubleClick, AddressOf OnMeasureTitleDoubleClick
                     AddHandler Temp.MyValue.DoubleClick, AddressOf OnMeasureValueDoubleClick
