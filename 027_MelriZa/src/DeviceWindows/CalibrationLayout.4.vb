@@ -374,7 +374,10 @@ Partial Friend Class CalibrationLayout
             ' Removes the box only when it exists as the last child at CommandIndex; an already
             ' removed box is left alone.
             If mctrl.Controls.Count = mctrl.CommandIndex + 1 Then
+                Dim oldPbx As Control = mctrl.Controls.Item(mctrl.CommandIndex)
                 mctrl.Controls.RemoveAt(mctrl.CommandIndex)
+                oldPbx.Dispose()
+                CommandPzObject.CommandSizeIsDefined = False
             End If
         End If
     End Sub
