@@ -51,15 +51,15 @@ Partial Friend Class CalibrationLayout
             CompleteDatatable = AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
             ' These columns are optional in the Channels table, and each related filter or field
             ' is used only when its column exists.
-            Dim ELFVarTypeExists As Boolean = CompleteDatatable.Columns.Contains("ELFVarType")
-            Dim ValidatedExists As Boolean = CompleteDatatable.Columns.Contains("Validated")
-            Dim OpenExists As Boolean = CompleteDatatable.Columns.Contains("Open")
-            dvwChn = AppState.ds7nxjLEy9(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
+            Dim ELFVarTypeExists As Boolean = CompleteDatatable IsNot Nothing AndAlso CompleteDatatable.Columns.Contains("ELFVarType")
+            Dim ValidatedExists As Boolean = CompleteDatatable IsNot Nothing AndAlso CompleteDatatable.Columns.Contains("Validated")
+            Dim OpenExists As Boolean = CompleteDatatable IsNot Nothing AndAlso CompleteDatatable.Columns.Contains("Open")
             ' Starts as an empty array, so if the Channels table is Nothing the length is 0 and
             ' the channel counts as not found (2).
             Dim result() As DataRowView = New DataRowView() {}
 
             If CompleteDatatable IsNot Nothing Then
+                dvwChn = AppState.ds7nxjLEy9(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
                 '
                 ' Filter Row
                 '
