@@ -16,11 +16,8 @@ Friend Partial Class CalibrationLayout
                 Exit For
             End If
         Next
-        If Not bInfoCtrlOK Then
-            Exit Sub
-        End If
-
         Dim infoChanged As Boolean = False
+        If bInfoCtrlOK Then
         Try
             ' Declared outside the loop, so these values carry over from one row to the next. Each
             ' branch overwrites the ones it needs before building its text.
@@ -240,6 +237,7 @@ Friend Partial Class CalibrationLayout
         Catch ex As Exception
             CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
+        End If
 
         Dim refreshmaybe As Boolean = False
         Dim calibrazioni_attive As New List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
@@ -314,20 +312,20 @@ Friend Partial Class CalibrationLayout
             ' gestione delle label che indicano le calibrazioni attive:
             If OneCalIsValid Then
                 Dim iii As Integer
-                ' Duplicate labels are hidden by comparing each visible item with every earlier
-                ' item, hidden ones included. Example: texts "A", "", "A", "" hide items 2 and 3,
-                ' while item 1 stays visible as an empty label.
+                ' Duplicate labels are hidden by comparing each item with every earlier item, hidden
+                ' ones included; the others are shown. Example: texts "A", "", "A", "" hide items 2
+                ' and 3, while item 1 stays visible as an empty label.
                 For iii = 1 To Screen.SessionStrip.Items.Count - 1
-                    If Screen.SessionStrip.Items(iii).Visible Then
-                        Dim kkk As Integer
-                        For kkk = 0 To iii - 1
-                            If Screen.SessionStrip.Items(iii).Text = Screen.SessionStrip.Items(kkk).Text Then
-                                'stessa tipologia di calibrazione già visualizzata
-                                Screen.SessionStrip.Items(iii).Visible = False
-                                Exit For
-                            End If
-                        Next
-                    End If
+                    Dim isDuplicate As Boolean = False
+                    Dim kkk As Integer
+                    For kkk = 0 To iii - 1
+                        If Screen.SessionStrip.Items(iii).Text = Screen.SessionStrip.Items(kkk).Text Then
+                            'stessa tipologia di calibrazione già visualizzata
+                            isDuplicate = True
+                            Exit For
+                        End If
+                    Next
+                    Screen.SessionStrip.Items(iii).Visible = Not isDuplicate
                 Next
                 ' The strip is shown again once at least one session is active.
                 If Me.Screen.SessionStrip.Visible = False Then
