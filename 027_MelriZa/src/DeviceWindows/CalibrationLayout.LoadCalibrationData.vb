@@ -301,6 +301,7 @@ Namespace DeviceWindows
 
 
                     If ParDt.DataSet.Tables.Contains("Increments") Then
+                        If StringaNonNull(dr(0).Item("Var_IncrementID")) <> "" Then
                         Dim gsfoundrowsi() As DataRow = ParDs.Tables("Increments").Select("(ID='" & CType(dr(0).Item("Var_IncrementID"), String) & "')")
                         ' The increment is optional and is copied only when exactly one row
                         ' matches. Otherwise the previous increment row is left in place.
@@ -308,6 +309,7 @@ Namespace DeviceWindows
                             'Datarow Increment
                             AppContext.AppState.CalibrationWindows(Index).CalibrationArrayElementIncrementVDataRow = ParDs.Tables("Increments").NewRow()
                             AppContext.AppState.CalibrationWindows(Index).CalibrationArrayElementIncrementVDataRow.ItemArray = gsfoundrowsi(0).ItemArray.Clone()
+                        End If
                         End If
                     End If
 
