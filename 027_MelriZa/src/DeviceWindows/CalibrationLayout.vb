@@ -397,10 +397,15 @@ Partial Friend Class CalibrationLayout
                 If ctrl.windowindex = WindowIndex Then
                     Select Case ctrl.tipo
                         Case 104, 105
-                            ' Every tipo 104 or 105 control in this window refreshes the first
-                            ' item of ControlsByKey. With several such controls the same refresh
-                            ' runs more than once.
-                            CType(ControlsByKey.Item(1), Controllo_tipo_CalibrationArray).refreshGraphs()
+                            ' The first tipo 104 or 105 control in this window refreshes the
+                            ' graphs of every calibration array in ControlsByKey once.
+                            Dim graphObj As Object
+                            For Each graphObj In ControlsByKey
+                                If TypeOf graphObj Is Controllo_tipo_CalibrationArray Then
+                                    CType(graphObj, Controllo_tipo_CalibrationArray).refreshGraphs()
+                                End If
+                            Next
+                            Exit For
 
                     End Select
 
