@@ -289,6 +289,7 @@ Partial Friend Class CalibrationLayout
         Else
             ApplySelectedColor(tRGB)
         End If
+        frm.Dispose()
     End Sub
     Private Sub OnColorPickerChanged(ByVal b As System.Drawing.Color, ByVal e As System.Drawing.Color)
         ApplySelectedColor(b)
