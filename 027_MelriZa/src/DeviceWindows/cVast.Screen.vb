@@ -76,7 +76,7 @@ Partial Friend Class CalibrationLayout
 	Public Function HasPotentiometer(ByVal ctrl As TalvaLor.CtrlWinClass) As Boolean
 		Dim found As Boolean
 		Dim pot As MelriZa.Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, found)
-		Return True
+		Return found
 	End Function
 	Public Sub ApplyWidthLayout(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro)
 		If pot Is Nothing Then Exit Sub
