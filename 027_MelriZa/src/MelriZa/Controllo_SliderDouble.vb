@@ -57,17 +57,19 @@ Public Class Controllo_SliderDouble
             Dim minBIN As Ulong = 0
             Dim MaxBIN As Ulong = 0
             ' 256 ^ n is a Double, and the conversion to ULong can overflow for wide variables.
-            ' When it does, both raw bounds stay 0.
+            ' When it does, the function returns False.
             Try
                 If IsSigned(contro.CustomConversionANDType) Then
                     minBIN = (256 ^ MyNumRegisters) / 2
                     MaxBIN = ((256 ^ MyNumRegisters) / 2) - 1
                 Else
                     minBIN = 0
-                    MaxBIN = 256 ^ MyNumRegisters
+                    MaxBIN = (256 ^ MyNumRegisters) - 1
                 End If
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
+                SetSlidingFreedomMinMaxDouble = False
+                Exit Function
             End Try
 
             MyMinSD = AppContext.AppContext.Devices(0).ECTCommObj.Bintoing_X(minBIN, contro)
@@ -163,11 +165,11 @@ Public Class Controllo_SliderDouble
         ' Decide between normal and jump steps according to shift
         If shift <> 0 Then
             ' The big step is 1% of the range. For example, a range of 0..1000 gives 10.
-            step1 = (MySlider.Maximum - MySlider.Minimum) / 100 'big step changed from 25 to 100 because too big
+            step1 = (CLng(MySlider.Maximum) - MySlider.Minimum) / 100 'big step changed from 25 to 100 because too big
             If step1 < 1 Then step1 = 1
         End If
         ' Increment without exceeding range
-        If MySlider.Value + step1 <= MySlider.Maximum Then
+        If CLng(MySlider.Value) + step1 <= MySlider.Maximum Then
             ' A step that would pass Maximum is dropped, not clamped. The guard is off so a big
             ' step is not cancelled as a jump.
             SliderPNEpermetted = False
@@ -179,11 +181,11 @@ Public Class Controllo_SliderDouble
         Dim step1 As Integer = 1
         ' Decide between normal and jump steps according to shift
         If shift <> 0 Then
-            step1 = (MySlider.Maximum - MySlider.Minimum) / 100 'big step changed from 25 to 100 because too big
+            step1 = (CLng(MySlider.Maximum) - MySlider.Minimum) / 100 'big step changed from 25 to 100 because too big
             If step1 < 1 Then step1 = 1
         End If
         ' Decrement without exceeding range
-        If MySlider.Value - step1 >= MySlider.Minimum Then
+        If CLng(MySlider.Value) - step1 >= MySlider.Minimum Then
             ' A step that would pass Minimum is dropped, not clamped.
             SliderPNEpermetted = False
             MySlider.Value -= step1
@@ -227,9 +229,9 @@ Public Class Controllo_SliderDouble
             Dim MyPercent As Double = 100 / App.DeviceStatus.CalibrationTools.FindControlByKey(ControlKey, False).SliderMaximumPercentageChange
             ' For example, with LargeChangePercent 10, MyPercent is 10 and a range of 1000 allows
             ' jumps of up to 100.
-            Dim jump As Integer = (MySlider.Maximum - MySlider.Minimum) / MyPercent
+            Dim jump As Long = (CLng(MySlider.Maximum) - MySlider.Minimum) / MyPercent
             If jump < 1 Then jump = 1
-            If Math.Abs(e.NewValue - MySlider.Value) > jump Then
+            If Math.Abs(CLng(e.NewValue) - MySlider.Value) > jump Then
                 ' Big change. Avoid it.
                 e.Cancel = True
 
