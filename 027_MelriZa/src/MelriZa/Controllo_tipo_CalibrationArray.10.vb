@@ -375,10 +375,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 Dim dt As Double = Math.Sqrt(((dataClient.X - e.X) ^ 2 + (dataClient.Y - e.Y) ^ 2))
                 If (dt < min_dist) Then
-                    ' CInt rounds the distance before storing it, so a later candidate wins when
-                    ' its raw distance is below the rounded one. For example, 4.6 is stored as 5,
-                    ' so a second point at 4.8 is still taken.
-                    min_dist = CInt(dt)
+                    ' The exact distance is stored, so a later candidate wins only when it is
+                    ' strictly nearer. For example, after 4.6 a second point at 4.8 is not taken.
+                    min_dist = dt
                     vxX = hitTestResult.DataPointIndex() + ii
                 End If
 
