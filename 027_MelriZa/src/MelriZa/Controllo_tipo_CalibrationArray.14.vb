@@ -506,8 +506,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
         If IsMouseCaptured Then
             PrimaDiModificaSu_Grid_New()
             FormStates(_currentIndex).selchange_proibito = True
-            For ii As Integer = 0 To Grid_New.RowCount
-                For jj As Integer = 0 To Grid_New.ColumnCount
+            For ii As Integer = 0 To Math.Min(Grid_New.RowCount, CellIndexGrid.GetUpperBound(0))
+                For jj As Integer = 0 To Math.Min(Grid_New.ColumnCount, CellIndexGrid.GetUpperBound(1))
                     If ii > 0 Or jj > 0 Then
                         VETTORE_VISUALIZZATO.Vettore_visualizzato(0, ii, jj) = CellIndexGrid(ii, jj)
                     End If
