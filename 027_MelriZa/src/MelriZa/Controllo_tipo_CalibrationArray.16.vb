@@ -428,6 +428,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         GridErrorBrush = New SolidBrush(Color.FromArgb(&HFF, &HFF, &HFF, &HFF))
         GridErrorGraphics.FillPolygon(GridErrorBrush, CreateCrossPolygon(New RectangleF(0, 0, GridErrorBmpW - 1, GridErrorBmpW - 1), myref + 1))
+        GridErrorBrush.Dispose()
 
         GridErrorBrush = New SolidBrush(mycolor)
         GridErrorGraphics.FillPolygon(GridErrorBrush, CreateCrossPolygon(New RectangleF(0, 0, GridErrorBmpW - 1, GridErrorBmpW - 1), myref)) 'The Bitmap used as FillStyle returns a Black FillStyle instead of the bitmap one (the wrong) when the image is too small
@@ -665,7 +666,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         vert(3).z = SurfaceDataPointZ + 1
         vert(3).x = SurfaceDataPointX
 
-        Dim min_def As Integer = Integer.MaxValue
+        Dim min_def As Double = Double.MaxValue
         Dim j As Integer = 0
         Do
             value.X = series.XValues(vert(j).x)
