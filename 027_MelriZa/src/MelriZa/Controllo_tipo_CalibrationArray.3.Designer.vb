@@ -56,10 +56,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Dim shi As Integer = 0
                 If My.Computer.Keyboard.ShiftKeyDown Then shi = 1
                 Form_Editor_KeyDown(e, e.KeyCode, shi)
-                handled = True
+                handled = Not TypeOf System.Windows.Forms.Control.FromHandle(m.HWnd) Is System.Windows.Forms.TextBoxBase
             Case &H101
                 Dim e As New System.Windows.Forms.KeyEventArgs(CType(m.WParam.ToInt32(), System.Windows.Forms.Keys))
-                handled = True
+                handled = Not TypeOf System.Windows.Forms.Control.FromHandle(m.HWnd) Is System.Windows.Forms.TextBoxBase
         End Select
         If Not handled Then handled = MyBase.ProcessKeyPreview(m)
         Return handled
@@ -80,6 +80,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     Public Sub GridArrow(ByVal e As Keys)
 
+        If CType(Grid_New, System.Windows.Forms.DataGridView).CurrentCell Is Nothing Then Exit Sub
         Select Case e
             Case Keys.Left
 
