@@ -25,7 +25,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' The column number is 1-based; a column that is not displayed at all returns False before
         ' the rectangles are compared.
-        fully_displayed = Grid_New.Columns(colonna - 1).Displayed
+        fully_displayed = Grid_New.ColumnCount >= colonna AndAlso Grid_New.Columns(colonna - 1).Displayed
         If Not fully_displayed Then
             Return False
         End If
@@ -329,13 +329,13 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 bp_x_index = ChartVar_animated_C_BP - X0
                 bp_z_index = ChartVar_animated_R_BP - Y0
 
-                If (bp_x_index > series.Data.GridSizeX) Then
+                If (bp_x_index >= series.Data.GridSizeX) Then
                     bp_x_index = series.Data.GridSizeX - 1
                 ElseIf (bp_x_index < 0) Then
                     bp_x_index = 0
                 End If
 
-                If (bp_z_index > series.Data.GridSizeZ) Then
+                If (bp_z_index >= series.Data.GridSizeZ) Then
                     bp_z_index = series.Data.GridSizeZ - 1
                 ElseIf (bp_z_index < 0) Then
                     bp_z_index = 0
@@ -372,6 +372,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 
             pen3.Dispose()
+            brush3.Dispose()
             gr3.Dispose()
 
 
