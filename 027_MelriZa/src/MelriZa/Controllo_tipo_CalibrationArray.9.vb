@@ -283,7 +283,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             viewMax += delta / 10
 
             rangeView = New Nevron.Chart.NRangeAxisView(New NRange1DD(viewMin, viewMax), True, True)
-            If CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).View.GetViewRange(New NRange1DD(), False).Begin <> viewMin And CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).View.GetViewRange(New NRange1DD(), False).End <> viewMax Then
+            If CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).View.GetViewRange(New NRange1DD(), False).Begin <> viewMin OrElse CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).View.GetViewRange(New NRange1DD(), False).End <> viewMax Then
                 CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).View = rangeView
             End If
             If Not CType(newApplication, Nevron.Chart.NChart).Axis(StandardAxis.PrimaryY).Visible Then
