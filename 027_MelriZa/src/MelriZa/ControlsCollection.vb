@@ -4,20 +4,22 @@ Namespace MelriZa
 Public Class ControlsCollection
 
   ''' <summary>
-  ''' Shared, so each new ControlsCollection replaces the list that every instance returns.
+  ''' Shared working list that ControlWalker fills while an instance is constructed.
   ''' </summary>
   Private Shared setOfControls As Microsoft.VisualBasic.Collection
+  Private instanceControls As Microsoft.VisualBasic.Collection
 
   Public Sub New(ByVal myForm As System.Windows.Forms.Control)
     setOfControls = New Microsoft.VisualBasic.Collection
 
     Dim controlCollectorUtility As New ControlWalker(myForm)
+    instanceControls = setOfControls
 
   End Sub
 
   Public ReadOnly Property Controls() As Microsoft.VisualBasic.Collection
     Get
-      Return setOfControls
+      Return instanceControls
     End Get
   End Property
 
