@@ -61,7 +61,7 @@ Public Class DisplayFormStateClass
             Dim I_DevaddrChangeStyle As Boolean
             Dim I_DeviceIsEncrypted As Boolean
             ' On failure the method returns False. FullPathDatabaseName and DeviceIsEncrypted keep
-            ' their earlier values, but Dataset is already the new instance.
+            ' their earlier values, and Dataset is left Nothing so the next call reloads.
             If ECTDevicesXMLClassObj.MyReadXML_device_MACRO(ownerform, MyRemotableInterface, DorroLio.EvmeLor.AlterDeviceEnum.DoNotAlterDevice, _
                                                             update_controllo_da_vettore_DbDeviceDiverso.Dataset, ECTDevicesXMLClassObj.Xmlforce(ECTDevicesXMLClassObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FullPathDeviceName)), I_DevaddrChangeStyle, 0, False, False, 0, 0, True, I_DeviceIsEncrypted, False, False) Then
                 ' The stored name is the resolved Xmlforce form, not the argument, so later
@@ -70,6 +70,8 @@ Public Class DisplayFormStateClass
                 update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted = I_DeviceIsEncrypted
                 Return True
             Else
+                update_controllo_da_vettore_DbDeviceDiverso.Dataset.Dispose()
+                update_controllo_da_vettore_DbDeviceDiverso.Dataset = Nothing
                 Return False
             End If
         Else
