@@ -1472,7 +1472,7 @@ Public Class LogClass
                             ManualModeFIFO_Acquisizioni_logger_Buffer.Clear()
                         Else
                             'riga corrente
-                            ManualModeFIFO_Acquisizioni_logger_Buffer.Insert(0, rigaValori)
+                            ManualModeFIFO_Acquisizioni_logger_Buffer.Insert(0, ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO))
                         End If
                     Next
                 End If
@@ -1734,9 +1734,9 @@ Public Class LogClass
                                 ' written.
                                 coefficienti = NUM_to_STRINGA_decimali_significativi(scala.G1, 10, ".") & ", " & NUM_to_STRINGA_decimali_significativi(scala.O1, 10, ".") & ", " & NUM_to_STRINGA_decimali_significativi(scala.G2, 10, ".") & ", " & NUM_to_STRINGA_decimali_significativi(scala.O2, 10, ".")
                                 coefficienti = coefficienti & ", " & tipoScala & ", " & dimensioneStr & ", " & minimoStr & ", " & massimoStr & ", " & formato & ", " & nomeDevice & ", " & descrizioneBase64 & ", " & nomeVisualizzato
-                                ' G3 and O3 are added only when G3 differs from 1 and O3 differs
-                                ' from 0 at the same time.
-                                If Not (scala.G3 = 1) And Not (scala.O3 = 0) Then
+                                ' G3 and O3 are added when G3 differs from 1 or O3 differs
+                                ' from 0.
+                                If Not (scala.G3 = 1) Or Not (scala.O3 = 0) Then
                                     coefficienti = coefficienti & ", " & NUM_to_STRINGA_decimali_significativi(scala.G3, 10, ".") & ", " & NUM_to_STRINGA_decimali_significativi(scala.O3, 10, ".") & ", "
                                 End If
                                 ETLLogPrintLine(ModuloLog_FileNumber, nomeCanale & "; " & coefficienti & ";")
@@ -1807,7 +1807,7 @@ Public Class LogClass
     End Function
     ''' <summary>
     ''' Before a snapshot file is written, refreshes Minimum and Maximum in the Channels rows with
-    ''' the chart limits in force at that moment. Rows are addressed by indiceColonna - 1; an index
+    ''' the chart limits in force at that moment. Rows are addressed by the logged channel count; an index
     ''' error is only printed.
     ''' </summary>
     Sub ridefinisci_min_max_per_stripchart(primafinestra As Integer, ultimafinestra As Integer)
@@ -1857,8 +1857,8 @@ Public Class LogClass
                                         MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
                                 End Select
                                 Try
-                                    MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(indiceColonna - 1)("Minimum") = minimo
-                                    MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(indiceColonna - 1)("Maximum") = massimo
+                                    MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(conteggioControlli - 1)("Minimum") = minimo
+                                    MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(conteggioControlli - 1)("Maximum") = massimo
                                 Catch ex As Exception
                                     SuperDebugPrint(ex.Message)
                                 End Try
