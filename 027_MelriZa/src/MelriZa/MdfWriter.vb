@@ -412,10 +412,10 @@ Public Class MDFWriter
         Dim NumberOfRealIndexe As UInt16 = 1
         NumberInBuffer(NumberOfRealIndexe, HDBuffer, indice)
 
-        Dim stringadata As String = Parteo.Parte_DataInizio.ToString("dd:MM:yyyy")
+        Dim stringadata As String = Parteo.Parte_DataInizio.ToString("dd:MM:yyyy", System.Globalization.CultureInfo.InvariantCulture)
         StringInBuffer(stringadata, HDBuffer, indice)
 
-        Dim stringatime As String = Parteo.Parte_DataInizio.ToString("HH:mm:ss")
+        Dim stringatime As String = Parteo.Parte_DataInizio.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
         StringInBuffer(stringatime, HDBuffer, indice)
 
         ' PadRight with the null character gives 32 zero bytes.
@@ -462,7 +462,7 @@ Public Class MDFWriter
     Private Function CreateTXBlockBuffer() As Byte()
         ' Four header bytes, the trimmed text and one terminating zero. A 10-character header
         ' gives 15 bytes; an empty one gives 5.
-        Dim tx_len As UInt16 = 4 + Len(TestoIntestazione.Trim) + 1
+        Dim tx_len As UInt16 = 4 + System.Text.Encoding.GetEncoding(65001).GetByteCount(TestoIntestazione.Trim) + 1
         Dim TXBuffer(0 To tx_len - 1) As Byte
         Dim indice As Integer = 0
 
@@ -640,7 +640,7 @@ Public Class MDFWriter
                 ReducedNames.Add(ShortName)
                 ShortName = ShortName.Substring(0, 31)
             End If
-            ShortName = ShortName.Trim.PadRight(32, vbNullChar)
+            ShortName = PadToBytes(CutToBytes(ShortName.Trim, 31), 32)
         Else
             ShortName = "t".PadRight(32, vbNullChar)
         End If
@@ -778,7 +778,7 @@ Public Class MDFWriter
                 ReducedUnits.Add(unitta)
                 unitta = unitta.Substring(0, 19)
             End If
-            unitta = unitta.PadRight(20, vbNullChar)
+            unitta = PadToBytes(CutToBytes(unitta, 19), 20)
         Else
             If MyDurata > 0 Then
                 unitta = "s".PadRight(20, vbNullChar)
@@ -890,7 +890,7 @@ Public Class MDFWriter
         testo = testo.Trim
         ' Four header bytes, the trimmed text and a terminating zero. "Start/Stop trigger" gives
         ' 23 bytes.
-        Dim TXBuffer_Size As UInt16 = 4 + Len(testo) + 1
+        Dim TXBuffer_Size As UInt16 = 4 + System.Text.Encoding.GetEncoding(65001).GetByteCount(testo) + 1
         Dim TXBuffer(0 To TXBuffer_Size - 1) As Byte
         Dim indice As Integer = 0
 
@@ -912,8 +912,8 @@ Public Class MDFWriter
 
     Private Function CreateCEBlockBuffer(ByVal indicec As Integer) As Byte()
         ' 128 bytes: 12 of id, size, two UInt16 and a UInt32, then an 80-character ID symbol, a
-        ' 32-character device name and a UInt32. PadRight never truncates, so this layout holds
-        ' only for ID symbols up to 80 and device names up to 32 characters.
+        ' 32-character device name and a UInt32. Longer UTF-8 text is cut at a character boundary
+        ' to fit the 80-byte ID symbol and the 32-byte device name.
         Dim CE_Size As UInt16 = 128
         Dim CEBuffer(0 To CE_Size - 1) As Byte
         Dim i As Integer = 0
@@ -941,11 +941,11 @@ Public Class MDFWriter
         'extesible constant                             id
 
         Dim CE_EC_tag As String = GetIDSymbol(indicec)
-        CE_EC_tag = CE_EC_tag.PadRight(80, vbNullChar)
+        CE_EC_tag = PadToBytes(CutToBytes(CE_EC_tag, 80), 80)
         StringInBuffer(CE_EC_tag, CEBuffer, i)
 
         Dim CE_Description As String = GetDevice(indicec)
-        CE_Description = CE_Description.PadRight(32, vbNullChar)
+        CE_Description = PadToBytes(CutToBytes(CE_Description, 32), 32)
         StringInBuffer(CE_Description, CEBuffer, i)
         Dim CE_rsv2 As UInt32 = 0
         NumberInBuffer(CE_rsv2, CEBuffer, i)
@@ -1093,15 +1093,31 @@ Public Class MDFWriter
 
     ''' <summary>
     ''' Every helper advances offset and bytesOffset together, which keeps the link positions
-    ''' recorded during building equal to real file offsets. This one advances by Len, the character
-    ''' count.
+    ''' recorded during building equal to real file offsets. This one advances by the length of the
+    ''' UTF-8 encoding.
     ''' </summary>
     Public Sub StringInBuffer(stringa As String, ByRef Buffer As Byte(), ByRef offset As Integer)
         Dim boo As Byte() = System.Text.Encoding.GetEncoding(65001).GetBytes(stringa)
-        Array.Copy(boo, 0, Buffer, offset, Len(stringa))
-        offset = offset + Len(stringa)
-        bytesOffset = bytesOffset + Len(stringa)
+        Array.Copy(boo, 0, Buffer, offset, boo.Length)
+        offset = offset + boo.Length
+        bytesOffset = bytesOffset + boo.Length
     End Sub
+
+    Private Function CutToBytes(ByVal testo As String, ByVal massimo As Integer) As String
+        ' Drops trailing characters until the UTF-8 text fits in massimo bytes.
+        Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
+        While testo.Length > 0 AndAlso enc.GetByteCount(testo) > massimo
+            testo = testo.Substring(0, testo.Length - 1)
+            If testo.Length > 0 AndAlso Char.IsHighSurrogate(testo(testo.Length - 1)) Then testo = testo.Substring(0, testo.Length - 1)
+        End While
+        Return testo
+    End Function
+
+    Private Function PadToBytes(ByVal testo As String, ByVal larghezza As Integer) As String
+        ' Appends null characters until the UTF-8 text fills larghezza bytes.
+        Dim conta As Integer = System.Text.Encoding.GetEncoding(65001).GetByteCount(testo)
+        Return testo & New String(vbNullChar, Math.Max(0, larghezza - conta))
+    End Function
 
     Public Sub NumberInBuffer(numero As Byte, ByRef Buffer As Byte(), ByRef offset As Integer)
         Buffer(offset) = numero
