@@ -617,7 +617,7 @@ Partial Public Class frmDeviceChannel
 
                 End If
                 ListaDevice.Rows.Add(strdevicename, Image1, strDescription, strdeviceEFIDID, strdeviceline, CStr(intDeviceBitRate), iDev)
-                If CurrentConfig.DeviceFilter = "" Then
+                If Not CurrentConfig.DeviceFilter = "" Then
                     If Not MachineLine = "" And Not MachineBitRate = 0 Then
                         For ic As Integer = 0 To ListaDevice.Columns.Count - 1
                             ListaDevice.Rows.Item(ListaDevice.Rows.Count - 1).Cells(ic).Style.BackColor = Color.Red
@@ -737,6 +737,7 @@ Partial Public Class frmDeviceChannel
                 update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName = pdm.Xmlforce(Dtbname)
                 Return True
             Else
+                update_controllo_da_vettore_DbDeviceDiverso.Dataset = Nothing
                 Return False
             End If
         Else
@@ -759,12 +760,17 @@ Partial Public Class frmDeviceChannel
     End Function
 
     Public Function Protected_Simulated_CurrentCalibrationBaseView(ByVal tabellaname As String, ByVal elforiented As Boolean) As Data.DataView
-        ' The view is built only for ELF-oriented devices with a table name. Once built, it is
-        ' returned whatever table name is passed, until a reload clears it.
+        ' The view is built only when a table name is given, sorted by FactoryName for ELF-oriented
+        ' devices and by OffsetByte otherwise, as FormStates builds it. Once built, it is returned
+        ' whatever table name is passed, until a reload clears it.
         If update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View Is Nothing Then
             If elforiented Then
                 If Not tabellaname = "" Then
                     update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = New Data.DataView(update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables(tabellaname), "", "FactoryName", Data.DataViewRowState.CurrentRows)
+                End If
+            Else
+                If Not tabellaname = "" Then
+                    update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = New Data.DataView(update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables(tabellaname), "", "OffsetByte", Data.DataViewRowState.CurrentRows)
                 End If
             End If
         End If
@@ -1446,7 +1452,7 @@ Partial Public Class frmDeviceChannel
             drv = ListaCanali.Rows.Item(ripartenzaControllo)
             ' Every column is tested, including hidden ones and Chk.
             For kColumns As Integer = 0 To ListaCanali.Columns.Count - 1
-                strMem = UCase(Trim(CStr(ListaCanali.Rows.Item(ripartenzaControllo).Cells.Item(kColumns).Value)))
+                strMem = UCase(Trim(Convert.ToString(ListaCanali.Rows.Item(ripartenzaControllo).Cells.Item(kColumns).Value)))
                 If strMem Like strDaRicercare Then
                     drv.Selected = True
                     ListaCanali.FirstDisplayedScrollingRowIndex = ripartenzaControllo
