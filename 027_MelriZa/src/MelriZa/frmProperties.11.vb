@@ -87,12 +87,11 @@ Partial Public Class frmProperties
         ValueDifference(_scalingGrid, 8, 7)
         _scalingGrid.Rows(8).Visible = True
 
-        ' The division gives a Double that CInt rounds to nearest, so 515 / 256 ≈ 2.01 selects
-        ' item 2. The combo items must already be loaded in this cell, and the result must be a
-        ' valid item index or Items throws.
-        _scalingGrid.Rows(9).Cells(iCol).Value = CType(_scalingGrid.Rows(9).Cells(iCol), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.DtbConversionANDType / 256)).ToString
+        ' Integer division drops the low byte, so 515 \ 256 selects item 2. The combo items must
+        ' already be loaded in this cell, and the result must be a valid item index or Items throws.
+        _scalingGrid.Rows(9).Cells(iCol).Value = CType(_scalingGrid.Rows(9).Cells(iCol), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.DtbConversionANDType \ 256)).ToString
         _scalingGrid.Rows(9).Visible = True
-        _scalingGrid.Rows(10).Cells(iCol).Value = CType(_scalingGrid.Rows(10).Cells(iCol), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType / 256)).ToString
+        _scalingGrid.Rows(10).Cells(iCol).Value = CType(_scalingGrid.Rows(10).Cells(iCol), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType \ 256)).ToString
         ComboDifference(_scalingGrid, 10, 9)
         _scalingGrid.Rows(10).Visible = True
 
