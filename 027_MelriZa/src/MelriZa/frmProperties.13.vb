@@ -104,7 +104,7 @@ Partial Public Class frmProperties
         Try
             ' The stored value is divided by 256, and the quotient picks the conversion item. For
             ' example, 512 selects item 2.
-            _scalingGrid.Rows(10).Cells(_valueColumn).Value = CType(_scalingGrid.Rows(10).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType / 256)).ToString
+            _scalingGrid.Rows(10).Cells(_valueColumn).Value = CType(_scalingGrid.Rows(10).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType \ 256)).ToString
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
