@@ -94,11 +94,11 @@ Partial Public Class frmProperties
             _scalingGrid.Rows(12).Visible = True
 
 
-            ' The combo index is the stored value divided by 256, rounded by CInt. For example,
-            ' 768 selects item 3. The index must lie within Items, or the lookup throws.
-            _scalingGrid.Rows(9).Cells(VarsColumn).Value = CType(_scalingGrid.Rows(9).Cells(VarsColumn), DataGridViewComboBoxCell).Items(CInt(.DtbConversionANDType / 256)).ToString
+            ' The combo index is the high byte of the stored value, taken by integer division by
+            ' 256. For example, 768 selects item 3. The index must lie within Items, or the lookup throws.
+            _scalingGrid.Rows(9).Cells(VarsColumn).Value = CType(_scalingGrid.Rows(9).Cells(VarsColumn), DataGridViewComboBoxCell).Items(CInt(.DtbConversionANDType \ 256)).ToString
             _scalingGrid.Rows(9).Visible = True
-            _scalingGrid.Rows(10).Cells(VarsColumn).Value = CType(_scalingGrid.Rows(10).Cells(VarsColumn), DataGridViewComboBoxCell).Items(CInt(.CustomConversionANDType / 256)).ToString
+            _scalingGrid.Rows(10).Cells(VarsColumn).Value = CType(_scalingGrid.Rows(10).Cells(VarsColumn), DataGridViewComboBoxCell).Items(CInt(.CustomConversionANDType \ 256)).ToString
             ComboDifference(_scalingGrid, 10, 9)
             _scalingGrid.Rows(10).Visible = True
 
