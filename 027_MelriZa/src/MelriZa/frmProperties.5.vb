@@ -26,12 +26,13 @@ Partial Public Class frmProperties
 
         ' _isSaved acts as a re-entrancy guard here, not as a saved flag: it is set on entry and
         ' cleared only at the end of this method, so a nested call made while the grids are being
-        ' written back returns at once. Any early Exit Sub added after this point must clear it
-        ' first, or every later call will return without doing anything.
+        ' written back returns at once. It is cleared in the Finally block below, so an early exit
+        ' or an exception after this point still releases it.
         If _isSaved Then
             Exit Sub
         End If
         _isSaved = True
+        Try
 
         Dim fonttemp As Font = New Font(Control.DefaultFont.Name, CalneZa.GetCustomFontSize(MelriZaCommonModule.ZoomFactor), System.Drawing.FontStyle.Bold)
 
@@ -955,9 +956,11 @@ Partial Public Class frmProperties
         ' visibility.
         RisistemaColonne()
 
+        Finally
         ' Clearing the guard must stay the last step. Until it runs, any call to this method
         ' returns immediately at the check above.
         _isSaved = False
+        End Try
     End Sub
 
 
