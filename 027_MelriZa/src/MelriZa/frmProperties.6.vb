@@ -75,6 +75,9 @@ Partial Public Class frmProperties
                             MyCwc.LarghezzaTesto1 = 0
                             MyCwc.LarghezzaTesto2 = 0
                             MyCwc.LarghezzaTestoV = 0
+                            FormController.ActiveControl.LarghezzaTesto1 = 0
+                            FormController.ActiveControl.LarghezzaTesto2 = 0
+                            FormController.ActiveControl.LarghezzaTestoV = 0
                         End If
 
                     End If
@@ -158,8 +161,8 @@ Partial Public Class frmProperties
                         If FormController.ActiveControl.EsponenteBase2NByteMemDumpRiga <> _clonedControl.EsponenteBase2NByteMemDumpRiga Then MyCwc.EsponenteBase2NByteMemDumpRiga = FormController.ActiveControl.EsponenteBase2NByteMemDumpRiga
                         ' These widths are copied with no comparison, after the font and
                         ' command-size blocks. When the command size changed, the zeros set on the
-                        ' editor reach MyCwc here. Otherwise they replace the zeros the font block
-                        ' may have written.
+                        ' editor reach MyCwc here. When the font changed, the zeros set on the
+                        ' editor reach MyCwc the same way.
                         MyCwc.LarghezzaTesto1 = FormController.ActiveControl.LarghezzaTesto1
                         MyCwc.LarghezzaTesto2 = FormController.ActiveControl.LarghezzaTesto2
                         MyCwc.LarghezzaTestoV = FormController.ActiveControl.LarghezzaTestoV
