@@ -36,7 +36,7 @@ Partial Public Class frmProperties
         If Not FormController.ClickableSlots(2) Then
             Dim BVAR_DBAlignEna As Boolean
             BVAR_DBAlignEna = CBool(_mainGrid.Rows(2).Cells(ColumnDB).Value)
-            If Not FormController.ActiveControl.UMisEn.Equals(BVAR_DBAlignEna) Then
+            If CBool(FormController.ActiveControl.AlignToDB) <> BVAR_DBAlignEna Then
                 FormController.ActiveControl.AlignToDB = BVAR_DBAlignEna
                 ' Only switching alignment on copies the database values into the custom fields
                 ' and grids. Switching it off changes just the flag.
