@@ -51,9 +51,9 @@ Public Class frmSetCom
         Select Case e.KeyCode
             Case Keys.Escape
                 ' KeyPreview is on, so the form sees Escape whichever control has focus. It closes
-                ' only once Load has finished, and it closes directly rather than through the
-                ' cancel routine.
-                If FormCaricato Then Me.Close()
+                ' only once Load has finished, and it closes through the cancel routine so the
+                ' port and baud indexes are restored.
+                If FormCaricato Then Gestione_frmSetCom_CANCEL()
         End Select
     End Sub
 
