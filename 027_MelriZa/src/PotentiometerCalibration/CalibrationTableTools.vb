@@ -358,8 +358,8 @@ Module CalibrationTableTools
 
         ' After a full read the default vector becomes a copy of the displayed raw values.
         ' CommitEditedCell and UpdateCellFromRaw later refresh single entries of it after edits.
-        For rowIndex = 0 To grid.Rows.Count - 1   'riempio i due vettori (visualizzato e default)
-            For columnIndex = 0 To grid.Columns.Count - 1
+        For rowIndex = 0 To pot.BreakPoint2_Count   'riempio i due vettori (visualizzato e default)
+            For columnIndex = 0 To pot.BreakPoint1_Count
                 pot.vettore_default_let(rowIndex, columnIndex, pot.vettore_visualizzato_get(rowIndex, columnIndex))
             Next
         Next
@@ -580,7 +580,6 @@ SkipAll:
             ' For cuboids, DataRow_OffsetByte moves to the start of plane bp_3d_corrente.
             ' FillGridFromTable and WriteCellValue both take their offsets from it.
             pot.DataRow_OffsetByte = pot.get_break_3d_byte_inizio(pot.bp_3d_corrente)
-            pot.DataRow_Size += 1
         End If
 
         LoadTableForBreakPoint = FillGridFromTable(windowIndex, control, pot, grid)
@@ -818,6 +817,7 @@ SkipAll:
     ''' </summary>
     Public Sub CommitEditedCell(ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro)
         Dim writeFailed As Boolean
+        Dim anyFailed As Boolean = False
         Dim lastRow, lastColumn, row, column As Short
         Dim currentValue As Double
         Dim currentRaw As UInt64
@@ -842,6 +842,7 @@ SkipAll:
             ' The expected old bytes come from the highlighted cell's value and are reused for
             ' every mirrored cell. This relies on the hidden copies holding the same value.
             WriteCellValue(pot, control, currentValue, newValue, row, column, modifiedBytes, True, writeFailed)
+            anyFailed = anyFailed Or writeFailed
 
             Dim hiddenRow As Short
             ' Walks up from the row above and stops at the first visible row. Only the contiguous
@@ -851,6 +852,7 @@ SkipAll:
                     Exit For
                 End If
                 WriteCellValue(pot, control, currentValue, newValue, hiddenRow, column, modifiedBytes, True, writeFailed)
+                anyFailed = anyFailed Or writeFailed
             Next
 
             Dim hiddenColumn As Short
@@ -859,6 +861,7 @@ SkipAll:
                     Exit For
                 End If
                 WriteCellValue(pot, control, currentValue, newValue, row, hiddenColumn, modifiedBytes, True, writeFailed)
+                anyFailed = anyFailed Or writeFailed
             Next
 
             ' When both the column and the row just before the cell are hidden, the whole block
@@ -871,12 +874,13 @@ SkipAll:
                         Dim blockRow As Short
                         For blockRow = CShort(row - 1) To 1 Step -1
                             WriteCellValue(pot, control, currentValue, newValue, blockRow, blockColumn, modifiedBytes, True, writeFailed)
+                            anyFailed = anyFailed Or writeFailed
                         Next
                     Next
                 End If
             End If
 
-            If writeFailed = False Then
+            If anyFailed = False Then
                 If pot.MySideGrid.Visible = True Then pot.MySideGrid.Rows(lastRow).Cells(lastColumn).Value = CalneZa.StringModule.FORMATTA_VALORE(newValue, pot.DataRow_Var_Format)
 
                 Dim passage As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
@@ -1959,7 +1963,7 @@ DownloadDone:
             If pot.SharedAxesBased Then
                 sourceRows = dataset.Tables("CalibrationSharedAxes").[Select]("FactoryName='" & row(prefix & "FactoryName") & "'")
                 If sourceRows.Length = 0 Then
-                    pot.BreakPoint1_Count = 0
+                    pot.BreakPoint2_Count = 0
                     Exit Sub
                 End If
                 ' A shared-axes row describes its single axis in BreakPoint1_ columns, so those
