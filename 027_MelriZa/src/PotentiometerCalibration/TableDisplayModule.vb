@@ -454,8 +454,8 @@ Namespace PotentiometerCalibration
 
 			' The raw values just read become the defaults. This point is reached only after every
 			' range has loaded.
-			For y = 0 To grid.Rows.Count - 1
-				For z = 0 To grid.Columns.Count - 1
+			For y = 0 To potArr.BreakPoint2_Count
+				For z = 0 To potArr.BreakPoint1_Count
 					potArr.vettore_default_let(y, z, potArr.vettore_visualizzato_get(y, z))
 				Next z
 			Next y
@@ -730,7 +730,6 @@ finishGrid:
 				' get active break3d
 
 				potArr.DataRow_OffsetByte = potArr.get_break_3d_byte_inizio(potArr.bp_3d_corrente)
-				potArr.DataRow_Size = potArr.DataRow_Size + 1
 
 			End If
 
@@ -954,8 +953,8 @@ finishGrid:
 
 				Next itmp1
 
-				' Rows are searched only when there are at least three; with fewer, row 0 is used.
-				If maxv > 1 Then
+				' Rows are searched only when there are at least two; with one, row 0 is used.
+				If maxv > 0 Then
 					For itmp1 = maxv To 0 Step -1
 
 						d = Val(grid.Rows.Item(itmp1).HeaderCell.Value)
@@ -1377,8 +1376,8 @@ finishGrid:
 		''' Writes byteCount bytes at iniziotabella + relativeOffset, then reads them back until
 		''' they match. The bytes are sent only once and the loop only repeats the read. Before each
 		''' retry, write-enable is dropped, the stored map is reopened and write-enable is restored.
-		''' The loop ends on a match or once 500 ms have passed since the last start mark. Each
-		''' successful reopen resets that mark. The result is True only if the final read matched.
+		''' The loop ends on a match or once 500 ms have passed since the start mark set after the
+		''' write. The result is True only if the final read matched.
 		''' </summary>
 		Public Function WriteAndVerifyBytes(windindex As Integer, potArr As Controllo_tipo_potenziometro, relativeOffset As Long, ByRef oldBytes() As Byte, ByRef newBytes() As Byte, ByRef changes() As EvneZa.ModifiedByteInfo, byteCount As Integer) As Boolean
 
@@ -1476,8 +1475,6 @@ finishGrid:
 				password = CalibrationWindowLoader.GetDisplayTitle(GlobalState.CurrentControl)
 
 				If WaitDialog.OpenStoredMap(windindex, potArr.DeviceName, 1, GlobalState.CurrentControl.StoreDescriptorName, StoreStatus.LoadCurves, potArr.ContenutoCampoPerAperturaMappa, potArr.Parola_richiesta, potArr.IndirizzoAssolutoWwTabSelezionata, password, False) Then
-
-					startTick = My.Computer.Clock.TickCount
 
 				End If
 
@@ -2576,7 +2573,8 @@ exitPoint:
 					dbtsq = _Dataset.Tables("CalibrationSharedAxes").Select("FactoryName='" & CType(potrow.Item(prefix & "FactoryName"), String) & "'")
 
 					If dbtsq.Length = 0 Then
-						PotArr.BreakPoint1_Count = 0
+						PotArr.BreakPoint2_Count = 0
+						PotArr.BreakPoint2_Exists = False
 						Exit Sub
 					End If
 
