@@ -451,7 +451,7 @@ Namespace StripChart
                 'Inserimento valori percentuale in scala
                 '-----------------------------------------------------
 
-                If CountActiveChannels() = 12 Then
+                If CountActiveChannels() > 12 Then
                     Exit Sub
                 End If
 
@@ -989,7 +989,7 @@ Namespace StripChart
             Private Sub OnSnapshotClick(ByVal b As Object, ByVal e As System.EventArgs)
 
                 ' Clicks within 300 ms of the last accepted one are ignored.
-                If System.Environment.TickCount - _lastSnapshotTick < 300 Then
+                If Math.Abs(System.Environment.TickCount - _lastSnapshotTick) < 300 Then
                     Return
                 End If
 
