@@ -805,6 +805,7 @@ Namespace VEAXKUri1SumupvQThgK
                             PollingModule.ComputeGaugeScale(e.windowindex, e)
                             If ResolveKind() = CalibrationTools.LoadStatus.AggregatoreControlliMisurePotenziometriQuad Then
                                 gaugeHeight = e.LedOrGaugeOrCustomControlSize
+                                MeasureText(e.Fonte, BuildDisplayLabel(e, e.CustomTitle), MeasuredWidth, FontHeight)
                                 If Not what.Width = movingHorizontalEntireRowWidth Then what.Width = movingHorizontalEntireRowWidth
                                 If gaugeHeight < FontHeight + 0 Then gaugeHeight = FontHeight + 0
                                 what.Height = gaugeHeight
