@@ -341,22 +341,19 @@ Namespace VEAXKUri1SumupvQThgK
 
                 If (devicesExistsInSTripSession) Then
 
-                    ' Item 0 has nothing before it, so the check starts at 1. A visible item is
+                    ' Item 0 has nothing before it, so the check starts at 1. An item is
                     ' hidden when its text equals any earlier item's text, whether or not that
-                    ' item is hidden. Two empty texts also count as equal.
+                    ' item is hidden, and shown otherwise. Two empty texts also count as equal.
                     For LenPass = 1 To ContentPanel.SessionStrip.Items.Count - 1
-                        ' Hidden items are never shown again here, even if their text later
-                        ' changes. Only a rebuild after a count change brings in new visible
-                        ' items.
-                        If (ContentPanel.SessionStrip.Items(LenPass).Visible = True) Then
-                            For LenPass1 As Integer = 0 To LenPass - 1
-                                If (ContentPanel.SessionStrip.Items(LenPass).Text = ContentPanel.SessionStrip.Items(LenPass1).Text) Then
-                                    ContentPanel.SessionStrip.Items(LenPass).Visible = False
-                                    Exit For
-                                End If
-                            Next
-
-                        End If
+                        ' Hidden items are shown again here once their text becomes distinct.
+                        Dim isDuplicate As Boolean = False
+                        For LenPass1 As Integer = 0 To LenPass - 1
+                            If (ContentPanel.SessionStrip.Items(LenPass).Text = ContentPanel.SessionStrip.Items(LenPass1).Text) Then
+                                isDuplicate = True
+                                Exit For
+                            End If
+                        Next
+                        ContentPanel.SessionStrip.Items(LenPass).Visible = Not isDuplicate
                     Next
 
                     If (ContentPanel.SessionStrip.Visible = False) Then
