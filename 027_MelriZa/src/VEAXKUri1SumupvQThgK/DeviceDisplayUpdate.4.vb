@@ -254,8 +254,10 @@ Partial Friend Class DisplayController
                                 Else
                                     If (numbytefiltrato = 8) Then
                                         pot_decimalvalue = CtrlMsg.CustomScaling.IngToIng_Scaled_to_Orig_X_Double(dblValore_Scaled, False)
+                                        pot_decimalvalue_raw = BitConverter.ToUInt64(BitConverter.GetBytes(pot_decimalvalue), 0)
                                     Else
                                         pot_decimalvalue = CtrlMsg.CustomScaling.IngToIng_Scaled_to_Orig_X_Single(CSng(dblValore_Scaled), False)
+                                        pot_decimalvalue_raw = BitConverter.ToUInt32(BitConverter.GetBytes(CSng(pot_decimalvalue)), 0)
                                     End If
                                     CtrlMsg.Dato_ING_Scaled = dblValore_Scaled
                                     dbl_valore_stringa = NUM_to_STRINGA_formato(CtrlMsg.Dato_ING_Scaled, CtrlMsg.CustomFormat)
@@ -507,12 +509,13 @@ Partial Friend Class DisplayController
                                     ElseIf CtrlMsg.CustomFormat = "B1" Then
                                         ' Conversion type 0 uses the unsigned device value. Any
                                         ' other type parses the interpreted hex string, and a
-                                        ' parse failure gives 0. An empty string leaves
-                                        ' dbl_valore_letto unchanged.
+                                        ' parse failure gives 0. An empty string also gives
+                                        ' 0.
                                         Select Case CtrlMsg.CustomConversionANDType
                                             Case 0
                                                 dbl_valore_letto = CtrlMsg.Valore_ULONG_DaDevice
                                             Case Else
+                                                dbl_valore_letto = 0
                                                 If CtrlMsg.DatoHex_Interpretato <> "" Then
                                                     Try
                                                         dbl_valore_letto = CDbl("&h" & CtrlMsg.DatoHex_Interpretato)
@@ -543,6 +546,7 @@ Partial Friend Class DisplayController
                                             Case 0
                                                 dbl_valore_letto = CtrlMsg.Valore_ULONG_DaDevice
                                             Case Else
+                                                dbl_valore_letto = 0
                                                 If CtrlMsg.DatoHex_Interpretato <> "" Then
                                                     Try
                                                         dbl_valore_letto = CDbl("&h" & CtrlMsg.DatoHex_Interpretato)
