@@ -220,7 +220,11 @@ Partial Friend Class DisplayController
         Dim dbExtension As String
 
         ' Cleared first so that a missing folder or a bad file leaves no image from a previous
-        ' load.
+        ' load. The panel lets go of the old image before it is disposed.
+        If _backgroundImage IsNot Nothing Then
+            ContentPanel.BackgroundImage = Nothing
+            _backgroundImage.Dispose()
+        End If
         _backgroundImage = Nothing
 
         dbPath = Trim(FormStates(FormIndex).Databasepath)
@@ -254,10 +258,10 @@ Partial Friend Class DisplayController
         For Each c As Control In cc.Controls
             Dim ty = c.GetType()
             If ty.GetProperty("Font") IsNot Nothing Then
-                ' Fonts are only enlarged, never shrunk. This Font constructor uses a regular
-                ' style, so bold or italic text loses that style when it is enlarged.
+                ' Fonts are only enlarged, never shrunk. The control's font style is kept when
+                ' it is enlarged.
                 If fontSize > c.Font.Size Then
-                    c.Font = New System.Drawing.Font(c.Font.FontFamily, fontSize)
+                    c.Font = New System.Drawing.Font(c.Font.FontFamily, fontSize, c.Font.Style)
                 End If
             End If
         Next
@@ -330,6 +334,7 @@ Partial Friend Class DisplayController
             ' still open.
             AddHandler fsrt.NewTime, AddressOf ApplyRefreshInterval
             fsrt.ShowDialog(frmMDI)
+            fsrt.Dispose()
 
             'CALIBRAZIONE PASSA ANCHE QUI:
             CalibrationTools.BuildRequestedSamplingRates()
