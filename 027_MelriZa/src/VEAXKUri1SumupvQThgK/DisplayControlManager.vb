@@ -686,9 +686,8 @@ Partial Friend Class DisplayController
         Dim nbytes As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
         Dim d2 As Double = ByVal_NUCLEOBaseClass.PotLimMaxCustom_NOT_scaled
 
-        ' Unlike GetMinLimit, the conversion here depends only on the signed check and not on
-        ' DtbELFVarType.
-        If IsSigned(ByVal_NUCLEOBaseClass.CustomConversionANDType) Then
+        ' As in GetMinLimit, the conversion applies only to signed, non-float variables.
+        If Not (ByVal_NUCLEOBaseClass.DtbELFVarType = 3) AndAlso IsSigned(ByVal_NUCLEOBaseClass.CustomConversionANDType) Then
             CONV_COMP2_Limite_con_segno(d2, CULng(256 ^ nbytes - 1))
         End If
 
