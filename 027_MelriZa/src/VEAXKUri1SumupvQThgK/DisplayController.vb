@@ -549,8 +549,9 @@ Partial Friend Class DisplayController
                             If showBounds And Not keepControls Then
                                 Dim ctrl As New Control
                                 TryGetControl(cnt.MyKeyInCollection, found, ctrl)
-                                visibleCount += 1
-                                visibleCount += 1
+                                If found AndAlso ctrl.Visible Then
+                                    visibleCount += 1
+                                End If
                             End If
                         End If
                     End If
