@@ -22,7 +22,7 @@ Partial Friend Class DisplayController
     Public Sub BuildControl(ByVal b As CtrlWinClass)
         Select Case b.tipo
             Case Is = 103, 1, 2, 11
-                Dim measureControl As New Controllo_tipo_misura With {.TabStop = False, .CtrlWinKey = b.MyKeyInCollection}
+                Dim measureControl As New Controllo_tipo_misura With {.TabStop = False, .CtrlWinKey = b.MyKeyInCollection, .Left = CInt(b.posx / AppContext.AppContext.ScaleX), .Top = CInt(b.posy / AppContext.AppContext.ScaleY)}
                 AddHandler measureControl.DoubleClick, AddressOf Me.OnMeterDoubleClick
                 AddHandler measureControl.MyTitle.DoubleClick, AddressOf Me.OnTitleTextDoubleClick
                 AddHandler measureControl.MyValue.DoubleClick, AddressOf Me.OnValueTextDoubleClick
@@ -357,7 +357,7 @@ Partial Friend Class DisplayController
 
                 ' With both values set, the command alternates: status 1 sends OFF and status 0
                 ' sends ON. Any other status sends nothing.
-                If CStr(b.CommandValue_ON) <> "" And CStr(b.CommandValue_OFF) <> "" Then
+                If CStr(b.CommandValue_ON) <> "" And CStr(b.CommandValue_OFF.Trim) <> "" Then
                     If b.LastAssignedSwitchStatus = 1 Then
                         commandValue = b.CommandValue_OFF
                         PushHistory(b, commandValue)
