@@ -52,6 +52,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' device memory is being written.
             Dim OldFromOffsetUpdaterEnabled As Boolean = AppContext.AppContext.FromOffsetUpdaterEnabled
             AppContext.AppContext.FromOffsetUpdaterEnabled = False
+            Try
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
             Dim ro1 As UInt64
             ' ro1 is set only in calibration mode. Otherwise GetChannelAddress receives zero.
@@ -69,14 +70,17 @@ Namespace VEAXKUri1SumupvQThgK
                     AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
                 End If
                 Dim Indirizzo As New AddressS
+                Try
                 Indirizzo = ApplicationRuntime.PollingModule.GetChannelAddress(writeControl, ro1).Clone
                 If Indirizzo.IsOK Then
                     AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_Hex_versioni(writeControl.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, AddressoutputNO0x, writeControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 4, 20)
                     Threading.Thread.Sleep(10)
                 End If
+                Finally
                 If writeControl.DbMisBasePuro_get <> "_PPCI_244_" Then
                     AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
                 End If
+                End Try
 
                 For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                     If cachedControl.MyKeyInCollection = writeControl.MyKeyInCollection Then
@@ -117,8 +121,10 @@ Namespace VEAXKUri1SumupvQThgK
             ' that input is dropped, not retried. The read-only calibration return above leaves
             ' the item at the head of the queue.
             Me.PendingWrites.RemoveAt(0)
+            Finally
             AppContext.AppContext.FromOffsetUpdaterEnabled = OldFromOffsetUpdaterEnabled
             Me._isRefreshing = False
+            End Try
 
             Return True
 
@@ -172,6 +178,7 @@ Namespace VEAXKUri1SumupvQThgK
         Private Sub ApplyBitFlags(ByVal item As CtrlWinClass, ByVal bitList As String, ByVal operation As BitOperation)
             Dim oldFromOffsetUpdaterEnabled As Boolean = AppContext.AppContext.FromOffsetUpdaterEnabled
             AppContext.AppContext.FromOffsetUpdaterEnabled = False
+            Try
             ' Unlike ProcessNextWrite, the worker is awaited before the read-only check, so a
             ' read-only form still waits here.
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
@@ -212,6 +219,7 @@ Namespace VEAXKUri1SumupvQThgK
                 AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
             End If
             Dim Indirizzo As New AddressS
+            Try
             Indirizzo = ApplicationRuntime.PollingModule.GetChannelAddress(item, ro1).Clone
             If Indirizzo.IsOK Then
                 Dim FlagBigEndian As Boolean = False
@@ -228,9 +236,11 @@ Namespace VEAXKUri1SumupvQThgK
                 AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(item.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, numero, item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), FlagBigEndian)
                 Threading.Thread.Sleep(10)
             End If
+            Finally
             If item.DbMisBasePuro_get <> "_PPCI_244_" Then
                 AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
             End If
+            End Try
 
 
             ' Unlike ProcessNextWrite, no calibration notification is sent here. The matching
@@ -245,7 +255,9 @@ Namespace VEAXKUri1SumupvQThgK
 ' Every path, including read-only and bad bit lists, ends here, so the updater flag is always
 ' restored.
 RestoreUpdater:
-            AppContext.AppContext.FromOffsetUpdaterEnabled = oldFromOffsetUpdaterEnabled
+            Finally
+                AppContext.AppContext.FromOffsetUpdaterEnabled = oldFromOffsetUpdaterEnabled
+            End Try
         End Sub
         Public Sub HidePlaceholder(ByVal item As CtrlWinClass)
             Me._loadingPicture.Visible = False
