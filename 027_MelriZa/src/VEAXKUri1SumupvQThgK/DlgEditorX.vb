@@ -483,9 +483,11 @@ Partial Friend Class DisplayController
             mycontrImageON.Visible = True
         Else
             ' The box is removed only when it is the last child, at CommandIndex. If more children
-            ' follow it, nothing is removed. RemoveAt detaches the box without disposing it.
+            ' follow it, nothing is removed. RemoveAt detaches the box, which is then disposed.
             If AACtrlsndFREQ.Controls.Count = AACtrlsndFREQ.CommandIndex + 1 Then
+                Dim RemovedBox As Control = AACtrlsndFREQ.Controls(AACtrlsndFREQ.CommandIndex)
                 AACtrlsndFREQ.Controls.RemoveAt(AACtrlsndFREQ.CommandIndex)
+                RemovedBox.Dispose()
             End If
         End If
 
