@@ -46,8 +46,8 @@ Partial Friend Class DisplayController
                             Select Case CtrlWindClass.tipo
                                 Case 104, 105
                                     oldScaleWasEnabled = True
+                                    Exit For
                             End Select
-                            Exit For
                         Next
                     End If
 
