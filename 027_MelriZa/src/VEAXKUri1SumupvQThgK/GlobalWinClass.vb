@@ -86,7 +86,7 @@ Partial Friend Class DisplayController
         ' se mando il carattere come numerico
         Select Case keyCode
             ' keyCode is a character code from Asc, and 43 is "+".
-            Case 43, Keys.Add, Keys.Oemplus ' "+"
+            Case 43 ' "+"
                 ' An empty box leaves the key unhandled, so the sign is typed as text.
                 If textBox.TextLength = 0 Then Exit Sub
                 If slider.Visible Then
@@ -97,7 +97,7 @@ Partial Friend Class DisplayController
                     handled = True
                 End If
             ' keyCode is a character code from Asc, and 45 is "-".
-            Case 45, Keys.Subtract, Keys.OemMinus ' "-"
+            Case 45 ' "-"
                 ' An empty box leaves the key unhandled, so the sign is typed as text.
                 If textBox.TextLength = 0 Then Exit Sub
                 If slider.Visible Then
@@ -193,7 +193,7 @@ Partial Friend Class DisplayController
         End If
         If Not applyNow Then Exit Sub
         ' Runs silently, because this path fires on focus and should not raise toasts.
-        If ConvertInput(ctrl, input, False, value, formatted, hexValue) Then
+        If ConvertInput(ctrl, input, False, value, hexValue, formatted) Then
             If EditorsByKey.ContainsKey(ctrl.MyKeyInCollection) Then
 
                 Dim slider As MelriZa.Controllo_SliderDouble
@@ -201,7 +201,7 @@ Partial Friend Class DisplayController
                 If slider IsNot Nothing Then
 
                     ' Keeps the slider in step with the value just parsed.
-                    slider.SetSlidingFreedomValueDouble(ctrl, ValTollerante_EsaDecSeparatori(hexValue))
+                    slider.SetSlidingFreedomValueDouble(ctrl, value)
                 End If
             End If
 
