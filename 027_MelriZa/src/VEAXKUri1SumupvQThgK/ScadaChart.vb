@@ -388,7 +388,7 @@ Partial Friend Class DisplayController
     Public Sub MinLimitsSel(ByRef xSel As Integer, ByRef ySel As Integer, ByRef dxSel As Integer, ByRef dySel As Integer)
         Dim visibile As Boolean
         ' The sentinels are replaced on the first visible control. With no visible selected
-        ' control they stay as they are, and MinValue minus MaxValue overflows Integer.
+        ' control the bounds are all returned as zero.
         Dim XMin As Integer = Integer.MaxValue
         Dim YMin As Integer = Integer.MaxValue
         Dim XMax As Integer = Integer.MinValue
@@ -410,6 +410,12 @@ Partial Friend Class DisplayController
                 End If
             End If
         Next
+        If XMin > XMax Then
+            XMin = 0
+            YMin = 0
+            XMax = 0
+            YMax = 0
+        End If
         xSel = XMin
         ySel = YMin
         dxSel = XMax - XMin
