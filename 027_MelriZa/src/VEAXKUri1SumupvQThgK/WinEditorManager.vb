@@ -209,6 +209,8 @@ Partial Friend Class DisplayController
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SIZERESET").Visible = True
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_MOVE").Visible = True
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_COPY").Visible = True
+                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_DELETE").Visible = True
+                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ENABLE").Visible = True
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SEPARATOR_EDIT").Visible = True
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESIZEWINDOW").Visible = True
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESET_PROPERTIES").Visible = True
