@@ -44,7 +44,7 @@ Partial Friend Class DisplayController
         PositionInformation.Width = myctrlTempo.Width
         PositionInformation.Height = myctrlTempo.Height
 
-        ValorePositionInformation.X = myctrlTempo.MyValue.Right
+        ValorePositionInformation.X = myctrlTempo.MyValue.Left
         ValorePositionInformation.Y = myctrlTempo.MyValue.Top
         ValorePositionInformation.Width = myctrlTempo.MyValue.Width
         ValorePositionInformation.Height = myctrlTempo.MyValue.Height
@@ -71,6 +71,7 @@ Partial Friend Class DisplayController
         ' A reused editor gets fresh text only when it is hidden. That also triggers a single
         ' re-centring of the slider further down.
         If Not New_ValueWriter Then
+            F_NewValueFromDevice.Dispose()
             If (Not Freedom_TextBox.Visible) Then
                 Freedom_TextBox.Text = myctrlTempo.MyValueText
                 CheckOneTimeAutoCenter = True
@@ -101,8 +102,8 @@ Partial Friend Class DisplayController
             Freedom_TextBox.Tag = MyctrlWin.MyKeyInCollection
         End If
 
-        ' The text box starts at the control's left plus the value's right edge, because
-        ' ValorePositionInformation.X holds MyValue.Right. It takes the value's width and height.
+        ' The text box starts at the control's left plus the value's left edge, because
+        ' ValorePositionInformation.X holds MyValue.Left. It takes the value's width and height.
         If Freedom_TextBox.Left <> PositionInformation.Left + ValorePositionInformation.Left Then
             Freedom_TextBox.Left = PositionInformation.Left + ValorePositionInformation.Left
         End If
@@ -556,11 +557,11 @@ Partial Friend Class DisplayController
         For Each ctrlwincfg_temp As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlwincfg_temp.Selected Then
                 If AreLineSettingsCompatible(ctrlwincfg_temp) Then
-                    PushUndoState(ctrlwincfg_temp)
+                    If Not undorefresh Then PushUndoState(ctrlwincfg_temp)
 
                     If Not undorefresh Then
-                        ' undorefresh leaves positions as they are and records no redo snapshot,
-                        ' but an undo snapshot is still pushed above.
+                        ' undorefresh leaves positions as they are and records no undo or redo
+                        ' snapshot.
                         ctrlwincfg_temp.posx = ctrlwincfg_temp.dx_vertice_selezione + actionX * AppContext.ScaleX
                         ctrlwincfg_temp.posy = ctrlwincfg_temp.dy_vertice_selezione + actionY * AppContext.ScaleY
                     End If
