@@ -240,11 +240,11 @@ Partial Friend Module MelriZaCommonModule
     ''' blocks shutdown. A reason stays registered until it is destroyed for that window or the
     ''' window itself is destroyed.
     ''' </summary>
-    Public Declare Function ShutdownBlockReasonCreate Lib "user32.dll" (ByVal p0 As Long, ByVal p1 As Long) As Long
+    Public Declare Unicode Function ShutdownBlockReasonCreate Lib "user32.dll" (ByVal p0 As IntPtr, ByVal p1 As String) As Integer
 
     Public Declare Function ShutdownBlockReasonDestroy Lib "user32.dll" (ByVal p0 As Long) As Long
 
-    Public Declare Function ShutdownBlockReasonQuery Lib "user32" (ByVal p0 As Long, ByRef p1 As Long, ByRef p2 As Integer) As Long
+    Public Declare Unicode Function ShutdownBlockReasonQuery Lib "user32" (ByVal p0 As IntPtr, ByVal p1 As System.Text.StringBuilder, ByRef p2 As Integer) As Integer
 
 
     ''' <summary>
