@@ -84,7 +84,9 @@ Friend Module FormController
         ' An already open panel is hidden first, which saves its location and size for the new
         ' panel.
         If MelriZaCommonModule.IsFormPending = True Then
+            Dim keepCommunicating As Boolean = wasCommunicating
             HideForm(True)
+            wasCommunicating = keepCommunicating
         End If
 
         Ris = CanShowForm(gs_index)
