@@ -20,10 +20,10 @@ Public Class AddressS : Implements ICloneable
         Done = True
     End Sub
     Public Sub SetDoubtAddress(ByVal IAddress As Long)
-        SetDoubtAddress(IAddress)
+        SetAddress(CULng(IAddress))
     End Sub
     Public Sub SetDoubtAddress(ByVal IAddress As Double)
-        SetDoubtAddress(IAddress)
+        SetAddress(CULng(IAddress))
     End Sub
 
     Public Function ReadOnlyAddressValue() As ULong
