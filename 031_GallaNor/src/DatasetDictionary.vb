@@ -5,6 +5,7 @@
 Public Class DatasetDictionary
     Private maxSize As Integer = 20
     Private ListaDatasetName As New List(Of NameDataset)
+    Private ReadOnly syncObj As New Object
 
     ''' <summary>
     ''' maX is the entry count at which MaxList starts evicting; below 1, its fallback removal would
@@ -34,6 +35,7 @@ Public Class DatasetDictionary
     Public Function [Lock](XMLFileName As String, XMLType As Integer) As Boolean
         Dim b As Boolean = False
         Dim trovato As Boolean = False
+        SyncLock syncObj
         For Each Item In ListaDatasetName.ToList
             If StrComp(Item.GetName, XMLFileName.Trim.ToUpper) = 0 Then
                 b = Item.Lock
@@ -46,6 +48,7 @@ Public Class DatasetDictionary
             SetDataset(XMLFileName, False, True, New DataSet, Nothing, XMLType)
             b = True
         End If
+        End SyncLock
         Return b
     End Function
 
@@ -113,6 +116,7 @@ Public Class DatasetDictionary
         Dim indice As Integer = -1
         Dim trovato As Boolean = False
         Dim er As Boolean = False
+        SyncLock syncObj
         ' The scan restarts whenever reading the list throws, e.g. when another caller shrinks it
         ' mid-scan.
         Do
@@ -166,6 +170,7 @@ Public Class DatasetDictionary
         Else
             ListaDatasetName.Item(indice) = thisname
         End If
+        End SyncLock
     End Sub
 
     ''' <summary>
