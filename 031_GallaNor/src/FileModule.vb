@@ -346,7 +346,12 @@ Public Module FileModule
     End Function
     Public Function OldEcbClientDll() As Boolean
         Dim risultato As Boolean = True
-        Dim versione As String = FileModule.GetFileVersion(Loaded_DLL_FullPath("ecbclientdll.dll"))
+        Dim versione As String = ""
+        Try
+            versione = FileModule.GetFileVersion(Loaded_DLL_FullPath("ecbclientdll.dll"))
+        Catch ex As Exception
+
+        End Try
         If versione <> "" Then
             Try
                 If Val(Split(versione, ".")(0)) > 2 Then risultato = False
@@ -388,8 +393,8 @@ Public Module FileModule
     ''' gets loaded by the call, and each successful call adds a reference that the matching
     ''' FreeLibrary releases.
     ''' </summary>
-    Private Declare Function GetModuleHandle Lib "Kernel32.dll" Alias "LoadLibraryA" (ByRef p0 As String) As IntPtr
-    Private Declare Function GetProcAddress Lib "Kernel32.dll" (ByVal p0 As IntPtr, ByRef p1 As String) As UIntPtr
+    Private Declare Function GetModuleHandle Lib "Kernel32.dll" Alias "LoadLibraryA" (ByVal p0 As String) As IntPtr
+    Private Declare Function GetProcAddress Lib "Kernel32.dll" (ByVal p0 As IntPtr, ByVal p1 As String) As UIntPtr
 
     Private Declare Function FreeLibrary Lib "kernel32" (ByVal p0 As IntPtr) As Boolean
     Public Function FunctionExists_in_DLL(ByVal dllname As String, ByVal functionname As String) As Boolean
