@@ -16,7 +16,7 @@ Public Class RemotableCOMMStartStopClass
         ' the setting of the event handlers within the applications
         ' In this way, during a Dead setup for instance, the TSR supervisor is not bothered
         ' with the "not initialized" exceptions...
-        If Not PassedCommunicationAgentRemotableInterface Is Nothing Then
+        If Not PassedCommunicationAgentRemotableInterface Is Nothing AndAlso Not CommunicationAgentRemotableInterface Is Nothing Then
             PassedCommunicationAgentRemotableInterface = CommunicationAgentRemotableInterface
             Return True
         End If
@@ -57,6 +57,13 @@ Public Class RemotableCOMMStartStopClass
         ' when closing ECL: la facciamo vedere...
         CommunicationAgentRemotableInterface = Nothing
         'channel removal
+        If Not m_chnl Is Nothing Then
+            Try
+                System.Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(m_chnl)
+            Catch ex As Exception
+                ' the channel was not registered, no problem
+            End Try
+        End If
         m_chnl = Nothing
         ServerProv = Nothing
         ClientProv = Nothing
