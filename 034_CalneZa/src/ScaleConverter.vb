@@ -362,7 +362,7 @@ Public Class ScaleConverter
 
         If nbyte > 4 Then Return 0
 
-        MinBIN = (256 ^ nbyte) - 1 'forse non mai sotto zero ...to manage!
+        MinBIN = 0 'forse non mai sotto zero ...to manage!
         MaxBIN = (256 ^ nbyte) - 1
         If signed Then
             MinBIN = -CLng((256 ^ nbyte) / 2)
@@ -500,7 +500,7 @@ Public Class ScaleConverter
             ValOrig = MaxORIG
             RicondottoForzatamenteNeiLimiti = True
         ElseIf ValOrig < MinORIG Then
-            ValOrig = MaxORIG
+            ValOrig = MinORIG
             RicondottoForzatamenteNeiLimiti = True
         End If
 
@@ -544,7 +544,7 @@ Public Class ScaleConverter
             ValOrig = MaxORIG
             RicondottoForzatamenteNeiLimiti = True
         ElseIf ValOrig < MinORIG Then
-            ValOrig = MaxORIG
+            ValOrig = MinORIG
             RicondottoForzatamenteNeiLimiti = True
         End If
 
@@ -580,7 +580,7 @@ Public Class ScaleConverter
 
 
         RicondottoForzatamenteNeiLimiti = False 'non prevedibile
-        If G1 - ((valoreing) * G2) = 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True 'non prevedibile
             Return MaxBIN
         End If
@@ -652,7 +652,11 @@ Public Class ScaleConverter
                 Val_bin = Val_binDouble
             Else
                 If Val_binDouble < 0 Then
-                    Val_bin = 0
+                    If Signed And QBit > 1 Then
+                        Val_bin = Math.Max(Val_binDouble, -((MaxBIN + 1) / 2))
+                    Else
+                        Val_bin = 0
+                    End If
                 Else
                     Val_bin = MaxBIN
                 End If
