@@ -145,14 +145,14 @@ Public Class calibrationHistoryEntryClass : Implements ICloneable
         ' The "s" format writes no offset and no fractional seconds, so a value read back from
         ' this has Unspecified Kind.
         st = st + spaziocorrente + tabbi(2) + "<DATE>" + csin_ENTRYDATE.ToString("s") + "</DATE>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSUS>" + csin_CSUS + "</CSUS>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSPR>" + csin_CSPR + "</CSPR>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSWP>" + csin_CSWP + "</CSWP>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSTO>" + csin_CSTO + "</CSTO>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSTV>" + csin_CSTV + "</CSTV>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSPI>" + csin_CSPI + "</CSPI>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<CSDI>" + csin_CSDI + "</CSDI>" + Environment.NewLine
-        st = st + spaziocorrente + tabbi(2) + "<REMARK><P>" + csin_REMARK + "</P></REMARK>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSUS>" + System.Security.SecurityElement.Escape(csin_CSUS) + "</CSUS>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSPR>" + System.Security.SecurityElement.Escape(csin_CSPR) + "</CSPR>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSWP>" + System.Security.SecurityElement.Escape(csin_CSWP) + "</CSWP>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSTO>" + System.Security.SecurityElement.Escape(csin_CSTO) + "</CSTO>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSTV>" + System.Security.SecurityElement.Escape(csin_CSTV) + "</CSTV>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSPI>" + System.Security.SecurityElement.Escape(csin_CSPI) + "</CSPI>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<CSDI>" + System.Security.SecurityElement.Escape(csin_CSDI) + "</CSDI>" + Environment.NewLine
+        st = st + spaziocorrente + tabbi(2) + "<REMARK><P>" + System.Security.SecurityElement.Escape(csin_REMARK) + "</P></REMARK>" + Environment.NewLine
         st = st + spaziocorrente + tabbi(1) + "</CS-ENTRY>" + Environment.NewLine
         GetXmlstring_ = st
     End Function
