@@ -131,6 +131,7 @@ Public Class ECTGPSettings
             ret = New DataSet
             ret.ReadXml(mFileNAme)
         Catch ex As Exception
+            ret = Nothing
         End Try
 
         If ret Is Nothing Then
@@ -282,6 +283,7 @@ Public Class ECTGPSettings
                         If mSettingTable.DataSetName <> mAppname Then mSettingTable.DataSetName = mAppname
                         mSettingTable.AcceptChanges()
                         mSettingTable.WriteXml(mFileNAme, XmlWriteMode.WriteSchema)
+                        retBOOL = True
                     End If
                 End If
             Catch ex As Exception
