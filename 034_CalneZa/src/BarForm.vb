@@ -123,6 +123,17 @@ Public Class BarForm
 
     End Sub
 
+    Private Sub BarForm_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If mg IsNot Nothing Then
+            mg.Dispose()
+            mg = Nothing
+        End If
+        If mFont IsNot Nothing Then
+            mFont.Dispose()
+            mFont = Nothing
+        End If
+    End Sub
+
     Private Sub BarForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Select Case e.KeyCode
