@@ -63,7 +63,7 @@ Public Module BriraLix
                 '******************************************************
                 '2 giri, così isola anche la data..
                 '******************************************************
-                If parolaprecedente <> "" Then
+                If parolaprecedente <> "" And parola <> "" Then
                     If parolaData = "" Then
                         If MASCHERA_INPUT_STRINGA_CUSTOM(parolaprecedente, cifreDATA, "") = parolaprecedente Then
                             parolaData = parolaprecedente
@@ -469,7 +469,7 @@ Public Class clsChartingToolWindowMessaging
     End Sub
 
     Public Function GetLoWord(ByVal l As Long) As Int32
-        Return (l / &H10000) And &HFFFF
+        Return (l \ &H10000) And &HFFFF
     End Function
 
     Public Function GetHiWord(ByVal l As Long) As Int32
@@ -490,9 +490,14 @@ Public Class clsChartingToolWindowMessaging
     ' IDisposable
     Public Sub Dispose() Implements IDisposable.Dispose
 
-        ' After ReleaseHandle the handle is zero, so a second Dispose does nothing.
+        ' After DestroyHandle the handle is zero, so a second Dispose does nothing.
         If Not Me.Handle.Equals(System.IntPtr.Zero) Then
-            Me.ReleaseHandle()
+            Try
+                Me.DestroyHandle()
+            Catch ex As InvalidCastException
+                ' Mono's X11 back end destroys only the windows of controls: this one is released.
+                Me.ReleaseHandle()
+            End Try
         End If
 
     End Sub
