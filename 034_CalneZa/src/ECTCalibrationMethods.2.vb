@@ -417,7 +417,7 @@ Partial Public Module ECTCalibrationMethods
           Oggetti(ncont).riga(2).VarName = jrow.Item("FactoryName")
 
         Case 52
-          Oggetti(ncont).lunghezza_in_bytes.QByte = jrow.Item("NBits") 'bits di spare
+          Oggetti(ncont).lunghezza_in_bytes.QBit = jrow.Item("NBit") 'bits di spare
 
       End Select
     Next jrow
@@ -728,6 +728,7 @@ NextSharedAxes:
         OggettiErrati(contErrati) = New OggettoDescrittoreClass
         OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
 
+        Oggetti(ncont) = New OggettoDescrittoreClass
         ncont = ncont - 1
         If Not (progresso Is Nothing) Then
           progresso.Value = ncont
@@ -752,6 +753,7 @@ NextSharedAxes:
         OggettiErrati(contErrati) = New OggettoDescrittoreClass
         OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
 
+        Oggetti(ncont) = New OggettoDescrittoreClass
         ncont = ncont - 1
         If Not (progresso Is Nothing) Then
           progresso.Value = ncont
@@ -1372,7 +1374,7 @@ NextCuboid:
 
     ' After the For loop above, ncont is UBound(Oggetti) + 1. This array receives the items plus
     ' the inserted spares and is cut to k at the end. Slot 0 is not filled.
-    ReDim OggettiSenzaBuchi(0 To ncont * 2)
+    ReDim OggettiSenzaBuchi(0 To ncont * 3)
     ' k is the last filled slot of OggettiSenzaBuchi.
     k = 0
 
@@ -1481,6 +1483,7 @@ NextCuboid:
             OggettiSenzaBuchi(k) = New OggettoDescrittoreClass
             OggettiSenzaBuchi(k) = CType(da.Clone, OggettoDescrittoreClass)
 
+            OggettiSenzaBuchi(k).byte_inizio.QByte = byte_attuale.QByte + spare_byte
             OggettiSenzaBuchi(k).byte_inizio.QBit = byte_attuale.QBit
 
             OggettiSenzaBuchi(k).lunghezza_in_bytes.QBit = spare_bit
@@ -1497,6 +1500,7 @@ NextCuboid:
           k = k + 1
           OggettiSenzaBuchi(k) = New OggettoDescrittoreClass
           OggettiSenzaBuchi(k) = CType(da.Clone, OggettoDescrittoreClass)
+          OggettiSenzaBuchi(k).byte_inizio.QByte = byte_attuale.QByte
           OggettiSenzaBuchi(k).byte_inizio.QBit = byte_attuale.QBit
 
           OggettiSenzaBuchi(k).lunghezza_in_bytes.QBit = spare_bit
@@ -1511,6 +1515,8 @@ NextCuboid:
       'riaggiorna il byte attuale di bit 
       byte_attuale.QByte = Oggetti(ncont).byte_inizio.QByte + Oggetti(ncont).lunghezza_in_bytes.QByte
       byte_attuale.QBit = Oggetti(ncont).byte_inizio.QBit + Oggetti(ncont).lunghezza_in_bytes.QBit
+      byte_attuale.QByte = byte_attuale.QByte + byte_attuale.QBit \ 8
+      byte_attuale.QBit = byte_attuale.QBit Mod 8
 
     Next ncont
 
