@@ -416,7 +416,7 @@ Partial Public Module ECTCalibrationMethods
     Public Function ConvertiTabellaInBinarioBase0(ByVal TabFilename As String, ByVal BinFileName As String) As Boolean
         Dim Vettore() As Byte = {}
 
-        Select Case IO.Path.GetExtension(TabFilename)
+        Select Case IO.Path.GetExtension(TabFilename).ToUpper
             Case ".TABX", ".LRNX", ".ECFX"
                 Try
 
