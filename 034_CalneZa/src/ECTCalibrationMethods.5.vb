@@ -613,7 +613,7 @@ Partial Public Module ECTCalibrationMethods
 
                                 If LSBMSB = False Then Array.Reverse(ba)
 
-                                Array.ConstrainedCopy(ba, 0, CalibrationContent, .byte_inizio.QByte + ((RigaIndex + VirtualIndex) * 2), .BytesSingolaVar)
+                                Array.ConstrainedCopy(ba, 0, CalibrationContent, .byte_inizio.QByte + ((RigaIndex + VirtualIndex) * .BytesSingolaVar), .BytesSingolaVar)
 
                                 FormattedStringValuesMatrix(0, RigaIndex + 1) = StringModule.FORMATTA_VALORE(var_ding, .riga(3).Format)
                                 BinaryValuesMatrix(0, RigaIndex + 1) = SegnaBinario(CLng(var_dout), ArrayDescriptorObject)
@@ -633,7 +633,7 @@ Partial Public Module ECTCalibrationMethods
                             var_ding = ValuesMatrix(RigaIndex + 1, 0)
                             var_dout = Ingtobin_X(var_ding, BpArrayDescriptorObject.riga(3).ParaDes1, BpArrayDescriptorObject.riga(3).ParaDes2, BpArrayDescriptorObject.riga(3).ParaDes3, BpArrayDescriptorObject.riga(3).ParaDes4, BpArrayDescriptorObject.BytesSingolaVar, BpArrayDescriptorObject.Signed)
                             Dim ba() As Byte = BitConverter.GetBytes(var_dout)
-                            Array.Resize(ba, .BytesSingolaVar)
+                            Array.Resize(ba, BpArrayDescriptorObject.BytesSingolaVar)
                             If LSBMSB = False Then Array.Reverse(ba)
                             Array.ConstrainedCopy(ba, 0, CalibrationContent, BpArrayDescriptorObject.byte_inizio.QByte + (RigaIndex * BpArrayDescriptorObject.BytesSingolaVar), BpArrayDescriptorObject.BytesSingolaVar)
 
