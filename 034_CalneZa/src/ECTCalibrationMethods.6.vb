@@ -26,10 +26,10 @@ Partial Public Module ECTCalibrationMethods
         Else
             If LSBMSB Then
                 i = 0
-                W_stop = oggetto.BytesSingolaVar - 1
+                W_stop = BytesUsed - 1
                 W_step = 1
             Else
-                i = oggetto.BytesSingolaVar - 1
+                i = BytesUsed - 1
                 W_stop = 0
                 W_step = -1
             End If
