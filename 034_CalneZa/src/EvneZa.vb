@@ -173,7 +173,7 @@ Public Module EvneZa
                 DD_PageSize = BitConverter.ToInt32(arione, positionptr)
                 positionptr += Len(DD_PageSize)
 
-                ChangedMemoryAreaStartAddress = BitConverter.ToUInt32(arione, positionptr)
+                ChangedMemoryAreaStartAddress = BitConverter.ToUInt64(arione, positionptr)
                 positionptr += Len(ChangedMemoryAreaStartAddress)
 
                 ChangedMemoryAreaSize = BitConverter.ToInt32(arione, positionptr)
@@ -474,9 +474,9 @@ Public Module EvneZa
         End If
         maxedit = VALORE_MAX_CALCOLATO
         MinEdit = VALORE_MIN_CALCOLATO
-        ' With G2 = 0 and O2 = 1, the value is raw × G1 + O1, spread over 255 steps. Example:
-        ' bounds 0 and 127.5 give G1 = 0.5, so raw 200 maps to 100.
-        G1 = (VALORE_MAX_CALCOLATO - VALORE_MIN_CALCOLATO) / 255 'la pendenza da min a max è la stessa (simmetria)
+        ' With G2 = 0 and O2 = 1, the value is raw × G1 + O1, spread over maxbyte steps. Example:
+        ' for 1 byte, bounds 0 and 127.5 give G1 = 0.5, so raw 200 maps to 100.
+        G1 = (VALORE_MAX_CALCOLATO - VALORE_MIN_CALCOLATO) / maxbyte 'la pendenza da min a max è la stessa (simmetria)
         O1 = VALORE_MIN_CALCOLATO
 
         G2 = 0 'la pendenza della retta y = 0 è nulla, per cui G2 va azzerato
@@ -996,6 +996,10 @@ Public Module EvneZa
                 valorecalcolato = MaxBinAssoluto / 2 - 1
                 RicondottoForzatamenteNeiLimiti = True
             End If
+            If valorecalcolato < -(MaxBinAssoluto / 2) Then
+                valorecalcolato = -(MaxBinAssoluto / 2)
+                RicondottoForzatamenteNeiLimiti = True
+            End If
             If valorecalcolato < 0 Then
                 valorecalcolato += MaxBinAssoluto
             End If
@@ -1042,7 +1046,7 @@ Public Module EvneZa
                 risultato = massimo
                 RicondottoForzatamenteNeiLimiti = True
             ElseIf risultato < minimo Then
-                risultato = massimo
+                risultato = minimo
                 RicondottoForzatamenteNeiLimiti = True
             End If
         End If
@@ -1069,12 +1073,12 @@ Public Module EvneZa
                 Return risultato
             End Try
             ' CSng turns a Double beyond the Single range into an infinity. This test clamps the
-            ' positive one to Single.MaxValue.
+            ' positive one to Single.MaxValue and the negative one to Single.MinValue.
             If risultato > massimo Then
                 risultato = massimo
                 RicondottoForzatamenteNeiLimiti = True
             ElseIf risultato < minimo Then
-                risultato = massimo
+                risultato = minimo
                 RicondottoForzatamenteNeiLimiti = True
             End If
         End If
@@ -1127,6 +1131,10 @@ Public Module EvneZa
         If Signed Then
             If valorecalcolato > 256 ^ Nbyte / 2 - 1 Then
                 valorecalcolato = 256 ^ Nbyte / 2 - 1
+                RicondottoForzatamenteNeiLimiti = True
+            End If
+            If valorecalcolato < -(256 ^ Nbyte / 2) Then
+                valorecalcolato = -(256 ^ Nbyte / 2)
                 RicondottoForzatamenteNeiLimiti = True
             End If
             If valorecalcolato < 0 Then
