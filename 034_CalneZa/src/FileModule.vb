@@ -242,9 +242,9 @@ Public Module FileModule
 
         If SourceDir.Exists Then
 
-            ' Only the last level of the destination is created, so its parent must already exist.
+            ' Only the last level of the destination is created, so its parent, if any, must already exist.
             ' Recursive calls pass this check because DestDir exists by then.
-            If Not DestDir.Parent.Exists Then
+            If DestDir.Parent IsNot Nothing AndAlso Not DestDir.Parent.Exists Then
                 Throw New System.IO.DirectoryNotFoundException _
                     ("Destination directory does not exist: " & DestDir.Parent.FullName)
             End If
