@@ -4,7 +4,7 @@ Imports System.Net.NetworkInformation
 Public Module NetworkModule
 
     Public Function VerificaSeIPRaggiungibile(ByVal ippolo As String, ByVal timeout As Integer) As Boolean
-        Dim pingSender As Ping = New Ping()
+        Using pingSender As Ping = New Ping()
         Dim options As PingOptions = New PingOptions()
         ' Only this literal skips the ping. Other loopback forms such as localhost are still
         ' pinged.
@@ -21,6 +21,7 @@ Public Module NetworkModule
         Catch e1 As Exception
             Return False
         End Try
+        End Using
     End Function
     'usando GetProxy(indirizzo).host si può scoprire il nome del proxy server
     Public Function GetProxyServerName(indirizzo As String, ByRef errore As Boolean) As String
