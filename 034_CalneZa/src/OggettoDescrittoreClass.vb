@@ -244,8 +244,8 @@ Public Class OggettoDescrittoreClass
             MAX = EvneZa.Bintoing_X(EvneZa.Ingtobin_X(MAX, g1Val, o1Val, g2Val, o2Val, BytesSingolaVar, Signed, False), g1Val, o1Val, g2Val, o2Val, BytesSingolaVar, Signed)
         End If
         DeltaIng = Math.Abs(MAX - MIN)
-        ValoreIngMin = Val(FORMATTA_VALORE(qg1g2, Format))
-        ValoreIngMax = Val(FORMATTA_VALORE(qo1o2, Format))
+        ValoreIngMin = Val(FORMATTA_VALORE(MIN, Format))
+        ValoreIngMax = Val(FORMATTA_VALORE(MAX, Format))
 
         'Incremento minimo: è la differenza ingegneristica tra 0 binario e 1 binario
         Dim bin0 As Double
