@@ -248,7 +248,9 @@ Public Module ProcessAndWindowModule
         p1.StartInfo.WindowStyle = ProcessWindowStyle.Normal
         p1.Start()
         p1.WaitForExit()
-        Return (p1.ExitCode)
+        Dim exitCode As Integer = p1.ExitCode
+        p1.Close()
+        Return (exitCode)
     End Function
 
     ''' <summary>
@@ -295,8 +297,11 @@ Public Module ProcessAndWindowModule
                         If p.Responding Then
                             Exit Do
                         End If
+                    Else
+                        Exit Do
                     End If
                 Loop Until Environment.TickCount() - tt >= 10000
+                p.Close()
             End If
         End If
         Return retval
