@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-<StructLayout(LayoutKind.Sequential, Charset:=CharSet.Unicode)> _
+<StructLayout(LayoutKind.Sequential, Charset:=CharSet.Unicode, Pack:=2)> _
 Structure BitmapFileHeader
     ''' <summary>
     ''' Members follow the BMP file header order: type, file size, two reserved words, offset to
