@@ -324,14 +324,17 @@ Public Module StringModule
                 If FORMATTATO.Contains("E") Then
                     Dim doppiostringa As String() = Split(FORMATTATO, "E")
                     If doppiostringa.Length = 2 Then
+                        Dim segno As String = If(doppiostringa(0).StartsWith("-"), "-", "")
+                        doppiostringa(0) = doppiostringa(0).TrimStart("-"c)
+                        If Not doppiostringa(0).Contains(".") Then doppiostringa(0) = doppiostringa(0) + "."
                         Dim esp As Integer = Convert.ToInt32(doppiostringa(1))
                         If Math.Sign(esp) = -1 Then
                             'esponente negativo: decimale <1
-                            FORMATTATO = "0." + (New String("0"c, -esp - 1)) + doppiostringa(0).Substring(0, 1) + doppiostringa(0).Substring(2, doppiostringa(0).Length - 2) ' esponente negativo
+                            FORMATTATO = segno + "0." + (New String("0"c, -esp - 1)) + doppiostringa(0).Substring(0, 1) + doppiostringa(0).Substring(2, doppiostringa(0).Length - 2) ' esponente negativo
                         Else
                             'esponente positivo: decimale > 1
                             doppiostringa(0) = doppiostringa(0) + New String("0"c, esp)
-                            FORMATTATO = doppiostringa(0).Substring(0, 1) + doppiostringa(0).Substring(2, esp)
+                            FORMATTATO = segno + doppiostringa(0).Substring(0, 1) + doppiostringa(0).Substring(2, esp)
                         End If
                     End If
                 End If
@@ -408,13 +411,13 @@ Public Module StringModule
         If partenza = 0 Then partenza = 1
 
         'consideriamo la prima stringa
-        NumeroAcapi = baseCorretto.IndexOf(D1Corretto, partenza - 1, StringComparison.CurrentCulture)
+        NumeroAcapi = baseCorretto.IndexOf(D1Corretto, partenza - 1, If(ignorecase, StringComparison.CurrentCultureIgnoreCase, StringComparison.CurrentCulture))
 
         'se la prima stringa non viene trovata esco
         If NumeroAcapi = -1 Then Exit Sub
 
         'cerchiamo la seconda stringa a partire dal termine della prima
-        NumeroAcapef = baseCorretto.IndexOf(D2Corretto, NumeroAcapi + D1Corretto.Length)
+        NumeroAcapef = baseCorretto.IndexOf(D2Corretto, NumeroAcapi + D1Corretto.Length, If(ignorecase, StringComparison.CurrentCultureIgnoreCase, StringComparison.CurrentCulture))
 
         If NumeroAcapef = -1 Then Exit Sub
 
@@ -783,6 +786,7 @@ Public Module StringModule
 
 
         While (nome.EndsWith("]"))
+            Dim lunghezzaPrima As Integer = nome.Length
             i1 = 0
             i2 = 0
             temp = ""
@@ -802,6 +806,7 @@ Public Module StringModule
                     i2 = 0
                 End If
             Next
+            If nome.Length = lunghezzaPrima Then Return False
         End While
         Return (i1 = 0 And i2 = 0)
     End Function
@@ -1030,7 +1035,7 @@ Public Module StringModule
 #Enable Warning IDE1006 ' Stili di denominazione
         Try
             If IsNumeric(Value) = True Then
-                Return (Val(Value) = CInt(Val(Value)))
+                Return (Val(Value) = CInt(Val(Value))) AndAlso (CDbl(Value) = CInt(CDbl(Value)))
             End If
             Return False
         Catch
@@ -1043,7 +1048,7 @@ Public Module StringModule
 #Enable Warning IDE1006 ' Stili di denominazione
         Try
             If IsNumeric(Value) = True Then
-                Return (Val(Value) = CLng(Val(Value)))
+                Return (Val(Value) = CLng(Val(Value))) AndAlso (CDbl(Value) = CLng(CDbl(Value)))
             End If
             Return False
         Catch
