@@ -183,7 +183,7 @@ Public Class frmCustomInputBox
     ''' Enter leave it as the caller set it.
     ''' </summary>
     Private Sub Testo_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Testo.KeyPress
-        Dim KeyAscii As Integer = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
 
         Select Case KeyAscii
 
@@ -195,7 +195,7 @@ Public Class frmCustomInputBox
         End Select
 
         ' Characters pass through unchanged; only a NUL character is marked handled.
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
