@@ -17,6 +17,7 @@ Namespace DeviceVersionLoader
             ' Polling is switched off before waiting for the pending worker, so no new poll starts
             ' while connection 0 is in use.
             AppContext.AppContext.PollingEnabled = False
+            Try
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
             Dim windowIndex As Integer = App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()
             If windowIndex >= 0 Then
@@ -61,12 +62,14 @@ Namespace DeviceVersionLoader
                     End If
                 End If
             End If
+            Finally
             ' Restores the value saved on entry rather than True, so polling that was already off
             ' stays off.
             AppContext.AppContext.PollingEnabled = savedPollingEnabled
             ' Reached on every path after polling was disabled, including when no window is
             ' active.
             App.DeviceStatus.CalibrationTools.UpdateLearnCheckbox()
+            End Try
         End Sub
 
         ''' <summary>
@@ -86,6 +89,7 @@ Namespace DeviceVersionLoader
                 ' Of the rows with CalibrationType=1, the one with the lowest Counter supplies
                 ' both addresses.
                 Dim calibrationRows() As DataRow = memoryMapData.Tables("MemoryMap").Select("CalibrationType=1", "Counter ASC")
+                If calibrationRows.Length > 0 Then
                 If CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_DefaultStatusAddress") <> "" Then
                     App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_DefaultStatusAddress")
                 Else
@@ -97,6 +101,7 @@ Namespace DeviceVersionLoader
                     App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_EnableAddress")
                 Else
                     App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = ""
+                End If
                 End If
             End If
             ' Disposed whether or not the XML read succeeded.
