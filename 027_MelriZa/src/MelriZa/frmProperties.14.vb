@@ -291,13 +291,13 @@ Partial Public Class frmProperties
             .Rows(8).Visible = True
 
 
-            ' The high byte of the conversion value picks the combo item, e.g. &H0203 / &H100 =
-            ' 2.01, which CInt turns into item 2. The same rule applies to the custom value on row
+            ' The high byte of the conversion value picks the combo item, e.g. &H0203 \ &H100 =
+            ' 2, which selects item 2. The same rule applies to the custom value on row
             ' 10.
-            .Rows(9).Cells(_valueColumn).Value = DirectCast(.Rows(9).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.DtbConversionANDType / &H100)).ToString
+            .Rows(9).Cells(_valueColumn).Value = DirectCast(.Rows(9).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.DtbConversionANDType \ &H100)).ToString
             .Rows(9).Visible = True
 
-            .Rows(10).Cells(_valueColumn).Value = DirectCast(.Rows(10).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType / &H100)).ToString
+            .Rows(10).Cells(_valueColumn).Value = DirectCast(.Rows(10).Cells(_valueColumn), DataGridViewComboBoxCell).Items(CInt(FormController.ActiveControl.CustomConversionANDType \ &H100)).ToString
             ' This is the combo version of the pair check, run once both conversion cells hold
             ' their items.
             Me.ComboDifference(_scalingGrid, 10, 9)
