@@ -102,13 +102,13 @@ Partial Public Class frmProperties
         ' The item index is the conversion value divided by 256, so 512 selects item 2. The
         ' quotient must be a valid index into the cell's Items, or the lookup throws instead of
         ' leaving the cell empty.
-        Me._scalingGrid.Rows(9).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_Conversion.Items(CInt(FormController.ActiveControl.DtbConversionANDType / 256)).ToString
+        Me._scalingGrid.Rows(9).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_Conversion.Items(CInt(FormController.ActiveControl.DtbConversionANDType \ 256)).ToString
         Me._scalingGrid.Rows(9).Visible = True
 
         Dim myDataGridViewComboBoxCell_CustomConversion As DataGridViewComboBoxCell = CType(Me._scalingGrid.Rows(10).Cells(m_iMachinaResources), DataGridViewComboBoxCell)
         ' The custom conversion uses the same division by 256 and needs the same Items range as
         ' the database conversion above.
-        Me._scalingGrid.Rows(10).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_CustomConversion.Items(CInt(FormController.ActiveControl.CustomConversionANDType / 256)).ToString
+        Me._scalingGrid.Rows(10).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_CustomConversion.Items(CInt(FormController.ActiveControl.CustomConversionANDType \ 256)).ToString
         ' ComboDifference is called only after both combo rows hold their values, so the
         ' comparison sees the current pair. The custom row is passed first and the database row
         ' second.
@@ -261,11 +261,11 @@ Partial Public Class frmProperties
         Dim myDataGridViewComboBoxCell_Conversion As DataGridViewComboBoxCell = CType(Me._scalingGrid.Rows(9).Cells(m_iMachinaResources), DataGridViewComboBoxCell)
         ' The index is the conversion value divided by 256, for example 768 selects item 3. It
         ' must fall within the combo's Items.
-        Me._scalingGrid.Rows(9).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_Conversion.Items(CInt(FormController.ActiveControl.DtbConversionANDType / 256)).ToString
+        Me._scalingGrid.Rows(9).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_Conversion.Items(CInt(FormController.ActiveControl.DtbConversionANDType \ 256)).ToString
         Me._scalingGrid.Rows(9).Visible = True
 
         Dim myDataGridViewComboBoxCell_CustomConversion As DataGridViewComboBoxCell = CType(Me._scalingGrid.Rows(10).Cells(m_iMachinaResources), DataGridViewComboBoxCell)
-        Me._scalingGrid.Rows(10).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_CustomConversion.Items(CInt(FormController.ActiveControl.CustomConversionANDType / 256)).ToString
+        Me._scalingGrid.Rows(10).Cells(m_iMachinaResources).Value = myDataGridViewComboBoxCell_CustomConversion.Items(CInt(FormController.ActiveControl.CustomConversionANDType \ 256)).ToString
         ' This runs after both conversion rows are set.
         ComboDifference(Me._scalingGrid, 10, 9)
         Me._scalingGrid.Rows(10).Visible = True
