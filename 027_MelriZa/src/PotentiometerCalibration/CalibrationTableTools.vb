@@ -739,9 +739,9 @@ SkipAll:
                 End If
             Next
 
-            ' The row search runs only when the grid has at least three rows. With fewer, row 0 is
+            ' The row search runs only when the grid has at least two rows. With one, row 0 is
             ' used.
-            If lastRowIndex > 1 Then
+            If lastRowIndex > 0 Then
                 For rowIndex = lastRowIndex To 0 Step -1
                     headerValue = Val(grid.Rows(rowIndex).HeaderCell.Value)
                     If Math.Abs(headerValue - bp2Value) < Math.Abs(nearestRowValue - bp2Value) Then
@@ -1100,8 +1100,7 @@ SkipAll:
         startTime = My.Computer.Clock.TickCount
 
         ' Retries for up to 500 ms. Each failed check turns write-enable off, tries to reopen the
-        ' calibration map and turns write-enable on again. A successful reopen restarts the clock,
-        ' so the loop can outlast 500 ms while reopening keeps succeeding.
+        ' calibration map and turns write-enable on again.
         Do
             verified = True
             readBytes = New Byte() {}
@@ -1137,9 +1136,7 @@ SkipAll:
 
             ' OpenCalibrationMap works on FormController.ActiveControl, not on the
             ' control whose cell is being written.
-            If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
-                startTime = My.Computer.Clock.TickCount
-            End If
+            ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False)
             AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
         Loop While My.Computer.Clock.TickCount - startTime < 500
         Return verified
@@ -1964,6 +1961,7 @@ DownloadDone:
                 sourceRows = dataset.Tables("CalibrationSharedAxes").[Select]("FactoryName='" & row(prefix & "FactoryName") & "'")
                 If sourceRows.Length = 0 Then
                     pot.BreakPoint2_Count = 0
+                    pot.BreakPoint2_Exists = False
                     Exit Sub
                 End If
                 ' A shared-axes row describes its single axis in BreakPoint1_ columns, so those
