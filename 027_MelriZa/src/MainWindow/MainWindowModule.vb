@@ -995,7 +995,7 @@ Module MainWindowModule
         ' Debounce: a key within 100 ms of the last handled key is ignored, and the ignored key
         ' does not move the timestamp. For example, keys at 5000, 5060 and 5110 ms give handled,
         ' ignored, handled.
-        If My.Computer.Clock.TickCount - MelriZaCommonModule.MemoryLimit > 100 Then
+        If Math.Abs(My.Computer.Clock.TickCount - MelriZaCommonModule.MemoryLimit) > 100 Then
             Dim atleastoneconnected As Boolean = False
 
             For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
