@@ -166,7 +166,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' Mouse downs within 250 ms of the last accepted one are dropped, whatever the button.
         ' ElapsedTicks is updated on every accepted press, right button or not.
-        If Environment.TickCount - ElapsedTicks < CLng(250) Then
+        If Math.Abs(Environment.TickCount - ElapsedTicks) < CLng(250) Then
             Exit Sub
         Else
             If e.Button = MouseButtons.Right Then
