@@ -138,6 +138,23 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal("ENGINE", led.DbMisBasePuro_get())
     End Sub
 
+    ' An Apply that failed (the LED's bit cell emptied) leaves the window's later Apply working.
+    <Fact>
+    Public Sub PropertiesApplyWorksAgainAfterAFailedOne()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_LED", Sub(picker) TickChannel(picker, "RPM"))
+        Dim led As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
+        Dim properties As MelriZa.frmProperties = OpenProperties(led)
+        Dim rows As DataGridViewRowCollection = Grid(properties, "_ledGrid").Rows
+        rows(7).Cells(0).Value = DBNull.Value
+        Record.Exception(Sub() properties.Apply_gen(False))
+        ' Then as LedLightsOnlyOutsideItsThresholds: comparison item 1, low 10, high 100, bit 3.
+        rows(1).Cells(0).Value = CType(rows(1).Cells(0), DataGridViewComboBoxCell).Items(1).ToString
+        rows(3).Cells(0).Value = "10" : rows(5).Cells(0).Value = "100" : rows(7).Cells(0).Value = "3"
+        properties.Apply_gen(True)
+        Assert.Equal({10.0, 100.0}, {led.LedLimMinIng, led.LedLimMaxIng})
+    End Sub
+
     <Fact>
     Public Sub PageOfPotAndMemoryValueIsSavedAndOpenedBack()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")

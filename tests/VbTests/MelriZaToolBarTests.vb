@@ -167,6 +167,21 @@ Public Class MelriZaToolBarTests
         End Try
     End Sub
 
+    ' Escape leaves the options as Cancel does: the port chosen in the list is not kept.
+    <Fact>
+    Public Sub EscapeDropsThePortChosenInTheOptions()
+        Dim stored As Integer
+        Integer.TryParse(AppContext.AppContext.GeneralSettings.GetGeneralSetting("SerialPortAddress", "0").settingValue, stored)
+        Using options As New MelriZa.frmSetCom()
+            options.Show()
+            ' What the port list's selection of the next port does.
+            options.Gestione_frmSetCom_CHANGE_COM(stored + 1)
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(options, {New KeyEventArgs(Keys.Escape)})
+            Assert.False(options.Visible)
+        End Using
+        Assert.Equal(stored, MelriZaCommonModule.ComPort)
+    End Sub
+
     <Fact>
     Public Sub SearchBoxSelectsTheControlWhoseTitleMatches()
         ' Two texts on a page, as the editor's popup places them; one titled RPM.
