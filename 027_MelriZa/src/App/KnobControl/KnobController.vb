@@ -481,10 +481,10 @@ ErrorHandler:
 
         Dim xxxNEI_C_in1 As Double = e.PotLimMinCustom_NOT_scaled
         Dim xxxNEI_C_in3 As Double = e.PotLimMaxCustom_NOT_scaled
-        If IsSigned(e.CustomConversionANDType) Then
+        If Not (e.DtbELFVarType = 3) AndAlso IsSigned(e.CustomConversionANDType) Then
 
-            ' Signed limits are converted with the mask 256 ^ bytes - 1 before the range is
-            ' measured, so for 2 bytes the mask is 65535.
+            ' Signed limits of non-float variables are converted with the mask 256 ^ bytes - 1
+            ' before the range is measured, so for 2 bytes the mask is 65535.
             CalneZa.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in1, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
             CalneZa.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in3, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
         End If
