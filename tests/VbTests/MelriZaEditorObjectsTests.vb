@@ -368,6 +368,9 @@ Public Class MelriZaEditorObjectsTests
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
         page.OnValueTextDoubleClick(CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValue, EventArgs.Empty)
         Dim editor As TextBox = page.EditorsByKey(measure.MyKeyInCollection).EditFreedomTextBox
+        ' The editor opens over the value it edits.
+        Dim shown As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura)
+        Assert.Equal(shown.Left + shown.MyValue.Left, editor.Left)
         ' The format as the properties window sets it.
         For Each format As String In {"0", "0.0"}
             measure.CustomFormat = format
