@@ -49,7 +49,7 @@ namespace ElneTix
                     long texts = cn + (cnSize + ccSize) * (count + 1);
                     // header block
                     w.Write(Encoding.ASCII.GetBytes("HD")); w.Write((ushort)208); w.Write((uint)dg); w.Write((uint)tx); w.Write(0u); w.Write((ushort)1);
-                    text(start.ToString("dd:MM:yyyy"), 10); text(start.ToString("HH:mm:ss"), 8);
+                    text(start.ToString("dd:MM:yyyy", System.Globalization.CultureInfo.InvariantCulture), 10); text(start.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), 8);
                     text(Environment.UserName, 32); text("", 32); text("", 32); text("", 32);
                     w.Write((ulong)((start.Ticks - new DateTime(1970, 1, 1).Ticks) * 100)); w.Write((short)(utcOffsetMinutes / 60)); w.Write((ushort)0); text("Local PC Reference Time", 32);
                     w.Write(Encoding.ASCII.GetBytes("TX")); w.Write((ushort)(4 + commentBytes.Length)); w.Write(commentBytes);
