@@ -102,8 +102,8 @@ namespace bravelia.MDF.V3
           DGBlocks = new List<IDGBLOCK>();
    // The colon-separated date is stored on purpose, because the Date property turns it into the
    // dotted form that RecordingTime parses.
-   this.deriviedDate = Encoding.ASCII.GetBytes(dateTime.ToString("dd:MM:yyyy"));
-   this.deriviedTime = Encoding.ASCII.GetBytes(dateTime.ToString("HH:mm:ss"));
+   this.deriviedDate = Encoding.ASCII.GetBytes(dateTime.ToString("dd:MM:yyyy", CultureInfo.InvariantCulture));
+   this.deriviedTime = Encoding.ASCII.GetBytes(dateTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture));
    TimeSpan ts = dateTime.Subtract(Utilities.Helper.ASAM_REF_TIME);
    // The stored value is in nanoseconds since the ASAM reference time, and one tick is 100 ns. For
    // example, one second is 10,000,000 ticks, which gives 1,000,000,000.
