@@ -56,6 +56,19 @@ public class ChartingToolTests
     }
 
     [Fact]
+    public void Mdf3HeaderDateAndTimeKeepTheirColonsUnderAnyCulture()
+    {
+        var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("fi-FI");
+        try
+        {
+            // The HD block after the 64-byte id block: 18 bytes, then the date and the time.
+            Assert.Equal("16:12:202610:30:00", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(WriteMdfLog()), 64 + 18, 18));
+        }
+        finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+    }
+
+    [Fact]
     public void DamagedMdfHeaderIsRefused()
     {
         string file = WriteMdfLog();

@@ -206,6 +206,25 @@ Public Class MelriZaEditorObjectsTests
         Assert.Matches("^Device \[.*ENGINE.*\] not found\. Choose another one\?$", asked(0))
     End Sub
 
+    ''' <summary>A page's device read again after another device failed to read: it is read anew, with its channels.</summary>
+    <Fact>
+    Public Sub DeviceReadAgainAfterAnotherFailedHasItsChannels()
+        Dim state As New MelriZa.DisplayFormStateClass()
+        Dim read As Func(Of String, Boolean) = Function(device) state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, device, AppContext.AppContext.DeviceCatalog)
+        Assert.True(read("ENGINE"))
+        Assert.False(read("GONE"))
+        Assert.True(read("ENGINE"))
+        Assert.Equal(2, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Rows.Count)
+    End Sub
+
+    ''' <summary>Shift and plus on a pot's slider that keeps its full range: a step of 1% of the range.</summary>
+    <Fact>
+    Public Sub ShiftPlusOnTheFullRangeSliderStepsOnePercent()
+        Dim slider As New MelriZa.Controllo_SliderDouble()
+        slider.incrementa(1)
+        Assert.Equal(42949671.0, slider.GetSlidingFreedomValueBin())
+    End Sub
+
     <Fact>
     Public Sub LedAndPotShowTheirChannelsPolledFromTheEcu()
         Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT")
