@@ -107,7 +107,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim Coord_X = 0
             Dim Coord_Y = 0
             Dim maxLargh = 0
-            ' If setCurrentDtb fails, no control is laid out and the result stays True.
+            ' If setCurrentDtb fails, no control is laid out and the result is False.
             If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                 Dim DeviceNameOUTPUT As String = ""
                 Dim NO_MACHING_ASSOCIATION_FOUND = False
@@ -173,6 +173,8 @@ Namespace VEAXKUri1SumupvQThgK
                     Coord_Y = CalibrationTools.SnapToNearestEightValue(Coord_Y)
                 Next
 
+            Else
+                Risultato = False
             End If
             Return Risultato
         End Function
