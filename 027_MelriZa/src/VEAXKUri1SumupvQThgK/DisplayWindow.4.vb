@@ -361,6 +361,7 @@ Partial Friend Class DisplayController
             ' OnColorPicked applied while the dialog was open.
             ApplyColorToSelected(currentColor)
         End If
+        picker.Dispose()
     End Sub
 
     Private Sub OnColorPicked(ByVal newColor As Color, ByVal oldColor As Color)
