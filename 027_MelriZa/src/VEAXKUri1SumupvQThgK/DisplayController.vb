@@ -445,11 +445,9 @@ Partial Friend Class DisplayController
 
             Dim mycontrol2 As New Windows.Forms.Control
             Dim found As Boolean
-            TryGetControl(cont.MyKeyInCollection, found, mycontrol2)
+            TryGetControl(CC.MyKeyInCollection, found, mycontrol2)
             If flag_trovato_il_corrispndente = True Then
 
-                ' Visibility is checked on the control for cont, not on the one that receives
-                ' focus.
                 If mycontrol2.Visible Then
                     MelriZaCommonModule.FormStates(FormIndex).Oggetto_focusato = CC.ID
                 End If
