@@ -185,7 +185,7 @@ Public Class FrmListaOggettiDaEreditare
     End Sub
 
     Private Sub FrmListaOggettiDaEreditare_KeyPress(eventSender As Object, eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        Dim KeyAscii As Integer = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
 
         Select Case KeyAscii
             ' Keys.Escape is 27, the same as the Esc character code, so it can be compared with
@@ -196,7 +196,7 @@ Public Class FrmListaOggettiDaEreditare
 
             Case Else
         End Select
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
