@@ -220,7 +220,7 @@ Public Class FrmListaOggettiELF
     End Sub
 
     Private Sub FrmListaStringhe_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        Dim KeyAscii As Int16 = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
 
         Select Case KeyAscii
             ' Keys.Escape is 27, the same value as the ESC character code, so the ASCII value can
@@ -229,7 +229,7 @@ Public Class FrmListaOggettiELF
                 uscita_frmListaStringhePlain()
         End Select
 
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then eventArgs.Handled = True
     End Sub
 
