@@ -28,6 +28,10 @@ Public Class CommonLibraryTests
         Assert.True(clamped)
         Assert.Equal(0UL, sc.Ingtobin_X(-1000, 1, False, clamped))
         Assert.True(clamped)
+        ' Signed, below -128 stays at -128 (0x80); a negative infinity at the lowest Double.
+        Assert.Equal(128UL, EvneZa.Ingtobin_X(-200, 1, 0, 0, 1, 1, True, clamped))
+        Assert.True(clamped)
+        Assert.Equal(Double.MinValue, EvneZa.IngToIng_Scaled_to_Orig_X_Double(-1.0E+300, 1.0E-300, 0, 0, 1))
         ' A zero denominator reads as infinity, and more than 4 bytes as 0.
         Assert.Equal(Double.PositiveInfinity, New ScaleConverter(1, 0, 0, 0).Bintoing_X(1, 1, False))
         Assert.Equal(0.0, sc.Bintoing_X(1, 5, False))
@@ -45,6 +49,9 @@ Public Class CommonLibraryTests
         Assert.Equal(10.0, o1)
         Assert.Equal(0.0, g2)
         Assert.Equal(1.0, o2)
+        ' Over two bytes the same formula keeps its slope.
+        Assert.True(EvneZa.GetFormulaScaling("#B*{K}+10", vars, 2, False, mn, mx, g1, o1, g2, o2))
+        Assert.Equal(2.0, g1)
         ' A decreasing formula still gives min <= max.
         Assert.True(EvneZa.GetFormulaScaling("100-#B", vars, 1, False, mn, mx, g1, o1, g2, o2))
         Assert.Equal(-155.0, mn)
@@ -97,6 +104,33 @@ Public Class CommonLibraryTests
         Assert.Equal("NAME", PULISCI_STRINGA(vbTab & "NAME" & Chr(0) & "junk", False))
         Assert.Equal("a &amp; &lt;b&gt;", PULISCI_STRINGA_PER_XML("a & <b>"))
         Assert.Equal("12_3", MASCHERA_INPUT_STRINGA_CUSTOM("12a3", "0123456789", "_"))
+        Assert.Equal("100000000000000000000", CalneZa.StringModule.FORMATTA_VALORE(1.0E+20, "MAX"))
+        Assert.Equal("-0.000015", CalneZa.StringModule.FORMATTA_VALORE(-1.5E-05, "MAX"))
+        ' A closing bracket with no opening one is a wrong name, found at once.
+        Dim check As Threading.Tasks.Task(Of Boolean) = Threading.Tasks.Task.Run(Function() CalneZa.StringModule.NomeErrato("ABC]"))
+        Assert.True(check.Wait(5000) AndAlso check.Result)
+        ' Under a decimal comma, 1,5 is no integer, nor is 1.5.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+        Try
+            Assert.False(CalneZa.StringModule.IsInt("1,5"))
+            Assert.False(CalneZa.StringModule.IsInt("1.5"))
+            Assert.True(CalneZa.StringModule.IsInt("15"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationHandOffRecordComesBackWhole()
+        Dim sent As New EvneZa.PassaggioDatiEditazioneCalibrazione
+        sent.Initialize()
+        sent.ChangedMemoryAreaStartAddress = &H100001000UL
+        sent.ChangedMemoryAreaSize = 16
+        Dim received As New EvneZa.PassaggioDatiEditazioneCalibrazione
+        received.FromByteArray(sent.ToByteArray())
+        Assert.Equal(&H100001000UL, received.ChangedMemoryAreaStartAddress)
+        Assert.Equal(16, received.ChangedMemoryAreaSize)
     End Sub
 
     <Fact>
@@ -149,6 +183,10 @@ Public Class CommonLibraryTests
         Try
             Assert.Equal(0, ProcessAndWindowModule.ExecProcess("/bin/sh", "-c ""pwd > '" & dir & "/folder.txt'""", True))
             Assert.Equal(dir, File.ReadAllText(Path.Combine(dir, "folder.txt")).Trim())
+            ' Not waited for, a program that ends at once does not hold its caller.
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            ProcessAndWindowModule.ExecProcess("/bin/true")
+            Assert.InRange(watch.ElapsedMilliseconds, 0, 5000)
         Finally
             SetJalriRiaSettingRegistryValue("Path", If(oldPath, ""))
             Environment.CurrentDirectory = oldDir
