@@ -277,9 +277,9 @@ Partial Module AsapDataSync
             End If
             localObj.riga(nRow).MaxEdit = doOld
             localObj.riga(nRow).MinEdit = doNew
-            ' Scale over 255 steps: min 0 and max 510 give 2 per count, with the offset in
-            ' ParaDes2.
-            localObj.riga(nRow).ParaDes1 = (doOld - doNew) / 255
+            ' Scale over MAXVAL steps: for 1 byte, min 0 and max 510 give 2 per count, with the
+            ' offset in ParaDes2.
+            localObj.riga(nRow).ParaDes1 = (doOld - doNew) / MAXVAL
             localObj.riga(nRow).ParaDes2 = doNew
             localObj.riga(nRow).ParaDes3 = 0
             localObj.riga(nRow).ParaDes4 = 1
