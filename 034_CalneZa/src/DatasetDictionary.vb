@@ -8,6 +8,7 @@ Public Class DatasetDictionary
 
     Private datasets As List(Of NameDataset)
     Private ReadOnly MaxDatasets As Integer = 10
+    Private ReadOnly syncObj As New Object
 
     Sub New(ByVal maX As Integer)
 
@@ -43,6 +44,7 @@ Public Class DatasetDictionary
 
         Dim ret As Boolean = False, Trov As Boolean = False
 
+        SyncLock syncObj
         For Each d As NameDataset In datasets
             If StrComp(d.GetName, XMLFileName.Trim.ToUpper) = 0 Then
                 ret = d.Lock
@@ -56,6 +58,7 @@ Public Class DatasetDictionary
             Me.SetDataset(XMLFileName, False, True, db, Nothing, XMLType)
             ret = True
         End If
+        End SyncLock
 
         Return ret
 
@@ -137,6 +140,7 @@ Public Class DatasetDictionary
 
         Dim d As NameDataset = Nothing, Idx As Integer = -1, ExistingDataset As Boolean, ok As Boolean
 
+        SyncLock syncObj
         ' Any exception while reading an entry restarts the scan from index 0.
         Do
             ok = False
@@ -181,6 +185,7 @@ Public Class DatasetDictionary
         Else
             datasets.Item(Idx) = d
         End If
+        End SyncLock
 
     End Sub
 
