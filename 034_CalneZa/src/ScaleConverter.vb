@@ -370,7 +370,7 @@ Public Class ScaleConverter
         End If
 
         RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-        If G1 - (valoreing * G2) = 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True ' non prevedibile
             Return MaxBIN
         End If
@@ -422,7 +422,7 @@ Public Class ScaleConverter
             MaxBIN = MaxBinAssoluto - 1
 
             RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-            If G1 - (valoreing * G2) = 0 Then
+            If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
                 RicondottoForzatamenteNeiLimiti = True ' non prevedibile
                 Return MaxBIN
             End If
@@ -477,8 +477,8 @@ Public Class ScaleConverter
         MinORIG = (Double.MinValue)
         MaxORIG = (Double.MaxValue)
 
-        If G1 - (valoreing * G2) = 0 Then
-            If valoreing * O2 - O1 > 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+            If ((valoreing - O3) / G3) * O2 - O1 > 0 Then
                 ValOrig = MaxORIG
             Else
                 ValOrig = MinORIG
@@ -521,8 +521,8 @@ Public Class ScaleConverter
         MinORIG = (Single.MinValue)
         MaxORIG = (Single.MaxValue)
 
-        If G1 - (valoreing * G2) = 0 Then
-            If valoreing * O2 - O1 > 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+            If ((valoreing - O3) / G3) * O2 - O1 > 0 Then
                 ValOrig = MaxORIG
             Else
                 ValOrig = MinORIG
@@ -641,7 +641,7 @@ Public Class ScaleConverter
         ' piu complicato trattare gli o1 non a metute etc, magari in protocollo, ma per ora non serve il numeretto.
 
 
-        If G1 - ((ValoreIng) * G2) = 0 Then
+        If G1 - (((ValoreIng - O3) / G3) * G2) = 0 Then
             Val_bin = 0
         Else
 
