@@ -440,6 +440,10 @@ Public Class ScaleConverter
                     Val_bin1 = (MaxBinAssoluto / 2) - 1
                     RicondottoForzatamenteNeiLimiti = True
                 End If
+                If Val_bin1 < -(MaxBinAssoluto / 2) Then
+                    Val_bin1 = -(MaxBinAssoluto / 2)
+                    RicondottoForzatamenteNeiLimiti = True
+                End If
                 If Val_bin1 < 0 Then
                     Val_bin1 = Val_bin1 + MaxBinAssoluto
                 End If
@@ -596,6 +600,10 @@ Public Class ScaleConverter
         If Signed Then
             If Val_bin1 > (256 ^ Nbyte) / 2 - 1 Then
                 Val_bin1 = (256 ^ Nbyte) / 2 - 1
+                RicondottoForzatamenteNeiLimiti = True
+            End If
+            If Val_bin1 < -((256 ^ Nbyte) / 2) Then
+                Val_bin1 = -((256 ^ Nbyte) / 2)
                 RicondottoForzatamenteNeiLimiti = True
             End If
             If Val_bin1 < 0 Then
