@@ -782,6 +782,7 @@ NextSharedAxes:
             ReDim Preserve OggettiErrati(0 To contErrati)
             OggettiErrati(contErrati) = New OggettoDescrittoreClass
             OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
+            Oggetti(ncont) = New OggettoDescrittoreClass
             ncont = ncont - 1
             If Not (progresso Is Nothing) Then
               progresso.Value = ncont
@@ -802,6 +803,7 @@ NextSharedAxes:
             ReDim Preserve OggettiErrati(0 To contErrati)
             OggettiErrati(contErrati) = New OggettoDescrittoreClass
             OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
+            Oggetti(ncont) = New OggettoDescrittoreClass
             ncont = ncont - 1
             If Not (progresso Is Nothing) Then
               progresso.Value = ncont
@@ -835,6 +837,7 @@ NextSharedAxes:
             ReDim Preserve OggettiErrati(0 To contErrati)
             OggettiErrati(contErrati) = New OggettoDescrittoreClass
             OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
+            Oggetti(ncont) = New OggettoDescrittoreClass
             ncont = ncont - 1
             If Not (progresso Is Nothing) Then
               progresso.Value = ncont
@@ -857,6 +860,7 @@ NextSharedAxes:
             ReDim Preserve OggettiErrati(0 To contErrati)
             OggettiErrati(contErrati) = New OggettoDescrittoreClass
             OggettiErrati(contErrati) = CType(Oggetti(ncont).Clone, OggettoDescrittoreClass)
+            Oggetti(ncont) = New OggettoDescrittoreClass
             ncont = ncont - 1
             If Not (progresso Is Nothing) Then
               progresso.Value = ncont
