@@ -38,6 +38,19 @@ Public Class CommonLibraryTests
     End Sub
 
     <Fact>
+    Public Sub SignedAndThirdScaleValuesReachTheirRawValue()
+        Dim identity As New ScaleConverter(1, 0, 0, 1)
+        ' A signed 4-bit field holds -3 as 13 (two's complement); a signed byte stops at -128.
+        Assert.Equal(CByte(13), identity.ingtobin_edit_bit(-3, 4, True))
+        Dim clamped As Boolean
+        Assert.Equal(128UL, identity.Ingtobin_X(-200, 1, True, clamped))
+        Assert.True(clamped)
+        ' eng = raw / (raw + 1) * 2: eng 1 is raw 1, though 1 is G1 / G2 before the third scale.
+        Assert.Equal(1UL, New ScaleConverter(1, 0, 1, 1, 2, 0).Ingtobin_X(1, 1, False, clamped))
+        Assert.False(clamped)
+    End Sub
+
+    <Fact>
     Public Sub FormulaBecomesALinearScaling()
         Dim vars As New Dictionary(Of String, CalibrationValueStructureAndContent)
         vars("K") = New CalibrationValueStructureAndContent With {.Value = 2}
@@ -155,6 +168,42 @@ Public Class CommonLibraryTests
         Dim ds As DataSet = Nothing, t As Integer
         Assert.False(cache.GetDataset("DEVICES.XML", ds, d, t))
         Assert.NotNull(ds)
+    End Sub
+
+    <Fact>
+    Public Sub DamagedSettingsFileIsMadeAgainAndKeepsANewSetting()
+        ' A program's settings file that no longer reads is made again from the data folder's
+        ' template, and a setting saved into it is there at the next start.
+        Dim oldPath As Object = GetJalriRiaSettingRegistryValue("Path")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "ect-set-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "Templates"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "Template.XDBX"), Path.Combine(dir, "Templates", "Template.XDBX"))
+        SetJalriRiaSettingRegistryValue("Path", dir)
+        Dim app As String = "Test" & Guid.NewGuid().ToString("N")
+        Dim appDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ELVENO Technology", "ECT", app)
+        Try
+            Directory.CreateDirectory(appDir)
+            File.WriteAllText(Path.Combine(appDir, app & ".MDBX"), "<Settings><Section>")
+            Assert.True(New ECTGPSettings(Environment.SpecialFolder.ApplicationData, app).SetGeneralSetting("Line", New JalroTec("2")))
+            Assert.Equal("2", New ECTGPSettings(Environment.SpecialFolder.ApplicationData, app).GetGeneralSetting("Line", "1").settingValue)
+        Finally
+            SetJalriRiaSettingRegistryValue("Path", If(oldPath, ""))
+            Directory.Delete(dir, True)
+            Directory.Delete(appDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationHistoryIsWrittenAsXmlThatReadsBack()
+        ' A history as a CDFX file holds it, its texts with an ampersand and a less-than sign.
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<SW-CS-HISTORY><CS-ENTRY><STATE>checked</STATE><DATE>2024-05-06T07:08:09</DATE><CSUS>R&amp;D</CSUS><REMARK><P>idle &lt; 900 rpm</P></REMARK></CS-ENTRY></SW-CS-HISTORY>")
+        Dim written As New Xml.XmlDocument
+        written.LoadXml(New calibrationHistoryClass(doc.DocumentElement).GetXMLString(""))
+        Dim entry As calibrationHistoryEntryClass = New calibrationHistoryClass(written.DocumentElement).HistoryEntries(0)
+        Assert.Equal("checked", entry.r_STATE)
+        Assert.Equal("R&D", entry.r_CSUS)
+        Assert.Equal("idle < 900 rpm", entry.r_REMARK)
     End Sub
 
     <Fact>
