@@ -424,10 +424,12 @@ Partial Module CalibrationTools
         Dim sourceImage As Image = CType(e.Clone, Image)
         Dim sizex_I As Integer = sourceImage.Width
         Dim sizey_I As Integer = sourceImage.Height
-        If sizex_I = 0 Or sizey_I = 0 Then Return False
         Dim sizex_F As Integer = b.Width
         Dim sizey_F As Integer = b.Height
-        If sizex_F = 0 Or sizey_F = 0 Then Return False
+        If sizex_I = 0 Or sizey_I = 0 Or sizex_F = 0 Or sizey_F = 0 Then
+            sourceImage.Dispose()
+            Return False
+        End If
         If Not _thumbnailBox Is Nothing Then
             If Not _thumbnailBox.Image Is Nothing Then _thumbnailBox.Image.Dispose()
             _thumbnailBox.Dispose()
