@@ -306,6 +306,7 @@ Partial Friend Module CalibrationTools
                     End If
             End Select
         Else
+            sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
             brettificato = "0x" & sQaddress
             sQaddress = "0x" & sQaddress
             btipo = ""
