@@ -47,7 +47,7 @@ Partial Module CalibrationTools
                         ' The flags are stored as ASCII digit characters at fixed byte offsets, 38
                         ' for encrypted and 42 for loggable. A file shorter than 39 bytes leaves
                         ' both flags False and fails.
-                        Using pone As New IO.FileStream(fileName, IO.FileMode.Open)
+                        Using pone As New IO.FileStream(fileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                             Dim posInt As Integer
                             posInt = 38
                             If (posInt < pone.Length) Then
