@@ -672,12 +672,12 @@ Partial Module CalibrationTools
             End If
 
             Dim fastxmldoc As XmlDocument
+            Dim arstream As FileStream = Nothing
 
             Try
                 MyWinIniDTS = New DataSet
 
                 Dim Fail As Boolean = False
-                Dim arstream As FileStream = Nothing
 
                 Dim ChrononOfStartingOfSerialReading As Long
                 Dim ChrononNow As Long
@@ -779,6 +779,7 @@ Partial Module CalibrationTools
 
 
             Catch exf As Exception
+                If arstream IsNot Nothing Then arstream.Close()
 
                 FormStates(newFormIndex).StatoDatiModificati = False
                 FormStates(newFormIndex).Loaded = False
