@@ -256,11 +256,11 @@ Partial Module CalibrationTools
                 GoTo UscitaDalloAperturaDb
             End If
 
+            Dim stream As FileStream
+            stream = Nothing
             Try
 
                 xmlData = New DataSet
-                Dim stream As FileStream
-                stream = Nothing
 
                 startTick = My.Computer.Clock.TickCount
                 ' The open is retried while TryOpenFileStream returns True. After 5000 ms of clock
@@ -350,6 +350,7 @@ Partial Module CalibrationTools
                 End Try
 
             Catch ex As Exception
+                If stream IsNot Nothing Then stream.Close()
                 MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
                 MelriZaCommonModule.FormStates(winIndex).Loaded = False
                 GoTo UscitaDalloAperturaDb
