@@ -223,6 +223,7 @@ Partial Module CalibrationTools
 
                 mybar.Font = New System.Drawing.Font(mybar.Font.FontFamily, GetCustomFontSize(ZoomFactor))
 
+                RemoveHandler mybar.DockTabChange, AddressOf OnDockTabChanged
                 AddHandler mybar.DockTabChange, AddressOf OnDockTabChanged
 
 
