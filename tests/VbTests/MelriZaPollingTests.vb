@@ -174,4 +174,33 @@ Public Class MelriZaPollingTests
         Assert.Equal(New String("#"c, 32), CStr(dump.Rows(0).Cells(0).Value))
     End Sub
 
+    ' The page popup's Info: the device report shows a value of the device's report read from the
+    ' ECU, here static table entry 2, which is no channel of the device.
+    <Fact>
+    Public Sub DeviceReportShowsTheValueReadForAnEntryThatIsNoChannel()
+        MelriZaEditorObjectsTests.WriteEngineDevice()
+        ' Saved a second later than the device was (the device cache keeps a file by its time in
+        ' seconds).
+        Threading.Thread.Sleep(1100)
+        Dim device As New DataSet
+        device.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        device.Tables.Add("DeviceInformation").Columns.Add("ReportStructure")
+        device.Tables("DeviceInformation").Rows.Add("SW %s,v(*2)")
+        device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        ' The ECU: static table at &H3000, entry 0 (RPM) a byte at &H2000, entry 2 a byte at &H2002.
+        WriteEcuMemory(0, {0, 0, &H30, 0})
+        WriteEcuMemory(&H3000, {0, &H20, 0, 0, 1, 0})
+        WriteEcuMemory(&H300C, {2, &H20, 0, 0, 1, 0})
+        WriteEcuMemory(&H2002, {&H2A})
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        MelriZaEditorObjectsTests.AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) MelriZaEditorObjectsTests.TickChannel(picker, "RPM"))
+        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaEditorObjectsTests.SavedAndOpenedAgain(slot, Sub()
+                                                                                                             ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+                                                                                                             MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+                                                                                                         End Sub)
+        CalibrationTools.BuildReportLines(CShort(made(0).windowindex))
+        Assert.Contains("SW 0x2A", CalibrationTools.ExcludedTitles)
+    End Sub
+
 End Class
