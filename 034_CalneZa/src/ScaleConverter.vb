@@ -362,7 +362,7 @@ Public Class ScaleConverter
 
         If nbyte > 4 Then Return 0
 
-        MinBIN = (256 ^ nbyte) - 1 'forse non mai sotto zero ...to manage!
+        MinBIN = 0 'forse non mai sotto zero ...to manage!
         MaxBIN = (256 ^ nbyte) - 1
         If signed Then
             MinBIN = -CLng((256 ^ nbyte) / 2)
@@ -370,7 +370,7 @@ Public Class ScaleConverter
         End If
 
         RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-        If G1 - (valoreing * G2) = 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True ' non prevedibile
             Return MaxBIN
         End If
@@ -422,7 +422,7 @@ Public Class ScaleConverter
             MaxBIN = MaxBinAssoluto - 1
 
             RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-            If G1 - (valoreing * G2) = 0 Then
+            If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
                 RicondottoForzatamenteNeiLimiti = True ' non prevedibile
                 Return MaxBIN
             End If
@@ -438,6 +438,10 @@ Public Class ScaleConverter
             If signed Then
                 If Val_bin1 > (MaxBinAssoluto / 2) - 1 Then
                     Val_bin1 = (MaxBinAssoluto / 2) - 1
+                    RicondottoForzatamenteNeiLimiti = True
+                End If
+                If Val_bin1 < -(MaxBinAssoluto / 2) Then
+                    Val_bin1 = -(MaxBinAssoluto / 2)
                     RicondottoForzatamenteNeiLimiti = True
                 End If
                 If Val_bin1 < 0 Then
@@ -477,8 +481,8 @@ Public Class ScaleConverter
         MinORIG = (Double.MinValue)
         MaxORIG = (Double.MaxValue)
 
-        If G1 - (valoreing * G2) = 0 Then
-            If valoreing * O2 - O1 > 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+            If ((valoreing - O3) / G3) * O2 - O1 > 0 Then
                 ValOrig = MaxORIG
             Else
                 ValOrig = MinORIG
@@ -500,7 +504,7 @@ Public Class ScaleConverter
             ValOrig = MaxORIG
             RicondottoForzatamenteNeiLimiti = True
         ElseIf ValOrig < MinORIG Then
-            ValOrig = MaxORIG
+            ValOrig = MinORIG
             RicondottoForzatamenteNeiLimiti = True
         End If
 
@@ -521,8 +525,8 @@ Public Class ScaleConverter
         MinORIG = (Single.MinValue)
         MaxORIG = (Single.MaxValue)
 
-        If G1 - (valoreing * G2) = 0 Then
-            If valoreing * O2 - O1 > 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+            If ((valoreing - O3) / G3) * O2 - O1 > 0 Then
                 ValOrig = MaxORIG
             Else
                 ValOrig = MinORIG
@@ -544,7 +548,7 @@ Public Class ScaleConverter
             ValOrig = MaxORIG
             RicondottoForzatamenteNeiLimiti = True
         ElseIf ValOrig < MinORIG Then
-            ValOrig = MaxORIG
+            ValOrig = MinORIG
             RicondottoForzatamenteNeiLimiti = True
         End If
 
@@ -580,7 +584,7 @@ Public Class ScaleConverter
 
 
         RicondottoForzatamenteNeiLimiti = False 'non prevedibile
-        If G1 - ((valoreing) * G2) = 0 Then
+        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True 'non prevedibile
             Return MaxBIN
         End If
@@ -596,6 +600,10 @@ Public Class ScaleConverter
         If Signed Then
             If Val_bin1 > (256 ^ Nbyte) / 2 - 1 Then
                 Val_bin1 = (256 ^ Nbyte) / 2 - 1
+                RicondottoForzatamenteNeiLimiti = True
+            End If
+            If Val_bin1 < -((256 ^ Nbyte) / 2) Then
+                Val_bin1 = -((256 ^ Nbyte) / 2)
                 RicondottoForzatamenteNeiLimiti = True
             End If
             If Val_bin1 < 0 Then
@@ -641,7 +649,7 @@ Public Class ScaleConverter
         ' piu complicato trattare gli o1 non a metute etc, magari in protocollo, ma per ora non serve il numeretto.
 
 
-        If G1 - ((ValoreIng) * G2) = 0 Then
+        If G1 - (((ValoreIng - O3) / G3) * G2) = 0 Then
             Val_bin = 0
         Else
 
@@ -652,7 +660,11 @@ Public Class ScaleConverter
                 Val_bin = Val_binDouble
             Else
                 If Val_binDouble < 0 Then
-                    Val_bin = 0
+                    If Signed And QBit > 1 Then
+                        Val_bin = Math.Max(Val_binDouble, -((MaxBIN + 1) / 2))
+                    Else
+                        Val_bin = 0
+                    End If
                 Else
                     Val_bin = MaxBIN
                 End If

@@ -28,9 +28,26 @@ Public Class CommonLibraryTests
         Assert.True(clamped)
         Assert.Equal(0UL, sc.Ingtobin_X(-1000, 1, False, clamped))
         Assert.True(clamped)
+        ' Signed, below -128 stays at -128 (0x80); a negative infinity at the lowest Double.
+        Assert.Equal(128UL, EvneZa.Ingtobin_X(-200, 1, 0, 0, 1, 1, True, clamped))
+        Assert.True(clamped)
+        Assert.Equal(Double.MinValue, EvneZa.IngToIng_Scaled_to_Orig_X_Double(-1.0E+300, 1.0E-300, 0, 0, 1))
         ' A zero denominator reads as infinity, and more than 4 bytes as 0.
         Assert.Equal(Double.PositiveInfinity, New ScaleConverter(1, 0, 0, 0).Bintoing_X(1, 1, False))
         Assert.Equal(0.0, sc.Bintoing_X(1, 5, False))
+    End Sub
+
+    <Fact>
+    Public Sub SignedAndThirdScaleValuesReachTheirRawValue()
+        Dim identity As New ScaleConverter(1, 0, 0, 1)
+        ' A signed 4-bit field holds -3 as 13 (two's complement); a signed byte stops at -128.
+        Assert.Equal(CByte(13), identity.ingtobin_edit_bit(-3, 4, True))
+        Dim clamped As Boolean
+        Assert.Equal(128UL, identity.Ingtobin_X(-200, 1, True, clamped))
+        Assert.True(clamped)
+        ' eng = raw / (raw + 1) * 2: eng 1 is raw 1, though 1 is G1 / G2 before the third scale.
+        Assert.Equal(1UL, New ScaleConverter(1, 0, 1, 1, 2, 0).Ingtobin_X(1, 1, False, clamped))
+        Assert.False(clamped)
     End Sub
 
     <Fact>
@@ -45,6 +62,9 @@ Public Class CommonLibraryTests
         Assert.Equal(10.0, o1)
         Assert.Equal(0.0, g2)
         Assert.Equal(1.0, o2)
+        ' Over two bytes the same formula keeps its slope.
+        Assert.True(EvneZa.GetFormulaScaling("#B*{K}+10", vars, 2, False, mn, mx, g1, o1, g2, o2))
+        Assert.Equal(2.0, g1)
         ' A decreasing formula still gives min <= max.
         Assert.True(EvneZa.GetFormulaScaling("100-#B", vars, 1, False, mn, mx, g1, o1, g2, o2))
         Assert.Equal(-155.0, mn)
@@ -97,6 +117,33 @@ Public Class CommonLibraryTests
         Assert.Equal("NAME", PULISCI_STRINGA(vbTab & "NAME" & Chr(0) & "junk", False))
         Assert.Equal("a &amp; &lt;b&gt;", PULISCI_STRINGA_PER_XML("a & <b>"))
         Assert.Equal("12_3", MASCHERA_INPUT_STRINGA_CUSTOM("12a3", "0123456789", "_"))
+        Assert.Equal("100000000000000000000", CalneZa.StringModule.FORMATTA_VALORE(1.0E+20, "MAX"))
+        Assert.Equal("-0.000015", CalneZa.StringModule.FORMATTA_VALORE(-1.5E-05, "MAX"))
+        ' A closing bracket with no opening one is a wrong name, found at once.
+        Dim check As Threading.Tasks.Task(Of Boolean) = Threading.Tasks.Task.Run(Function() CalneZa.StringModule.NomeErrato("ABC]"))
+        Assert.True(check.Wait(5000) AndAlso check.Result)
+        ' Under a decimal comma, 1,5 is no integer, nor is 1.5.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+        Try
+            Assert.False(CalneZa.StringModule.IsInt("1,5"))
+            Assert.False(CalneZa.StringModule.IsInt("1.5"))
+            Assert.True(CalneZa.StringModule.IsInt("15"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationHandOffRecordComesBackWhole()
+        Dim sent As New EvneZa.PassaggioDatiEditazioneCalibrazione
+        sent.Initialize()
+        sent.ChangedMemoryAreaStartAddress = &H100001000UL
+        sent.ChangedMemoryAreaSize = 16
+        Dim received As New EvneZa.PassaggioDatiEditazioneCalibrazione
+        received.FromByteArray(sent.ToByteArray())
+        Assert.Equal(&H100001000UL, received.ChangedMemoryAreaStartAddress)
+        Assert.Equal(16, received.ChangedMemoryAreaSize)
     End Sub
 
     <Fact>
@@ -121,6 +168,42 @@ Public Class CommonLibraryTests
         Dim ds As DataSet = Nothing, t As Integer
         Assert.False(cache.GetDataset("DEVICES.XML", ds, d, t))
         Assert.NotNull(ds)
+    End Sub
+
+    <Fact>
+    Public Sub DamagedSettingsFileIsMadeAgainAndKeepsANewSetting()
+        ' A program's settings file that no longer reads is made again from the data folder's
+        ' template, and a setting saved into it is there at the next start.
+        Dim oldPath As Object = GetJalriRiaSettingRegistryValue("Path")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "ect-set-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "Templates"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "Template.XDBX"), Path.Combine(dir, "Templates", "Template.XDBX"))
+        SetJalriRiaSettingRegistryValue("Path", dir)
+        Dim app As String = "Test" & Guid.NewGuid().ToString("N")
+        Dim appDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ELVENO Technology", "ECT", app)
+        Try
+            Directory.CreateDirectory(appDir)
+            File.WriteAllText(Path.Combine(appDir, app & ".MDBX"), "<Settings><Section>")
+            Assert.True(New ECTGPSettings(Environment.SpecialFolder.ApplicationData, app).SetGeneralSetting("Line", New JalroTec("2")))
+            Assert.Equal("2", New ECTGPSettings(Environment.SpecialFolder.ApplicationData, app).GetGeneralSetting("Line", "1").settingValue)
+        Finally
+            SetJalriRiaSettingRegistryValue("Path", If(oldPath, ""))
+            Directory.Delete(dir, True)
+            Directory.Delete(appDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationHistoryIsWrittenAsXmlThatReadsBack()
+        ' A history as a CDFX file holds it, its texts with an ampersand and a less-than sign.
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<SW-CS-HISTORY><CS-ENTRY><STATE>checked</STATE><DATE>2024-05-06T07:08:09</DATE><CSUS>R&amp;D</CSUS><REMARK><P>idle &lt; 900 rpm</P></REMARK></CS-ENTRY></SW-CS-HISTORY>")
+        Dim written As New Xml.XmlDocument
+        written.LoadXml(New calibrationHistoryClass(doc.DocumentElement).GetXMLString(""))
+        Dim entry As calibrationHistoryEntryClass = New calibrationHistoryClass(written.DocumentElement).HistoryEntries(0)
+        Assert.Equal("checked", entry.r_STATE)
+        Assert.Equal("R&D", entry.r_CSUS)
+        Assert.Equal("idle < 900 rpm", entry.r_REMARK)
     End Sub
 
     <Fact>
@@ -149,6 +232,10 @@ Public Class CommonLibraryTests
         Try
             Assert.Equal(0, ProcessAndWindowModule.ExecProcess("/bin/sh", "-c ""pwd > '" & dir & "/folder.txt'""", True))
             Assert.Equal(dir, File.ReadAllText(Path.Combine(dir, "folder.txt")).Trim())
+            ' Not waited for, a program that ends at once does not hold its caller.
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            ProcessAndWindowModule.ExecProcess("/bin/true")
+            Assert.InRange(watch.ElapsedMilliseconds, 0, 5000)
         Finally
             SetJalriRiaSettingRegistryValue("Path", If(oldPath, ""))
             Environment.CurrentDirectory = oldDir

@@ -138,6 +138,23 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal("ENGINE", led.DbMisBasePuro_get())
     End Sub
 
+    ' An Apply that failed (the LED's bit cell emptied) leaves the window's later Apply working.
+    <Fact>
+    Public Sub PropertiesApplyWorksAgainAfterAFailedOne()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_LED", Sub(picker) TickChannel(picker, "RPM"))
+        Dim led As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
+        Dim properties As MelriZa.frmProperties = OpenProperties(led)
+        Dim rows As DataGridViewRowCollection = Grid(properties, "_ledGrid").Rows
+        rows(7).Cells(0).Value = DBNull.Value
+        Record.Exception(Sub() properties.Apply_gen(False))
+        ' Then as LedLightsOnlyOutsideItsThresholds: comparison item 1, low 10, high 100, bit 3.
+        rows(1).Cells(0).Value = CType(rows(1).Cells(0), DataGridViewComboBoxCell).Items(1).ToString
+        rows(3).Cells(0).Value = "10" : rows(5).Cells(0).Value = "100" : rows(7).Cells(0).Value = "3"
+        properties.Apply_gen(True)
+        Assert.Equal({10.0, 100.0}, {led.LedLimMinIng, led.LedLimMaxIng})
+    End Sub
+
     <Fact>
     Public Sub PageOfPotAndMemoryValueIsSavedAndOpenedBack()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
@@ -187,6 +204,25 @@ Public Class MelriZaEditorObjectsTests
         Dim asked As List(Of String) = DalmeTraDevice.Answered(Sub() opened = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
         Assert.Equal(-1, opened)
         Assert.Matches("^Device \[.*ENGINE.*\] not found\. Choose another one\?$", asked(0))
+    End Sub
+
+    ''' <summary>A page's device read again after another device failed to read: it is read anew, with its channels.</summary>
+    <Fact>
+    Public Sub DeviceReadAgainAfterAnotherFailedHasItsChannels()
+        Dim state As New MelriZa.DisplayFormStateClass()
+        Dim read As Func(Of String, Boolean) = Function(device) state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, device, AppContext.AppContext.DeviceCatalog)
+        Assert.True(read("ENGINE"))
+        Assert.False(read("GONE"))
+        Assert.True(read("ENGINE"))
+        Assert.Equal(2, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Rows.Count)
+    End Sub
+
+    ''' <summary>Shift and plus on a pot's slider that keeps its full range: a step of 1% of the range.</summary>
+    <Fact>
+    Public Sub ShiftPlusOnTheFullRangeSliderStepsOnePercent()
+        Dim slider As New MelriZa.Controllo_SliderDouble()
+        slider.incrementa(1)
+        Assert.Equal(42949671.0, slider.GetSlidingFreedomValueBin())
     End Sub
 
     <Fact>
@@ -351,6 +387,9 @@ Public Class MelriZaEditorObjectsTests
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
         page.OnValueTextDoubleClick(CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValue, EventArgs.Empty)
         Dim editor As TextBox = page.EditorsByKey(measure.MyKeyInCollection).EditFreedomTextBox
+        ' The editor opens over the value it edits.
+        Dim shown As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura)
+        Assert.Equal(shown.Left + shown.MyValue.Left, editor.Left)
         ' The format as the properties window sets it.
         For Each format As String In {"0", "0.0"}
             measure.CustomFormat = format
