@@ -185,7 +185,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim ro1 As UInt64
             If MelriZaCommonModule.FormStates(item.windowindex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 If MelriZaCommonModule.FormStates(item.windowindex).Base.ReadOnlyFlag Then
-                    GoTo RestoreUpdater
+                    Exit Sub
                 Else
                     ro1 = ApplicationRuntime.PollingModule.GetCalibrationAddress(AppContext.AppContext.MainForm, item).ReadOnlyAddressValue
 
@@ -212,7 +212,7 @@ Namespace VEAXKUri1SumupvQThgK
                 SuperDebugPrint(ex.Message)
                 Dim messageArgs() As String = {bitList}
                 ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), messageArgs))
-                GoTo RestoreUpdater
+                Exit Sub
             End Try
 
             If item.DbMisBasePuro_get <> "_PPCI_244_" Then
@@ -252,10 +252,9 @@ Namespace VEAXKUri1SumupvQThgK
                     Exit For
                 End If
             Next
-' Every path, including read-only and bad bit lists, ends here, so the updater flag is always
-' restored.
-RestoreUpdater:
             Finally
+                ' Every path, including the read-only and bad bit list exits, passes here, so the
+                ' updater flag is always restored.
                 AppContext.AppContext.FromOffsetUpdaterEnabled = oldFromOffsetUpdaterEnabled
             End Try
         End Sub
