@@ -49,10 +49,6 @@ Partial Friend Class DisplayController
         ValorePositionInformation.Width = myctrlTempo.MyValue.Width
         ValorePositionInformation.Height = myctrlTempo.MyValue.Height
 
-
-        ' This copy keeps only family and size, so the editor text shows in regular style.
-        F_NewValueFromDevice = New Font(myctrlTempo.MyValue.Font.FontFamily, myctrlTempo.MyValue.Font.Size)
-
         Dim New_ValueWriter As Boolean = False
         Dim ACurrentValueWriter As ValueWriterClass = Nothing
 
@@ -71,12 +67,13 @@ Partial Friend Class DisplayController
         ' A reused editor gets fresh text only when it is hidden. That also triggers a single
         ' re-centring of the slider further down.
         If Not New_ValueWriter Then
-            F_NewValueFromDevice.Dispose()
             If (Not Freedom_TextBox.Visible) Then
                 Freedom_TextBox.Text = myctrlTempo.MyValueText
                 CheckOneTimeAutoCenter = True
             End If
         Else
+            ' This copy keeps only family and size, so the editor text shows in regular style.
+            F_NewValueFromDevice = New Font(myctrlTempo.MyValue.Font.FontFamily, myctrlTempo.MyValue.Font.Size)
 
 
             'TEXTBOX
