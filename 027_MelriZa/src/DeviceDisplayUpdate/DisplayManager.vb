@@ -59,16 +59,6 @@ Partial Friend Class DisplayController
             Dim ControlloEsistenzaFieldOpen As Boolean
             Dim ControlloEsistenzaFieldELFVarType As Boolean
 
-            'colonna elfvartype
-            If FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels") IsNot Nothing Then
-                ControlloEsistenzaFieldELFVarType = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("ELFVarType")
-
-                ControlloEsistenzaField = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Validated")
-                'Valorizzo l'Open con la visibilità dei parametri protetti
-                ControlloEsistenzaFieldOpen = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Open")
-            End If
-
-
             Dim L() As DataRowView
             Dim FILTROVIEWV As String
             ' An empty array, so when the Channels table is missing L.Length is 0 and the control
@@ -76,6 +66,15 @@ Partial Friend Class DisplayController
             ReDim L(-1)
             'almeno per i campi scalati interrogo la tabella dei canali
             If FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels") IsNot Nothing Then
+                ' The column flags are read only here and when rows were found, so they are set
+                ' only when the Channels table exists.
+                'colonna elfvartype
+                ControlloEsistenzaFieldELFVarType = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("ELFVarType")
+
+                ControlloEsistenzaField = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Validated")
+                'Valorizzo l'Open con la visibilità dei parametri protetti
+                ControlloEsistenzaFieldOpen = FormStates(ActiveWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels").Columns.Contains("Open")
+
                 FILTROROWV = FormStates(ctrl.windowindex).CurrentChannelBaseView(ControlloFiltroELF)
                 If ControlloFiltroELF Then
                     FILTROVIEWV = ""
