@@ -509,7 +509,7 @@ Partial Module CalibrationTools
     ''' unchanged. i must be at least 1, because a Bitmap with a zero size throws.
     ''' </summary>
     Public Function CaptureControlToBitmap(ByVal b As Control, ByRef e As Bitmap, ByVal i As Integer) As Boolean
-        Dim controlGraphics As Graphics = b.CreateGraphics()
+        b.CreateGraphics().Dispose()
         Dim thumbWidth As Integer
         Dim thumbHeight As Integer
         Dim controlWidth As Integer
@@ -517,7 +517,6 @@ Partial Module CalibrationTools
         controlWidth = b.Width
         controlHeight = b.Height
         If controlWidth = 0 Or controlHeight = 0 Then
-            controlGraphics.Dispose()
             Return False 'esce senza aver fatto il lavoro
         End If
         ' The longer side is capped at i and the shorter side is scaled to match, so the image is
@@ -563,7 +562,6 @@ Partial Module CalibrationTools
         thumbGraphics.Dispose()
         fullGraphics.Dispose()
         fullBitmap.Dispose()
-        controlGraphics.Dispose()
         Return True
     End Function
 End Module

@@ -469,11 +469,10 @@ Partial Module CalibrationWindowLoader
     Public Function CaptureControlBitmap(ByVal mycontrol As Control, ByRef TheBitmap As Bitmap, ByVal Higharrayimmagini As Integer) As Boolean
         Dim n_width2 As Integer
         Dim n_height2 As Integer
-        Dim myg As Graphics
         Dim width As Integer
         Dim height As Integer
 
-        myg = mycontrol.CreateGraphics
+        mycontrol.CreateGraphics().Dispose()
 
         width = mycontrol.Width
         height = mycontrol.Height
@@ -481,7 +480,6 @@ Partial Module CalibrationWindowLoader
         ' Returns before TheBitmap is assigned, so on a zero-size control the caller's bitmap
         ' reference stays as it was.
         If width = 0 Or height = 0 Then
-            myg.Dispose()
             Return False
         End If
 
@@ -523,7 +521,6 @@ Partial Module CalibrationWindowLoader
         apppG.Dispose()
         myoriginaleG.Dispose()
         originaleImg.Dispose()
-        myg.Dispose()
 
         Return True
     End Function
@@ -533,17 +530,15 @@ Partial Module CalibrationWindowLoader
     Public Function CaptureControlBitmapAlt(ByVal mycontrol As Control, ByRef TheBitmap As Bitmap, ByVal Highbarrayimmagini As Integer) As Boolean
         Dim n_width2 As Integer
         Dim n_height2 As Integer
-        Dim myg As Graphics
         Dim width As Integer
         Dim height As Integer
 
-        myg = mycontrol.CreateGraphics
+        mycontrol.CreateGraphics().Dispose()
 
         width = mycontrol.Width
         height = mycontrol.Height
 
         If width = 0 Or height = 0 Then
-            myg.Dispose()
             Return False
         End If
 
@@ -582,7 +577,6 @@ Partial Module CalibrationWindowLoader
         apppG.Dispose()
         myoriginaleG.Dispose()
         originaleImg.Dispose()
-        myg.Dispose()
 
         Return True
     End Function
