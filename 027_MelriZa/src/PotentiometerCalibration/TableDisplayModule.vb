@@ -1474,9 +1474,7 @@ finishGrid:
 				Dim password As String
 				password = CalibrationWindowLoader.GetDisplayTitle(GlobalState.CurrentControl)
 
-				If WaitDialog.OpenStoredMap(windindex, potArr.DeviceName, 1, GlobalState.CurrentControl.StoreDescriptorName, StoreStatus.LoadCurves, potArr.ContenutoCampoPerAperturaMappa, potArr.Parola_richiesta, potArr.IndirizzoAssolutoWwTabSelezionata, password, False) Then
-
-				End If
+				WaitDialog.OpenStoredMap(windindex, potArr.DeviceName, 1, GlobalState.CurrentControl.StoreDescriptorName, StoreStatus.LoadCurves, potArr.ContenutoCampoPerAperturaMappa, potArr.Parola_richiesta, potArr.IndirizzoAssolutoWwTabSelezionata, password, False)
 
 				MainForm.CommChannels(0).ECTCommObj.SCO_EnWren()
 
