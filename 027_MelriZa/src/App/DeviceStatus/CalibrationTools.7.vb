@@ -475,13 +475,11 @@ Partial Module CalibrationTools
                                         ' holds the slider orientation. Whatever reads these
                                         ' databases must use the same mapping.
                                         d_lm.EFIDtbTableRecordSet("ControlMax") = CStr(ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue())
-                                        ' ControlStep is 0 for types 2, 4, 5 and 6. For types 11
-                                        ' and 13 it is 2 when the conversion is signed, otherwise
-                                        ' it follows the conversion type.
+                                        ' ControlStep is 0 except for types 11 and 13. For those
+                                        ' it is 2 when the conversion is signed, otherwise it
+                                        ' follows the conversion type (0 for any type not listed).
                                         passo = 0
                                         Select Case valtipo
-                                            Case 2, 4, 5, 6
-                                                passo = 0
                                             Case 11, 13
                                                 If IsSigned(ctrl.CustomConversionANDType) Then
                                                     passo = 2
