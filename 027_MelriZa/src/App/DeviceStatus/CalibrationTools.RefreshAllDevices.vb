@@ -405,8 +405,6 @@ Partial Module CalibrationTools
                                                                 End If
 
                                                             Else
-                                                                dtb = Nothing
-                                                                dtbRef = Nothing
                                                                 dvw = Nothing
                                                                 dvwRef = Nothing
                                                             End If
