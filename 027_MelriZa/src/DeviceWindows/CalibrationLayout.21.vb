@@ -464,8 +464,7 @@ Partial Class CalibrationLayout
         MioValoreBin = "0x" & mioctrl.DatoHex_Originale
         ff2 = ""
         Dim oldflagasincrono As Boolean = AppContext2.AppContext.ASINCRONO
-        ' Asynchronous mode is off for the whole write and restored before returning; any new exit
-        ' path must restore it as well.
+        ' Asynchronous mode is off for the whole write; the Finally below restores it.
         AppContext2.AppContext.ASINCRONO = False
         Try
         AddressResolver.AddressResolver.nobusy()
