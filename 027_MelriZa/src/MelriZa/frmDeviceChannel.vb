@@ -764,14 +764,8 @@ Partial Public Class frmDeviceChannel
         ' devices and by OffsetByte otherwise, as FormStates builds it. Once built, it is returned
         ' whatever table name is passed, until a reload clears it.
         If update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View Is Nothing Then
-            If elforiented Then
-                If Not tabellaname = "" Then
-                    update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = New Data.DataView(update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables(tabellaname), "", "FactoryName", Data.DataViewRowState.CurrentRows)
-                End If
-            Else
-                If Not tabellaname = "" Then
-                    update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = New Data.DataView(update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables(tabellaname), "", "OffsetByte", Data.DataViewRowState.CurrentRows)
-                End If
+            If tabellaname <> "" Then
+                update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = New Data.DataView(update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables(tabellaname), "", If(elforiented, "FactoryName", "OffsetByte"), Data.DataViewRowState.CurrentRows)
             End If
         End If
         Return update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View
