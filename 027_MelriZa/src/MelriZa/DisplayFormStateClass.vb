@@ -70,7 +70,10 @@ Public Class DisplayFormStateClass
                 update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted = I_DeviceIsEncrypted
                 Return True
             Else
-                update_controllo_da_vettore_DbDeviceDiverso.Dataset.Dispose()
+                ' A failed read can already have set Dataset to Nothing.
+                If update_controllo_da_vettore_DbDeviceDiverso.Dataset IsNot Nothing Then
+                    update_controllo_da_vettore_DbDeviceDiverso.Dataset.Dispose()
+                End If
                 update_controllo_da_vettore_DbDeviceDiverso.Dataset = Nothing
                 Return False
             End If
