@@ -4,22 +4,20 @@ Namespace MelriZa
 Public Class ControlsCollection
 
   ''' <summary>
-  ''' Shared working list that ControlWalker fills while an instance is constructed.
+  ''' This instance's own list, filled by ControlWalker in the constructor.
   ''' </summary>
-  Private Shared setOfControls As Microsoft.VisualBasic.Collection
-  Private instanceControls As Microsoft.VisualBasic.Collection
+  Private setOfControls As Microsoft.VisualBasic.Collection
 
   Public Sub New(ByVal myForm As System.Windows.Forms.Control)
     setOfControls = New Microsoft.VisualBasic.Collection
 
-    Dim controlCollectorUtility As New ControlWalker(myForm)
-    instanceControls = setOfControls
+    Dim controlCollectorUtility As New ControlWalker(myForm, setOfControls)
 
   End Sub
 
   Public ReadOnly Property Controls() As Microsoft.VisualBasic.Collection
     Get
-      Return instanceControls
+      Return setOfControls
     End Get
   End Property
 
@@ -29,15 +27,15 @@ Public Class ControlsCollection
   Private Class ControlWalker
     Private unusedState As Object
 
-    Public Sub New(ByVal theContainer As System.Windows.Forms.Control)
+    Public Sub New(ByVal theContainer As System.Windows.Forms.Control, ByVal theSet As Microsoft.VisualBasic.Collection)
       'COPY ALL THE CONTROLS WITHIN THIS CONTROL TO THE COLLECTION
       If theContainer.HasChildren Then
         For Each aControl As System.Windows.Forms.Control In theContainer.Controls
           ' Each control is added before its children, so parents come first in the list; the
           ' starting container itself is never added.
-          setOfControls.Add(aControl)
+          theSet.Add(aControl)
           Dim controlCollectorUtility As ControlWalker
-          If aControl.HasChildren Then controlCollectorUtility = New ControlWalker(aControl)
+          If aControl.HasChildren Then controlCollectorUtility = New ControlWalker(aControl, theSet)
         Next
       End If
     End Sub
