@@ -339,17 +339,13 @@ Partial Module CalibrationGridHelper
                     byteAddressSpace = selAddressSpace
                 Else
                     ' Message 226 appears only when the selection failed without a cancel. Either
-                    ' way the snapshot is restored here, the jump to FINE skips the bookkeeping
-                    ' below, and the method returns False.
+                    ' way the save is marked as failed: the snapshot is restored after End Select,
+                    ' the bookkeeping is skipped, and the method returns False.
                     If Not selectionCancelled Then
                         MessageService.ShowMessage(My.Forms.MainWindow, ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, MsgBoxStyle.Critical, 226, New String() {})
                     End If
-                    If CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.TabelType = enmTableType.Table Then
-                        For mn As Integer = 0 To CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.num_bytes_tabella - 1
-                            CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based(mn) = backupTable(mn)
-                        Next
-                    End If
-                    GoTo FINE
+                    saveFailed = True
+                    Exit Select
                 End If
 
                 Dim index As Integer
