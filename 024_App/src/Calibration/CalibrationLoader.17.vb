@@ -302,8 +302,8 @@ Partial Module CalibrationLoader
 
                 ' inizializza vettore visualizzato con default
 
-                vettore_visualizzato(pIndiceWnd, 0, rowindex + 1) = BitConverter.ToInt32(BitConverter.GetBytes(valore), 0)
-                vettore_default(pIndiceWnd, 0, rowindex + 1) = BitConverter.ToInt32(BitConverter.GetBytes(valore), 0)
+                vettore_visualizzato(pIndiceWnd, 0, rowindex + 1) = RawToInt32(valore)
+                vettore_default(pIndiceWnd, 0, rowindex + 1) = RawToInt32(valore)
 
                 WriteRangeCell(pIndiceWnd, 0, rowindex + 1, valoreReale, pIndiceFromZoom, 3)
 
