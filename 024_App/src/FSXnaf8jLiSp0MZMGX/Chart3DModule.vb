@@ -10,7 +10,6 @@ Partial Module Chart3DModule
     Dim RedColour As Color = Color.FromArgb(255, 0, 0)
 
     Dim SpareIndex As Integer
-    Dim InAfterPaint As Boolean
 
 
     ''' <summary>
@@ -181,9 +180,10 @@ Partial Module Chart3DModule
 
     ''' <summary>
     ''' This fills the edit-point and working-point labels with the axis values and the surface
-    ''' value at each point.
+    ''' value at each point. The chart is then refreshed unless refresh is False, as it is from
+    ''' the paint callback.
     ''' </summary>
-    Public Sub UpdateChartLabels(ByVal IndexWindows As Integer)
+    Public Sub UpdateChartLabels(ByVal IndexWindows As Integer, Optional ByVal refresh As Boolean = True)
         If Not Calibration.CalibrationLoader.Is3dViewVisible(IndexWindows) Then Exit Sub
 
         'Pulizia delle labels delle coordinate
@@ -289,7 +289,7 @@ Partial Module Chart3DModule
             End If
 
 
-            If Not InAfterPaint Then AppContext.AppState.CalibEditors(IndexWindows).Chart3d.Refresh()
+            If refresh Then AppContext.AppState.CalibEditors(IndexWindows).Chart3d.Refresh()
         End With
     End Sub
 
@@ -611,12 +611,7 @@ Partial Module Chart3DModule
             Dim IndexWindows As Integer = ownerForm.myWindowIndex
             Dim index_ogg As Integer = AppContext.AppState.GridStates(IndexWindows).indice_oggetto
 
-            InAfterPaint = True
-            Try
-                UpdateChartLabels(IndexWindows)
-            Finally
-                InAfterPaint = False
-            End Try
+            UpdateChartLabels(IndexWindows, False)
 
             UpdateWatermarks(IndexWindows, index_ogg)
 
