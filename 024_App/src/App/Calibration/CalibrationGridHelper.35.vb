@@ -79,7 +79,7 @@ Partial Friend Module CalibrationGridHelper
             If (finestra_confronto > -1) And (OnlineEditing_OggLastColCalibSrc_Codice_intero > 0) Then
                 ' The comparison window is coloured against this window's selected object; when -1
                 ' is passed, ColorCell only checks defaults.
-                If (OnlineEditing_OggLastColCalibSrc_Codice_intero > 0) And bOggettiCompatibili Then
+                If bOggettiCompatibili Then
                     finestra_confronto_pass1 = ind_calibr
                     finestra_confronto_pass2 = lastIndOgg
                 Else
