@@ -551,13 +551,13 @@ Partial Module CalibrationGridHelper
                                            .riga(2).Unita, .riga(2).Scaling, .riga(3).MinEdit, .riga(3).MaxEdit, _
                                            valore_scelto_convertito, OFF_TAB_VALUES, strNewValue)
                             If valore_scelto_convertito Then Exit Sub
-                            If OFF_TAB_VALUES And valore_scelto * 10 ^ (.riga(3).XD2) > 65535 Then Exit Sub
-                        Loop While valore_scelto > 65535 Or valore_scelto * 10 ^ (.riga(3).XD2) > 65535
+                            valore_scalato = valore_scelto * 10 ^ (.riga(3).XD2)
+                            If OFF_TAB_VALUES And valore_scalato > 65535 Then Exit Sub
+                        Loop While valore_scelto > 65535 Or valore_scalato > 65535
                         ' Example: 3.14159 with XD2 = 2 gives 314.159. When XD1 is not 2 the sign
                         ' is dropped, and the split gives bytes 1 and CByte(58.159) = 58. When XD1
                         ' = 2, CLng rounds to a whole number and the result passes through
                         ' CONV_COMP2_INVERSA_seCCA with 2 before the split.
-                        valore_scalato = valore_scelto * 10 ^ (.riga(3).XD2)
                         If .riga(3).XD1 = 2 Then
                             valore_long = CLng(valore_scalato)
                             CONV_COMP2_INVERSA_seCCA(valore_long, 2)
