@@ -402,9 +402,10 @@ Partial Module CalibrationGridHelper
 			buffer(0) = valore_dei_bit_integer(b0, b1, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit - 1, Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB)
 		Else
 
+			Dim byteCount As Integer = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar)
 			' Single-byte values need no byte order. Wider values are placed by the device's
 			' LSBMSB setting.
-			Select Case CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar)
+			Select Case byteCount
 				Case 1
 					start = 0
 					finish = 0
@@ -412,10 +413,10 @@ Partial Module CalibrationGridHelper
 				Case Else
 					If Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB Then
 						start = 0
-						finish = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar) - 1
+						finish = byteCount - 1
 						inc = 1
 					Else
-						start = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar) - 1
+						start = byteCount - 1
 						finish = 0
 						inc = -1
 					End If
