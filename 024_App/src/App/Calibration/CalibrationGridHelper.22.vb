@@ -44,17 +44,10 @@ Partial Module CalibrationGridHelper
 		CalibrationMenus(Devi).LayOutVettore.RowStyles.Item(0).Height = 25
 		CalibrationMenus(Devi).LayOutVettore.Refresh()
 
-		' The shared-axis descriptor is loaded only when the vector's own descriptor loads and the
-		' index is not -1.
-		If LoadObjectDescriptor(Devi, k) Then
-			If Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index > -1 Then
-				Call LoadObjectDescriptor(Devi, Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index)
-			Else
-				Exit Sub
-			End If
-		Else
-			Exit Sub
-		End If
+		' The sub returns here unless the vector's own descriptor loads and its shared-axis index is
+		' above -1; only then is the shared-axis descriptor loaded.
+		If Not (LoadObjectDescriptor(Devi, k) AndAlso Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index > -1) Then Exit Sub
+		Call LoadObjectDescriptor(Devi, Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index)
 		BpShared = Calibrations(Devi).OGGETTI_ARRAY(Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index)
 
 		LibDesc = Calibrations(Devi).OGGETTI_ARRAY(k)
