@@ -163,7 +163,7 @@ Namespace App.Calibration
                         ' "DescL2". When the column is missing the description is blank. A
                         ' DBNull cell also gives a blank description.
                         If dt.Tables("MemoryMap").Columns.Contains("DescL" & Trim(Str(CalibrationGlobals.LanguageId))) Then
-                            CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = System.Convert.ToString(MemoryMapDataRowArray2_EditableArray(ind_label - 1).Item("DescL" & Trim(Str(CalibrationGlobals.LanguageId))))
+                            CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = CalneZa.StringModule.StringaNonNull(MemoryMapDataRowArray2_EditableArray(ind_label - 1), "DescL" & Trim(Str(CalibrationGlobals.LanguageId)))
                         Else
                             CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = ""
                         End If
