@@ -246,9 +246,8 @@ Partial Public Class Memory_Control
 
             EvidenziaPannelloCorrispondenteATipoTrasmissione()
             VerificheInizialiAIndirizzi()
-            VerificaVisibilityButtonsMemoryControl()
-            ' Runs after VerificaVisibilityButtonsMemoryControl. Its Delete setting combines
-            ' expert mode with the record count, so Delete stays off with no records.
+            ' Sets Delete from expert mode and the record count, so Delete stays off with no
+            ' records.
             VerificaAbilitazioniInFunzioneDiExpertMode()
         End If
     End Sub
