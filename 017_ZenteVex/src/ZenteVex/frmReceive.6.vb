@@ -459,7 +459,7 @@ Partial Public Class frmReceive
 
     Private Sub OnPathComboSelectionChanged(sender As Object, e As EventArgs) Handles indirizzo.SelectedValueChanged
         If indirizzo.Enabled Then
-            Dim percorso As String = If(CType(sender, ComboBox).SelectedIndex >= 0, CStr(CType(sender, ComboBox).Items(CType(sender, ComboBox).SelectedIndex)), "")
+            Dim percorso As String = CStr(CType(sender, ComboBox).SelectedItem)
             ' Only an existing folder that the tree can select triggers navigation. The address is
             ' validated in every case.
             If System.IO.Directory.Exists(percorso) AndAlso CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, percorso) Then
