@@ -656,9 +656,6 @@ Module ChannelTableHelper
     ''' language column for M2x4TkFFBH, because these are written without a Contains check.
     ''' </summary>
     Public Function AddChannelRow(ByVal Table As DataTable, Optional ByVal Name As String = "", Optional ByVal Address As String = "", Optional ByVal VarName As String = "", Optional ByVal Description As String = "", Optional ByVal FormatText As String = "", Optional ByVal NByteSingleValue As Integer = 1, Optional ByVal NByte As Integer = 1, Optional ByVal ScalingID As String = "", Optional ByVal Unit As String = "", Optional ByVal ChannelType As Integer = 0, Optional ByVal DefaultValue As Double = 0, Optional ByVal ASAPName As String = "", Optional ByVal LoggerMaxPer As Integer = 0, Optional ByVal LoggerNBytes As Integer = 1, Optional ByVal Logger As Boolean = False, Optional ByVal ElfVarType As Byte = 0, Optional ByVal Exportable As Boolean = True, Optional ByVal VarFormat As String = "", Optional ByVal IsArray As Boolean = False, Optional ByVal UseMaxSize As Boolean = False, Optional ByVal IsOpen As Boolean = False, Optional ByVal Oscilloscope As Boolean = False) As Integer
-        Dim LastIndex As Integer = -1
-        If Table.Rows.Count > 0 Then LastIndex = Table.Rows.Count - 1
-
         Dim NewRow As DataRow = Table.NewRow()
         Dim CurColumn As DataColumn
         ' Every column is pre-filled, "" for strings and 0 for everything else. Columns without an
@@ -702,15 +699,13 @@ Module ChannelTableHelper
             UpdateVirtualChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented, NewRow, NewRow.Table.DataSet)
         ElseIf Table.TableName = "Channels" Then
             NextTabAdr = 0
-            If Table.Rows.Count > 0 Then
-                ' The next TabAdr is the highest TabAdr in the table plus 1, null values skipped.
-                ' A highest value of 7 gives 8, and an unnamed channel is then called "-- 8".
-                ' An empty table starts at 0.
-                If Table.Columns.Contains("TabAdr") Then
-                    For Each TabRow As DataRow In Table.Rows
-                        If TabRow.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(TabRow("TabAdr")) AndAlso CInt(TabRow("TabAdr")) + 1 > NextTabAdr Then NextTabAdr = CInt(TabRow("TabAdr")) + 1
-                    Next
-                End If
+            ' The next TabAdr is the highest TabAdr in the table plus 1, null values skipped.
+            ' A highest value of 7 gives 8, and an unnamed channel is then called "-- 8".
+            ' An empty table starts at 0.
+            If Table.Columns.Contains("TabAdr") Then
+                For Each TabRow As DataRow In Table.Rows
+                    If TabRow.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(TabRow("TabAdr")) Then NextTabAdr = Math.Max(NextTabAdr, CInt(TabRow("TabAdr")) + 1)
+                Next
             End If
             If Name = "" Then
                 NewRow("FactoryName") = "-- " & Trim(Str(NextTabAdr))
@@ -816,9 +811,8 @@ Module ChannelTableHelper
         End If
 
         Table.Rows.Add(NewRow)
-        LastIndex = Table.Rows.Count - 1
         ' Rows.Add appends, so the new row is always at Count - 1.
-        AddChannelRow = LastIndex
+        AddChannelRow = Table.Rows.Count - 1
     End Function
 
     ''' <summary>
