@@ -44,14 +44,15 @@ Partial Public Class Values_Control
 
                                 LeggiTipo(Values_Navigator, tipoElementoDaDb)
 
-                                ' Val returns 0 for text it cannot read, so the size text falls
-                                ' back to the type for 0.
-                                Dim tmpstr As String = ELFVarSizeToDBType(CInt(Val(tipoElementoDaDb)))
+                                ' Val returns 0 for text it cannot read, so such text is handled
+                                ' as type 0, by the size text and by the cases below.
+                                Dim tipoElemento As Integer = CInt(Val(tipoElementoDaDb))
+                                Dim tmpstr As String = ELFVarSizeToDBType(tipoElemento)
 
 
                                 ValuesBar.ChangeItem(30, , tmpstr, , , , , , , , "")
 
-                                Select Case CInt(Val(tipoElementoDaDb))
+                                Select Case tipoElemento
 
                                     Case 10
                                         Dim subtype = CType(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType"), CheckSumTypeId)
@@ -152,7 +153,7 @@ Partial Public Class Values_Control
                                         ValuesBar.ChangeGroup(3, , False)
 
                                         ' This is reached only for types other than 10, 50 and 6.
-                                        Select Case CInt(Val(tipoElementoDaDb))
+                                        Select Case tipoElemento
                                             Case 9
                                                 ValuesBar.ChangeItem(5, , "0", , False, True)
 
