@@ -1040,8 +1040,9 @@ Partial Public Class frmCRPManager
                 ListaDevice.Enabled = True
                 If ListaBin.Rows.Count > 1 Then
 
-                    ' Val(Tag) is 0 both after the reset in LoadChangeBin and when Tag holds a
-                    ' file name that does not start with digits.
+                    ' After the reset in LoadChangeBin Tag is 0, and the second row is selected. A
+                    ' file name in Tag is a String and keeps the restored file, even when Val reads
+                    ' it as 0.
                     If Not TypeOf ListaBin.Tag Is String AndAlso CDbl(Val(ListaBin.Tag)) = 0 Then
                         Try
                             ListaBin.CurrentCell = ListaBin.Rows(1).Cells(1)
