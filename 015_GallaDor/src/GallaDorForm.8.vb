@@ -208,13 +208,9 @@ Partial Public Class GallaDorForm
     End Function
 
     Public Sub UpdateFont(ByVal fonte As Font)
-        ' Row height is 18 pixels at 96 dpi and scales with the screen. At 144 dpi the factor is
-        ' 1.5 and the height is 27.
-        Dim GraficaTemp As Graphics = Me.CreateGraphics()
-        Dim Fattore As Double = GraficaTemp.DpiX / 96
-        GraficaTemp.Dispose()
-        Dim Altezza As Integer = CInt(18 * Fattore)
-        FormAndControlModule.ChangeFont(Me, fonte, Altezza)
+        ' Row height is diciottino: 18 pixels at 96 dpi, scaled with the screen when the form is
+        ' built. At 144 dpi the factor is 1.5 and the height is 27.
+        FormAndControlModule.ChangeFont(Me, fonte, diciottino)
     End Sub
 
     Private Sub OnDataError(e As Object, o As DataGridViewDataErrorEventArgs) Handles Tabella.DataError
