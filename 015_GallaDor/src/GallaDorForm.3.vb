@@ -175,15 +175,9 @@ Partial Public Class GallaDorForm
                 _pendingStatusText = CurrentDisplayOrder()
                 Tabella.Visible = SetItVisible
                 With Tabella
-                    Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
-                    Dim TextDimension_ As SizeF = CalneZa.StringModule.DimensionestringaGenerico(GraficaTemp, "Mg", Tabella.Font)
-                    GraficaTemp.Dispose()
                     ' The row height is the height of "Mg" plus 4 px, never below diciottino. For
                     ' example, 13 px text gives 17, which is raised to 18 at 96 DPI.
-                    Dim DesiredHeightRow_ As Integer = TextDimension_.Height + 4
-                    If DesiredHeightRow_ < diciottino Then
-                        DesiredHeightRow_ = diciottino
-                    End If
+                    Dim DesiredHeightRow_ As Integer = AltezzaRigaMg(Tabella.Font)
                     Tabella.RowTemplate.Height = DesiredHeightRow_
 
                     For Each RigaLoc As DataGridViewRow In Tabella.Rows

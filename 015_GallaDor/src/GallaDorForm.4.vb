@@ -354,17 +354,7 @@ esci:
         Dim transfont As FontStyle = New FontStyle
         transfont = fonte.Style
 
-        ' "Mg" covers both the ascender and the descender height of the font. Four pixels of
-        ' padding are added, and diciottino is the minimum. For example, a measured height of 13.6
-        ' gives CInt(17.6) = 18.
-        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", fonte)
-        GraficaTemp.Dispose()
-        Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
-        If Hmassimo < diciottino Then
-            Hmassimo = diciottino
-
-        End If
+        Dim Hmassimo As Integer = AltezzaRigaMg(fonte)
 
         Dim NomeTabelle As List(Of String)
 
@@ -419,14 +409,7 @@ esci:
         LIstaTabelle.PrimaryGrid.Rows.Clear()
         ChangeFont(fonte)
 
-        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", fonte)
-        GraficaTemp.Dispose()
-        Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
-        If Hmassimo < diciottino Then
-            Hmassimo = diciottino
-
-        End If
+        Dim Hmassimo As Integer = AltezzaRigaMg(fonte)
 
         ' -- DA QUI RIFERIMENTO CODICE PER POPOLARE ELENCO TABELLE: BEGIN --
         ' Cicla su tutte le tabelle e crea un elenco in ordine alfabetico
@@ -499,14 +482,7 @@ esci:
         LIstaTabelle.Font = New Font(Fonte, transfont)
         LIstaTabelle.PrimaryGrid.CellStyles.Default.Font = New Font(Fonte, transfont)
 
-        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", Fonte)
-        GraficaTemp.Dispose()
-        Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
-        If Hmassimo < diciottino Then
-            Hmassimo = diciottino
-
-        End If
+        Dim Hmassimo As Integer = AltezzaRigaMg(Fonte)
 
         LIstaTabelle.PrimaryGrid.DefaultRowHeight = Hmassimo
 
@@ -518,6 +494,24 @@ esci:
         Next
 
     End Sub ' sub change font
+
+    Private Function AltezzaRigaMg(ByVal fonte As Font) As Integer
+
+        ' "Mg" covers both the ascender and the descender height of the font. Four pixels of
+        ' padding are added, and diciottino is the minimum. For example, a measured height of 13.6
+        ' gives CInt(17.6) = 18.
+        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
+        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", fonte)
+        GraficaTemp.Dispose()
+        Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
+        If Hmassimo < diciottino Then
+            Hmassimo = diciottino
+
+        End If
+
+        Return Hmassimo
+
+    End Function
 
 
     ''' <summary>
