@@ -117,14 +117,12 @@ Public Class DatasetDictionary
         Dim trovato As Boolean = False
         Dim er As Boolean = False
         SyncLock syncObj
-        ' The scan restarts whenever reading the list throws, e.g. when another caller shrinks it
-        ' mid-scan.
+        ' The scan restarts whenever reading the list throws. Every change to the list is made
+        ' under syncObj, so no other caller shrinks it mid-scan.
         Do
             er = False
             For i As Integer = 0 To ListaDatasetName.ToList.Count - 1
                 Try
-                    ' The count can drop between the loop bound and this read, so the index is
-                    ' checked again.
                     If ListaDatasetName.ToList.Count > i Then
                         Dim tNameData As NameDataset = ListaDatasetName.Item(i)
                         If StrComp(tNameData.GetName, XMLFileName.Trim.ToUpper) = 0 Then
