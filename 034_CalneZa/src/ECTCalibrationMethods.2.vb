@@ -74,8 +74,8 @@ Partial Public Module ECTCalibrationMethods
     ' cuts the array to ncont.
     ReDim Oggetti(0 To NumeroOggetti)
 
-    ' Every slot is created here. The loaders then write into these existing objects and never
-    ' create new ones.
+    ' Every slot is created here. The loaders then write into these existing objects; only a
+    ' rejected curve's slot is made new again, before the next curve reuses it.
     For i = 1 To UBound(Oggetti)
       Oggetti(i) = New OggettoDescrittoreClass
     Next i
