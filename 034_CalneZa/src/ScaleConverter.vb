@@ -370,13 +370,13 @@ Public Class ScaleConverter
         End If
 
         RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+        Val_bin1 = ((valoreing - O3) / G3)
+        If G1 - (Val_bin1 * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True ' non prevedibile
             Return MaxBIN
         End If
 
         Try
-            Val_bin1 = ((valoreing - O3) / G3)
             Val_bin1 = ((Val_bin1 * O2 - O1) / (G1 - (Val_bin1 * G2)))
         Catch hh As Exception
             RicondottoForzatamenteNeiLimiti = True
@@ -422,13 +422,13 @@ Public Class ScaleConverter
             MaxBIN = MaxBinAssoluto - 1
 
             RicondottoForzatamenteNeiLimiti = False ' non prevedibile
-            If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+            Val_bin1 = ((valoreing - O3) / G3)
+            If G1 - (Val_bin1 * G2) = 0 Then
                 RicondottoForzatamenteNeiLimiti = True ' non prevedibile
                 Return MaxBIN
             End If
 
             Try
-                Val_bin1 = ((valoreing - O3) / G3)
                 Val_bin1 = ((Val_bin1 * O2 - O1) / (G1 - (Val_bin1 * G2)))
             Catch hh As Exception
                 RicondottoForzatamenteNeiLimiti = True
@@ -481,8 +481,9 @@ Public Class ScaleConverter
         MinORIG = (Double.MinValue)
         MaxORIG = (Double.MaxValue)
 
-        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
-            If ((valoreing - O3) / G3) * O2 - O1 > 0 Then
+        ValOrig = ((valoreing - O3) / G3)
+        If G1 - (ValOrig * G2) = 0 Then
+            If ValOrig * O2 - O1 > 0 Then
                 ValOrig = MaxORIG
             Else
                 ValOrig = MinORIG
@@ -492,7 +493,6 @@ Public Class ScaleConverter
         End If
 
         Try
-            ValOrig = ((valoreing - O3) / G3)
             ValOrig = ((ValOrig * O2 - O1) / (G1 - (ValOrig * G2)))
         Catch hh As Exception
             ValOrig = MaxORIG
@@ -584,13 +584,13 @@ Public Class ScaleConverter
 
 
         RicondottoForzatamenteNeiLimiti = False 'non prevedibile
-        If G1 - (((valoreing - O3) / G3) * G2) = 0 Then
+        Val_bin1 = ((valoreing - O3) / G3)
+        If G1 - (Val_bin1 * G2) = 0 Then
             RicondottoForzatamenteNeiLimiti = True 'non prevedibile
             Return MaxBIN
         End If
 
         Try
-            Val_bin1 = ((valoreing - O3) / G3)
             Val_bin1 = ((Val_bin1 * O2 - O1) / (G1 - ((Val_bin1) * G2)))
         Catch hh As Exception
             RicondottoForzatamenteNeiLimiti = True
@@ -649,11 +649,11 @@ Public Class ScaleConverter
         ' piu complicato trattare gli o1 non a metute etc, magari in protocollo, ma per ora non serve il numeretto.
 
 
-        If G1 - (((ValoreIng - O3) / G3) * G2) = 0 Then
+        Val_binDouble = ((ValoreIng - O3) / G3)
+        If G1 - (Val_binDouble * G2) = 0 Then
             Val_bin = 0
         Else
 
-            Val_binDouble = ((ValoreIng - O3) / G3)
             Val_binDouble = ((Val_binDouble * O2 - O1) / (G1 - ((Val_binDouble) * G2)))
 
             If Val_binDouble >= 0 And Val_binDouble <= MaxBIN Then
