@@ -271,7 +271,6 @@ Public Class ECTGPSettings
                             ' lets a later ReadXml rebuild the Settings columns.
                             mSettingTable.WriteXml(mFileNAme, XmlWriteMode.WriteSchema)
                         End If
-                        retBOOL = True
                     Else
                         ' Assumes the table has Section, Variable and Value columns. If one is
                         ' missing an exception is thrown, which is caught.
@@ -283,8 +282,8 @@ Public Class ECTGPSettings
                         If mSettingTable.DataSetName <> mAppname Then mSettingTable.DataSetName = mAppname
                         mSettingTable.AcceptChanges()
                         mSettingTable.WriteXml(mFileNAme, XmlWriteMode.WriteSchema)
-                        retBOOL = True
                     End If
+                    retBOOL = True
                 End If
             Catch ex As Exception
                 Dim messaggio As String = ex.Message
