@@ -391,6 +391,7 @@ Public Module StringModule
 
         Dim NumeroAcapi As Integer
         Dim NumeroAcapef As Integer
+        Dim confronto As StringComparison = If(ignorecase, StringComparison.CurrentCultureIgnoreCase, StringComparison.CurrentCulture)
 
         'baseCorretto stringa in cui cercare
         'D1Corretto stringa 1
@@ -411,13 +412,13 @@ Public Module StringModule
         If partenza = 0 Then partenza = 1
 
         'consideriamo la prima stringa
-        NumeroAcapi = baseCorretto.IndexOf(D1Corretto, partenza - 1, If(ignorecase, StringComparison.CurrentCultureIgnoreCase, StringComparison.CurrentCulture))
+        NumeroAcapi = baseCorretto.IndexOf(D1Corretto, partenza - 1, confronto)
 
         'se la prima stringa non viene trovata esco
         If NumeroAcapi = -1 Then Exit Sub
 
         'cerchiamo la seconda stringa a partire dal termine della prima
-        NumeroAcapef = baseCorretto.IndexOf(D2Corretto, NumeroAcapi + D1Corretto.Length, If(ignorecase, StringComparison.CurrentCultureIgnoreCase, StringComparison.CurrentCulture))
+        NumeroAcapef = baseCorretto.IndexOf(D2Corretto, NumeroAcapi + D1Corretto.Length, confronto)
 
         If NumeroAcapef = -1 Then Exit Sub
 
