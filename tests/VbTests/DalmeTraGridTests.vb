@@ -31,6 +31,28 @@ Public Class DalmeTraGridTests
         GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window.ToolStripVettore, {New ToolStripItemClickedEventArgs(window.ToolStripVettore.Items(button))})
     End Sub
 
+    ''' <summary>Clicks a tool bar button while a timer answers each input box it opens, in turn, with answers (the last one again once they run out); gives the boxes' prompts.</summary>
+    Private Function ClickAnswering(ByVal button As String, ByVal answers As String()) As List(Of String)
+        Dim prompts As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().Where(Function(f) f.Visible).ToList()
+                                        prompts.Add(box.Controls.Find("lbl0", True)(0).Text)
+                                        box.Controls.Find("Testo", True)(0).Text = answers(Math.Min(prompts.Count, answers.Length) - 1)
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        Click(button)
+        answer.Stop()
+        Return prompts
+    End Function
+
+    ''' <summary>The grid's shown cells past the header column, a row's joined by commas, the rows by semicolons.</summary>
+    Private Shared Function Shown(ByVal grid As DataGridView) As String
+        Return String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
+    End Function
+
     Private Shared Iterator Function Nodes(ByVal list As DevComponents.AdvTree.NodeCollection) As IEnumerable(Of DevComponents.AdvTree.Node)
         For Each node As DevComponents.AdvTree.Node In list
             Yield node
@@ -166,14 +188,13 @@ Public Class DalmeTraGridTests
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
         Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
-        Dim shown = Function() String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
         ' BUTTON04 on the breakpoint 4 turns the breakpoint editing on: its buttons show.
         grid.CurrentCell = grid.Rows(0).Cells(2)
         Click("BUTTON04")
         Assert.Equal({True, True, True}, {"BUTTON05", "BUTTON06", "BUTTON07"}.Select(Function(b) window.GetToolbarItemVisibility(window.ToolStripVettore.Items(b))))
         ' The breakpoints and values shown. BUTTON07 deletes the breakpoint 4: its column is hidden.
         Click("BUTTON07")
-        Assert.Equal("3,5;8,10;11,13", shown())
+        Assert.Equal("3,5;8,10;11,13", Shown(grid))
         ' BUTTON05 on the axis asks a new breakpoint, 6 typed: the hidden column takes it, its values extended.
         Dim answer As New Timer With {.Interval = 100}
         AddHandler answer.Tick, Sub()
@@ -187,7 +208,7 @@ Public Class DalmeTraGridTests
         grid.CurrentCell = grid.Rows(0).Cells(2)
         Click("BUTTON05")
         answer.Stop()
-        Assert.Equal("3,5,6;8,10,10;11,13,13", shown())
+        Assert.Equal("3,5,6;8,10,10;11,13,13", Shown(grid))
         Click("BUTTON09")
         Click("BUTTON04")
         Assert.False(window.GetToolbarItemVisibility(window.ToolStripVettore.Items("BUTTON05")))
@@ -202,21 +223,10 @@ Public Class DalmeTraGridTests
         Click("BUTTON04")
         Click("BUTTON07")
         ' BUTTON06 asks how many breakpoints (the one hidden line), 1 typed, then the value, 6 typed.
-        Dim prompts As New List(Of String)
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().Where(Function(f) f.Visible).ToList()
-                                        prompts.Add(box.Controls.Find("lbl0", True)(0).Text)
-                                        box.Controls.Find("Testo", True)(0).Text = If(prompts.Count = 1, "1", "6")
-                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
-                                    Next
-                                End Sub
-        answer.Start()
         grid.CurrentCell = grid.Rows(0).Cells(2)
-        Click("BUTTON06")
-        answer.Stop()
+        Dim prompts As List(Of String) = ClickAnswering("BUTTON06", {"1", "6"})
         Assert.Equal("Quanti breakpoint inserire? (1 : 1)", prompts(0))
-        Assert.Equal("3,5,6;8,10,10;11,13,13", String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value))))))
+        Assert.Equal("3,5,6;8,10,10;11,13,13", Shown(grid))
         Click("BUTTON09")
         Click("BUTTON04")
     End Sub
@@ -232,23 +242,11 @@ Public Class DalmeTraGridTests
         grid.CurrentCell = grid.Rows(0).Cells(2)
         Click("BUTTON07")
         ' Two breakpoints from 6: a step of 300 would end past the axis' 255, so the step is asked again; 1 typed.
-        Dim answers As String() = {"2", "6", "300", "1"}
-        Dim prompts As New List(Of String)
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().Where(Function(f) f.Visible).ToList()
-                                        prompts.Add(box.Controls.Find("lbl0", True)(0).Text)
-                                        box.Controls.Find("Testo", True)(0).Text = answers(Math.Min(prompts.Count, answers.Length) - 1)
-                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
-                                    Next
-                                End Sub
-        answer.Start()
         grid.CurrentCell = grid.Rows(0).Cells(3)
-        Click("BUTTON06")
-        answer.Stop()
+        Dim prompts As List(Of String) = ClickAnswering("BUTTON06", {"2", "6", "300", "1"})
         Assert.Equal(4, prompts.Count)
         Assert.Equal(prompts(2), prompts(3))
-        Assert.Equal("5,6,7;10,10,10;13,13,13", String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value))))))
+        Assert.Equal("5,6,7;10,10,10;13,13,13", Shown(grid))
         Click("BUTTON09")
         Click("BUTTON04")
     End Sub
