@@ -188,27 +188,25 @@ Namespace WindowStateNotifier
             ' back until its window is gone. The send does not wait for the tool here (user32
             ' stand-in), so each round waits a tenth of a second, or the messages flood the tool.
             ' A tool still there after five seconds (busy, or asking the user) is left open.
-            Dim rounds As Integer = 0
+            Dim started As Integer = Environment.TickCount()
             Do
                 MsgWindow = ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool")
                 If MsgWindow.ToInt32 <> 0 Then
                     MessageModule.SuperSendMessage(MsgWindow, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
                     System.Threading.Thread.Sleep(100)
-                    rounds += 1
                 End If
-            Loop Until MsgWindow.ToInt32 = 0 OrElse rounds = 50
+            Loop Until MsgWindow.ToInt32 = 0 OrElse Environment.TickCount() - started >= 5000
 
 
             ' Same prefix loop and the same requirement as for the charting tool.
-            rounds = 0
+            started = Environment.TickCount()
             Do
                 MsgWindow = ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Oscilloscope")
                 If MsgWindow.ToInt32 <> 0 Then
                     MessageModule.SuperSendMessage(MsgWindow, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
                     System.Threading.Thread.Sleep(100)
-                    rounds += 1
                 End If
-            Loop Until MsgWindow.ToInt32 = 0 OrElse rounds = 50
+            Loop Until MsgWindow.ToInt32 = 0 OrElse Environment.TickCount() - started >= 5000
 
 
             ' The logger is killed as a process instead of being sent WM_ECTDN_CLOSE, and only
