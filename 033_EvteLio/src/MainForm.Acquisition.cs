@@ -521,10 +521,8 @@ namespace EvteLio
 						datafieldNumber++;
 					}
 
-					// ScaleOffset carries the channel minimum and ScaleFactor the maximum.
-					// ShowRecord reads them back as such.
-					aD.Buffers[selectedChannelIndex].ScaleOffset = newMinimumValue;
-					aD.Buffers[selectedChannelIndex].ScaleFactor = newMaximumValue;
+					aD.Buffers[selectedChannelIndex].MinimumValue = newMinimumValue;
+					aD.Buffers[selectedChannelIndex].MaximumValue = newMaximumValue;
 				}
 			}
 			// durata di acquisizione che mi serve poi per fissare il limite delle x
@@ -689,8 +687,8 @@ namespace EvteLio
 					y[d] = aD.Buffers[i].Values[d];
 				}
 
-				chart.SeriesData.SetMinimumValue(chartSeriesGuid, aD.Buffers[i].ScaleOffset);
-				chart.SeriesData.SetMaximumValue(chartSeriesGuid, aD.Buffers[i].ScaleFactor);
+				chart.SeriesData.SetMinimumValue(chartSeriesGuid, aD.Buffers[i].MinimumValue);
+				chart.SeriesData.SetMaximumValue(chartSeriesGuid, aD.Buffers[i].MaximumValue);
 				chart.SeriesData.SetAverageSamplingRate(chartSeriesGuid, aD.MinValue);
 				chart.SeriesData.SetMinimumSamplingRate(chartSeriesGuid, aD.MinValue);
 				chart.SeriesData.SetMaximumSamplingRate(chartSeriesGuid, aD.MinValue);

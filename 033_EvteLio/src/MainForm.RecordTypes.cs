@@ -12,8 +12,8 @@ namespace EvteLio
 		{
 			public double[] TimeStamps;
 			public double[] Values;
-			public double ScaleFactor;
-			public double ScaleOffset;
+			public double MaximumValue;
+			public double MinimumValue;
 			public int Length;
 
 			public WaveformBuffer(int size)
