@@ -528,10 +528,8 @@ namespace EvteLio
 			// durata di acquisizione che mi serve poi per fissare il limite delle x
 			double duration = (actualAcquisitionSize - 1) * samplePeriod;
 
-			// MinValue carries the sample rate and MaxValue the duration. ShowRecord uses them in
-			// that sense.
-			aD.MinValue = sampleRate;
-			aD.MaxValue = duration;
+			aD.SampleRate = sampleRate;
+			aD.Duration = duration;
 
 			// The list and the grid are trimmed together so that grid row i keeps matching
 			// records[i]. Selection and export rely on this.
@@ -689,9 +687,9 @@ namespace EvteLio
 
 				chart.SeriesData.SetMinimumValue(chartSeriesGuid, aD.Buffers[i].MinimumValue);
 				chart.SeriesData.SetMaximumValue(chartSeriesGuid, aD.Buffers[i].MaximumValue);
-				chart.SeriesData.SetAverageSamplingRate(chartSeriesGuid, aD.MinValue);
-				chart.SeriesData.SetMinimumSamplingRate(chartSeriesGuid, aD.MinValue);
-				chart.SeriesData.SetMaximumSamplingRate(chartSeriesGuid, aD.MinValue);
+				chart.SeriesData.SetAverageSamplingRate(chartSeriesGuid, aD.SampleRate);
+				chart.SeriesData.SetMinimumSamplingRate(chartSeriesGuid, aD.SampleRate);
+				chart.SeriesData.SetMaximumSamplingRate(chartSeriesGuid, aD.SampleRate);
 				chart.SetSeriesPointToMemoryChannel(chartSeriesGuid, x, y);
 
 				chart.SetSeriesPoint2(chartSeriesGuid, values);
@@ -711,7 +709,7 @@ namespace EvteLio
 
 
 			double newMin = 0;
-			double newMax = aD.MaxValue;
+			double newMax = aD.Duration;
 			// Duration is set before the limits are read. newMax is passed by ref and can be
 			// overwritten.
 			chart.Duration[0] = newMax;

@@ -29,11 +29,11 @@ namespace EvteLio
 			public WaveformBuffer[] Buffers;
 			public int RowCount;
 			public int ColumnCount;
-			public double MinValue;
-			public double MaxValue;
+			public double SampleRate;
+			public double Duration;
 
 			/// <summary>
-			/// Allocates rowCount buffers of columnCount samples each. MinValue and MaxValue are
+			/// Allocates rowCount buffers of columnCount samples each. SampleRate and Duration are
 			/// left at zero.
 			/// </summary>
 			public AcquisitionRecord(int rowCount, int columnCount)
