@@ -18,12 +18,12 @@ namespace EvteLio
     {
         private void ExportCsvMenuItem_Click(object sender, EventArgs e)
         {
-            tLsmZhMqvqg.ExportToCSVFile(kavmcSUY5px.Checked, "", false);
+            chart.ExportToCSVFile(kavmcSUY5px.Checked, "", false);
         }
 
         private void ExportImageMenuItem_Click(object sender, EventArgs e)
         {
-            tLsmZhMqvqg.ExportImage();
+            chart.ExportImage();
         }
 
         private void Panel_Paint(object sender, PaintEventArgs e)
@@ -38,7 +38,7 @@ namespace EvteLio
                 case Keys.O:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.ResetFullView(tLsmZhMqvqg.GetSideCount() == 2);
+                        chart.ResetFullView(chart.GetSideCount() == 2);
                     }
 
                     break;
@@ -46,11 +46,11 @@ namespace EvteLio
                 case Keys.R:
                     if (e.Control)
                     {
-                        if (tLsmZhMqvqg.GetCursorsCount() == 1)
+                        if (chart.GetCursorsCount() == 1)
                         {
                             VEJmb6FT3Al();
                         }
-                        else if (tLsmZhMqvqg.GetCursorsCount() == 2)
+                        else if (chart.GetCursorsCount() == 2)
                         {
                             efvmbJutAsq();
                         }
@@ -61,13 +61,13 @@ namespace EvteLio
                 case Keys.V:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.ChangeVisibilityOfSelectedChannels();
+                        chart.ChangeVisibilityOfSelectedChannels();
                     }
 
                     break;
 
                 case Keys.F3:
-                    tLsmZhMqvqg.CercaTesto();
+                    chart.CercaTesto();
                     break;
 
                 case Keys.P:
@@ -79,7 +79,7 @@ namespace EvteLio
                 case Keys.NumPad1:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(1);
+                        chart.MoveSelectedChannelsToSegment(1);
                     }
 
                     break;
@@ -88,7 +88,7 @@ namespace EvteLio
                 case Keys.NumPad2:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(2);
+                        chart.MoveSelectedChannelsToSegment(2);
                     }
 
                     break;
@@ -97,7 +97,7 @@ namespace EvteLio
                 case Keys.NumPad3:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(3);
+                        chart.MoveSelectedChannelsToSegment(3);
                     }
 
                     break;
@@ -106,7 +106,7 @@ namespace EvteLio
                 case Keys.NumPad4:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(4);
+                        chart.MoveSelectedChannelsToSegment(4);
                     }
 
                     break;
@@ -115,7 +115,7 @@ namespace EvteLio
                 case Keys.NumPad5:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(5);
+                        chart.MoveSelectedChannelsToSegment(5);
                     }
 
                     break;
@@ -531,11 +531,11 @@ namespace EvteLio
         {
             double xMinimum = 0;
             double xMaximum = 0;
-            tLsmZhMqvqg.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref xMinimum, ref xMaximum);
+            chart.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref xMinimum, ref xMaximum);
 
-            var cx1 = tLsmZhMqvqg.GetCursorOnViewX(0);
-            var cx2 = tLsmZhMqvqg.GetCursorOnViewX(1);
-            tLsmZhMqvqg.SuperPreSeriesChange(true);
+            var cx1 = chart.GetCursorOnViewX(0);
+            var cx2 = chart.GetCursorOnViewX(1);
+            chart.SuperPreSeriesChange(true);
             for (var jjj = 0; jjj < ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count; jjj++)
             {
                 var chf = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList[jjj];
@@ -556,34 +556,34 @@ namespace EvteLio
                     limits_for_memory_channel_y[xxx] = source.UeBm6mt8RYY[jjj].lX3mczx6VC5[xxx];
                 }
 
-                tLsmZhMqvqg.SeriesData.SetMinimumValue(guid, source.UeBm6mt8RYY[jjj].aaTm6hTpuYx);
-                tLsmZhMqvqg.SeriesData.SetMaximumValue(guid, source.UeBm6mt8RYY[jjj].Dmjm6endX9C);
+                chart.SeriesData.SetMinimumValue(guid, source.UeBm6mt8RYY[jjj].aaTm6hTpuYx);
+                chart.SeriesData.SetMaximumValue(guid, source.UeBm6mt8RYY[jjj].Dmjm6endX9C);
 
-                tLsmZhMqvqg.SeriesData.SetAverageSamplingRate(guid,
+                chart.SeriesData.SetAverageSamplingRate(guid,
                     source.Qrhm6dcJQEn);
-                tLsmZhMqvqg.SeriesData.SetMinimumSamplingRate(guid,
+                chart.SeriesData.SetMinimumSamplingRate(guid,
                     source.Qrhm6dcJQEn);
-                tLsmZhMqvqg.SeriesData.SetMaximumSamplingRate(guid,
+                chart.SeriesData.SetMaximumSamplingRate(guid,
                     source.Qrhm6dcJQEn);
 
-                tLsmZhMqvqg.SetSeriesPointToMemoryChannel(guid,
+                chart.SetSeriesPointToMemoryChannel(guid,
                     limits_for_memory_channel_x,
                     limits_for_memory_channel_y);
-                tLsmZhMqvqg.SetSeriesPoint2(guid, temp);
+                chart.SetSeriesPoint2(guid, temp);
                 bool guid_auto_min_max;
                 wuimrN0DkAJ.TryGetValue(chf, out guid_auto_min_max);
                 if (guid_auto_min_max)
                 {
-                    tLsmZhMqvqg.AutoMinMaxGuids(guid, true);
+                    chart.AutoMinMaxGuids(guid, true);
                 }
             }
 
-            tLsmZhMqvqg.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+            chart.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
 
             double calculated_xMinimum = 0;
             double calculated_xMaximum = source.sikm68qiP6I;
-            tLsmZhMqvqg.Duration[0] = calculated_xMaximum;
-            tLsmZhMqvqg.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref calculated_xMinimum,
+            chart.Duration[0] = calculated_xMaximum;
+            chart.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref calculated_xMinimum,
                 ref calculated_xMaximum);
 
             // If the X range changed by more than 1e-6 the view and cursors are reset to the new
@@ -592,26 +592,26 @@ namespace EvteLio
             if (!(MathModule.uguaglianzaTollerante(calculated_xMinimum, xMinimum, 1.0E-6)
                   && MathModule.uguaglianzaTollerante(calculated_xMaximum, xMaximum, 1.0E-6)))
             {
-                tLsmZhMqvqg.ResetFullView(false);
-                tLsmZhMqvqg.RecalcActiveChannelCount();
-                tLsmZhMqvqg.UpdateSeriesDataGrid(false);
-                tLsmZhMqvqg.RisistemazioneAssiY();
-                tLsmZhMqvqg.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
-                tLsmZhMqvqg.RisistemazioneCursoriAlCentroDellAsseX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+                chart.ResetFullView(false);
+                chart.RecalcActiveChannelCount();
+                chart.UpdateSeriesDataGrid(false);
+                chart.RisistemazioneAssiY();
+                chart.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+                chart.RisistemazioneCursoriAlCentroDellAsseX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
             }
             else
             {
-                tLsmZhMqvqg.RecalcActiveChannelCount();
-                tLsmZhMqvqg.UpdateSeriesDataGrid(false);
-                tLsmZhMqvqg.RisistemazioneAssiY();
-                tLsmZhMqvqg.AdjustCursorPositionOnActuallyUsedX(0, cx1, true);
-                tLsmZhMqvqg.AdjustCursorPositionOnActuallyUsedX(1, cx2, true);
+                chart.RecalcActiveChannelCount();
+                chart.UpdateSeriesDataGrid(false);
+                chart.RisistemazioneAssiY();
+                chart.AdjustCursorPositionOnActuallyUsedX(0, cx1, true);
+                chart.AdjustCursorPositionOnActuallyUsedX(1, cx2, true);
             }
 
-            tLsmZhMqvqg.FixYAxesPositionMainChart_WithoutMainChartUpdate();
+            chart.FixYAxesPositionMainChart_WithoutMainChartUpdate();
 
-            tLsmZhMqvqg.SuperPostSeriesChange();
-            tLsmZhMqvqg.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
+            chart.SuperPostSeriesChange();
+            chart.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
 
             aDJmrfccJdC();
         }
@@ -709,7 +709,7 @@ namespace EvteLio
                     }
                     catch (Exception ex)
                     {
-                        tLsmZhMqvqg.SuperPostSeriesChange();
+                        chart.SuperPostSeriesChange();
                         CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     }
                 }
@@ -760,7 +760,7 @@ namespace EvteLio
                         tempvalue = tempvalue.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF";
 
                         var tempFilePath = Path.Combine(Path.GetTempPath(), tempvalue);
-                        tLsmZhMqvqg.ExportToMDFFile(tempFilePath, true);
+                        chart.ExportToMDFFile(tempFilePath, true);
                         apriFileConChartingTool(tempFilePath);
                     }
                     catch (Exception ex)

@@ -346,14 +346,14 @@ namespace EvteLio
                 // 10_15.MDF".
                 fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF";
                 string mdfPath = Path.Combine(directory, fileName);
-                tLsmZhMqvqg.ExportToMDFFile(mdfPath, true);
+                chart.ExportToMDFFile(mdfPath, true);
                 break;
               case "CSV":
                 // The CSV export uses the same sanitising as the MDF export so both formats
                 // produce matching base names.
                 fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".CSV";
                 string csvPath = Path.Combine(directory, fileName);
-                tLsmZhMqvqg.ExportToCSVFile(kavmcSUY5px.Checked, csvPath, true);
+                chart.ExportToCSVFile(kavmcSUY5px.Checked, csvPath, true);
                 break;
             }
           }
