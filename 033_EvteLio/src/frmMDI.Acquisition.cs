@@ -18,7 +18,7 @@ namespace EvteLio
     {
         private void ExportCsvMenuItem_Click(object sender, EventArgs e)
         {
-            chart.ExportToCSVFile(kavmcSUY5px.Checked, "", false);
+            chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, "", false);
         }
 
         private void ExportImageMenuItem_Click(object sender, EventArgs e)

@@ -353,7 +353,7 @@ namespace EvteLio
                 // produce matching base names.
                 fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".CSV";
                 string csvPath = Path.Combine(directory, fileName);
-                chart.ExportToCSVFile(kavmcSUY5px.Checked, csvPath, true);
+                chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, csvPath, true);
                 break;
             }
           }
