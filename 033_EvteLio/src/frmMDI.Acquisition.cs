@@ -235,7 +235,7 @@ namespace EvteLio
         private void BeginCapture()
         {
             kM6mr7ESv1o = new List<wtYbPLm6YdRlrfLShFFx>();
-            sbumcgVGOK2.PrimaryGrid.Rows.Clear();
+            history.PrimaryGrid.Rows.Clear();
             ((BaseItem) nmqmcC7qCeI).Enabled = false;
             ((Control) BQ7mZLhJat2).Enabled = false;
             ((BaseItem) Q0dmZVZXO59).Enabled = false;
@@ -496,7 +496,7 @@ namespace EvteLio
             if (kM6mr7ESv1o.Count == 50)
             {
                 kM6mr7ESv1o.RemoveAt(0);
-                sbumcgVGOK2.PrimaryGrid.Rows.RemoveAt(0);
+                history.PrimaryGrid.Rows.RemoveAt(0);
             }
 
             kM6mr7ESv1o.Add(temp);
@@ -507,11 +507,11 @@ namespace EvteLio
             IaumrsLwAd4++;
             ((BaseItem) ENomcBwLFdN).Text = " | " + IaumrsLwAd4;
 
-            var newRow = sbumcgVGOK2.PrimaryGrid.NewRow();
+            var newRow = history.PrimaryGrid.NewRow();
             newRow["Index"].Value = IaumrsLwAd4;
             newRow["DateAndTime"].Value = dNow.ToString("yyyy/MM/dd HH:mm:ss.fff");
-            sbumcgVGOK2.PrimaryGrid.Rows.Add(newRow);
-            ((BaseItem) nmqmcC7qCeI).Enabled = sbumcgVGOK2.PrimaryGrid.Rows.Count > 0;
+            history.PrimaryGrid.Rows.Add(newRow);
+            ((BaseItem) nmqmcC7qCeI).Enabled = history.PrimaryGrid.Rows.Count > 0;
 
             // The shown time is the interval since the previous acquisition (or since BeginCapture
             // for the first), so the stopwatch restarts after each read.
@@ -691,14 +691,14 @@ namespace EvteLio
                 return;
 
             int source_index = -1;
-            if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
-            else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+            if (history.PrimaryGrid.ActiveRow != null)
+                source_index = history.PrimaryGrid.ActiveRow.Index;
+            else if (history.PrimaryGrid.ActiveCell != null)
+                source_index = history.PrimaryGrid.ActiveCell.RowIndex;
 
             // The grid row index is used directly as the list index, which holds because rows and
             // list entries are added and removed together.
-            if (source_index > -1 && source_index < sbumcgVGOK2.PrimaryGrid.Rows.Count)
+            if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
                 if (source_index < kM6mr7ESv1o.Count)
                 {
@@ -741,19 +741,19 @@ namespace EvteLio
             if (pZTmZ2kr6R0.Enabled == true)
                 return;
             int source_index = -1;
-            if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
-            else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+            if (history.PrimaryGrid.ActiveRow != null)
+                source_index = history.PrimaryGrid.ActiveRow.Index;
+            else if (history.PrimaryGrid.ActiveCell != null)
+                source_index = history.PrimaryGrid.ActiveCell.RowIndex;
 
-            if (source_index > -1 && source_index < sbumcgVGOK2.PrimaryGrid.Rows.Count)
+            if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
                 if (source_index < kM6mr7ESv1o.Count)
                 {
                     try
                     {
                         var tempvalue =
-                            (string) ((GridRow) sbumcgVGOK2.PrimaryGrid.Rows[source_index]).Cells[fn6mcWgKQQK].Value;
+                            (string) ((GridRow) history.PrimaryGrid.Rows[source_index]).Cells[fn6mcWgKQQK].Value;
 
                         // The timestamp text is turned into a file name by replacing '/', '.' and
                         // ':' with '_', so each acquisition time gives its own temp file.

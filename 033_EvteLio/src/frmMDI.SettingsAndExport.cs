@@ -317,16 +317,16 @@ namespace EvteLio
         // The selected row is taken from the active row, or else from the active cell. It stays -1
         // when nothing is selected, and then nothing is reloaded afterwards.
         int activeIndex = -1;
-        if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
+        if (history.PrimaryGrid.ActiveRow != null)
         {
-          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
+          activeIndex = history.PrimaryGrid.ActiveRow.Index;
         }
-        else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
+        else if (history.PrimaryGrid.ActiveCell != null)
         {
-          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+          activeIndex = history.PrimaryGrid.ActiveCell.RowIndex;
         }
 
-        for (int i = 0; i < sbumcgVGOK2.PrimaryGrid.Rows.Count; i++)
+        for (int i = 0; i < history.PrimaryGrid.Rows.Count; i++)
         {
           // Each recording has its own try block, so one failed load or write does not stop the
           // remaining exports.
@@ -337,7 +337,7 @@ namespace EvteLio
             // the chart currently holds.
             ARamr8rZRSo(recording);
             // The name is the stored prefix followed by the row's cell text.
-            string fileName = Settings.Default.filePrefix + (string)((GridRow)sbumcgVGOK2.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
+            string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
             switch (format)
             {
               case "MDF":
