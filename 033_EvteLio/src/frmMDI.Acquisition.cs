@@ -214,9 +214,9 @@ namespace EvteLio
                     }
 
                     // Shows the most recent acquisition each tick while recording continues.
-                    if (kM6mr7ESv1o.Count > 0)
+                    if (records.Count > 0)
                     {
-                        recuperaDaLista(kM6mr7ESv1o[kM6mr7ESv1o.Count - 1]);
+                        recuperaDaLista(records[records.Count - 1]);
                     }
 
                     break;
@@ -234,7 +234,7 @@ namespace EvteLio
         /// </summary>
         private void BeginCapture()
         {
-            kM6mr7ESv1o = new List<wtYbPLm6YdRlrfLShFFx>();
+            records = new List<wtYbPLm6YdRlrfLShFFx>();
             history.PrimaryGrid.Rows.Clear();
             ((BaseItem) nmqmcC7qCeI).Enabled = false;
             ((Control) BQ7mZLhJat2).Enabled = false;
@@ -298,9 +298,9 @@ namespace EvteLio
             HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.One;
             Qybmr0n4NfR = false;
 
-            if (kM6mr7ESv1o.Count > 0)
+            if (records.Count > 0)
             {
-                recuperaDaLista(kM6mr7ESv1o[kM6mr7ESv1o.Count - 1]);
+                recuperaDaLista(records[records.Count - 1]);
             }
 
             ProjectLibrary.MyOscilloscope.SendResetCommand();
@@ -493,13 +493,13 @@ namespace EvteLio
             // The history is capped at 50 acquisitions; the oldest entry and its grid row are
             // dropped together so list index and grid row index keep pointing at the same
             // acquisition.
-            if (kM6mr7ESv1o.Count == 50)
+            if (records.Count == 50)
             {
-                kM6mr7ESv1o.RemoveAt(0);
+                records.RemoveAt(0);
                 history.PrimaryGrid.Rows.RemoveAt(0);
             }
 
-            kM6mr7ESv1o.Add(temp);
+            records.Add(temp);
             if (((BaseItem) ENomcBwLFdN).Visible == false)
                 ((BaseItem) ENomcBwLFdN).Visible = true;
             if (((BaseItem) qP5mc5Lm737).Visible == false)
@@ -700,11 +700,11 @@ namespace EvteLio
             // list entries are added and removed together.
             if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
-                if (source_index < kM6mr7ESv1o.Count)
+                if (source_index < records.Count)
                 {
                     try
                     {
-                        var source = kM6mr7ESv1o[source_index];
+                        var source = records[source_index];
                         recuperaDaLista(source);
                     }
                     catch (Exception ex)
@@ -748,7 +748,7 @@ namespace EvteLio
 
             if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
-                if (source_index < kM6mr7ESv1o.Count)
+                if (source_index < records.Count)
                 {
                     try
                     {

@@ -332,7 +332,7 @@ namespace EvteLio
           // remaining exports.
           try
           {
-            MainForm.wtYbPLm6YdRlrfLShFFx recording = kM6mr7ESv1o[i];
+            MainForm.wtYbPLm6YdRlrfLShFFx recording = records[i];
             // The recording must be loaded before exporting, because the export writes whatever
             // the chart currently holds.
             ARamr8rZRSo(recording);
@@ -367,7 +367,7 @@ namespace EvteLio
         // export.
         if (activeIndex > -1)
         {
-          MainForm.wtYbPLm6YdRlrfLShFFx activeRecording = kM6mr7ESv1o[activeIndex];
+          MainForm.wtYbPLm6YdRlrfLShFFx activeRecording = records[activeIndex];
           ARamr8rZRSo(activeRecording);
         }
 
