@@ -234,7 +234,7 @@ namespace EvteLio
         /// </summary>
         private void BeginCapture()
         {
-            records = new List<wtYbPLm6YdRlrfLShFFx>();
+            records = new List<AcquisitionRecord>();
             history.PrimaryGrid.Rows.Clear();
             ((BaseItem) nmqmcC7qCeI).Enabled = false;
             ((Control) BQ7mZLhJat2).Enabled = false;
@@ -403,7 +403,7 @@ namespace EvteLio
                 1e6;
 
             double delta1 = 1.0 / delta;
-            var temp = new wtYbPLm6YdRlrfLShFFx(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count, length);
+            var temp = new AcquisitionRecord(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count, length);
             var msBlockSize = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count * 4;
             var islsbmsb = ProjectLibrary.ectserver.GetLSBMSB(ProjectLibrary.MyOscilloscope.DeviceFullName);
 
@@ -527,7 +527,7 @@ namespace EvteLio
         /// positions are taken before the series change so they can be compared and restored
         /// afterwards.
         /// </summary>
-        private void recuperaDaLista(wtYbPLm6YdRlrfLShFFx source)
+        private void recuperaDaLista(AcquisitionRecord source)
         {
             double xMinimum = 0;
             double xMaximum = 0;
@@ -718,7 +718,7 @@ namespace EvteLio
 
         private void ExportWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            var argument = (wtYbPLm6YdRlrfLShFFx) e.Argument;
+            var argument = (AcquisitionRecord) e.Argument;
         }
 
         private void NoOperation_Click(object sender, EventArgs e)

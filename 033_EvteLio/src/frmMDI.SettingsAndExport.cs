@@ -332,7 +332,7 @@ namespace EvteLio
           // remaining exports.
           try
           {
-            MainForm.wtYbPLm6YdRlrfLShFFx recording = records[i];
+            MainForm.AcquisitionRecord recording = records[i];
             // The recording must be loaded before exporting, because the export writes whatever
             // the chart currently holds.
             ARamr8rZRSo(recording);
@@ -367,7 +367,7 @@ namespace EvteLio
         // export.
         if (activeIndex > -1)
         {
-          MainForm.wtYbPLm6YdRlrfLShFFx activeRecording = records[activeIndex];
+          MainForm.AcquisitionRecord activeRecording = records[activeIndex];
           ARamr8rZRSo(activeRecording);
         }
 
