@@ -451,7 +451,7 @@ namespace EvteLio
                     for (var k = index; k < length; k++)
                     {
                         var xbase = position * delta;
-                        temp.UeBm6mt8RYY[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].OpYmc0b26AC[position] = position * delta;
 
                         // Each record is msBlockSize bytes and each channel owns a 4-byte slot, so
                         // channel 2 of record 10 with 3 channels starts at 10*12 + 2*4 = 128. Size
@@ -459,7 +459,7 @@ namespace EvteLio
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.UeBm6mt8RYY[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].lX3mczx6VC5[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
@@ -471,17 +471,17 @@ namespace EvteLio
                     for (var k = 0; k < index; k++)
                     {
                         var xbase = position * delta;
-                        temp.UeBm6mt8RYY[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].OpYmc0b26AC[position] = position * delta;
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.UeBm6mt8RYY[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].lX3mczx6VC5[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
 
-                    temp.UeBm6mt8RYY[jjj].aaTm6hTpuYx = minimo;
-                    temp.UeBm6mt8RYY[jjj].Dmjm6endX9C = massimo;
+                    temp.Buffers[jjj].aaTm6hTpuYx = minimo;
+                    temp.Buffers[jjj].Dmjm6endX9C = massimo;
                 }
             }
 
@@ -549,15 +549,15 @@ namespace EvteLio
                 var limits_for_memory_channel_y = new double[source.dkJm6PUZf6r];
                 for (var xxx = 0; xxx < source.dkJm6PUZf6r; xxx++)
                 {
-                    temp[xxx].X = source.UeBm6mt8RYY[jjj].OpYmc0b26AC[xxx];
-                    limits_for_memory_channel_x[xxx] = source.UeBm6mt8RYY[jjj].OpYmc0b26AC[xxx];
+                    temp[xxx].X = source.Buffers[jjj].OpYmc0b26AC[xxx];
+                    limits_for_memory_channel_x[xxx] = source.Buffers[jjj].OpYmc0b26AC[xxx];
 
-                    temp[xxx].Y = source.UeBm6mt8RYY[jjj].lX3mczx6VC5[xxx];
-                    limits_for_memory_channel_y[xxx] = source.UeBm6mt8RYY[jjj].lX3mczx6VC5[xxx];
+                    temp[xxx].Y = source.Buffers[jjj].lX3mczx6VC5[xxx];
+                    limits_for_memory_channel_y[xxx] = source.Buffers[jjj].lX3mczx6VC5[xxx];
                 }
 
-                chart.SeriesData.SetMinimumValue(guid, source.UeBm6mt8RYY[jjj].aaTm6hTpuYx);
-                chart.SeriesData.SetMaximumValue(guid, source.UeBm6mt8RYY[jjj].Dmjm6endX9C);
+                chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].aaTm6hTpuYx);
+                chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].Dmjm6endX9C);
 
                 chart.SeriesData.SetAverageSamplingRate(guid,
                     source.Qrhm6dcJQEn);
