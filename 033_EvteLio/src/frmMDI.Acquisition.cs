@@ -451,7 +451,7 @@ namespace EvteLio
                     for (var k = index; k < length; k++)
                     {
                         var xbase = position * delta;
-                        temp.Buffers[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].TimeStamps[position] = position * delta;
 
                         // Each record is msBlockSize bytes and each channel owns a 4-byte slot, so
                         // channel 2 of record 10 with 3 channels starts at 10*12 + 2*4 = 128. Size
@@ -471,7 +471,7 @@ namespace EvteLio
                     for (var k = 0; k < index; k++)
                     {
                         var xbase = position * delta;
-                        temp.Buffers[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].TimeStamps[position] = position * delta;
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
@@ -549,8 +549,8 @@ namespace EvteLio
                 var limits_for_memory_channel_y = new double[source.dkJm6PUZf6r];
                 for (var xxx = 0; xxx < source.dkJm6PUZf6r; xxx++)
                 {
-                    temp[xxx].X = source.Buffers[jjj].OpYmc0b26AC[xxx];
-                    limits_for_memory_channel_x[xxx] = source.Buffers[jjj].OpYmc0b26AC[xxx];
+                    temp[xxx].X = source.Buffers[jjj].TimeStamps[xxx];
+                    limits_for_memory_channel_x[xxx] = source.Buffers[jjj].TimeStamps[xxx];
 
                     temp[xxx].Y = source.Buffers[jjj].lX3mczx6VC5[xxx];
                     limits_for_memory_channel_y[xxx] = source.Buffers[jjj].lX3mczx6VC5[xxx];
