@@ -459,7 +459,7 @@ namespace EvteLio
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.Buffers[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].Values[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
@@ -475,7 +475,7 @@ namespace EvteLio
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.Buffers[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].Values[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
@@ -552,8 +552,8 @@ namespace EvteLio
                     temp[xxx].X = source.Buffers[jjj].TimeStamps[xxx];
                     limits_for_memory_channel_x[xxx] = source.Buffers[jjj].TimeStamps[xxx];
 
-                    temp[xxx].Y = source.Buffers[jjj].lX3mczx6VC5[xxx];
-                    limits_for_memory_channel_y[xxx] = source.Buffers[jjj].lX3mczx6VC5[xxx];
+                    temp[xxx].Y = source.Buffers[jjj].Values[xxx];
+                    limits_for_memory_channel_y[xxx] = source.Buffers[jjj].Values[xxx];
                 }
 
                 chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].aaTm6hTpuYx);
