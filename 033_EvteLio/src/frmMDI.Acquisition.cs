@@ -544,10 +544,10 @@ namespace EvteLio
                 // on to the chart calls.
                 ProjectLibrary.MyOscilloscope.chartChannelsGUIDFormFactoryNameDictionary.TryGetValue(chf, out guid);
 
-                var temp = new SeriesPoint[source.dkJm6PUZf6r];
-                var limits_for_memory_channel_x = new double[source.dkJm6PUZf6r];
-                var limits_for_memory_channel_y = new double[source.dkJm6PUZf6r];
-                for (var xxx = 0; xxx < source.dkJm6PUZf6r; xxx++)
+                var temp = new SeriesPoint[source.ColumnCount];
+                var limits_for_memory_channel_x = new double[source.ColumnCount];
+                var limits_for_memory_channel_y = new double[source.ColumnCount];
+                for (var xxx = 0; xxx < source.ColumnCount; xxx++)
                 {
                     temp[xxx].X = source.Buffers[jjj].TimeStamps[xxx];
                     limits_for_memory_channel_x[xxx] = source.Buffers[jjj].TimeStamps[xxx];
