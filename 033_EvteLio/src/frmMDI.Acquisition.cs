@@ -480,7 +480,7 @@ namespace EvteLio
                         position++;
                     }
 
-                    temp.Buffers[jjj].aaTm6hTpuYx = minimo;
+                    temp.Buffers[jjj].MinimumValue = minimo;
                     temp.Buffers[jjj].Dmjm6endX9C = massimo;
                 }
             }
@@ -556,7 +556,7 @@ namespace EvteLio
                     limits_for_memory_channel_y[xxx] = source.Buffers[jjj].Values[xxx];
                 }
 
-                chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].aaTm6hTpuYx);
+                chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].MinimumValue);
                 chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].Dmjm6endX9C);
 
                 chart.SeriesData.SetAverageSamplingRate(guid,
