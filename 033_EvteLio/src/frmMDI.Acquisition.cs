@@ -481,7 +481,7 @@ namespace EvteLio
                     }
 
                     temp.Buffers[jjj].MinimumValue = minimo;
-                    temp.Buffers[jjj].Dmjm6endX9C = massimo;
+                    temp.Buffers[jjj].MaximumValue = massimo;
                 }
             }
 
@@ -557,7 +557,7 @@ namespace EvteLio
                 }
 
                 chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].MinimumValue);
-                chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].Dmjm6endX9C);
+                chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].MaximumValue);
 
                 chart.SeriesData.SetAverageSamplingRate(guid,
                     source.Qrhm6dcJQEn);
