@@ -488,7 +488,7 @@ namespace EvteLio
             // Duration spans first to last sample, hence length - 1 intervals: 1000 samples at 1
             // ms give 0.999 s.
             var _duration = (length - 1) * delta;
-            temp.Qrhm6dcJQEn = delta1;
+            temp.SampleRate = delta1;
             temp.sikm68qiP6I = _duration;
             // The history is capped at 50 acquisitions; the oldest entry and its grid row are
             // dropped together so list index and grid row index keep pointing at the same
@@ -560,11 +560,11 @@ namespace EvteLio
                 chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].MaximumValue);
 
                 chart.SeriesData.SetAverageSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
+                    source.SampleRate);
                 chart.SeriesData.SetMinimumSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
+                    source.SampleRate);
                 chart.SeriesData.SetMaximumSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
+                    source.SampleRate);
 
                 chart.SetSeriesPointToMemoryChannel(guid,
                     limits_for_memory_channel_x,
