@@ -489,7 +489,7 @@ namespace EvteLio
             // ms give 0.999 s.
             var _duration = (length - 1) * delta;
             temp.SampleRate = delta1;
-            temp.sikm68qiP6I = _duration;
+            temp.Duration = _duration;
             // The history is capped at 50 acquisitions; the oldest entry and its grid row are
             // dropped together so list index and grid row index keep pointing at the same
             // acquisition.
@@ -581,7 +581,7 @@ namespace EvteLio
             chart.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
 
             double calculated_xMinimum = 0;
-            double calculated_xMaximum = source.sikm68qiP6I;
+            double calculated_xMaximum = source.Duration;
             chart.Duration[0] = calculated_xMaximum;
             chart.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref calculated_xMinimum,
                 ref calculated_xMaximum);
