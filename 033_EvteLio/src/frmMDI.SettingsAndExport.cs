@@ -335,7 +335,7 @@ namespace EvteLio
             MainForm.AcquisitionRecord recording = records[i];
             // The recording must be loaded before exporting, because the export writes whatever
             // the chart currently holds.
-            ARamr8rZRSo(recording);
+            ShowRecord(recording);
             // The name is the stored prefix followed by the row's cell text.
             string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
             switch (format)
@@ -368,7 +368,7 @@ namespace EvteLio
         if (activeIndex > -1)
         {
           MainForm.AcquisitionRecord activeRecording = records[activeIndex];
-          ARamr8rZRSo(activeRecording);
+          ShowRecord(activeRecording);
         }
 
         this.Enabled = true;
