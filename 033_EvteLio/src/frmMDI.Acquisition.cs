@@ -753,7 +753,7 @@ namespace EvteLio
                     try
                     {
                         var tempvalue =
-                            (string) ((GridRow) history.PrimaryGrid.Rows[source_index]).Cells[fn6mcWgKQQK].Value;
+                            (string) ((GridRow) history.PrimaryGrid.Rows[source_index]).Cells[DateAndTime].Value;
 
                         // The timestamp text is turned into a file name by replacing '/', '.' and
                         // ':' with '_', so each acquisition time gives its own temp file.

@@ -337,7 +337,7 @@ namespace EvteLio
             // the chart currently holds.
             ShowRecord(recording);
             // The name is the stored prefix followed by the row's cell text.
-            string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
+            string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[DateAndTime].Value;
             switch (format)
             {
               case "MDF":
