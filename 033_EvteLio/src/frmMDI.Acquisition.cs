@@ -262,7 +262,7 @@ namespace EvteLio
 
             jQemrIggoWe = new Stopwatch();
             jQemrIggoWe.Start();
-            pZTmZ2kr6R0.Enabled = true;
+            reloadOperationTimer.Enabled = true;
         }
 
         /// <summary>
@@ -282,7 +282,7 @@ namespace EvteLio
 
             jQemrIggoWe.Stop();
 
-            pZTmZ2kr6R0.Enabled = false;
+            reloadOperationTimer.Enabled = false;
             ((Control) BQ7mZLhJat2).Enabled = true;
             ((BaseItem) Q0dmZVZXO59).Enabled = true;
             ((BaseItem) wCwmcwLKfIg).Enabled = true;
@@ -687,7 +687,7 @@ namespace EvteLio
         /// </summary>
         private void AcquisitionsGrid_ActiveRowChanged(object sender, GridEventArgs e)
         {
-            if (pZTmZ2kr6R0.Enabled == true)
+            if (reloadOperationTimer.Enabled == true)
                 return;
 
             int source_index = -1;
@@ -733,12 +733,12 @@ namespace EvteLio
             T5Wmr1pZLKW = 0;
             WplmrlcpGNp = true;
             D9FmbokRPG0();
-            ((BaseItem) CD0mZMP6tEY).Enabled = !pZTmZ2kr6R0.Enabled;
+            ((BaseItem) CD0mZMP6tEY).Enabled = !reloadOperationTimer.Enabled;
         }
 
         private void OpenSelectedAcquisition()
         {
-            if (pZTmZ2kr6R0.Enabled == true)
+            if (reloadOperationTimer.Enabled == true)
                 return;
             int source_index = -1;
             if (history.PrimaryGrid.ActiveRow != null)

@@ -308,7 +308,7 @@ namespace EvteLio
     private void ExportAllRecordings(string format, string directory)
     {
       // Export runs only while that control is disabled.
-      if (!pZTmZ2kr6R0.Enabled)
+      if (!reloadOperationTimer.Enabled)
       {
         // The form is disabled during the loop so user input cannot change the selection or the
         // loaded recording.
