@@ -386,10 +386,10 @@ namespace EvteLio
     {
       // Assigning Text resets the caret, so its position is saved and put back. The assignment
       // raises this handler again, and that second pass leaves the text unchanged.
-      int selectionStart = fRjmcuc5eUn.SelectionStart;
-      fRjmcuc5eUn.Text = RemoveInvalidFileNameChars(fRjmcuc5eUn.Text);
-      fRjmcuc5eUn.SelectionStart = selectionStart;
-      Settings.Default.filePrefix = fRjmcuc5eUn.Text;
+      int selectionStart = PrefixBox.SelectionStart;
+      PrefixBox.Text = RemoveInvalidFileNameChars(PrefixBox.Text);
+      PrefixBox.SelectionStart = selectionStart;
+      Settings.Default.filePrefix = PrefixBox.Text;
       // The prefix is saved on every keystroke, so the export uses it even if the window is closed
       // without confirming.
       Settings.Default.Save();
