@@ -253,9 +253,9 @@ namespace EvteLio
 
             ((BaseItem) ENomcBwLFdN).Visible = true;
             ((BaseItem) qP5mc5Lm737).Visible = true;
-            ((BaseItem) surmc3Kgipm).Visible = true;
+            ((BaseItem) downloadingProgressCircle).Visible = true;
 
-            ((BaseItem)surmc3Kgipm).Refresh();
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
             XCLmZCSrEd0.RecalcLayout();
             XCLmZCSrEd0.Refresh();
@@ -275,8 +275,8 @@ namespace EvteLio
             ((BaseItem) ENomcBwLFdN).Visible = false;
             ((BaseItem) qP5mc5Lm737).Visible = false;
             IaumrsLwAd4 = 0;
-            ((BaseItem) surmc3Kgipm).Visible = false;
-            ((BaseItem)surmc3Kgipm).Refresh();
+            ((BaseItem) downloadingProgressCircle).Visible = false;
+            ((BaseItem)downloadingProgressCircle).Refresh();
             XCLmZCSrEd0.RecalcLayout();
             XCLmZCSrEd0.Refresh();
 
@@ -320,13 +320,13 @@ namespace EvteLio
         private void FermaCaptureSingle()
         {
             wgUmrudopyh = true;
-            surmc3Kgipm.Value = 0;
-            ((BaseItem)surmc3Kgipm).Refresh();
+            downloadingProgressCircle.Value = 0;
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
             CaricaDatiDaModuloHardware();
 
-            surmc3Kgipm.Value = 0;
-            ((BaseItem)surmc3Kgipm).Refresh();
+            downloadingProgressCircle.Value = 0;
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
             wgUmrudopyh = false;
         }

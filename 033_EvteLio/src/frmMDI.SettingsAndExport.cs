@@ -162,16 +162,16 @@ namespace EvteLio
     private void StepProgressBar()
     {
       // The value counts 0 to 100 and then wraps. For example, 99 becomes 100 and then 0.
-      if (surmc3Kgipm.Value == 100)
+      if (downloadingProgressCircle.Value == 100)
       {
-        surmc3Kgipm.Value = 0;
+        downloadingProgressCircle.Value = 0;
       }
       else
       {
-        surmc3Kgipm.Value += 1;
+        downloadingProgressCircle.Value += 1;
       }
       // Refresh repaints immediately, so progress shows even while this thread is busy.
-      surmc3Kgipm.Refresh();
+      downloadingProgressCircle.Refresh();
     }
 
     /// <summary>
