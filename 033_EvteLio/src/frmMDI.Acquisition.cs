@@ -131,7 +131,7 @@ namespace EvteLio
             ProjectLibrary.MyOscilloscope.SendStartCommand();
             while (!false)
             {
-                if (YMxmZ6aUjD0.CancellationPending)
+                if (downloadingBackgroundWorker.CancellationPending)
                 {
                     HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
                     break;
@@ -180,11 +180,11 @@ namespace EvteLio
         {
             if (Qybmr0n4NfR)
             {
-                if (YMxmZ6aUjD0 != null)
+                if (downloadingBackgroundWorker != null)
                 {
-                    if (YMxmZ6aUjD0.IsBusy)
+                    if (downloadingBackgroundWorker.IsBusy)
                     {
-                        YMxmZ6aUjD0.CancelAsync();
+                        downloadingBackgroundWorker.CancelAsync();
                     }
                     else
                     {
@@ -206,7 +206,7 @@ namespace EvteLio
                     {
                         T5Wmr1pZLKW++;
                         HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single;
-                        YMxmZ6aUjD0.RunWorkerAsync();
+                        downloadingBackgroundWorker.RunWorkerAsync();
                     }
                     else
                     {
