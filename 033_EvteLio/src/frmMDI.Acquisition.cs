@@ -133,7 +133,7 @@ namespace EvteLio
             {
                 if (downloadingBackgroundWorker.CancellationPending)
                 {
-                    HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                    HegmrqdUtEj = CaptureState.Single_Termination;
                     break;
                 }
 
@@ -165,10 +165,10 @@ namespace EvteLio
         /// </summary>
         private void CaptureWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            if (HegmrqdUtEj == CvmwD3m6AhJ4iaWRxxxA.Single)
+            if (HegmrqdUtEj == CaptureState.Single)
             {
                 FermaCaptureSingle();
-                HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.One;
+                HegmrqdUtEj = CaptureState.One;
             }
         }
 
@@ -188,29 +188,29 @@ namespace EvteLio
                     }
                     else
                     {
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                        HegmrqdUtEj = CaptureState.Single_Termination;
                     }
                 }
                 else
                 {
-                    HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                    HegmrqdUtEj = CaptureState.Single_Termination;
                 }
             }
 
             switch (HegmrqdUtEj)
             {
-                case CvmwD3m6AhJ4iaWRxxxA.One:
+                case CaptureState.One:
                     // When WplmrlcpGNp is set only the first pass (counter 0) starts a recording;
                     // later ticks terminate, so Start yields a single acquisition.
                     if (!WplmrlcpGNp || T5Wmr1pZLKW == 0)
                     {
                         T5Wmr1pZLKW++;
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single;
+                        HegmrqdUtEj = CaptureState.Single;
                         downloadingBackgroundWorker.RunWorkerAsync();
                     }
                     else
                     {
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                        HegmrqdUtEj = CaptureState.Single_Termination;
                     }
 
                     // Shows the most recent acquisition each tick while recording continues.
@@ -221,7 +221,7 @@ namespace EvteLio
 
                     break;
 
-                case CvmwD3m6AhJ4iaWRxxxA.Single_Termination:
+                case CaptureState.Single_Termination:
 
                     EndCapture();
                     break;
@@ -295,7 +295,7 @@ namespace EvteLio
 
             CD0mZMP6tEY.Symbol = "\uF04B";
             ((BaseItem) CD0mZMP6tEY).Text = "Start";
-            HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.One;
+            HegmrqdUtEj = CaptureState.One;
             Qybmr0n4NfR = false;
 
             if (records.Count > 0)
