@@ -133,7 +133,7 @@ namespace EvteLio
             {
                 if (downloadingBackgroundWorker.CancellationPending)
                 {
-                    HegmrqdUtEj = CaptureState.Single_Termination;
+                    captureState = CaptureState.Single_Termination;
                     break;
                 }
 
@@ -165,10 +165,10 @@ namespace EvteLio
         /// </summary>
         private void CaptureWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            if (HegmrqdUtEj == CaptureState.Single)
+            if (captureState == CaptureState.Single)
             {
                 FermaCaptureSingle();
-                HegmrqdUtEj = CaptureState.One;
+                captureState = CaptureState.One;
             }
         }
 
@@ -188,16 +188,16 @@ namespace EvteLio
                     }
                     else
                     {
-                        HegmrqdUtEj = CaptureState.Single_Termination;
+                        captureState = CaptureState.Single_Termination;
                     }
                 }
                 else
                 {
-                    HegmrqdUtEj = CaptureState.Single_Termination;
+                    captureState = CaptureState.Single_Termination;
                 }
             }
 
-            switch (HegmrqdUtEj)
+            switch (captureState)
             {
                 case CaptureState.One:
                     // When WplmrlcpGNp is set only the first pass (counter 0) starts a recording;
@@ -205,12 +205,12 @@ namespace EvteLio
                     if (!WplmrlcpGNp || T5Wmr1pZLKW == 0)
                     {
                         T5Wmr1pZLKW++;
-                        HegmrqdUtEj = CaptureState.Single;
+                        captureState = CaptureState.Single;
                         downloadingBackgroundWorker.RunWorkerAsync();
                     }
                     else
                     {
-                        HegmrqdUtEj = CaptureState.Single_Termination;
+                        captureState = CaptureState.Single_Termination;
                     }
 
                     // Shows the most recent acquisition each tick while recording continues.
@@ -295,7 +295,7 @@ namespace EvteLio
 
             CD0mZMP6tEY.Symbol = "\uF04B";
             ((BaseItem) CD0mZMP6tEY).Text = "Start";
-            HegmrqdUtEj = CaptureState.One;
+            captureState = CaptureState.One;
             Qybmr0n4NfR = false;
 
             if (records.Count > 0)
