@@ -178,7 +178,7 @@ namespace EvteLio
         /// </summary>
         private void CaptureTimer_Tick(object sender, EventArgs e)
         {
-            if (Qybmr0n4NfR)
+            if (stopRequested)
             {
                 if (downloadingBackgroundWorker != null)
                 {
@@ -296,7 +296,7 @@ namespace EvteLio
             CD0mZMP6tEY.Symbol = "\uF04B";
             ((BaseItem) CD0mZMP6tEY).Text = "Start";
             captureState = CaptureState.One;
-            Qybmr0n4NfR = false;
+            stopRequested = false;
 
             if (records.Count > 0)
             {
