@@ -200,9 +200,9 @@ namespace EvteLio
             switch (captureState)
             {
                 case CaptureState.One:
-                    // When WplmrlcpGNp is set only the first pass (counter 0) starts a recording;
+                    // When isRepeatMode is set only the first pass (counter 0) starts a recording;
                     // later ticks terminate, so Start yields a single acquisition.
-                    if (!WplmrlcpGNp || T5Wmr1pZLKW == 0)
+                    if (!isRepeatMode || T5Wmr1pZLKW == 0)
                     {
                         T5Wmr1pZLKW++;
                         captureState = CaptureState.Single;
@@ -731,7 +731,7 @@ namespace EvteLio
         private void Start_Click(object sender, EventArgs e)
         {
             T5Wmr1pZLKW = 0;
-            WplmrlcpGNp = true;
+            isRepeatMode = true;
             D9FmbokRPG0();
             ((BaseItem) CD0mZMP6tEY).Enabled = !reloadOperationTimer.Enabled;
         }
