@@ -202,9 +202,9 @@ namespace EvteLio
                 case CaptureState.One:
                     // When isRepeatMode is set only the first pass (counter 0) starts a recording;
                     // later ticks terminate, so Start yields a single acquisition.
-                    if (!isRepeatMode || T5Wmr1pZLKW == 0)
+                    if (!isRepeatMode || runCount == 0)
                     {
-                        T5Wmr1pZLKW++;
+                        runCount++;
                         captureState = CaptureState.Single;
                         downloadingBackgroundWorker.RunWorkerAsync();
                     }
@@ -730,7 +730,7 @@ namespace EvteLio
         /// </summary>
         private void Start_Click(object sender, EventArgs e)
         {
-            T5Wmr1pZLKW = 0;
+            runCount = 0;
             isRepeatMode = true;
             D9FmbokRPG0();
             ((BaseItem) CD0mZMP6tEY).Enabled = !reloadOperationTimer.Enabled;
