@@ -155,7 +155,7 @@ namespace EvteLio
                     break;
 
                 // UI updates must go through Invoke because this loop is off the UI thread.
-                Invoke(QpMmrC0Pbuj);
+                Invoke(updateCallback);
             }
         }
 
