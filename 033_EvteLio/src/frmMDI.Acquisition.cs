@@ -236,7 +236,7 @@ namespace EvteLio
         {
             records = new List<AcquisitionRecord>();
             history.PrimaryGrid.Rows.Clear();
-            ((BaseItem) nmqmcC7qCeI).Enabled = false;
+            ((BaseItem) ExportItem).Enabled = false;
             ((Control) BQ7mZLhJat2).Enabled = false;
             ((BaseItem) Q0dmZVZXO59).Enabled = false;
             ((BaseItem) wCwmcwLKfIg).Enabled = false;
@@ -511,7 +511,7 @@ namespace EvteLio
             newRow["Index"].Value = IaumrsLwAd4;
             newRow["DateAndTime"].Value = dNow.ToString("yyyy/MM/dd HH:mm:ss.fff");
             history.PrimaryGrid.Rows.Add(newRow);
-            ((BaseItem) nmqmcC7qCeI).Enabled = history.PrimaryGrid.Rows.Count > 0;
+            ((BaseItem) ExportItem).Enabled = history.PrimaryGrid.Rows.Count > 0;
 
             // The shown time is the interval since the previous acquisition (or since BeginCapture
             // for the first), so the stopwatch restarts after each read.
