@@ -237,7 +237,7 @@ namespace EvteLio
             records = new List<AcquisitionRecord>();
             history.PrimaryGrid.Rows.Clear();
             ((BaseItem) ExportItem).Enabled = false;
-            ((Control) BQ7mZLhJat2).Enabled = false;
+            ((Control) channelEnablingGrid).Enabled = false;
             ((BaseItem) Q0dmZVZXO59).Enabled = false;
             ((BaseItem) wCwmcwLKfIg).Enabled = false;
             ((BaseItem) bZOmZBgCq5k).Enabled = false;
@@ -283,7 +283,7 @@ namespace EvteLio
             jQemrIggoWe.Stop();
 
             reloadOperationTimer.Enabled = false;
-            ((Control) BQ7mZLhJat2).Enabled = true;
+            ((Control) channelEnablingGrid).Enabled = true;
             ((BaseItem) Q0dmZVZXO59).Enabled = true;
             ((BaseItem) wCwmcwLKfIg).Enabled = true;
             ((BaseItem) bZOmZBgCq5k).Enabled = true;

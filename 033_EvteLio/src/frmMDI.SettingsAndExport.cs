@@ -134,7 +134,7 @@ namespace EvteLio
                 // The stored value comes from bool.ToString(), which writes "True", so the
                 // comparison lowercases it first.
                 bool channelautoscale = Convert.ToString(dr["autoscale"]).ToLower() == "true";
-                foreach (GridRow row in BQ7mZLhJat2.PrimaryGrid.Rows)
+                foreach (GridRow row in channelEnablingGrid.PrimaryGrid.Rows)
                 {
                   if (Convert.ToString(row.Cells["ChannelName"].Value) == channelname)
                   {
