@@ -238,7 +238,7 @@ namespace EvteLio
             history.PrimaryGrid.Rows.Clear();
             ((BaseItem) ExportItem).Enabled = false;
             ((Control) channelEnablingGrid).Enabled = false;
-            ((BaseItem) Q0dmZVZXO59).Enabled = false;
+            ((BaseItem) DeviceList).Enabled = false;
             ((BaseItem) wCwmcwLKfIg).Enabled = false;
             ((BaseItem) bZOmZBgCq5k).Enabled = false;
             ((BaseItem) kJomZnAY7m1).Enabled = false;
@@ -284,7 +284,7 @@ namespace EvteLio
 
             reloadOperationTimer.Enabled = false;
             ((Control) channelEnablingGrid).Enabled = true;
-            ((BaseItem) Q0dmZVZXO59).Enabled = true;
+            ((BaseItem) DeviceList).Enabled = true;
             ((BaseItem) wCwmcwLKfIg).Enabled = true;
             ((BaseItem) bZOmZBgCq5k).Enabled = true;
             ((BaseItem) kJomZnAY7m1).Enabled = true;
@@ -670,7 +670,7 @@ namespace EvteLio
 
         private void ChannelFilter_Click(object sender, EventArgs e)
         {
-            if (Q0dmZVZXO59.Enabled == false)
+            if (DeviceList.Enabled == false)
                 return;
             ojMmbABd3E5();
         }

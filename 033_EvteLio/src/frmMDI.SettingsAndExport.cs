@@ -72,7 +72,7 @@ namespace EvteLio
       
       // Settings are restored only when the stored device base name matches the one shown,
       // ignoring case. Otherwise every control keeps its current value.
-      if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() != Q0dmZVZXO59.Text.ToUpper()) 
+      if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() != DeviceList.Text.ToUpper()) 
         { settingGood = false; }
       
       if (settingGood) 
