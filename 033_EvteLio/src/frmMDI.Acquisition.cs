@@ -239,7 +239,7 @@ namespace EvteLio
             ((BaseItem) ExportItem).Enabled = false;
             ((Control) channelEnablingGrid).Enabled = false;
             ((BaseItem) DeviceList).Enabled = false;
-            ((BaseItem) wCwmcwLKfIg).Enabled = false;
+            ((BaseItem) RefreshButton).Enabled = false;
             ((BaseItem) bZOmZBgCq5k).Enabled = false;
             ((BaseItem) kJomZnAY7m1).Enabled = false;
             ((BaseItem) y01mZ3BjEd4).Enabled = false;
@@ -285,7 +285,7 @@ namespace EvteLio
             reloadOperationTimer.Enabled = false;
             ((Control) channelEnablingGrid).Enabled = true;
             ((BaseItem) DeviceList).Enabled = true;
-            ((BaseItem) wCwmcwLKfIg).Enabled = true;
+            ((BaseItem) RefreshButton).Enabled = true;
             ((BaseItem) bZOmZBgCq5k).Enabled = true;
             ((BaseItem) kJomZnAY7m1).Enabled = true;
             ((BaseItem) y01mZ3BjEd4).Enabled = true;
