@@ -240,7 +240,7 @@ namespace EvteLio
             ((Control) channelEnablingGrid).Enabled = false;
             ((BaseItem) DeviceList).Enabled = false;
             ((BaseItem) RefreshButton).Enabled = false;
-            ((BaseItem) bZOmZBgCq5k).Enabled = false;
+            ((BaseItem) BasePeriodMultiplier).Enabled = false;
             ((BaseItem) kJomZnAY7m1).Enabled = false;
             ((BaseItem) y01mZ3BjEd4).Enabled = false;
             ((BaseItem) mb6mZletr3P).Enabled = false;
@@ -286,7 +286,7 @@ namespace EvteLio
             ((Control) channelEnablingGrid).Enabled = true;
             ((BaseItem) DeviceList).Enabled = true;
             ((BaseItem) RefreshButton).Enabled = true;
-            ((BaseItem) bZOmZBgCq5k).Enabled = true;
+            ((BaseItem) BasePeriodMultiplier).Enabled = true;
             ((BaseItem) kJomZnAY7m1).Enabled = true;
             ((BaseItem) y01mZ3BjEd4).Enabled = true;
             ((BaseItem) mb6mZletr3P).Enabled = true;
@@ -399,7 +399,7 @@ namespace EvteLio
             // a product of 1000 gives 1 ms per sample and delta1 is then a rate of 1000 per
             // second. A zero product makes delta1 infinite.
             double delta =
-                (Convert.ToDouble(QSmmZ9fvrXT.Text) * Convert.ToDouble(bZOmZBgCq5k.Text)) /
+                (Convert.ToDouble(QSmmZ9fvrXT.Text) * Convert.ToDouble(BasePeriodMultiplier.Text)) /
                 1e6;
 
             double delta1 = 1.0 / delta;

@@ -24,7 +24,7 @@ namespace EvteLio
     {
       // Store Oscilloscope settings.
       //
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(bZOmZBgCq5k.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(BasePeriodMultiplier.Text));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(kJomZnAY7m1.Text));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(y01mZ3BjEd4.Text));
 
@@ -183,7 +183,7 @@ namespace EvteLio
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
       if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
-        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(bZOmZBgCq5k.Text), Convert.ToInt32(kJomZnAY7m1.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(kJomZnAY7m1.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
         string recordingStatus = "";
