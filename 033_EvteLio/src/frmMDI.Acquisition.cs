@@ -241,7 +241,7 @@ namespace EvteLio
             ((BaseItem) DeviceList).Enabled = false;
             ((BaseItem) RefreshButton).Enabled = false;
             ((BaseItem) BasePeriodMultiplier).Enabled = false;
-            ((BaseItem) kJomZnAY7m1).Enabled = false;
+            ((BaseItem) DataPercentage).Enabled = false;
             ((BaseItem) y01mZ3BjEd4).Enabled = false;
             ((BaseItem) mb6mZletr3P).Enabled = false;
             ((BaseItem) cccmZbtMxqK).Enabled = false;
@@ -287,7 +287,7 @@ namespace EvteLio
             ((BaseItem) DeviceList).Enabled = true;
             ((BaseItem) RefreshButton).Enabled = true;
             ((BaseItem) BasePeriodMultiplier).Enabled = true;
-            ((BaseItem) kJomZnAY7m1).Enabled = true;
+            ((BaseItem) DataPercentage).Enabled = true;
             ((BaseItem) y01mZ3BjEd4).Enabled = true;
             ((BaseItem) mb6mZletr3P).Enabled = true;
             ((BaseItem) cccmZbtMxqK).Enabled = true;

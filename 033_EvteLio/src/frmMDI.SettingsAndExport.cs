@@ -25,7 +25,7 @@ namespace EvteLio
       // Store Oscilloscope settings.
       //
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(BasePeriodMultiplier.Text));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(kJomZnAY7m1.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(DataPercentage.Text));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(y01mZ3BjEd4.Text));
 
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(mb6mZletr3P.SelectedIndex));
@@ -83,7 +83,7 @@ namespace EvteLio
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentage", "").settingValue;
         // An empty stored value leaves the current text unchanged, so a first run keeps the
         // defaults.
-        kJomZnAY7m1.Text = string.IsNullOrEmpty(value) == true ? kJomZnAY7m1.Text : value;
+        DataPercentage.Text = string.IsNullOrEmpty(value) == true ? DataPercentage.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
         y01mZ3BjEd4.Text = string.IsNullOrEmpty(value) == true ? y01mZ3BjEd4.Text : value;
@@ -183,7 +183,7 @@ namespace EvteLio
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
       if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
-        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(kJomZnAY7m1.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
         string recordingStatus = "";
