@@ -242,7 +242,7 @@ namespace EvteLio
             ((BaseItem) RefreshButton).Enabled = false;
             ((BaseItem) BasePeriodMultiplier).Enabled = false;
             ((BaseItem) DataPercentage).Enabled = false;
-            ((BaseItem) y01mZ3BjEd4).Enabled = false;
+            ((BaseItem) DataPercentageAfterTrigger).Enabled = false;
             ((BaseItem) mb6mZletr3P).Enabled = false;
             ((BaseItem) cccmZbtMxqK).Enabled = false;
             ((BaseItem) FdkmZrZxAlq).Enabled = false;
@@ -288,7 +288,7 @@ namespace EvteLio
             ((BaseItem) RefreshButton).Enabled = true;
             ((BaseItem) BasePeriodMultiplier).Enabled = true;
             ((BaseItem) DataPercentage).Enabled = true;
-            ((BaseItem) y01mZ3BjEd4).Enabled = true;
+            ((BaseItem) DataPercentageAfterTrigger).Enabled = true;
             ((BaseItem) mb6mZletr3P).Enabled = true;
             ((BaseItem) cccmZbtMxqK).Enabled = true;
             ((BaseItem) FdkmZrZxAlq).Enabled = true;

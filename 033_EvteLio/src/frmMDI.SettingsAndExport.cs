@@ -26,7 +26,7 @@ namespace EvteLio
       //
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(BasePeriodMultiplier.Text));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(DataPercentage.Text));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(y01mZ3BjEd4.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(DataPercentageAfterTrigger.Text));
 
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(mb6mZletr3P.SelectedIndex));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(cccmZbtMxqK.Text));
@@ -86,7 +86,7 @@ namespace EvteLio
         DataPercentage.Text = string.IsNullOrEmpty(value) == true ? DataPercentage.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
-        y01mZ3BjEd4.Text = string.IsNullOrEmpty(value) == true ? y01mZ3BjEd4.Text : value;
+        DataPercentageAfterTrigger.Text = string.IsNullOrEmpty(value) == true ? DataPercentageAfterTrigger.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerType", "").settingValue;
         if (String.IsNullOrEmpty(value) == false)
@@ -183,7 +183,7 @@ namespace EvteLio
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
       if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
-        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
         string recordingStatus = "";
