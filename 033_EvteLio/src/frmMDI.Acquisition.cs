@@ -243,7 +243,7 @@ namespace EvteLio
             ((BaseItem) BasePeriodMultiplier).Enabled = false;
             ((BaseItem) DataPercentage).Enabled = false;
             ((BaseItem) DataPercentageAfterTrigger).Enabled = false;
-            ((BaseItem) mb6mZletr3P).Enabled = false;
+            ((BaseItem) TriggerType).Enabled = false;
             ((BaseItem) cccmZbtMxqK).Enabled = false;
             ((BaseItem) FdkmZrZxAlq).Enabled = false;
 
@@ -289,7 +289,7 @@ namespace EvteLio
             ((BaseItem) BasePeriodMultiplier).Enabled = true;
             ((BaseItem) DataPercentage).Enabled = true;
             ((BaseItem) DataPercentageAfterTrigger).Enabled = true;
-            ((BaseItem) mb6mZletr3P).Enabled = true;
+            ((BaseItem) TriggerType).Enabled = true;
             ((BaseItem) cccmZbtMxqK).Enabled = true;
             ((BaseItem) FdkmZrZxAlq).Enabled = true;
 

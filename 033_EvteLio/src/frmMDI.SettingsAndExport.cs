@@ -28,7 +28,7 @@ namespace EvteLio
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(DataPercentage.Text));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(DataPercentageAfterTrigger.Text));
 
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(mb6mZletr3P.SelectedIndex));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(TriggerType.SelectedIndex));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(cccmZbtMxqK.Text));
 
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(FdkmZrZxAlq.Text));
@@ -94,11 +94,11 @@ namespace EvteLio
             // A non-numeric stored value throws here. A negative index is clamped to 0.
             int triggerType = Convert.ToInt32(value);
             if (triggerType < 0) { triggerType = 0; }
-            mb6mZletr3P.SelectedIndex = triggerType;
+            TriggerType.SelectedIndex = triggerType;
         }
         else
         {
-            mb6mZletr3P.SelectedIndex = 0;
+            TriggerType.SelectedIndex = 0;
         }
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
@@ -182,7 +182,7 @@ namespace EvteLio
     {
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
-      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
+      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)TriggerType.SelectedIndex, FdkmZrZxAlq.Text)
         && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
