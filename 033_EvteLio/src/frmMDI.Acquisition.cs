@@ -244,7 +244,7 @@ namespace EvteLio
             ((BaseItem) DataPercentage).Enabled = false;
             ((BaseItem) DataPercentageAfterTrigger).Enabled = false;
             ((BaseItem) TriggerType).Enabled = false;
-            ((BaseItem) cccmZbtMxqK).Enabled = false;
+            ((BaseItem) TriggerChannelNameList).Enabled = false;
             ((BaseItem) FdkmZrZxAlq).Enabled = false;
 
             ((BaseItem) ENomcBwLFdN).Text = "0";
@@ -290,7 +290,7 @@ namespace EvteLio
             ((BaseItem) DataPercentage).Enabled = true;
             ((BaseItem) DataPercentageAfterTrigger).Enabled = true;
             ((BaseItem) TriggerType).Enabled = true;
-            ((BaseItem) cccmZbtMxqK).Enabled = true;
+            ((BaseItem) TriggerChannelNameList).Enabled = true;
             ((BaseItem) FdkmZrZxAlq).Enabled = true;
 
             CD0mZMP6tEY.Symbol = "\uF04B";

@@ -29,7 +29,7 @@ namespace EvteLio
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(DataPercentageAfterTrigger.Text));
 
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(TriggerType.SelectedIndex));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(cccmZbtMxqK.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(TriggerChannelNameList.Text));
 
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(FdkmZrZxAlq.Text));
 
@@ -104,13 +104,13 @@ namespace EvteLio
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
         // The saved trigger channel is used only if the device still offers it. Otherwise the
         // first entry is used, and an empty list leaves the text as it is.
-        if (cccmZbtMxqK.Items.Contains(value))
+        if (TriggerChannelNameList.Items.Contains(value))
         {
-            cccmZbtMxqK.Text = value;
+            TriggerChannelNameList.Text = value;
         }
-        else if (cccmZbtMxqK.Items.Count > 0)
+        else if (TriggerChannelNameList.Items.Count > 0)
         {
-            cccmZbtMxqK.Text = cccmZbtMxqK.Items[0].ToString();
+            TriggerChannelNameList.Text = TriggerChannelNameList.Items[0].ToString();
         }
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
@@ -182,7 +182,7 @@ namespace EvteLio
     {
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
-      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)TriggerType.SelectedIndex, FdkmZrZxAlq.Text)
+      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, FdkmZrZxAlq.Text)
         && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
