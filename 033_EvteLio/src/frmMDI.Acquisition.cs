@@ -245,7 +245,7 @@ namespace EvteLio
             ((BaseItem) DataPercentageAfterTrigger).Enabled = false;
             ((BaseItem) TriggerType).Enabled = false;
             ((BaseItem) TriggerChannelNameList).Enabled = false;
-            ((BaseItem) FdkmZrZxAlq).Enabled = false;
+            ((BaseItem) TriggerChannelValue).Enabled = false;
 
             ((BaseItem) ENomcBwLFdN).Text = "0";
             ((BaseItem) qP5mc5Lm737).Text = "0s";
@@ -291,7 +291,7 @@ namespace EvteLio
             ((BaseItem) DataPercentageAfterTrigger).Enabled = true;
             ((BaseItem) TriggerType).Enabled = true;
             ((BaseItem) TriggerChannelNameList).Enabled = true;
-            ((BaseItem) FdkmZrZxAlq).Enabled = true;
+            ((BaseItem) TriggerChannelValue).Enabled = true;
 
             CD0mZMP6tEY.Symbol = "\uF04B";
             ((BaseItem) CD0mZMP6tEY).Text = "Start";

@@ -31,7 +31,7 @@ namespace EvteLio
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(TriggerType.SelectedIndex));
       SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(TriggerChannelNameList.Text));
 
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(FdkmZrZxAlq.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(TriggerChannelValue.Text));
 
       // The channel list stays empty when there is no active channel table or it has no rows. The
       // restore code relies on this to skip parsing.
@@ -114,7 +114,7 @@ namespace EvteLio
         }
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
-        FdkmZrZxAlq.Text = string.IsNullOrEmpty(value) == true ? FdkmZrZxAlq.Text : value;
+        TriggerChannelValue.Text = string.IsNullOrEmpty(value) == true ? TriggerChannelValue.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "EnabledChannels", "").settingValue;
         // The value is parsed only when it looks like a saved channel list. The stored value is
@@ -182,7 +182,7 @@ namespace EvteLio
     {
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
-      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, FdkmZrZxAlq.Text)
+      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text)
         && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
