@@ -247,11 +247,11 @@ namespace EvteLio
             ((BaseItem) TriggerChannelNameList).Enabled = false;
             ((BaseItem) TriggerChannelValue).Enabled = false;
 
-            ((BaseItem) ENomcBwLFdN).Text = "0";
+            ((BaseItem) labelCounter).Text = "0";
             ((BaseItem) qP5mc5Lm737).Text = "0s";
             IaumrsLwAd4 = 0;
 
-            ((BaseItem) ENomcBwLFdN).Visible = true;
+            ((BaseItem) labelCounter).Visible = true;
             ((BaseItem) qP5mc5Lm737).Visible = true;
             ((BaseItem) downloadingProgressCircle).Visible = true;
 
@@ -272,7 +272,7 @@ namespace EvteLio
         /// </summary>
         private void EndCapture()
         {
-            ((BaseItem) ENomcBwLFdN).Visible = false;
+            ((BaseItem) labelCounter).Visible = false;
             ((BaseItem) qP5mc5Lm737).Visible = false;
             IaumrsLwAd4 = 0;
             ((BaseItem) downloadingProgressCircle).Visible = false;
@@ -500,12 +500,12 @@ namespace EvteLio
             }
 
             records.Add(temp);
-            if (((BaseItem) ENomcBwLFdN).Visible == false)
-                ((BaseItem) ENomcBwLFdN).Visible = true;
+            if (((BaseItem) labelCounter).Visible == false)
+                ((BaseItem) labelCounter).Visible = true;
             if (((BaseItem) qP5mc5Lm737).Visible == false)
                 ((BaseItem) qP5mc5Lm737).Visible = true;
             IaumrsLwAd4++;
-            ((BaseItem) ENomcBwLFdN).Text = " | " + IaumrsLwAd4;
+            ((BaseItem) labelCounter).Text = " | " + IaumrsLwAd4;
 
             var newRow = history.PrimaryGrid.NewRow();
             newRow["Index"].Value = IaumrsLwAd4;
