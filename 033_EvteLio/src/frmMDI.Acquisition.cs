@@ -248,11 +248,11 @@ namespace EvteLio
             ((BaseItem) TriggerChannelValue).Enabled = false;
 
             ((BaseItem) labelCounter).Text = "0";
-            ((BaseItem) qP5mc5Lm737).Text = "0s";
+            ((BaseItem) labelPeriod).Text = "0s";
             IaumrsLwAd4 = 0;
 
             ((BaseItem) labelCounter).Visible = true;
-            ((BaseItem) qP5mc5Lm737).Visible = true;
+            ((BaseItem) labelPeriod).Visible = true;
             ((BaseItem) downloadingProgressCircle).Visible = true;
 
             ((BaseItem)downloadingProgressCircle).Refresh();
@@ -273,7 +273,7 @@ namespace EvteLio
         private void EndCapture()
         {
             ((BaseItem) labelCounter).Visible = false;
-            ((BaseItem) qP5mc5Lm737).Visible = false;
+            ((BaseItem) labelPeriod).Visible = false;
             IaumrsLwAd4 = 0;
             ((BaseItem) downloadingProgressCircle).Visible = false;
             ((BaseItem)downloadingProgressCircle).Refresh();
@@ -502,8 +502,8 @@ namespace EvteLio
             records.Add(temp);
             if (((BaseItem) labelCounter).Visible == false)
                 ((BaseItem) labelCounter).Visible = true;
-            if (((BaseItem) qP5mc5Lm737).Visible == false)
-                ((BaseItem) qP5mc5Lm737).Visible = true;
+            if (((BaseItem) labelPeriod).Visible == false)
+                ((BaseItem) labelPeriod).Visible = true;
             IaumrsLwAd4++;
             ((BaseItem) labelCounter).Text = " | " + IaumrsLwAd4;
 
@@ -517,7 +517,7 @@ namespace EvteLio
             // for the first), so the stopwatch restarts after each read.
             jQemrIggoWe.Stop();
             var z = jQemrIggoWe.ElapsedMilliseconds;
-            ((BaseItem) qP5mc5Lm737).Text = " | " + (z / 1000.0).ToString("0.000") + "s";
+            ((BaseItem) labelPeriod).Text = " | " + (z / 1000.0).ToString("0.000") + "s";
             jQemrIggoWe.Reset();
             jQemrIggoWe.Start();
         }
