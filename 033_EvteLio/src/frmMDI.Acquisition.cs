@@ -249,7 +249,7 @@ namespace EvteLio
 
             ((BaseItem) labelCounter).Text = "0";
             ((BaseItem) labelPeriod).Text = "0s";
-            IaumrsLwAd4 = 0;
+            recordCount = 0;
 
             ((BaseItem) labelCounter).Visible = true;
             ((BaseItem) labelPeriod).Visible = true;
@@ -274,7 +274,7 @@ namespace EvteLio
         {
             ((BaseItem) labelCounter).Visible = false;
             ((BaseItem) labelPeriod).Visible = false;
-            IaumrsLwAd4 = 0;
+            recordCount = 0;
             ((BaseItem) downloadingProgressCircle).Visible = false;
             ((BaseItem)downloadingProgressCircle).Refresh();
             XCLmZCSrEd0.RecalcLayout();
@@ -504,11 +504,11 @@ namespace EvteLio
                 ((BaseItem) labelCounter).Visible = true;
             if (((BaseItem) labelPeriod).Visible == false)
                 ((BaseItem) labelPeriod).Visible = true;
-            IaumrsLwAd4++;
-            ((BaseItem) labelCounter).Text = " | " + IaumrsLwAd4;
+            recordCount++;
+            ((BaseItem) labelCounter).Text = " | " + recordCount;
 
             var newRow = history.PrimaryGrid.NewRow();
-            newRow["Index"].Value = IaumrsLwAd4;
+            newRow["Index"].Value = recordCount;
             newRow["DateAndTime"].Value = dNow.ToString("yyyy/MM/dd HH:mm:ss.fff");
             history.PrimaryGrid.Rows.Add(newRow);
             ((BaseItem) ExportItem).Enabled = history.PrimaryGrid.Rows.Count > 0;
