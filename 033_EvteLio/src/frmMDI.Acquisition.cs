@@ -257,8 +257,8 @@ namespace EvteLio
 
             ((BaseItem)downloadingProgressCircle).Refresh();
 
-            XCLmZCSrEd0.RecalcLayout();
-            XCLmZCSrEd0.Refresh();
+            activationBar.RecalcLayout();
+            activationBar.Refresh();
 
             jQemrIggoWe = new Stopwatch();
             jQemrIggoWe.Start();
@@ -277,8 +277,8 @@ namespace EvteLio
             recordCount = 0;
             ((BaseItem) downloadingProgressCircle).Visible = false;
             ((BaseItem)downloadingProgressCircle).Refresh();
-            XCLmZCSrEd0.RecalcLayout();
-            XCLmZCSrEd0.Refresh();
+            activationBar.RecalcLayout();
+            activationBar.Refresh();
 
             jQemrIggoWe.Stop();
 
