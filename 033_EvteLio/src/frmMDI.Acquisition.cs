@@ -260,8 +260,8 @@ namespace EvteLio
             activationBar.RecalcLayout();
             activationBar.Refresh();
 
-            jQemrIggoWe = new Stopwatch();
-            jQemrIggoWe.Start();
+            elapsedTimer = new Stopwatch();
+            elapsedTimer.Start();
             reloadOperationTimer.Enabled = true;
         }
 
@@ -280,7 +280,7 @@ namespace EvteLio
             activationBar.RecalcLayout();
             activationBar.Refresh();
 
-            jQemrIggoWe.Stop();
+            elapsedTimer.Stop();
 
             reloadOperationTimer.Enabled = false;
             ((Control) channelEnablingGrid).Enabled = true;
@@ -515,11 +515,11 @@ namespace EvteLio
 
             // The shown time is the interval since the previous acquisition (or since BeginCapture
             // for the first), so the stopwatch restarts after each read.
-            jQemrIggoWe.Stop();
-            var z = jQemrIggoWe.ElapsedMilliseconds;
+            elapsedTimer.Stop();
+            var z = elapsedTimer.ElapsedMilliseconds;
             ((BaseItem) labelPeriod).Text = " | " + (z / 1000.0).ToString("0.000") + "s";
-            jQemrIggoWe.Reset();
-            jQemrIggoWe.Start();
+            elapsedTimer.Reset();
+            elapsedTimer.Start();
         }
 
         /// <summary>

@@ -215,8 +215,8 @@ namespace EvteLio
     {
       // A new stopwatch each time means elapsed time counts from this start, not from an earlier
       // run.
-      jQemrIggoWe = new Stopwatch();
-      jQemrIggoWe.Start();
+      elapsedTimer = new Stopwatch();
+      elapsedTimer.Start();
       mAJmrDSLo4l();
     }
 
