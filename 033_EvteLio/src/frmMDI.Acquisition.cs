@@ -293,8 +293,8 @@ namespace EvteLio
             ((BaseItem) TriggerChannelNameList).Enabled = true;
             ((BaseItem) TriggerChannelValue).Enabled = true;
 
-            CD0mZMP6tEY.Symbol = "\uF04B";
-            ((BaseItem) CD0mZMP6tEY).Text = "Start";
+            StartStopButton.Symbol = "\uF04B";
+            ((BaseItem) StartStopButton).Text = "Start";
             captureState = CaptureState.One;
             stopRequested = false;
 
@@ -311,7 +311,7 @@ namespace EvteLio
                                                &&
                                                ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count <=
                                                ProjectLibrary.MyOscilloscope.MaximumChannelCount;
-            ((BaseItem) CD0mZMP6tEY).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+            ((BaseItem) StartStopButton).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
                                                &&
                                                ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count <=
                                                ProjectLibrary.MyOscilloscope.MaximumChannelCount;
@@ -733,7 +733,7 @@ namespace EvteLio
             runCount = 0;
             isRepeatMode = true;
             D9FmbokRPG0();
-            ((BaseItem) CD0mZMP6tEY).Enabled = !reloadOperationTimer.Enabled;
+            ((BaseItem) StartStopButton).Enabled = !reloadOperationTimer.Enabled;
         }
 
         private void OpenSelectedAcquisition()
