@@ -305,7 +305,7 @@ namespace EvteLio
 
             ProjectLibrary.MyOscilloscope.SendResetCommand();
 
-            A38mbOsqOhW();
+            UpdateChartStatusItems();
 
             ((BaseItem) oRHmcKVPaF1).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
                                                &&
