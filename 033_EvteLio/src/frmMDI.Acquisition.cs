@@ -613,7 +613,7 @@ namespace EvteLio
             chart.SuperPostSeriesChange();
             chart.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
 
-            aDJmrfccJdC();
+            UpdateChartStatusItems();
         }
 
         /// <summary>
