@@ -307,7 +307,7 @@ namespace EvteLio
 
             UpdateChartStatusItems();
 
-            ((BaseItem) oRHmcKVPaF1).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+            ((BaseItem) SingleRunButton).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
                                                &&
                                                ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count <=
                                                ProjectLibrary.MyOscilloscope.MaximumChannelCount;
