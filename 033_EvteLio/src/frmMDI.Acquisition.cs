@@ -319,7 +319,7 @@ namespace EvteLio
 
         private void FermaCaptureSingle()
         {
-            wgUmrudopyh = true;
+            isReadingData = true;
             downloadingProgressCircle.Value = 0;
             ((BaseItem)downloadingProgressCircle).Refresh();
 
@@ -328,7 +328,7 @@ namespace EvteLio
             downloadingProgressCircle.Value = 0;
             ((BaseItem)downloadingProgressCircle).Refresh();
 
-            wgUmrudopyh = false;
+            isReadingData = false;
         }
 
         /// <summary>
