@@ -399,7 +399,7 @@ namespace EvteLio
             // a product of 1000 gives 1 ms per sample and delta1 is then a rate of 1000 per
             // second. A zero product makes delta1 infinite.
             double delta =
-                (Convert.ToDouble(QSmmZ9fvrXT.Text) * Convert.ToDouble(BasePeriodMultiplier.Text)) /
+                (Convert.ToDouble(BasePeriod.Text) * Convert.ToDouble(BasePeriodMultiplier.Text)) /
                 1e6;
 
             double delta1 = 1.0 / delta;
