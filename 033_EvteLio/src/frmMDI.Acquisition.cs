@@ -571,7 +571,7 @@ namespace EvteLio
                     limits_for_memory_channel_y);
                 chart.SetSeriesPoint2(guid, temp);
                 bool guid_auto_min_max;
-                wuimrN0DkAJ.TryGetValue(chf, out guid_auto_min_max);
+                autoMinMaxByChannel.TryGetValue(chf, out guid_auto_min_max);
                 if (guid_auto_min_max)
                 {
                     chart.AutoMinMaxGuids(guid, true);

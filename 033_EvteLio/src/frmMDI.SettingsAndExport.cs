@@ -45,7 +45,7 @@ namespace EvteLio
           String channelname = (String)rw["Name"];
           bool autoscale;
           // A channel with no autoscale entry leaves autoscale at false.
-          wuimrN0DkAJ.TryGetValue(channelname, out autoscale);
+          autoMinMaxByChannel.TryGetValue(channelname, out autoscale);
 
           channellist += "<channel>";
           channellist += "<name>";
