@@ -48,7 +48,7 @@ namespace EvteLio
                     {
                         if (chart.GetCursorsCount() == 1)
                         {
-                            VEJmb6FT3Al();
+                            SetDualCursorMode();
                         }
                         else if (chart.GetCursorsCount() == 2)
                         {
