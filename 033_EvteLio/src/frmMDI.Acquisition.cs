@@ -52,7 +52,7 @@ namespace EvteLio
                         }
                         else if (chart.GetCursorsCount() == 2)
                         {
-                            efvmbJutAsq();
+                            SetSingleCursorMode();
                         }
                     }
 
