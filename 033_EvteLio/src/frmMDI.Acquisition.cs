@@ -72,7 +72,7 @@ namespace EvteLio
 
                 case Keys.P:
                     if (e.Control)
-                        cVumbnbh5qX();
+                        UndoLastZoom();
                     break;
 
                 case Keys.D1:
