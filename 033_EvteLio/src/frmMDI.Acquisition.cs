@@ -672,7 +672,7 @@ namespace EvteLio
         {
             if (DeviceList.Enabled == false)
                 return;
-            ojMmbABd3E5();
+            HandleDeviceSelection();
         }
 
         private void About_Click(object sender, EventArgs e)
