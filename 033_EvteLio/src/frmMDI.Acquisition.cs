@@ -732,7 +732,7 @@ namespace EvteLio
         {
             runCount = 0;
             isRepeatMode = true;
-            D9FmbokRPG0();
+            SendConfigurationToDevice();
             ((BaseItem) StartStopButton).Enabled = !reloadOperationTimer.Enabled;
         }
 
