@@ -217,7 +217,7 @@ namespace EvteLio
       // run.
       elapsedTimer = new Stopwatch();
       elapsedTimer.Start();
-      mAJmrDSLo4l();
+      ReadAcquiredRecord();
     }
 
     private void startLoggingButtonItem_Click(object sender, EventArgs e)
