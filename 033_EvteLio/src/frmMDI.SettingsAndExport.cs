@@ -200,11 +200,11 @@ namespace EvteLio
         // Logging is allowed only when the device reports a recording status above 3.
         if (status > 3)
         {
-          cZbmcvFoLiN.Enabled = true;
+          ReloadDataButton.Enabled = true;
           return true;
         }
       }
-      cZbmcvFoLiN.Enabled = false;
+      ReloadDataButton.Enabled = false;
       return false;
     }
 
