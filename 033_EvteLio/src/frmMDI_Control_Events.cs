@@ -11,7 +11,7 @@ namespace EvteLio
     public partial class MainForm : Form
     {
         //-----------------------------------------------------------
-        private void prcmbSDDFim()
+        private void UpdateToolbarEnabledState()
         {
             // Every control here needs both a chosen device and a loaded oscilloscope
             // configuration. If either is missing, they are all disabled.
