@@ -136,7 +136,7 @@ namespace EvteLio
                             // Listed channels are switched on with their saved autoscale. Rows not
                             // in the list are not cleared here, and a name that matches no row is
                             // ignored.
-                            foreach (GridRow gridRow in ((GridContainer)channelEnablingGrid.PrimaryGrid).Rows)
+                            foreach (GridRow gridRow in channelEnablingGrid.PrimaryGrid.Rows)
                             {
                                 if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == text2)
                                 {

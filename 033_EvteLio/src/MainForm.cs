@@ -107,13 +107,13 @@ namespace EvteLio
 			AutomaticallyDeleteDuplicateChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AutomaticallyDeleteDuplicateChannels");
 			AskTheUserWhetherToShowDuplicateChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AskTheUserWhetherToShowDuplicateChannels");
 
-			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["ChannelName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelName");
-			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["ChannelDisplayName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelDisplayName");
-			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["EnabledChannel"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_Enabled");
-			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["AutoScale"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_AutoScale");
+			channelEnablingGrid.PrimaryGrid.Columns["ChannelName"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelName");
+			channelEnablingGrid.PrimaryGrid.Columns["ChannelDisplayName"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelDisplayName");
+			channelEnablingGrid.PrimaryGrid.Columns["EnabledChannel"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_Enabled");
+			channelEnablingGrid.PrimaryGrid.Columns["AutoScale"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_AutoScale");
 
-			((GridColumn)history.PrimaryGrid.Columns["Index"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_Index");
-			((GridColumn)history.PrimaryGrid.Columns["DateAndTime"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_DateAndTime");
+			history.PrimaryGrid.Columns["Index"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_Index");
+			history.PrimaryGrid.Columns["DateAndTime"].HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_DateAndTime");
 
 			DeviceLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DEVICE");
 			BasePeriodLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BASEPERIOD");
@@ -290,7 +290,7 @@ namespace EvteLio
 		{
 			//Tabella dei canali selezionabili
 			//Init table of selectabile channels
-			((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Clear();
+			channelEnablingGrid.PrimaryGrid.Rows.Clear();
 
 			// The trigger probe list is rebuilt together with the grid, so both always hold the
 			// same channels.
@@ -327,7 +327,7 @@ namespace EvteLio
 					oRow["ChannelDisplayName"].Value = oSC.displayName;
 					oRow["EnabledChannel"].Value = false;
 					oRow["AutoScale"].Value = false;
-					((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Add(oRow);
+					channelEnablingGrid.PrimaryGrid.Rows.Add(oRow);
 					
 					//Aggiungi voce alla lista della combo box del trigger
 					//Add entry to list of trigger combo box
@@ -377,8 +377,8 @@ namespace EvteLio
 			
 			//Loop sulle righe (segnali)
 			//loop on signals
-			for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Count; i++) {
-				GridRow oGridRow = (GridRow)((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows)[i];
+			for (int i = 0; i < channelEnablingGrid.PrimaryGrid.Rows.Count; i++) {
+				GridRow oGridRow = (GridRow)channelEnablingGrid.PrimaryGrid.Rows[i];
 				
 				//Lettura della configurazione di auto-nodo
 				//Read auto-node configuration
@@ -473,7 +473,7 @@ namespace EvteLio
 						} //if (dSC.Length == 1)
 					} //if (dR.Length == 1)
 				} //if (enableCurrentChannel && ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable != null)
-			} //for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Count; i++)
+			} //for (int i = 0; i < channelEnablingGrid.PrimaryGrid.Rows.Count; i++)
 
 			// The session is built from the table just filled. Only its first part, parti[0], is
 			// loaded into the chart.
