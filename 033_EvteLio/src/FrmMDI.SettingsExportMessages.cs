@@ -205,38 +205,38 @@ namespace EvteLio
             elapsedTimer.Start();
             ReadAcquiredRecord();
         }
-        private void ShowOscillogram_Click(object m, EventArgs o)
+        private void ShowOscillogram_Click(object sender, EventArgs e)
         {
             if (CheckOscillogramAvailable())
             {
                 StartRedraw();
             }
         }
-        private void BasePeriodMultiplier_Changed(object m, EventArgs o)
+        private void BasePeriodMultiplier_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void DataPercentage_Changed(object m, EventArgs o)
+        private void DataPercentage_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void DataPercentageAfterTrigger_Changed(object m, EventArgs o)
+        private void DataPercentageAfterTrigger_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerType_Changed(object m, EventArgs o)
+        private void TriggerType_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerChannelName_Changed(object m, EventArgs o)
+        private void TriggerChannelName_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerChannelValue_Changed(object m, EventArgs o)
+        private void TriggerChannelValue_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void SaveToMDFFile_Click(object m, EventArgs o)
+        private void SaveToMDFFile_Click(object sender, EventArgs e)
         {
             FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
             {
@@ -253,7 +253,7 @@ namespace EvteLio
 
             SaveDataToFile("MDF", folderBrowserDialog.SelectedPath);
         }
-        private void SaveToCSVFile_Click(object m, EventArgs o)
+        private void SaveToCSVFile_Click(object sender, EventArgs e)
         {
             FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
             {
@@ -350,10 +350,10 @@ namespace EvteLio
                 this.Enabled = true;
             }
         }
-        private void SelectVisibleRange_Click(object m, EventArgs o)
+        private void SelectVisibleRange_Click(object sender, EventArgs e)
         {
         }
-        private void FileNamePrefix_TextChanged(object m, EventArgs o)
+        private void FileNamePrefix_TextChanged(object sender, EventArgs e)
         {
             // Assigning Text moves the caret, so the caret position is saved and restored. Setting
             // Text raises this handler again, but that second pass finds nothing left to strip.
@@ -373,7 +373,7 @@ namespace EvteLio
             // becomes "abc".
             return string.Concat(name.Split(Path.GetInvalidFileNameChars()));
         }
-        private void TimerExternalControl_Tick(object m, EventArgs o)
+        private void TimerExternalControl_Tick(object sender, EventArgs e)
         {
             // WndProc sets this flag to 1. State 2 sends the notification once and moves to 3, so
             // it is never sent twice.
@@ -623,11 +623,11 @@ namespace EvteLio
 
             base.WndProc(ref m);
         }
-        private void FrmMDI_Paint(object m, PaintEventArgs o)
+        private void FrmMDI_Paint(object sender, PaintEventArgs e)
         {
             isPainted = true;
         }
-        private void FrmMDI_Closed(object m, EventArgs o)
+        private void FrmMDI_Closed(object sender, EventArgs e)
         {
         }
         /// <summary>

@@ -409,21 +409,21 @@ namespace EvteLio
 		/// Restores the grid panel width and expanded state that FrmMDI_FormClosing saved. Only the
 		/// width is replaced; the height is kept from the current size.
 		/// </summary>
-		private void FrmMDI_Load(object m, EventArgs o)
+		private void FrmMDI_Load(object sender, EventArgs e)
 		{
 			Size size = this.gridPanel.Size;
 			size.Width = Properties.Settings.Default.gridAndChartSliptter_SplitterDistance;
 			this.gridPanel.Size = size;
 			this.gridAndChartExpandableSplitter.Expanded = Properties.Settings.Default.gridPanelIsExpanded;
 		}
-		private void FrmMDI_FormClosing(object m, FormClosingEventArgs o)
+		private void FrmMDI_FormClosing(object sender, FormClosingEventArgs e)
 		{
 			
 			// Closing is refused while reloadOperationTimer is running. In that case nothing below
 			// runs, so neither layout nor settings are saved.
 			if (this.reloadOperationTimer.Enabled)
 			{
-				o.Cancel = true;
+				e.Cancel = true;
 				return;
 			}
 			
