@@ -56,17 +56,17 @@ namespace EvteLio
                 text += "<channellist>";
                 foreach (DataRow dataRow in ProjectLibrary.ActiveConfigurationChannelTable.Rows)
                 {
-                    // TryGetValue leaves flag false for a channel missing from autoMinMaxByChannel, so
+                    // TryGetValue leaves autoScale false for a channel missing from autoMinMaxByChannel, so
                     // that channel is saved with autoscale False.
-                    string text2 = (string)dataRow["Name"];
-                    bool flag;
-                    autoMinMaxByChannel.TryGetValue(text2, out flag);
+                    string channelName = (string)dataRow["Name"];
+                    bool autoScale;
+                    autoMinMaxByChannel.TryGetValue(channelName, out autoScale);
                     text += "<channel>";
                     text += "<name>";
-                    text += text2;
+                    text += channelName;
                     text += "</name>";
                     text += "<autoscale>";
-                    text += flag.ToString();
+                    text += autoScale.ToString();
                     text += "</autoscale>";
                     text += "</channel>";
                 }
@@ -93,12 +93,12 @@ namespace EvteLio
                 {
                     // A negative stored index is clamped to 0. Values above the item count are not
                     // clamped.
-                    int num = Convert.ToInt32(text);
-                    if (num < 0)
+                    int triggerType = Convert.ToInt32(text);
+                    if (triggerType < 0)
                     {
-                        num = 0;
+                        triggerType = 0;
                     }
-                    TriggerType.SelectedIndex = num;
+                    TriggerType.SelectedIndex = triggerType;
                 }
                 else
                 {
@@ -129,19 +129,19 @@ namespace EvteLio
                         dataSet.ReadXml(XmlReader.Create(new StringReader(text)));
                         foreach (DataRow dataRow in dataSet.Tables["channel"].Rows)
                         {
-                            string text2 = Convert.ToString(dataRow["name"]);
+                            string channelName = Convert.ToString(dataRow["name"]);
                             // bool.ToString writes "True" or "False", so the comparison lowercases
                             // the text first.
-                            bool flag = Convert.ToString(dataRow["autoscale"]).ToLower() == "true";
+                            bool autoScale = Convert.ToString(dataRow["autoscale"]).ToLower() == "true";
                             // Listed channels are switched on with their saved autoscale. Rows not
                             // in the list are not cleared here, and a name that matches no row is
                             // ignored.
                             foreach (GridRow gridRow in channelEnablingGrid.PrimaryGrid.Rows)
                             {
-                                if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == text2)
+                                if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == channelName)
                                 {
                                     gridRow.Cells["EnabledChannel"].Value = true;
-                                    gridRow.Cells["AutoScale"].Value = flag;
+                                    gridRow.Cells["AutoScale"].Value = autoScale;
                                 }
                             }
                         }
@@ -175,20 +175,20 @@ namespace EvteLio
             // trigger, period, buffer or channel settings differ from the ECU's.
             if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
             {
-                string s = "";
-                ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref s);
-                // If the read leaves s empty or non-numeric, the conversion throws, num stays 0,
+                string recordingStatus = "";
+                ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref recordingStatus);
+                // If the read leaves recordingStatus empty or non-numeric, the conversion throws, status stays 0,
                 // and the recording counts as not ready.
-                int num = 0;
+                int status = 0;
                 try
                 {
-                    num = Convert.ToInt32(s);
+                    status = Convert.ToInt32(recordingStatus);
                 }
                 catch
                 {
                 }
                 // Only a status value above 3 counts as a finished recording that can be shown.
-                if (num > 3)
+                if (status > 3)
                 {
                     ReloadDataButton.Enabled = true;
                     return true;
