@@ -68,28 +68,28 @@ namespace EvteLio
 		/// </summary>
 		public static bool ApriComunicazione()
 		{
-			bool flag;
+			bool connected;
 			if (ProjectLibrary.ectserver == null)
 			{
 				ProjectLibrary.ectserver = new ECT(false, false, true);
-				flag = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
+				connected = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
 			}
 			else
 			{
-				flag = ProjectLibrary.ectserver.IsConnectedToECServer(true);
-				if (!flag)
+				connected = ProjectLibrary.ectserver.IsConnectedToECServer(true);
+				if (!connected)
 				{
 					// The reconnect path builds ECT with a single argument, unlike the
 					// three-argument form used on first connect.
 					ProjectLibrary.ectserver = new ECT(false);
-					flag = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
+					connected = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
 				}
 			}
-			if (!flag)
+			if (!connected)
 			{
 				ProjectLibrary.OscilloscopeErrorList.Add(ProjectLibrary.OscilloscopeError.UnableToConnectToCommunicationServer);
 			}
-			return flag;
+			return connected;
 		}
 
 		/// <summary>
@@ -152,33 +152,33 @@ namespace EvteLio
 				ds = null;
 				return MsgBoxResult.No;
 			}
-			string text = ProjectLibrary.EvmeLorObj.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(pureDeviceName);
+			string deviceBaseName = ProjectLibrary.EvmeLorObj.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(pureDeviceName);
 			// The full device name is the file name of the device description without its
 			// extension. It is the key used for every later server call.
-			string text2 = Path.GetFileNameWithoutExtension(ProjectLibrary.EvmeLorObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(pureDeviceName));
+			string deviceFullName = Path.GetFileNameWithoutExtension(ProjectLibrary.EvmeLorObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(pureDeviceName));
 			string device_Description = ProjectLibrary.EvmeLorObj.GetDevice_Description(device_MainIndex);
 			int device_ToEcu_App_EFI_Id = ProjectLibrary.EvmeLorObj.GetDevice_ToEcu_App_EFI_Id(device_MainIndex);
 			long deviceNameTableIdent = 0L;
 			// Reading the static table address is the first exchange with the device itself, so
 			// its failure is reported as a device communication error rather than a server error.
-			if (!ProjectLibrary.ectserver.ReadStaticTableAddress(text2, ref deviceNameTableIdent))
+			if (!ProjectLibrary.ectserver.ReadStaticTableAddress(deviceFullName, ref deviceNameTableIdent))
 			{
 				ProjectLibrary.OscilloscopeErrorList.Add(ProjectLibrary.OscilloscopeError.UnableToCommunicateWithTheDevice);
 				ds = null;
 				return MsgBoxResult.No;
 			}
-			ProjectLibrary.MyOscilloscope.DeviceBaseName = text;
-			ProjectLibrary.MyOscilloscope.DeviceFullName = text2;
+			ProjectLibrary.MyOscilloscope.DeviceBaseName = deviceBaseName;
+			ProjectLibrary.MyOscilloscope.DeviceFullName = deviceFullName;
 			ProjectLibrary.MyOscilloscope.deviceDescription = device_Description;
 			ProjectLibrary.MyOscilloscope.deviceEFIID = device_ToEcu_App_EFI_Id;
 			// Copy detaches the table from ds, so the object keeps its data after ds is released.
 			ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable = ds.Tables["Channels"].Copy();
-			string text3 = "";
-			ProjectLibrary.ectserver.GetGainAndOffsetScalingListXML(ProjectLibrary.MyOscilloscope.DeviceFullName, ref text3);
-			StringReader textReader = new StringReader(text3);
+			string scalingListXml = "";
+			ProjectLibrary.ectserver.GetGainAndOffsetScalingListXML(ProjectLibrary.MyOscilloscope.DeviceFullName, ref scalingListXml);
+			StringReader textReader = new StringReader(scalingListXml);
 			// An empty scaling reply leaves currentEctDeviceScalingTable null; code that reads
 			// scalings must allow for that.
-			if (text3 != "")
+			if (scalingListXml != "")
 			{
 				DataSet dataSet = new DataSet();
 				dataSet.ReadXml(textReader);
@@ -221,10 +221,10 @@ namespace EvteLio
 			ProjectLibrary.MyOscilloscope.DeviceIsCorrectAndCommunicationIsWorking = true;
 			// Persisted only after all checks pass, so a device that fails validation is never
 			// remembered as the last choice.
-			ProjectLibrary.EvmeLorObj.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(text);
-			ProjectLibrary.EvmeLorObj.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(text2);
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceBaseName", new JalroTec(text));
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceFullName", new JalroTec(text2));
+			ProjectLibrary.EvmeLorObj.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(deviceBaseName);
+			ProjectLibrary.EvmeLorObj.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(deviceFullName);
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceBaseName", new JalroTec(deviceBaseName));
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceFullName", new JalroTec(deviceFullName));
 			ds = null;
 			return MsgBoxResult.Yes;
 		}
