@@ -455,10 +455,10 @@ namespace EvteLio
 			this.DeviceList.Text = "";
 			this.DeviceList.Items.Clear();
 			this.DeviceList.Text = "";
-			var text = ProjectLibrary.EvmeLorObj.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim().ToUpper();
+			var registryDeviceBaseName = ProjectLibrary.EvmeLorObj.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim().ToUpper();
 			// The device saved under OscilloscopeConfiguration/DeviceBaseName is looked up, with
 			// the registry device name, trimmed and upper-cased, as the default value.
-			var deviceFromSettings = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", text).settingValue;
+			var deviceFromSettings = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", registryDeviceBaseName).settingValue;
             var ecttoolApp = ProjectLibrary.MyRemotableInterface;
 			var excludeAlertConditions = ProjectLibrary.MyAlterParameter;
 			ProjectLibrary.EvmeLorObj.LoadDeviceList(this, ecttoolApp, excludeAlertConditions, "ECT Oscilloscope", false, false, true);
@@ -469,9 +469,9 @@ namespace EvteLio
 				// and Main is true. Rows with a positive ChildrenCount are skipped.
 				if (System.Convert.ToInt32(dataTable.Rows[i]["ChildrenCount"]) == 0 || (System.Convert.ToInt32(dataTable.Rows[i]["ChildrenCount"]) < 0 && System.Convert.ToBoolean(dataTable.Rows[i]["Main"])))
 				{
-					var text2 = System.Convert.ToString(dataTable.Rows[i]["DeviceName"]);
-					var text3 = System.Convert.ToString(dataTable.Rows[i]["Description"]);
-					if (text2 != "")
+					var deviceName = System.Convert.ToString(dataTable.Rows[i]["DeviceName"]);
+					var description = System.Convert.ToString(dataTable.Rows[i]["Description"]);
+					if (deviceName != "")
 					{
 						// The DtbHaOscilloscopio check uses OriginalDeviceIndex, not the loop
 						// index i, because ExpandWithMultiDevice can produce a table whose rows do
@@ -479,12 +479,12 @@ namespace EvteLio
 						var submatrixIndex = System.Convert.ToInt32(dataTable.Rows[i]["OriginalDeviceIndex"]);
 						if (ProjectLibrary.EvmeLorObj.DtbHaOscilloscopio(submatrixIndex))
 						{
-							this.DeviceList.Items.Add(text2);
+							this.DeviceList.Items.Add(deviceName);
 							// Names are compared trimmed and case-insensitively. If several rows
 							// match, the last one wins.
-							if (text2.ToUpper().Trim() == deviceFromSettings.ToUpper().Trim())
+							if (deviceName.ToUpper().Trim() == deviceFromSettings.ToUpper().Trim())
 							{
-								this.DeviceList.Text = text2;
+								this.DeviceList.Text = deviceName;
 							}
 						}
 					}
