@@ -17,7 +17,7 @@ namespace EvteLio
             // configuration. If either is missing, they are all disabled.
             if (ProjectLibrary.deviceIsSet && ProjectLibrary.oscilloscopeConfigurationIsLoaded)
             {
-                cscmbSDD.Enabled = true;
+                BasePeriodMultiplier.Enabled = true;
                 ESCmbSDD.Enabled = true;
                 SDI3Imb.Enabled = true;
 
@@ -50,7 +50,7 @@ namespace EvteLio
             }
             else
             {
-                cscmbSDD.Enabled = false;
+                BasePeriodMultiplier.Enabled = false;
                 ESCmbSDD.Enabled = false;
                 SDI3Imb.Enabled = false;
                 startBtn.Enabled = false;
@@ -155,7 +155,7 @@ namespace EvteLio
             }
             // Convert.ToInt32 throws on empty or non-integer text in any of the three combos, so
             // they must hold whole numbers before Start is pressed.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(cscmbSDD.Text), Convert.ToInt32(ESCmbSDD.Text), Convert.ToInt32(SDI3Imb.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(ESCmbSDD.Text), Convert.ToInt32(SDI3Imb.Text));
             
             // reportOperatioExeqution runs only after the channel list was accepted. Otherwise the
             // collected errors are shown.
