@@ -18,7 +18,7 @@ namespace EvteLio
             if (ProjectLibrary.deviceIsSet && ProjectLibrary.oscilloscopeConfigurationIsLoaded)
             {
                 BasePeriodMultiplier.Enabled = true;
-                ESCmbSDD.Enabled = true;
+                DataPercentage.Enabled = true;
                 SDI3Imb.Enabled = true;
 
                 // Start is allowed only for 1 to MaximumChannelCount selected channels. With a
@@ -51,7 +51,7 @@ namespace EvteLio
             else
             {
                 BasePeriodMultiplier.Enabled = false;
-                ESCmbSDD.Enabled = false;
+                DataPercentage.Enabled = false;
                 SDI3Imb.Enabled = false;
                 startBtn.Enabled = false;
                 startStopButton.Enabled = false;
@@ -155,7 +155,7 @@ namespace EvteLio
             }
             // Convert.ToInt32 throws on empty or non-integer text in any of the three combos, so
             // they must hold whole numbers before Start is pressed.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(ESCmbSDD.Text), Convert.ToInt32(SDI3Imb.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(SDI3Imb.Text));
             
             // reportOperatioExeqution runs only after the channel list was accepted. Otherwise the
             // collected errors are shown.
