@@ -19,7 +19,7 @@ namespace EvteLio
             {
                 BasePeriodMultiplier.Enabled = true;
                 DataPercentage.Enabled = true;
-                SDI3Imb.Enabled = true;
+                DataPercentageAfterTrigger.Enabled = true;
 
                 // Start is allowed only for 1 to MaximumChannelCount selected channels. With a
                 // maximum of 8, selecting 0 or 9 channels disables both start buttons.
@@ -52,7 +52,7 @@ namespace EvteLio
             {
                 BasePeriodMultiplier.Enabled = false;
                 DataPercentage.Enabled = false;
-                SDI3Imb.Enabled = false;
+                DataPercentageAfterTrigger.Enabled = false;
                 startBtn.Enabled = false;
                 startStopButton.Enabled = false;
                 retrieveMDFBtn.Enabled = false;
@@ -155,7 +155,7 @@ namespace EvteLio
             }
             // Convert.ToInt32 throws on empty or non-integer text in any of the three combos, so
             // they must hold whole numbers before Start is pressed.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(SDI3Imb.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text));
             
             // reportOperatioExeqution runs only after the channel list was accepted. Otherwise the
             // collected errors are shown.
