@@ -35,14 +35,14 @@ namespace EvteLio
                     // Refresh repaints the label and grid at once instead of waiting for the next
                     // paint cycle.
                     tooManyChannelsLabel.Refresh();
-                    Super_Grid3mb1.Refresh();
+                    activationBar.Refresh();
                 }
                 else
                 {
                     tooManyChannelsLabel.Text = "";
                     tooManyChannelsLabel.Visible = false;
                     tooManyChannelsLabel.Refresh();
-                    Super_Grid3mb1.Refresh();
+                    activationBar.Refresh();
                 }
                 retrieveMDFBtn.Enabled = true;
                 retrieveMDFFromBoardBtn.Enabled = true;
