@@ -76,13 +76,13 @@ namespace EvteLio
         {
             // Only the enable and autoscale columns rebuild the list. The grid is disabled
             // meanwhile, so no cell can change mid-update.
-            if (Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
+            if (channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
             {
-                this.Super_Grid2mb1.Enabled = false;
+                this.channelEnablingGrid.Enabled = false;
                 updateOscilloscopeXAList();
-                this.Super_Grid2mb1.Enabled = true;
+                this.channelEnablingGrid.Enabled = true;
             }
-            if (Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
+            if (channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
             {
                 updateGridXLAfterEnableChannel();
             }
