@@ -88,7 +88,7 @@ namespace EvteLio
             }
             // Any cell change invalidates the second grid. Its rows are cleared and its update
             // button stays off until it is built again.
-            Super_Grid2mb2.PrimaryGrid.Rows.Clear();
+            history.PrimaryGrid.Rows.Clear();
             btnUpdateConfiguration2.Enabled = false;
         }
         //---------------------------------------------------------
