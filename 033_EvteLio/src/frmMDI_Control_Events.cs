@@ -45,7 +45,7 @@ namespace EvteLio
                     activationBar.Refresh();
                 }
                 retrieveMDFBtn.Enabled = true;
-                retrieveMDFFromBoardBtn.Enabled = true;
+                TriggerChannelNameList.Enabled = true;
                 exportToAscii.Enabled = true;
             }
             else
@@ -56,7 +56,7 @@ namespace EvteLio
                 startBtn.Enabled = false;
                 startStopButton.Enabled = false;
                 retrieveMDFBtn.Enabled = false;
-                retrieveMDFFromBoardBtn.Enabled = false;
+                TriggerChannelNameList.Enabled = false;
                 exportToAscii.Enabled = false;
             }
         }
@@ -148,7 +148,7 @@ namespace EvteLio
             // The device gets the trigger first, then period and buffer usage, then the channel
             // list. A failed trigger stops the sequence before anything else is sent. With no
             // selection, a SelectedIndex of -1 casts to byte 255.
-            if (!ProjectLibrary.MyOscilloscope.SendTrigger(retrieveMDFFromBoardBtn.Text, (byte)retrieveMDFBtn.SelectedIndex, exportToAscii.Text))
+            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)retrieveMDFBtn.SelectedIndex, exportToAscii.Text))
             {
                 ProjectLibrary.ShowErrors(this);
                 return;
