@@ -44,7 +44,7 @@ namespace EvteLio
                     tooManyChannelsLabel.Refresh();
                     activationBar.Refresh();
                 }
-                retrieveMDFBtn.Enabled = true;
+                TriggerType.Enabled = true;
                 TriggerChannelNameList.Enabled = true;
                 exportToAscii.Enabled = true;
             }
@@ -55,7 +55,7 @@ namespace EvteLio
                 DataPercentageAfterTrigger.Enabled = false;
                 startBtn.Enabled = false;
                 startStopButton.Enabled = false;
-                retrieveMDFBtn.Enabled = false;
+                TriggerType.Enabled = false;
                 TriggerChannelNameList.Enabled = false;
                 exportToAscii.Enabled = false;
             }
@@ -148,7 +148,7 @@ namespace EvteLio
             // The device gets the trigger first, then period and buffer usage, then the channel
             // list. A failed trigger stops the sequence before anything else is sent. With no
             // selection, a SelectedIndex of -1 casts to byte 255.
-            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)retrieveMDFBtn.SelectedIndex, exportToAscii.Text))
+            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, exportToAscii.Text))
             {
                 ProjectLibrary.ShowErrors(this);
                 return;
