@@ -46,7 +46,7 @@ namespace EvteLio
                 }
                 TriggerType.Enabled = true;
                 TriggerChannelNameList.Enabled = true;
-                exportToAscii.Enabled = true;
+                TriggerChannelValue.Enabled = true;
             }
             else
             {
@@ -57,7 +57,7 @@ namespace EvteLio
                 startStopButton.Enabled = false;
                 TriggerType.Enabled = false;
                 TriggerChannelNameList.Enabled = false;
-                exportToAscii.Enabled = false;
+                TriggerChannelValue.Enabled = false;
             }
         }
         //-----------------------------------------------------------
@@ -148,7 +148,7 @@ namespace EvteLio
             // The device gets the trigger first, then period and buffer usage, then the channel
             // list. A failed trigger stops the sequence before anything else is sent. With no
             // selection, a SelectedIndex of -1 casts to byte 255.
-            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, exportToAscii.Text))
+            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text))
             {
                 ProjectLibrary.ShowErrors(this);
                 return;
