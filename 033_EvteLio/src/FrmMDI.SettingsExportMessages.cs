@@ -377,10 +377,10 @@ namespace EvteLio
         {
             // WndProc sets this flag to 1. State 2 sends the notification once and moves to 3, so
             // it is never sent twice.
-            if (ProjectLibrary.extern_pending_notify_flag == 2)
+            if (ProjectLibrary.extern_pending_notify_flag == StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_2_ESAUDIBILE)
             {
                 Send_Message_To_ECTDN_MAINMENU_MSG_MANAGER(1);
-                ProjectLibrary.extern_pending_notify_flag = 3;
+                ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_3_EFFETTUATA;
             }
             // Quitting waits until this is the only open form, so an open dialog delays the close
             // to a later tick. The timer is stopped so Close is not re-entered, and it restarts
@@ -485,7 +485,7 @@ namespace EvteLio
             if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_NOTIFY_REQUEST())
             {
                 MessageModule.SendDebugMessage(9, "WM notify request");
-                ProjectLibrary.extern_pending_notify_flag = 1;
+                ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA;
 
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_LANGUAGE())

@@ -289,7 +289,7 @@ namespace EvteLio
 			// MainManuModuleIsNOTRunning returns false, extern_pending_notify_flag is set to 1.
 			if (!ProcessAndWindowModule.MainManuModuleIsNOTRunning())
 			{
-				ProjectLibrary.extern_pending_notify_flag = 1;
+				ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA;
 				this.isReady = true;
 			}
 			else
@@ -323,9 +323,9 @@ namespace EvteLio
 			
 			// A flag of 1, set above, is moved on to 2 once chart and grid initialisation has run.
 			// Any other value is left unchanged.
-			if (ProjectLibrary.extern_pending_notify_flag == 1)
+			if (ProjectLibrary.extern_pending_notify_flag == StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA)
 			{
-				ProjectLibrary.extern_pending_notify_flag = 2;
+				ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_2_ESAUDIBILE;
 			}
 			// The delegate is created once here and kept in updateCallback.
 			this.updateCallback = new UpdateCallback(this.StepProcessingProgress);

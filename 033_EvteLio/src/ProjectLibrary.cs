@@ -601,7 +601,7 @@ namespace EvteLio
 
 		public static string MyVersion = "";
 
-		public static int extern_pending_notify_flag = 0;
+		public static int extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_0_AZZERATA;
 
 		public static bool extern_pending_windowstate_received = false;
 
