@@ -312,18 +312,18 @@ namespace EvteLio
 		private static bool ReadOscilloscopeChannels()
 		{
 			bool result = false;
-			DataRow[] array = ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable.Select("Oscilloscope = true");
-			if (array.Length != 0)
+			DataRow[] channelRows = ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable.Select("Oscilloscope = true");
+			if (channelRows.Length != 0)
 			{
 				result = true;
 			}
-			Array.Resize<ProjectLibrary.OscilloscopeChannel>(ref ProjectLibrary.MyOscilloscope.OscilloscopeChannels, array.Length);
-			int num = 0;
-			foreach (DataRow dataRow in array)
+			Array.Resize<ProjectLibrary.OscilloscopeChannel>(ref ProjectLibrary.MyOscilloscope.OscilloscopeChannels, channelRows.Length);
+			int channelIndex = 0;
+			foreach (DataRow dataRow in channelRows)
 			{
 				// The array length equals the row count, so this never triggers; it only guards
 				// the index.
-				if (num >= ProjectLibrary.MyOscilloscope.OscilloscopeChannels.Length)
+				if (channelIndex >= ProjectLibrary.MyOscilloscope.OscilloscopeChannels.Length)
 				{
 					break;
 				}
@@ -346,7 +346,7 @@ namespace EvteLio
 					result = false;
 					break;
 				}
-				ProjectLibrary.MyOscilloscope.OscilloscopeChannels[num++] = oscilloscopeChannel;
+				ProjectLibrary.MyOscilloscope.OscilloscopeChannels[channelIndex++] = oscilloscopeChannel;
 			}
 			return result;
 		}
@@ -357,13 +357,13 @@ namespace EvteLio
 		/// </summary>
 		private static bool ReadOscilloscopeSearchValue(string n, out int v)
 		{
-			DataRow[] array = new DataRow[0];
+			DataRow[] rows = new DataRow[0];
 			bool result = false;
 			// n is put into the filter unescaped; the callers pass only fixed literal names.
-			array = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
-			if (array.Length == 1)
+			rows = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
+			if (rows.Length == 1)
 			{
-				v = Convert.ToInt32(array[0]["value"]);
+				v = Convert.ToInt32(rows[0]["value"]);
 				result = true;
 			}
 			else
@@ -381,12 +381,12 @@ namespace EvteLio
 		/// </summary>
 		private static bool ReadOscilloscopeChannelAttrOscilloscopeSearchValue(string n, ref ProjectLibrary.OscilloscopeChannel oc)
 		{
-			DataRow[] array = new DataRow[0];
-			bool flag = false;
-			array = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
-			if (array.Length == 1)
+			DataRow[] rows = new DataRow[0];
+			bool result = false;
+			rows = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
+			if (rows.Length == 1)
 			{
-				oc.name = Convert.ToString(array[0]["value"]);
+				oc.name = Convert.ToString(rows[0]["value"]);
 				string filterExpression = "";
 				if (ProjectLibrary.ectserver.DeviceIsElfOriented(ProjectLibrary.MyOscilloscope.DeviceFullName))
 				{
@@ -407,19 +407,19 @@ namespace EvteLio
 				}
 				if (ProjectLibrary.ectserver.ReadChannelAttributes(ProjectLibrary.MyOscilloscope.DeviceFullName, oc.name, ref oc.adress, ref oc.size, ref oc.signedtype, ref oc.floattype))
 				{
-					flag = true;
+					result = true;
 				}
 				else
 				{
-					flag = false;
+					result = false;
 				}
 			}
 			else
 			{
 				oc.name = "";
-				flag = false;
+				result = false;
 			}
-			return flag;
+			return result;
 		}
 
 		/// <summary>
