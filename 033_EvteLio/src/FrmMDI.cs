@@ -289,7 +289,7 @@ namespace EvteLio
 			// MainManuModuleIsNOTRunning returns false, extern_pending_notify_flag is set to 1.
 			if (!ProcessAndWindowModule.MainManuModuleIsNOTRunning())
 			{
-				ProjectLibrary.extern_pending_notify_flag = 1;
+				ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA;
 				this.isReady = true;
 			}
 			else
@@ -323,9 +323,9 @@ namespace EvteLio
 			
 			// A flag of 1, set above, is moved on to 2 once chart and grid initialisation has run.
 			// Any other value is left unchanged.
-			if (ProjectLibrary.extern_pending_notify_flag == 1)
+			if (ProjectLibrary.extern_pending_notify_flag == StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA)
 			{
-				ProjectLibrary.extern_pending_notify_flag = 2;
+				ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_2_ESAUDIBILE;
 			}
 			// The delegate is created once here and kept in updateCallback.
 			this.updateCallback = new UpdateCallback(this.StepProcessingProgress);
@@ -409,21 +409,21 @@ namespace EvteLio
 		/// Restores the grid panel width and expanded state that FrmMDI_FormClosing saved. Only the
 		/// width is replaced; the height is kept from the current size.
 		/// </summary>
-		private void FrmMDI_Load(object m, EventArgs o)
+		private void FrmMDI_Load(object sender, EventArgs e)
 		{
 			Size size = this.gridPanel.Size;
 			size.Width = Properties.Settings.Default.gridAndChartSliptter_SplitterDistance;
 			this.gridPanel.Size = size;
 			this.gridAndChartExpandableSplitter.Expanded = Properties.Settings.Default.gridPanelIsExpanded;
 		}
-		private void FrmMDI_FormClosing(object m, FormClosingEventArgs o)
+		private void FrmMDI_FormClosing(object sender, FormClosingEventArgs e)
 		{
 			
 			// Closing is refused while reloadOperationTimer is running. In that case nothing below
 			// runs, so neither layout nor settings are saved.
 			if (this.reloadOperationTimer.Enabled)
 			{
-				o.Cancel = true;
+				e.Cancel = true;
 				return;
 			}
 			
@@ -455,10 +455,10 @@ namespace EvteLio
 			this.DeviceList.Text = "";
 			this.DeviceList.Items.Clear();
 			this.DeviceList.Text = "";
-			var text = ProjectLibrary.EvmeLorObj.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim().ToUpper();
+			var registryDeviceBaseName = ProjectLibrary.EvmeLorObj.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim().ToUpper();
 			// The device saved under OscilloscopeConfiguration/DeviceBaseName is looked up, with
 			// the registry device name, trimmed and upper-cased, as the default value.
-			var deviceFromSettings = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", text).settingValue;
+			var deviceFromSettings = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", registryDeviceBaseName).settingValue;
             var ecttoolApp = ProjectLibrary.MyRemotableInterface;
 			var excludeAlertConditions = ProjectLibrary.MyAlterParameter;
 			ProjectLibrary.EvmeLorObj.LoadDeviceList(this, ecttoolApp, excludeAlertConditions, "ECT Oscilloscope", false, false, true);
@@ -469,9 +469,9 @@ namespace EvteLio
 				// and Main is true. Rows with a positive ChildrenCount are skipped.
 				if (System.Convert.ToInt32(dataTable.Rows[i]["ChildrenCount"]) == 0 || (System.Convert.ToInt32(dataTable.Rows[i]["ChildrenCount"]) < 0 && System.Convert.ToBoolean(dataTable.Rows[i]["Main"])))
 				{
-					var text2 = System.Convert.ToString(dataTable.Rows[i]["DeviceName"]);
-					var text3 = System.Convert.ToString(dataTable.Rows[i]["Description"]);
-					if (text2 != "")
+					var deviceName = System.Convert.ToString(dataTable.Rows[i]["DeviceName"]);
+					var description = System.Convert.ToString(dataTable.Rows[i]["Description"]);
+					if (deviceName != "")
 					{
 						// The DtbHaOscilloscopio check uses OriginalDeviceIndex, not the loop
 						// index i, because ExpandWithMultiDevice can produce a table whose rows do
@@ -479,12 +479,12 @@ namespace EvteLio
 						var submatrixIndex = System.Convert.ToInt32(dataTable.Rows[i]["OriginalDeviceIndex"]);
 						if (ProjectLibrary.EvmeLorObj.DtbHaOscilloscopio(submatrixIndex))
 						{
-							this.DeviceList.Items.Add(text2);
+							this.DeviceList.Items.Add(deviceName);
 							// Names are compared trimmed and case-insensitively. If several rows
 							// match, the last one wins.
-							if (text2.ToUpper().Trim() == deviceFromSettings.ToUpper().Trim())
+							if (deviceName.ToUpper().Trim() == deviceFromSettings.ToUpper().Trim())
 							{
-								this.DeviceList.Text = text2;
+								this.DeviceList.Text = deviceName;
 							}
 						}
 					}

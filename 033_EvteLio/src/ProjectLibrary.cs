@@ -68,28 +68,28 @@ namespace EvteLio
 		/// </summary>
 		public static bool ApriComunicazione()
 		{
-			bool flag;
+			bool connected;
 			if (ProjectLibrary.ectserver == null)
 			{
 				ProjectLibrary.ectserver = new ECT(false, false, true);
-				flag = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
+				connected = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
 			}
 			else
 			{
-				flag = ProjectLibrary.ectserver.IsConnectedToECServer(true);
-				if (!flag)
+				connected = ProjectLibrary.ectserver.IsConnectedToECServer(true);
+				if (!connected)
 				{
 					// The reconnect path builds ECT with a single argument, unlike the
 					// three-argument form used on first connect.
 					ProjectLibrary.ectserver = new ECT(false);
-					flag = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
+					connected = ProjectLibrary.ectserver.ConnectECServer(ProjectLibrary.EctIP(), "");
 				}
 			}
-			if (!flag)
+			if (!connected)
 			{
 				ProjectLibrary.OscilloscopeErrorList.Add(ProjectLibrary.OscilloscopeError.UnableToConnectToCommunicationServer);
 			}
-			return flag;
+			return connected;
 		}
 
 		/// <summary>
@@ -152,33 +152,33 @@ namespace EvteLio
 				ds = null;
 				return MsgBoxResult.No;
 			}
-			string text = ProjectLibrary.EvmeLorObj.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(pureDeviceName);
+			string deviceBaseName = ProjectLibrary.EvmeLorObj.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(pureDeviceName);
 			// The full device name is the file name of the device description without its
 			// extension. It is the key used for every later server call.
-			string text2 = Path.GetFileNameWithoutExtension(ProjectLibrary.EvmeLorObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(pureDeviceName));
+			string deviceFullName = Path.GetFileNameWithoutExtension(ProjectLibrary.EvmeLorObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(pureDeviceName));
 			string device_Description = ProjectLibrary.EvmeLorObj.GetDevice_Description(device_MainIndex);
 			int device_ToEcu_App_EFI_Id = ProjectLibrary.EvmeLorObj.GetDevice_ToEcu_App_EFI_Id(device_MainIndex);
 			long deviceNameTableIdent = 0L;
 			// Reading the static table address is the first exchange with the device itself, so
 			// its failure is reported as a device communication error rather than a server error.
-			if (!ProjectLibrary.ectserver.ReadStaticTableAddress(text2, ref deviceNameTableIdent))
+			if (!ProjectLibrary.ectserver.ReadStaticTableAddress(deviceFullName, ref deviceNameTableIdent))
 			{
 				ProjectLibrary.OscilloscopeErrorList.Add(ProjectLibrary.OscilloscopeError.UnableToCommunicateWithTheDevice);
 				ds = null;
 				return MsgBoxResult.No;
 			}
-			ProjectLibrary.MyOscilloscope.DeviceBaseName = text;
-			ProjectLibrary.MyOscilloscope.DeviceFullName = text2;
+			ProjectLibrary.MyOscilloscope.DeviceBaseName = deviceBaseName;
+			ProjectLibrary.MyOscilloscope.DeviceFullName = deviceFullName;
 			ProjectLibrary.MyOscilloscope.deviceDescription = device_Description;
 			ProjectLibrary.MyOscilloscope.deviceEFIID = device_ToEcu_App_EFI_Id;
 			// Copy detaches the table from ds, so the object keeps its data after ds is released.
 			ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable = ds.Tables["Channels"].Copy();
-			string text3 = "";
-			ProjectLibrary.ectserver.GetGainAndOffsetScalingListXML(ProjectLibrary.MyOscilloscope.DeviceFullName, ref text3);
-			StringReader textReader = new StringReader(text3);
+			string scalingListXml = "";
+			ProjectLibrary.ectserver.GetGainAndOffsetScalingListXML(ProjectLibrary.MyOscilloscope.DeviceFullName, ref scalingListXml);
+			StringReader textReader = new StringReader(scalingListXml);
 			// An empty scaling reply leaves currentEctDeviceScalingTable null; code that reads
 			// scalings must allow for that.
-			if (text3 != "")
+			if (scalingListXml != "")
 			{
 				DataSet dataSet = new DataSet();
 				dataSet.ReadXml(textReader);
@@ -221,10 +221,10 @@ namespace EvteLio
 			ProjectLibrary.MyOscilloscope.DeviceIsCorrectAndCommunicationIsWorking = true;
 			// Persisted only after all checks pass, so a device that fails validation is never
 			// remembered as the last choice.
-			ProjectLibrary.EvmeLorObj.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(text);
-			ProjectLibrary.EvmeLorObj.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(text2);
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceBaseName", new JalroTec(text));
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceFullName", new JalroTec(text2));
+			ProjectLibrary.EvmeLorObj.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(deviceBaseName);
+			ProjectLibrary.EvmeLorObj.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(deviceFullName);
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceBaseName", new JalroTec(deviceBaseName));
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DeviceFullName", new JalroTec(deviceFullName));
 			ds = null;
 			return MsgBoxResult.Yes;
 		}
@@ -312,18 +312,18 @@ namespace EvteLio
 		private static bool ReadOscilloscopeChannels()
 		{
 			bool result = false;
-			DataRow[] array = ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable.Select("Oscilloscope = true");
-			if (array.Length != 0)
+			DataRow[] channelRows = ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable.Select("Oscilloscope = true");
+			if (channelRows.Length != 0)
 			{
 				result = true;
 			}
-			Array.Resize<ProjectLibrary.OscilloscopeChannel>(ref ProjectLibrary.MyOscilloscope.OscilloscopeChannels, array.Length);
-			int num = 0;
-			foreach (DataRow dataRow in array)
+			Array.Resize<ProjectLibrary.OscilloscopeChannel>(ref ProjectLibrary.MyOscilloscope.OscilloscopeChannels, channelRows.Length);
+			int channelIndex = 0;
+			foreach (DataRow dataRow in channelRows)
 			{
 				// The array length equals the row count, so this never triggers; it only guards
 				// the index.
-				if (num >= ProjectLibrary.MyOscilloscope.OscilloscopeChannels.Length)
+				if (channelIndex >= ProjectLibrary.MyOscilloscope.OscilloscopeChannels.Length)
 				{
 					break;
 				}
@@ -346,7 +346,7 @@ namespace EvteLio
 					result = false;
 					break;
 				}
-				ProjectLibrary.MyOscilloscope.OscilloscopeChannels[num++] = oscilloscopeChannel;
+				ProjectLibrary.MyOscilloscope.OscilloscopeChannels[channelIndex++] = oscilloscopeChannel;
 			}
 			return result;
 		}
@@ -357,13 +357,13 @@ namespace EvteLio
 		/// </summary>
 		private static bool ReadOscilloscopeSearchValue(string n, out int v)
 		{
-			DataRow[] array = new DataRow[0];
+			DataRow[] rows = new DataRow[0];
 			bool result = false;
 			// n is put into the filter unescaped; the callers pass only fixed literal names.
-			array = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
-			if (array.Length == 1)
+			rows = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
+			if (rows.Length == 1)
 			{
-				v = Convert.ToInt32(array[0]["value"]);
+				v = Convert.ToInt32(rows[0]["value"]);
 				result = true;
 			}
 			else
@@ -381,12 +381,12 @@ namespace EvteLio
 		/// </summary>
 		private static bool ReadOscilloscopeChannelAttrOscilloscopeSearchValue(string n, ref ProjectLibrary.OscilloscopeChannel oc)
 		{
-			DataRow[] array = new DataRow[0];
-			bool flag = false;
-			array = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
-			if (array.Length == 1)
+			DataRow[] rows = new DataRow[0];
+			bool result = false;
+			rows = ProjectLibrary.MyOscilloscope.currentEctDeviceOscilloscopeTable.Select("Name = '" + n + "'");
+			if (rows.Length == 1)
 			{
-				oc.name = Convert.ToString(array[0]["value"]);
+				oc.name = Convert.ToString(rows[0]["value"]);
 				string filterExpression = "";
 				if (ProjectLibrary.ectserver.DeviceIsElfOriented(ProjectLibrary.MyOscilloscope.DeviceFullName))
 				{
@@ -407,19 +407,19 @@ namespace EvteLio
 				}
 				if (ProjectLibrary.ectserver.ReadChannelAttributes(ProjectLibrary.MyOscilloscope.DeviceFullName, oc.name, ref oc.adress, ref oc.size, ref oc.signedtype, ref oc.floattype))
 				{
-					flag = true;
+					result = true;
 				}
 				else
 				{
-					flag = false;
+					result = false;
 				}
 			}
 			else
 			{
 				oc.name = "";
-				flag = false;
+				result = false;
 			}
-			return flag;
+			return result;
 		}
 
 		/// <summary>
@@ -601,7 +601,7 @@ namespace EvteLio
 
 		public static string MyVersion = "";
 
-		public static int extern_pending_notify_flag = 0;
+		public static int extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_0_AZZERATA;
 
 		public static bool extern_pending_windowstate_received = false;
 

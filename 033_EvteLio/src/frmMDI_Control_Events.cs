@@ -11,15 +11,15 @@ namespace EvteLio
     public partial class MainForm : Form
     {
         //-----------------------------------------------------------
-        private void prcmbSDDFim()
+        private void UpdateToolbarEnabledState()
         {
             // Every control here needs both a chosen device and a loaded oscilloscope
             // configuration. If either is missing, they are all disabled.
             if (ProjectLibrary.deviceIsSet && ProjectLibrary.oscilloscopeConfigurationIsLoaded)
             {
-                cscmbSDD.Enabled = true;
-                ESCmbSDD.Enabled = true;
-                SDI3Imb.Enabled = true;
+                BasePeriodMultiplier.Enabled = true;
+                DataPercentage.Enabled = true;
+                DataPercentageAfterTrigger.Enabled = true;
 
                 // Start is allowed only for 1 to MaximumChannelCount selected channels. With a
                 // maximum of 8, selecting 0 or 9 channels disables both start buttons.
@@ -35,29 +35,29 @@ namespace EvteLio
                     // Refresh repaints the label and grid at once instead of waiting for the next
                     // paint cycle.
                     tooManyChannelsLabel.Refresh();
-                    Super_Grid3mb1.Refresh();
+                    activationBar.Refresh();
                 }
                 else
                 {
                     tooManyChannelsLabel.Text = "";
                     tooManyChannelsLabel.Visible = false;
                     tooManyChannelsLabel.Refresh();
-                    Super_Grid3mb1.Refresh();
+                    activationBar.Refresh();
                 }
-                retrieveMDFBtn.Enabled = true;
-                retrieveMDFFromBoardBtn.Enabled = true;
-                exportToAscii.Enabled = true;
+                TriggerType.Enabled = true;
+                TriggerChannelNameList.Enabled = true;
+                TriggerChannelValue.Enabled = true;
             }
             else
             {
-                cscmbSDD.Enabled = false;
-                ESCmbSDD.Enabled = false;
-                SDI3Imb.Enabled = false;
+                BasePeriodMultiplier.Enabled = false;
+                DataPercentage.Enabled = false;
+                DataPercentageAfterTrigger.Enabled = false;
                 startBtn.Enabled = false;
                 startStopButton.Enabled = false;
-                retrieveMDFBtn.Enabled = false;
-                retrieveMDFFromBoardBtn.Enabled = false;
-                exportToAscii.Enabled = false;
+                TriggerType.Enabled = false;
+                TriggerChannelNameList.Enabled = false;
+                TriggerChannelValue.Enabled = false;
             }
         }
         //-----------------------------------------------------------
@@ -76,19 +76,19 @@ namespace EvteLio
         {
             // Only the enable and autoscale columns rebuild the list. The grid is disabled
             // meanwhile, so no cell can change mid-update.
-            if (Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
+            if (channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
             {
-                this.Super_Grid2mb1.Enabled = false;
+                this.channelEnablingGrid.Enabled = false;
                 updateOscilloscopeXAList();
-                this.Super_Grid2mb1.Enabled = true;
+                this.channelEnablingGrid.Enabled = true;
             }
-            if (Super_Grid2mb1.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
+            if (channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
             {
                 updateGridXLAfterEnableChannel();
             }
             // Any cell change invalidates the second grid. Its rows are cleared and its update
             // button stays off until it is built again.
-            Super_Grid2mb2.PrimaryGrid.Rows.Clear();
+            history.PrimaryGrid.Rows.Clear();
             btnUpdateConfiguration2.Enabled = false;
         }
         //---------------------------------------------------------
@@ -148,14 +148,14 @@ namespace EvteLio
             // The device gets the trigger first, then period and buffer usage, then the channel
             // list. A failed trigger stops the sequence before anything else is sent. With no
             // selection, a SelectedIndex of -1 casts to byte 255.
-            if (!ProjectLibrary.MyOscilloscope.SendTrigger(retrieveMDFFromBoardBtn.Text, (byte)retrieveMDFBtn.SelectedIndex, exportToAscii.Text))
+            if (!ProjectLibrary.MyOscilloscope.SendTrigger(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text))
             {
                 ProjectLibrary.ShowErrors(this);
                 return;
             }
             // Convert.ToInt32 throws on empty or non-integer text in any of the three combos, so
             // they must hold whole numbers before Start is pressed.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(cscmbSDD.Text), Convert.ToInt32(ESCmbSDD.Text), Convert.ToInt32(SDI3Imb.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text));
             
             // reportOperatioExeqution runs only after the channel list was accepted. Otherwise the
             // collected errors are shown.

@@ -56,17 +56,17 @@ namespace EvteLio
                 text += "<channellist>";
                 foreach (DataRow dataRow in ProjectLibrary.ActiveConfigurationChannelTable.Rows)
                 {
-                    // TryGetValue leaves flag false for a channel missing from autoMinMaxByChannel, so
+                    // TryGetValue leaves autoScale false for a channel missing from autoMinMaxByChannel, so
                     // that channel is saved with autoscale False.
-                    string text2 = (string)dataRow["Name"];
-                    bool flag;
-                    autoMinMaxByChannel.TryGetValue(text2, out flag);
+                    string channelName = (string)dataRow["Name"];
+                    bool autoScale;
+                    autoMinMaxByChannel.TryGetValue(channelName, out autoScale);
                     text += "<channel>";
                     text += "<name>";
-                    text += text2;
+                    text += channelName;
                     text += "</name>";
                     text += "<autoscale>";
-                    text += flag.ToString();
+                    text += autoScale.ToString();
                     text += "</autoscale>";
                     text += "</channel>";
                 }
@@ -93,12 +93,12 @@ namespace EvteLio
                 {
                     // A negative stored index is clamped to 0. Values above the item count are not
                     // clamped.
-                    int num = Convert.ToInt32(text);
-                    if (num < 0)
+                    int triggerType = Convert.ToInt32(text);
+                    if (triggerType < 0)
                     {
-                        num = 0;
+                        triggerType = 0;
                     }
-                    TriggerType.SelectedIndex = num;
+                    TriggerType.SelectedIndex = triggerType;
                 }
                 else
                 {
@@ -129,19 +129,19 @@ namespace EvteLio
                         dataSet.ReadXml(XmlReader.Create(new StringReader(text)));
                         foreach (DataRow dataRow in dataSet.Tables["channel"].Rows)
                         {
-                            string text2 = Convert.ToString(dataRow["name"]);
+                            string channelName = Convert.ToString(dataRow["name"]);
                             // bool.ToString writes "True" or "False", so the comparison lowercases
                             // the text first.
-                            bool flag = Convert.ToString(dataRow["autoscale"]).ToLower() == "true";
+                            bool autoScale = Convert.ToString(dataRow["autoscale"]).ToLower() == "true";
                             // Listed channels are switched on with their saved autoscale. Rows not
                             // in the list are not cleared here, and a name that matches no row is
                             // ignored.
-                            foreach (GridRow gridRow in ((GridContainer)channelEnablingGrid.PrimaryGrid).Rows)
+                            foreach (GridRow gridRow in channelEnablingGrid.PrimaryGrid.Rows)
                             {
-                                if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == text2)
+                                if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == channelName)
                                 {
                                     gridRow.Cells["EnabledChannel"].Value = true;
-                                    gridRow.Cells["AutoScale"].Value = flag;
+                                    gridRow.Cells["AutoScale"].Value = autoScale;
                                 }
                             }
                         }
@@ -175,20 +175,20 @@ namespace EvteLio
             // trigger, period, buffer or channel settings differ from the ECU's.
             if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
             {
-                string s = "";
-                ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref s);
-                // If the read leaves s empty or non-numeric, the conversion throws, num stays 0,
+                string recordingStatus = "";
+                ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref recordingStatus);
+                // If the read leaves recordingStatus empty or non-numeric, the conversion throws, status stays 0,
                 // and the recording counts as not ready.
-                int num = 0;
+                int status = 0;
                 try
                 {
-                    num = Convert.ToInt32(s);
+                    status = Convert.ToInt32(recordingStatus);
                 }
                 catch
                 {
                 }
                 // Only a status value above 3 counts as a finished recording that can be shown.
-                if (num > 3)
+                if (status > 3)
                 {
                     ReloadDataButton.Enabled = true;
                     return true;
@@ -205,38 +205,38 @@ namespace EvteLio
             elapsedTimer.Start();
             ReadAcquiredRecord();
         }
-        private void ShowOscillogram_Click(object m, EventArgs o)
+        private void ShowOscillogram_Click(object sender, EventArgs e)
         {
             if (CheckOscillogramAvailable())
             {
                 StartRedraw();
             }
         }
-        private void BasePeriodMultiplier_Changed(object m, EventArgs o)
+        private void BasePeriodMultiplier_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void DataPercentage_Changed(object m, EventArgs o)
+        private void DataPercentage_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void DataPercentageAfterTrigger_Changed(object m, EventArgs o)
+        private void DataPercentageAfterTrigger_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerType_Changed(object m, EventArgs o)
+        private void TriggerType_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerChannelName_Changed(object m, EventArgs o)
+        private void TriggerChannelName_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void TriggerChannelValue_Changed(object m, EventArgs o)
+        private void TriggerChannelValue_Changed(object sender, EventArgs e)
         {
             CheckOscillogramAvailable();
         }
-        private void SaveToMDFFile_Click(object m, EventArgs o)
+        private void SaveToMDFFile_Click(object sender, EventArgs e)
         {
             FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
             {
@@ -253,7 +253,7 @@ namespace EvteLio
 
             SaveDataToFile("MDF", folderBrowserDialog.SelectedPath);
         }
-        private void SaveToCSVFile_Click(object m, EventArgs o)
+        private void SaveToCSVFile_Click(object sender, EventArgs e)
         {
             FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
             {
@@ -350,10 +350,10 @@ namespace EvteLio
                 this.Enabled = true;
             }
         }
-        private void SelectVisibleRange_Click(object m, EventArgs o)
+        private void SelectVisibleRange_Click(object sender, EventArgs e)
         {
         }
-        private void FileNamePrefix_TextChanged(object m, EventArgs o)
+        private void FileNamePrefix_TextChanged(object sender, EventArgs e)
         {
             // Assigning Text moves the caret, so the caret position is saved and restored. Setting
             // Text raises this handler again, but that second pass finds nothing left to strip.
@@ -373,14 +373,14 @@ namespace EvteLio
             // becomes "abc".
             return string.Concat(name.Split(Path.GetInvalidFileNameChars()));
         }
-        private void TimerExternalControl_Tick(object m, EventArgs o)
+        private void TimerExternalControl_Tick(object sender, EventArgs e)
         {
             // WndProc sets this flag to 1. State 2 sends the notification once and moves to 3, so
             // it is never sent twice.
-            if (ProjectLibrary.extern_pending_notify_flag == 2)
+            if (ProjectLibrary.extern_pending_notify_flag == StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_2_ESAUDIBILE)
             {
                 Send_Message_To_ECTDN_MAINMENU_MSG_MANAGER(1);
-                ProjectLibrary.extern_pending_notify_flag = 3;
+                ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_3_EFFETTUATA;
             }
             // Quitting waits until this is the only open form, so an open dialog delays the close
             // to a later tick. The timer is stopped so Close is not re-entered, and it restarts
@@ -485,7 +485,7 @@ namespace EvteLio
             if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_NOTIFY_REQUEST())
             {
                 MessageModule.SendDebugMessage(9, "WM notify request");
-                ProjectLibrary.extern_pending_notify_flag = 1;
+                ProjectLibrary.extern_pending_notify_flag = StaticWindowsMessageClass.RICHIESTA_PENDENTE_DI_NOTIFICA_PRESENZA_1_IMPOSTATA;
 
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_LANGUAGE())
@@ -623,11 +623,11 @@ namespace EvteLio
 
             base.WndProc(ref m);
         }
-        private void FrmMDI_Paint(object m, PaintEventArgs o)
+        private void FrmMDI_Paint(object sender, PaintEventArgs e)
         {
             isPainted = true;
         }
-        private void FrmMDI_Closed(object m, EventArgs o)
+        private void FrmMDI_Closed(object sender, EventArgs e)
         {
         }
         /// <summary>

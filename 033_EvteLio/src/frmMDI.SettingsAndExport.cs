@@ -24,14 +24,14 @@ namespace EvteLio
     {
       // Store Oscilloscope settings.
       //
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(bZOmZBgCq5k.Text));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(kJomZnAY7m1.Text));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(y01mZ3BjEd4.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(BasePeriodMultiplier.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(DataPercentage.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(DataPercentageAfterTrigger.Text));
 
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(mb6mZletr3P.SelectedIndex));
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(cccmZbtMxqK.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(TriggerType.SelectedIndex));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(TriggerChannelNameList.Text));
 
-      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(FdkmZrZxAlq.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(TriggerChannelValue.Text));
 
       // The channel list stays empty when there is no active channel table or it has no rows. The
       // restore code relies on this to skip parsing.
@@ -45,7 +45,7 @@ namespace EvteLio
           String channelname = (String)rw["Name"];
           bool autoscale;
           // A channel with no autoscale entry leaves autoscale at false.
-          wuimrN0DkAJ.TryGetValue(channelname, out autoscale);
+          autoMinMaxByChannel.TryGetValue(channelname, out autoscale);
 
           channellist += "<channel>";
           channellist += "<name>";
@@ -72,7 +72,7 @@ namespace EvteLio
       
       // Settings are restored only when the stored device base name matches the one shown,
       // ignoring case. Otherwise every control keeps its current value.
-      if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() != Q0dmZVZXO59.Text.ToUpper()) 
+      if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() != DeviceList.Text.ToUpper()) 
         { settingGood = false; }
       
       if (settingGood) 
@@ -83,10 +83,10 @@ namespace EvteLio
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentage", "").settingValue;
         // An empty stored value leaves the current text unchanged, so a first run keeps the
         // defaults.
-        kJomZnAY7m1.Text = string.IsNullOrEmpty(value) == true ? kJomZnAY7m1.Text : value;
+        DataPercentage.Text = string.IsNullOrEmpty(value) == true ? DataPercentage.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
-        y01mZ3BjEd4.Text = string.IsNullOrEmpty(value) == true ? y01mZ3BjEd4.Text : value;
+        DataPercentageAfterTrigger.Text = string.IsNullOrEmpty(value) == true ? DataPercentageAfterTrigger.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerType", "").settingValue;
         if (String.IsNullOrEmpty(value) == false)
@@ -94,27 +94,27 @@ namespace EvteLio
             // A non-numeric stored value throws here. A negative index is clamped to 0.
             int triggerType = Convert.ToInt32(value);
             if (triggerType < 0) { triggerType = 0; }
-            mb6mZletr3P.SelectedIndex = triggerType;
+            TriggerType.SelectedIndex = triggerType;
         }
         else
         {
-            mb6mZletr3P.SelectedIndex = 0;
+            TriggerType.SelectedIndex = 0;
         }
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
         // The saved trigger channel is used only if the device still offers it. Otherwise the
         // first entry is used, and an empty list leaves the text as it is.
-        if (cccmZbtMxqK.Items.Contains(value))
+        if (TriggerChannelNameList.Items.Contains(value))
         {
-            cccmZbtMxqK.Text = value;
+            TriggerChannelNameList.Text = value;
         }
-        else if (cccmZbtMxqK.Items.Count > 0)
+        else if (TriggerChannelNameList.Items.Count > 0)
         {
-            cccmZbtMxqK.Text = cccmZbtMxqK.Items[0].ToString();
+            TriggerChannelNameList.Text = TriggerChannelNameList.Items[0].ToString();
         }
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
-        FdkmZrZxAlq.Text = string.IsNullOrEmpty(value) == true ? FdkmZrZxAlq.Text : value;
+        TriggerChannelValue.Text = string.IsNullOrEmpty(value) == true ? TriggerChannelValue.Text : value;
 
         value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "EnabledChannels", "").settingValue;
         // The value is parsed only when it looks like a saved channel list. The stored value is
@@ -134,7 +134,7 @@ namespace EvteLio
                 // The stored value comes from bool.ToString(), which writes "True", so the
                 // comparison lowercases it first.
                 bool channelautoscale = Convert.ToString(dr["autoscale"]).ToLower() == "true";
-                foreach (GridRow row in BQ7mZLhJat2.PrimaryGrid.Rows)
+                foreach (GridRow row in channelEnablingGrid.PrimaryGrid.Rows)
                 {
                   if (Convert.ToString(row.Cells["ChannelName"].Value) == channelname)
                   {
@@ -162,16 +162,16 @@ namespace EvteLio
     private void StepProgressBar()
     {
       // The value counts 0 to 100 and then wraps. For example, 99 becomes 100 and then 0.
-      if (surmc3Kgipm.Value == 100)
+      if (downloadingProgressCircle.Value == 100)
       {
-        surmc3Kgipm.Value = 0;
+        downloadingProgressCircle.Value = 0;
       }
       else
       {
-        surmc3Kgipm.Value += 1;
+        downloadingProgressCircle.Value += 1;
       }
       // Refresh repaints immediately, so progress shows even while this thread is busy.
-      surmc3Kgipm.Refresh();
+      downloadingProgressCircle.Refresh();
     }
 
     /// <summary>
@@ -182,8 +182,8 @@ namespace EvteLio
     {
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
       // acquired channels. The recording status is read only when all three match.
-      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
-        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(bZOmZBgCq5k.Text), Convert.ToInt32(kJomZnAY7m1.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
+      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text)
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
         string recordingStatus = "";
@@ -200,11 +200,11 @@ namespace EvteLio
         // Logging is allowed only when the device reports a recording status above 3.
         if (status > 3)
         {
-          cZbmcvFoLiN.Enabled = true;
+          ReloadDataButton.Enabled = true;
           return true;
         }
       }
-      cZbmcvFoLiN.Enabled = false;
+      ReloadDataButton.Enabled = false;
       return false;
     }
 
@@ -215,9 +215,9 @@ namespace EvteLio
     {
       // A new stopwatch each time means elapsed time counts from this start, not from an earlier
       // run.
-      jQemrIggoWe = new Stopwatch();
-      jQemrIggoWe.Start();
-      mAJmrDSLo4l();
+      elapsedTimer = new Stopwatch();
+      elapsedTimer.Start();
+      ReadAcquiredRecord();
     }
 
     private void startLoggingButtonItem_Click(object sender, EventArgs e)
@@ -308,7 +308,7 @@ namespace EvteLio
     private void ExportAllRecordings(string format, string directory)
     {
       // Export runs only while that control is disabled.
-      if (!pZTmZ2kr6R0.Enabled)
+      if (!reloadOperationTimer.Enabled)
       {
         // The form is disabled during the loop so user input cannot change the selection or the
         // loaded recording.
@@ -317,27 +317,27 @@ namespace EvteLio
         // The selected row is taken from the active row, or else from the active cell. It stays -1
         // when nothing is selected, and then nothing is reloaded afterwards.
         int activeIndex = -1;
-        if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
+        if (history.PrimaryGrid.ActiveRow != null)
         {
-          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
+          activeIndex = history.PrimaryGrid.ActiveRow.Index;
         }
-        else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
+        else if (history.PrimaryGrid.ActiveCell != null)
         {
-          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+          activeIndex = history.PrimaryGrid.ActiveCell.RowIndex;
         }
 
-        for (int i = 0; i < sbumcgVGOK2.PrimaryGrid.Rows.Count; i++)
+        for (int i = 0; i < history.PrimaryGrid.Rows.Count; i++)
         {
           // Each recording has its own try block, so one failed load or write does not stop the
           // remaining exports.
           try
           {
-            MainForm.wtYbPLm6YdRlrfLShFFx recording = kM6mr7ESv1o[i];
+            MainForm.AcquisitionRecord recording = records[i];
             // The recording must be loaded before exporting, because the export writes whatever
             // the chart currently holds.
-            ARamr8rZRSo(recording);
+            ShowRecord(recording);
             // The name is the stored prefix followed by the row's cell text.
-            string fileName = Settings.Default.filePrefix + (string)((GridRow)sbumcgVGOK2.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
+            string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[DateAndTime].Value;
             switch (format)
             {
               case "MDF":
@@ -346,14 +346,14 @@ namespace EvteLio
                 // 10_15.MDF".
                 fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF";
                 string mdfPath = Path.Combine(directory, fileName);
-                tLsmZhMqvqg.ExportToMDFFile(mdfPath, true);
+                chart.ExportToMDFFile(mdfPath, true);
                 break;
               case "CSV":
                 // The CSV export uses the same sanitising as the MDF export so both formats
                 // produce matching base names.
                 fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".CSV";
                 string csvPath = Path.Combine(directory, fileName);
-                tLsmZhMqvqg.ExportToCSVFile(kavmcSUY5px.Checked, csvPath, true);
+                chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, csvPath, true);
                 break;
             }
           }
@@ -367,8 +367,8 @@ namespace EvteLio
         // export.
         if (activeIndex > -1)
         {
-          MainForm.wtYbPLm6YdRlrfLShFFx activeRecording = kM6mr7ESv1o[activeIndex];
-          ARamr8rZRSo(activeRecording);
+          MainForm.AcquisitionRecord activeRecording = records[activeIndex];
+          ShowRecord(activeRecording);
         }
 
         this.Enabled = true;
@@ -386,10 +386,10 @@ namespace EvteLio
     {
       // Assigning Text resets the caret, so its position is saved and put back. The assignment
       // raises this handler again, and that second pass leaves the text unchanged.
-      int selectionStart = fRjmcuc5eUn.SelectionStart;
-      fRjmcuc5eUn.Text = RemoveInvalidFileNameChars(fRjmcuc5eUn.Text);
-      fRjmcuc5eUn.SelectionStart = selectionStart;
-      Settings.Default.filePrefix = fRjmcuc5eUn.Text;
+      int selectionStart = PrefixBox.SelectionStart;
+      PrefixBox.Text = RemoveInvalidFileNameChars(PrefixBox.Text);
+      PrefixBox.SelectionStart = selectionStart;
+      Settings.Default.filePrefix = PrefixBox.Text;
       // The prefix is saved on every keystroke, so the export uses it even if the window is closed
       // without confirming.
       Settings.Default.Save();

@@ -18,12 +18,12 @@ namespace EvteLio
     {
         private void ExportCsvMenuItem_Click(object sender, EventArgs e)
         {
-            tLsmZhMqvqg.ExportToCSVFile(kavmcSUY5px.Checked, "", false);
+            chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, "", false);
         }
 
         private void ExportImageMenuItem_Click(object sender, EventArgs e)
         {
-            tLsmZhMqvqg.ExportImage();
+            chart.ExportImage();
         }
 
         private void Panel_Paint(object sender, PaintEventArgs e)
@@ -38,7 +38,7 @@ namespace EvteLio
                 case Keys.O:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.ResetFullView(tLsmZhMqvqg.GetSideCount() == 2);
+                        chart.ResetFullView(chart.GetSideCount() == 2);
                     }
 
                     break;
@@ -46,13 +46,13 @@ namespace EvteLio
                 case Keys.R:
                     if (e.Control)
                     {
-                        if (tLsmZhMqvqg.GetCursorsCount() == 1)
+                        if (chart.GetCursorsCount() == 1)
                         {
-                            VEJmb6FT3Al();
+                            SetDualCursorMode();
                         }
-                        else if (tLsmZhMqvqg.GetCursorsCount() == 2)
+                        else if (chart.GetCursorsCount() == 2)
                         {
-                            efvmbJutAsq();
+                            SetSingleCursorMode();
                         }
                     }
 
@@ -61,25 +61,25 @@ namespace EvteLio
                 case Keys.V:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.ChangeVisibilityOfSelectedChannels();
+                        chart.ChangeVisibilityOfSelectedChannels();
                     }
 
                     break;
 
                 case Keys.F3:
-                    tLsmZhMqvqg.CercaTesto();
+                    chart.CercaTesto();
                     break;
 
                 case Keys.P:
                     if (e.Control)
-                        cVumbnbh5qX();
+                        UndoLastZoom();
                     break;
 
                 case Keys.D1:
                 case Keys.NumPad1:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(1);
+                        chart.MoveSelectedChannelsToSegment(1);
                     }
 
                     break;
@@ -88,7 +88,7 @@ namespace EvteLio
                 case Keys.NumPad2:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(2);
+                        chart.MoveSelectedChannelsToSegment(2);
                     }
 
                     break;
@@ -97,7 +97,7 @@ namespace EvteLio
                 case Keys.NumPad3:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(3);
+                        chart.MoveSelectedChannelsToSegment(3);
                     }
 
                     break;
@@ -106,7 +106,7 @@ namespace EvteLio
                 case Keys.NumPad4:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(4);
+                        chart.MoveSelectedChannelsToSegment(4);
                     }
 
                     break;
@@ -115,7 +115,7 @@ namespace EvteLio
                 case Keys.NumPad5:
                     if (e.Control)
                     {
-                        tLsmZhMqvqg.MoveSelectedChannelsToSegment(5);
+                        chart.MoveSelectedChannelsToSegment(5);
                     }
 
                     break;
@@ -131,9 +131,9 @@ namespace EvteLio
             ProjectLibrary.MyOscilloscope.SendStartCommand();
             while (!false)
             {
-                if (YMxmZ6aUjD0.CancellationPending)
+                if (downloadingBackgroundWorker.CancellationPending)
                 {
-                    HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                    captureState = CaptureState.Single_Termination;
                     break;
                 }
 
@@ -155,7 +155,7 @@ namespace EvteLio
                     break;
 
                 // UI updates must go through Invoke because this loop is off the UI thread.
-                Invoke(QpMmrC0Pbuj);
+                Invoke(updateCallback);
             }
         }
 
@@ -165,10 +165,10 @@ namespace EvteLio
         /// </summary>
         private void CaptureWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            if (HegmrqdUtEj == CvmwD3m6AhJ4iaWRxxxA.Single)
+            if (captureState == CaptureState.Single)
             {
                 FermaCaptureSingle();
-                HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.One;
+                captureState = CaptureState.One;
             }
         }
 
@@ -178,50 +178,50 @@ namespace EvteLio
         /// </summary>
         private void CaptureTimer_Tick(object sender, EventArgs e)
         {
-            if (Qybmr0n4NfR)
+            if (stopRequested)
             {
-                if (YMxmZ6aUjD0 != null)
+                if (downloadingBackgroundWorker != null)
                 {
-                    if (YMxmZ6aUjD0.IsBusy)
+                    if (downloadingBackgroundWorker.IsBusy)
                     {
-                        YMxmZ6aUjD0.CancelAsync();
+                        downloadingBackgroundWorker.CancelAsync();
                     }
                     else
                     {
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                        captureState = CaptureState.Single_Termination;
                     }
                 }
                 else
                 {
-                    HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                    captureState = CaptureState.Single_Termination;
                 }
             }
 
-            switch (HegmrqdUtEj)
+            switch (captureState)
             {
-                case CvmwD3m6AhJ4iaWRxxxA.One:
-                    // When WplmrlcpGNp is set only the first pass (counter 0) starts a recording;
+                case CaptureState.One:
+                    // When isRepeatMode is set only the first pass (counter 0) starts a recording;
                     // later ticks terminate, so Start yields a single acquisition.
-                    if (!WplmrlcpGNp || T5Wmr1pZLKW == 0)
+                    if (!isRepeatMode || runCount == 0)
                     {
-                        T5Wmr1pZLKW++;
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single;
-                        YMxmZ6aUjD0.RunWorkerAsync();
+                        runCount++;
+                        captureState = CaptureState.Single;
+                        downloadingBackgroundWorker.RunWorkerAsync();
                     }
                     else
                     {
-                        HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.Single_Termination;
+                        captureState = CaptureState.Single_Termination;
                     }
 
                     // Shows the most recent acquisition each tick while recording continues.
-                    if (kM6mr7ESv1o.Count > 0)
+                    if (records.Count > 0)
                     {
-                        recuperaDaLista(kM6mr7ESv1o[kM6mr7ESv1o.Count - 1]);
+                        recuperaDaLista(records[records.Count - 1]);
                     }
 
                     break;
 
-                case CvmwD3m6AhJ4iaWRxxxA.Single_Termination:
+                case CaptureState.Single_Termination:
 
                     EndCapture();
                     break;
@@ -234,35 +234,35 @@ namespace EvteLio
         /// </summary>
         private void BeginCapture()
         {
-            kM6mr7ESv1o = new List<wtYbPLm6YdRlrfLShFFx>();
-            sbumcgVGOK2.PrimaryGrid.Rows.Clear();
-            ((BaseItem) nmqmcC7qCeI).Enabled = false;
-            ((Control) BQ7mZLhJat2).Enabled = false;
-            ((BaseItem) Q0dmZVZXO59).Enabled = false;
-            ((BaseItem) wCwmcwLKfIg).Enabled = false;
-            ((BaseItem) bZOmZBgCq5k).Enabled = false;
-            ((BaseItem) kJomZnAY7m1).Enabled = false;
-            ((BaseItem) y01mZ3BjEd4).Enabled = false;
-            ((BaseItem) mb6mZletr3P).Enabled = false;
-            ((BaseItem) cccmZbtMxqK).Enabled = false;
-            ((BaseItem) FdkmZrZxAlq).Enabled = false;
+            records = new List<AcquisitionRecord>();
+            history.PrimaryGrid.Rows.Clear();
+            ((BaseItem) ExportItem).Enabled = false;
+            ((Control) channelEnablingGrid).Enabled = false;
+            ((BaseItem) DeviceList).Enabled = false;
+            ((BaseItem) RefreshButton).Enabled = false;
+            ((BaseItem) BasePeriodMultiplier).Enabled = false;
+            ((BaseItem) DataPercentage).Enabled = false;
+            ((BaseItem) DataPercentageAfterTrigger).Enabled = false;
+            ((BaseItem) TriggerType).Enabled = false;
+            ((BaseItem) TriggerChannelNameList).Enabled = false;
+            ((BaseItem) TriggerChannelValue).Enabled = false;
 
-            ((BaseItem) ENomcBwLFdN).Text = "0";
-            ((BaseItem) qP5mc5Lm737).Text = "0s";
-            IaumrsLwAd4 = 0;
+            ((BaseItem) labelCounter).Text = "0";
+            ((BaseItem) labelPeriod).Text = "0s";
+            recordCount = 0;
 
-            ((BaseItem) ENomcBwLFdN).Visible = true;
-            ((BaseItem) qP5mc5Lm737).Visible = true;
-            ((BaseItem) surmc3Kgipm).Visible = true;
+            ((BaseItem) labelCounter).Visible = true;
+            ((BaseItem) labelPeriod).Visible = true;
+            ((BaseItem) downloadingProgressCircle).Visible = true;
 
-            ((BaseItem)surmc3Kgipm).Refresh();
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
-            XCLmZCSrEd0.RecalcLayout();
-            XCLmZCSrEd0.Refresh();
+            activationBar.RecalcLayout();
+            activationBar.Refresh();
 
-            jQemrIggoWe = new Stopwatch();
-            jQemrIggoWe.Start();
-            pZTmZ2kr6R0.Enabled = true;
+            elapsedTimer = new Stopwatch();
+            elapsedTimer.Start();
+            reloadOperationTimer.Enabled = true;
         }
 
         /// <summary>
@@ -272,46 +272,46 @@ namespace EvteLio
         /// </summary>
         private void EndCapture()
         {
-            ((BaseItem) ENomcBwLFdN).Visible = false;
-            ((BaseItem) qP5mc5Lm737).Visible = false;
-            IaumrsLwAd4 = 0;
-            ((BaseItem) surmc3Kgipm).Visible = false;
-            ((BaseItem)surmc3Kgipm).Refresh();
-            XCLmZCSrEd0.RecalcLayout();
-            XCLmZCSrEd0.Refresh();
+            ((BaseItem) labelCounter).Visible = false;
+            ((BaseItem) labelPeriod).Visible = false;
+            recordCount = 0;
+            ((BaseItem) downloadingProgressCircle).Visible = false;
+            ((BaseItem)downloadingProgressCircle).Refresh();
+            activationBar.RecalcLayout();
+            activationBar.Refresh();
 
-            jQemrIggoWe.Stop();
+            elapsedTimer.Stop();
 
-            pZTmZ2kr6R0.Enabled = false;
-            ((Control) BQ7mZLhJat2).Enabled = true;
-            ((BaseItem) Q0dmZVZXO59).Enabled = true;
-            ((BaseItem) wCwmcwLKfIg).Enabled = true;
-            ((BaseItem) bZOmZBgCq5k).Enabled = true;
-            ((BaseItem) kJomZnAY7m1).Enabled = true;
-            ((BaseItem) y01mZ3BjEd4).Enabled = true;
-            ((BaseItem) mb6mZletr3P).Enabled = true;
-            ((BaseItem) cccmZbtMxqK).Enabled = true;
-            ((BaseItem) FdkmZrZxAlq).Enabled = true;
+            reloadOperationTimer.Enabled = false;
+            ((Control) channelEnablingGrid).Enabled = true;
+            ((BaseItem) DeviceList).Enabled = true;
+            ((BaseItem) RefreshButton).Enabled = true;
+            ((BaseItem) BasePeriodMultiplier).Enabled = true;
+            ((BaseItem) DataPercentage).Enabled = true;
+            ((BaseItem) DataPercentageAfterTrigger).Enabled = true;
+            ((BaseItem) TriggerType).Enabled = true;
+            ((BaseItem) TriggerChannelNameList).Enabled = true;
+            ((BaseItem) TriggerChannelValue).Enabled = true;
 
-            CD0mZMP6tEY.Symbol = "\uF04B";
-            ((BaseItem) CD0mZMP6tEY).Text = "Start";
-            HegmrqdUtEj = CvmwD3m6AhJ4iaWRxxxA.One;
-            Qybmr0n4NfR = false;
+            StartStopButton.Symbol = "\uF04B";
+            ((BaseItem) StartStopButton).Text = "Start";
+            captureState = CaptureState.One;
+            stopRequested = false;
 
-            if (kM6mr7ESv1o.Count > 0)
+            if (records.Count > 0)
             {
-                recuperaDaLista(kM6mr7ESv1o[kM6mr7ESv1o.Count - 1]);
+                recuperaDaLista(records[records.Count - 1]);
             }
 
             ProjectLibrary.MyOscilloscope.SendResetCommand();
 
-            A38mbOsqOhW();
+            UpdateChartStatusItems();
 
-            ((BaseItem) oRHmcKVPaF1).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+            ((BaseItem) SingleRunButton).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
                                                &&
                                                ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count <=
                                                ProjectLibrary.MyOscilloscope.MaximumChannelCount;
-            ((BaseItem) CD0mZMP6tEY).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+            ((BaseItem) StartStopButton).Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
                                                &&
                                                ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count <=
                                                ProjectLibrary.MyOscilloscope.MaximumChannelCount;
@@ -319,16 +319,16 @@ namespace EvteLio
 
         private void FermaCaptureSingle()
         {
-            wgUmrudopyh = true;
-            surmc3Kgipm.Value = 0;
-            ((BaseItem)surmc3Kgipm).Refresh();
+            isReadingData = true;
+            downloadingProgressCircle.Value = 0;
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
             CaricaDatiDaModuloHardware();
 
-            surmc3Kgipm.Value = 0;
-            ((BaseItem)surmc3Kgipm).Refresh();
+            downloadingProgressCircle.Value = 0;
+            ((BaseItem)downloadingProgressCircle).Refresh();
 
-            wgUmrudopyh = false;
+            isReadingData = false;
         }
 
         /// <summary>
@@ -399,11 +399,11 @@ namespace EvteLio
             // a product of 1000 gives 1 ms per sample and delta1 is then a rate of 1000 per
             // second. A zero product makes delta1 infinite.
             double delta =
-                (Convert.ToDouble(QSmmZ9fvrXT.Text) * Convert.ToDouble(bZOmZBgCq5k.Text)) /
+                (Convert.ToDouble(BasePeriod.Text) * Convert.ToDouble(BasePeriodMultiplier.Text)) /
                 1e6;
 
             double delta1 = 1.0 / delta;
-            var temp = new wtYbPLm6YdRlrfLShFFx(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count, length);
+            var temp = new AcquisitionRecord(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count, length);
             var msBlockSize = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count * 4;
             var islsbmsb = ProjectLibrary.ectserver.GetLSBMSB(ProjectLibrary.MyOscilloscope.DeviceFullName);
 
@@ -451,7 +451,7 @@ namespace EvteLio
                     for (var k = index; k < length; k++)
                     {
                         var xbase = position * delta;
-                        temp.UeBm6mt8RYY[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].TimeStamps[position] = position * delta;
 
                         // Each record is msBlockSize bytes and each channel owns a 4-byte slot, so
                         // channel 2 of record 10 with 3 channels starts at 10*12 + 2*4 = 128. Size
@@ -459,7 +459,7 @@ namespace EvteLio
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.UeBm6mt8RYY[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].Values[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
@@ -471,55 +471,55 @@ namespace EvteLio
                     for (var k = 0; k < index; k++)
                     {
                         var xbase = position * delta;
-                        temp.UeBm6mt8RYY[jjj].OpYmc0b26AC[position] = position * delta;
+                        temp.Buffers[jjj].TimeStamps[position] = position * delta;
                         var y = CalculateData2(data, (int) Size, k * msBlockSize + jjj * 4, islsbmsb, signed, isfloat,
                             scalaconv);
 
-                        temp.UeBm6mt8RYY[jjj].lX3mczx6VC5[position] = y;
+                        temp.Buffers[jjj].Values[position] = y;
                         CalibraDato(xbase, y, jjj, position, ref minimo, ref massimo);
                         position++;
                     }
 
-                    temp.UeBm6mt8RYY[jjj].aaTm6hTpuYx = minimo;
-                    temp.UeBm6mt8RYY[jjj].Dmjm6endX9C = massimo;
+                    temp.Buffers[jjj].MinimumValue = minimo;
+                    temp.Buffers[jjj].MaximumValue = massimo;
                 }
             }
 
             // Duration spans first to last sample, hence length - 1 intervals: 1000 samples at 1
             // ms give 0.999 s.
             var _duration = (length - 1) * delta;
-            temp.Qrhm6dcJQEn = delta1;
-            temp.sikm68qiP6I = _duration;
+            temp.SampleRate = delta1;
+            temp.Duration = _duration;
             // The history is capped at 50 acquisitions; the oldest entry and its grid row are
             // dropped together so list index and grid row index keep pointing at the same
             // acquisition.
-            if (kM6mr7ESv1o.Count == 50)
+            if (records.Count == 50)
             {
-                kM6mr7ESv1o.RemoveAt(0);
-                sbumcgVGOK2.PrimaryGrid.Rows.RemoveAt(0);
+                records.RemoveAt(0);
+                history.PrimaryGrid.Rows.RemoveAt(0);
             }
 
-            kM6mr7ESv1o.Add(temp);
-            if (((BaseItem) ENomcBwLFdN).Visible == false)
-                ((BaseItem) ENomcBwLFdN).Visible = true;
-            if (((BaseItem) qP5mc5Lm737).Visible == false)
-                ((BaseItem) qP5mc5Lm737).Visible = true;
-            IaumrsLwAd4++;
-            ((BaseItem) ENomcBwLFdN).Text = " | " + IaumrsLwAd4;
+            records.Add(temp);
+            if (((BaseItem) labelCounter).Visible == false)
+                ((BaseItem) labelCounter).Visible = true;
+            if (((BaseItem) labelPeriod).Visible == false)
+                ((BaseItem) labelPeriod).Visible = true;
+            recordCount++;
+            ((BaseItem) labelCounter).Text = " | " + recordCount;
 
-            var newRow = sbumcgVGOK2.PrimaryGrid.NewRow();
-            newRow["Index"].Value = IaumrsLwAd4;
+            var newRow = history.PrimaryGrid.NewRow();
+            newRow["Index"].Value = recordCount;
             newRow["DateAndTime"].Value = dNow.ToString("yyyy/MM/dd HH:mm:ss.fff");
-            sbumcgVGOK2.PrimaryGrid.Rows.Add(newRow);
-            ((BaseItem) nmqmcC7qCeI).Enabled = sbumcgVGOK2.PrimaryGrid.Rows.Count > 0;
+            history.PrimaryGrid.Rows.Add(newRow);
+            ((BaseItem) ExportItem).Enabled = history.PrimaryGrid.Rows.Count > 0;
 
             // The shown time is the interval since the previous acquisition (or since BeginCapture
             // for the first), so the stopwatch restarts after each read.
-            jQemrIggoWe.Stop();
-            var z = jQemrIggoWe.ElapsedMilliseconds;
-            ((BaseItem) qP5mc5Lm737).Text = " | " + (z / 1000.0).ToString("0.000") + "s";
-            jQemrIggoWe.Reset();
-            jQemrIggoWe.Start();
+            elapsedTimer.Stop();
+            var z = elapsedTimer.ElapsedMilliseconds;
+            ((BaseItem) labelPeriod).Text = " | " + (z / 1000.0).ToString("0.000") + "s";
+            elapsedTimer.Reset();
+            elapsedTimer.Start();
         }
 
         /// <summary>
@@ -527,15 +527,15 @@ namespace EvteLio
         /// positions are taken before the series change so they can be compared and restored
         /// afterwards.
         /// </summary>
-        private void recuperaDaLista(wtYbPLm6YdRlrfLShFFx source)
+        private void recuperaDaLista(AcquisitionRecord source)
         {
             double xMinimum = 0;
             double xMaximum = 0;
-            tLsmZhMqvqg.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref xMinimum, ref xMaximum);
+            chart.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref xMinimum, ref xMaximum);
 
-            var cx1 = tLsmZhMqvqg.GetCursorOnViewX(0);
-            var cx2 = tLsmZhMqvqg.GetCursorOnViewX(1);
-            tLsmZhMqvqg.SuperPreSeriesChange(true);
+            var cx1 = chart.GetCursorOnViewX(0);
+            var cx2 = chart.GetCursorOnViewX(1);
+            chart.SuperPreSeriesChange(true);
             for (var jjj = 0; jjj < ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count; jjj++)
             {
                 var chf = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList[jjj];
@@ -544,46 +544,46 @@ namespace EvteLio
                 // on to the chart calls.
                 ProjectLibrary.MyOscilloscope.chartChannelsGUIDFormFactoryNameDictionary.TryGetValue(chf, out guid);
 
-                var temp = new SeriesPoint[source.dkJm6PUZf6r];
-                var limits_for_memory_channel_x = new double[source.dkJm6PUZf6r];
-                var limits_for_memory_channel_y = new double[source.dkJm6PUZf6r];
-                for (var xxx = 0; xxx < source.dkJm6PUZf6r; xxx++)
+                var temp = new SeriesPoint[source.ColumnCount];
+                var limits_for_memory_channel_x = new double[source.ColumnCount];
+                var limits_for_memory_channel_y = new double[source.ColumnCount];
+                for (var xxx = 0; xxx < source.ColumnCount; xxx++)
                 {
-                    temp[xxx].X = source.UeBm6mt8RYY[jjj].OpYmc0b26AC[xxx];
-                    limits_for_memory_channel_x[xxx] = source.UeBm6mt8RYY[jjj].OpYmc0b26AC[xxx];
+                    temp[xxx].X = source.Buffers[jjj].TimeStamps[xxx];
+                    limits_for_memory_channel_x[xxx] = source.Buffers[jjj].TimeStamps[xxx];
 
-                    temp[xxx].Y = source.UeBm6mt8RYY[jjj].lX3mczx6VC5[xxx];
-                    limits_for_memory_channel_y[xxx] = source.UeBm6mt8RYY[jjj].lX3mczx6VC5[xxx];
+                    temp[xxx].Y = source.Buffers[jjj].Values[xxx];
+                    limits_for_memory_channel_y[xxx] = source.Buffers[jjj].Values[xxx];
                 }
 
-                tLsmZhMqvqg.SeriesData.SetMinimumValue(guid, source.UeBm6mt8RYY[jjj].aaTm6hTpuYx);
-                tLsmZhMqvqg.SeriesData.SetMaximumValue(guid, source.UeBm6mt8RYY[jjj].Dmjm6endX9C);
+                chart.SeriesData.SetMinimumValue(guid, source.Buffers[jjj].MinimumValue);
+                chart.SeriesData.SetMaximumValue(guid, source.Buffers[jjj].MaximumValue);
 
-                tLsmZhMqvqg.SeriesData.SetAverageSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
-                tLsmZhMqvqg.SeriesData.SetMinimumSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
-                tLsmZhMqvqg.SeriesData.SetMaximumSamplingRate(guid,
-                    source.Qrhm6dcJQEn);
+                chart.SeriesData.SetAverageSamplingRate(guid,
+                    source.SampleRate);
+                chart.SeriesData.SetMinimumSamplingRate(guid,
+                    source.SampleRate);
+                chart.SeriesData.SetMaximumSamplingRate(guid,
+                    source.SampleRate);
 
-                tLsmZhMqvqg.SetSeriesPointToMemoryChannel(guid,
+                chart.SetSeriesPointToMemoryChannel(guid,
                     limits_for_memory_channel_x,
                     limits_for_memory_channel_y);
-                tLsmZhMqvqg.SetSeriesPoint2(guid, temp);
+                chart.SetSeriesPoint2(guid, temp);
                 bool guid_auto_min_max;
-                wuimrN0DkAJ.TryGetValue(chf, out guid_auto_min_max);
+                autoMinMaxByChannel.TryGetValue(chf, out guid_auto_min_max);
                 if (guid_auto_min_max)
                 {
-                    tLsmZhMqvqg.AutoMinMaxGuids(guid, true);
+                    chart.AutoMinMaxGuids(guid, true);
                 }
             }
 
-            tLsmZhMqvqg.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+            chart.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
 
             double calculated_xMinimum = 0;
-            double calculated_xMaximum = source.sikm68qiP6I;
-            tLsmZhMqvqg.Duration[0] = calculated_xMaximum;
-            tLsmZhMqvqg.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref calculated_xMinimum,
+            double calculated_xMaximum = source.Duration;
+            chart.Duration[0] = calculated_xMaximum;
+            chart.GeSideCalculatedXLimits(ZentaRio.ProjectLibrary.SIDE.Sinistro, ref calculated_xMinimum,
                 ref calculated_xMaximum);
 
             // If the X range changed by more than 1e-6 the view and cursors are reset to the new
@@ -592,28 +592,28 @@ namespace EvteLio
             if (!(MathModule.uguaglianzaTollerante(calculated_xMinimum, xMinimum, 1.0E-6)
                   && MathModule.uguaglianzaTollerante(calculated_xMaximum, xMaximum, 1.0E-6)))
             {
-                tLsmZhMqvqg.ResetFullView(false);
-                tLsmZhMqvqg.RecalcActiveChannelCount();
-                tLsmZhMqvqg.UpdateSeriesDataGrid(false);
-                tLsmZhMqvqg.RisistemazioneAssiY();
-                tLsmZhMqvqg.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
-                tLsmZhMqvqg.RisistemazioneCursoriAlCentroDellAsseX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+                chart.ResetFullView(false);
+                chart.RecalcActiveChannelCount();
+                chart.UpdateSeriesDataGrid(false);
+                chart.RisistemazioneAssiY();
+                chart.RicalcoloLimitiX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
+                chart.RisistemazioneCursoriAlCentroDellAsseX(ZentaRio.ProjectLibrary.SIDE.Sinistro);
             }
             else
             {
-                tLsmZhMqvqg.RecalcActiveChannelCount();
-                tLsmZhMqvqg.UpdateSeriesDataGrid(false);
-                tLsmZhMqvqg.RisistemazioneAssiY();
-                tLsmZhMqvqg.AdjustCursorPositionOnActuallyUsedX(0, cx1, true);
-                tLsmZhMqvqg.AdjustCursorPositionOnActuallyUsedX(1, cx2, true);
+                chart.RecalcActiveChannelCount();
+                chart.UpdateSeriesDataGrid(false);
+                chart.RisistemazioneAssiY();
+                chart.AdjustCursorPositionOnActuallyUsedX(0, cx1, true);
+                chart.AdjustCursorPositionOnActuallyUsedX(1, cx2, true);
             }
 
-            tLsmZhMqvqg.FixYAxesPositionMainChart_WithoutMainChartUpdate();
+            chart.FixYAxesPositionMainChart_WithoutMainChartUpdate();
 
-            tLsmZhMqvqg.SuperPostSeriesChange();
-            tLsmZhMqvqg.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
+            chart.SuperPostSeriesChange();
+            chart.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
 
-            aDJmrfccJdC();
+            UpdateChartStatusItems();
         }
 
         /// <summary>
@@ -670,9 +670,9 @@ namespace EvteLio
 
         private void ChannelFilter_Click(object sender, EventArgs e)
         {
-            if (Q0dmZVZXO59.Enabled == false)
+            if (DeviceList.Enabled == false)
                 return;
-            ojMmbABd3E5();
+            HandleDeviceSelection();
         }
 
         private void About_Click(object sender, EventArgs e)
@@ -687,29 +687,29 @@ namespace EvteLio
         /// </summary>
         private void AcquisitionsGrid_ActiveRowChanged(object sender, GridEventArgs e)
         {
-            if (pZTmZ2kr6R0.Enabled == true)
+            if (reloadOperationTimer.Enabled == true)
                 return;
 
             int source_index = -1;
-            if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
-            else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+            if (history.PrimaryGrid.ActiveRow != null)
+                source_index = history.PrimaryGrid.ActiveRow.Index;
+            else if (history.PrimaryGrid.ActiveCell != null)
+                source_index = history.PrimaryGrid.ActiveCell.RowIndex;
 
             // The grid row index is used directly as the list index, which holds because rows and
             // list entries are added and removed together.
-            if (source_index > -1 && source_index < sbumcgVGOK2.PrimaryGrid.Rows.Count)
+            if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
-                if (source_index < kM6mr7ESv1o.Count)
+                if (source_index < records.Count)
                 {
                     try
                     {
-                        var source = kM6mr7ESv1o[source_index];
+                        var source = records[source_index];
                         recuperaDaLista(source);
                     }
                     catch (Exception ex)
                     {
-                        tLsmZhMqvqg.SuperPostSeriesChange();
+                        chart.SuperPostSeriesChange();
                         CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     }
                 }
@@ -718,7 +718,7 @@ namespace EvteLio
 
         private void ExportWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            var argument = (wtYbPLm6YdRlrfLShFFx) e.Argument;
+            var argument = (AcquisitionRecord) e.Argument;
         }
 
         private void NoOperation_Click(object sender, EventArgs e)
@@ -730,37 +730,37 @@ namespace EvteLio
         /// </summary>
         private void Start_Click(object sender, EventArgs e)
         {
-            T5Wmr1pZLKW = 0;
-            WplmrlcpGNp = true;
-            D9FmbokRPG0();
-            ((BaseItem) CD0mZMP6tEY).Enabled = !pZTmZ2kr6R0.Enabled;
+            runCount = 0;
+            isRepeatMode = true;
+            SendConfigurationToDevice();
+            ((BaseItem) StartStopButton).Enabled = !reloadOperationTimer.Enabled;
         }
 
         private void OpenSelectedAcquisition()
         {
-            if (pZTmZ2kr6R0.Enabled == true)
+            if (reloadOperationTimer.Enabled == true)
                 return;
             int source_index = -1;
-            if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
-            else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
-                source_index = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+            if (history.PrimaryGrid.ActiveRow != null)
+                source_index = history.PrimaryGrid.ActiveRow.Index;
+            else if (history.PrimaryGrid.ActiveCell != null)
+                source_index = history.PrimaryGrid.ActiveCell.RowIndex;
 
-            if (source_index > -1 && source_index < sbumcgVGOK2.PrimaryGrid.Rows.Count)
+            if (source_index > -1 && source_index < history.PrimaryGrid.Rows.Count)
             {
-                if (source_index < kM6mr7ESv1o.Count)
+                if (source_index < records.Count)
                 {
                     try
                     {
                         var tempvalue =
-                            (string) ((GridRow) sbumcgVGOK2.PrimaryGrid.Rows[source_index]).Cells[fn6mcWgKQQK].Value;
+                            (string) ((GridRow) history.PrimaryGrid.Rows[source_index]).Cells[DateAndTime].Value;
 
                         // The timestamp text is turned into a file name by replacing '/', '.' and
                         // ':' with '_', so each acquisition time gives its own temp file.
                         tempvalue = tempvalue.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF";
 
                         var tempFilePath = Path.Combine(Path.GetTempPath(), tempvalue);
-                        tLsmZhMqvqg.ExportToMDFFile(tempFilePath, true);
+                        chart.ExportToMDFFile(tempFilePath, true);
                         apriFileConChartingTool(tempFilePath);
                     }
                     catch (Exception ex)
