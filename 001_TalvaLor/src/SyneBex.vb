@@ -4123,10 +4123,10 @@ Download_From_ECU_Memory_bytes_error:
     ''' </summary>
     Private Sub LOGFunctionCall(functionName As String, args As Object())
         Dim filename = Directory_Log_File_ECT() & "\ServerDebug.log"
-        Dim d1ateString As String
+        Dim timeString As String
         Dim g As SYSTEMTIME
         GetLocalTime(g)
-        d1ateString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
+        timeString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
         Dim strarguments As String = ""
         For i = 0 To UBound(args)
             Dim astr As String
@@ -4155,7 +4155,7 @@ Download_From_ECU_Memory_bytes_error:
         strarguments = "(" & strarguments & ")"
 
         Try
-            System.IO.File.AppendAllText(filename, d1ateString & " " & UID & " " & functionName & strarguments & vbCrLf)
+            System.IO.File.AppendAllText(filename, timeString & " " & UID & " " & functionName & strarguments & vbCrLf)
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -4168,10 +4168,10 @@ Download_From_ECU_Memory_bytes_error:
     ''' </summary>
     Public Sub ServerCallResult(functionName As String, arg As Object())
         Dim filename = Directory_Log_File_ECT() & "\ServerDebug.log"
-        Dim d1ateString As String
+        Dim timeString As String
         Dim g As SYSTEMTIME
         GetLocalTime(g)
-        d1ateString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
+        timeString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
         Dim strarguments As String = ""
         For i = 0 To UBound(arg)
             Dim astr As String
@@ -4200,7 +4200,7 @@ Download_From_ECU_Memory_bytes_error:
         strarguments = "(" & strarguments & ")"
 
         Try
-            System.IO.File.AppendAllText(filename, d1ateString & "   " & UID & " " & functionName & " = " & strarguments & vbCrLf)
+            System.IO.File.AppendAllText(filename, timeString & "   " & UID & " " & functionName & " = " & strarguments & vbCrLf)
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
