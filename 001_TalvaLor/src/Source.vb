@@ -211,8 +211,7 @@ Public Class Source
 
     Private Function Custom_SizeBlockCounter(ByVal a As Integer, ByVal b As Integer) As Integer
         ' The larger of the two sizes decides the range checked.
-        Dim StartCounter As Integer = If(a > b, a, b)
-        Return StartCounter
+        Return If(a > b, a, b)
     End Function
 
 #End Region

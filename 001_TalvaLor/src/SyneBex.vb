@@ -1136,7 +1136,7 @@ scr05_exit:
                     If Me.log_is_enabled Then
                         Me.LOGFunctionCall("ecbObj_letturaBloccoMemoriaECU", New Object() {DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI, CUInt(IN_Indirizzo), CInt(IN_LunghezzaTotale), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(1)})
                     End If
-                    Dim j As Integer = CInt(0)
+                    Dim j As Integer = 0
                     ' Element 1 is passed by reference as the start of the buffer.
                     esito = ecbObj_letturaBloccoMemoriaECU(CByte(DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI), CUInt(IN_Indirizzo + j), CInt(IN_LunghezzaTotale - j), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(1 + j))
 
@@ -1203,7 +1203,7 @@ scr05_exit:
                     If Me.log_is_enabled Then
                         Me.LOGFunctionCall("ecbObj_letturaBloccoMemoriaECU", New Object() {DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI, CUInt(IN_Indirizzo), CInt(IN_LunghezzaTotale), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(0)})
                     End If
-                    Dim j As Integer = CInt(0)
+                    Dim j As Integer = 0
                     esito = ecbObj_letturaBloccoMemoriaECU(CByte(DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI), CUInt(IN_Indirizzo + j), CInt(IN_LunghezzaTotale - j), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(j))
 
                     If Me.log_is_enabled Then

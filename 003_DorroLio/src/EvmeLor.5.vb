@@ -408,8 +408,7 @@ Partial Public Class EvmeLor
 
         Dim ens = myDd
         If myvv <> "" Then ens &= "." & myvv
-        Dim rp = System.IO.Path.Combine(mydir, ens & mydext)
-        Return rp
+        Return System.IO.Path.Combine(mydir, ens & mydext)
 
     End Function
 

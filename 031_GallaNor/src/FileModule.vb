@@ -51,8 +51,7 @@ Public Module FileModule
         ' In Visual Basic, Nothing compares equal to "", so Nothing also returns "".
         If nome_completo_in = "" Then Return ""
 
-        Dim r1 As String = Path.GetFileNameWithoutExtension(nome_completo_in)
-        Return r1
+        Return Path.GetFileNameWithoutExtension(nome_completo_in)
 
     End Function
     Public Function GetExtension(ByVal FileName As String) As String
