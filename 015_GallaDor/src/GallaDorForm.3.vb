@@ -44,9 +44,9 @@ Partial Public Class GallaDorForm
             ' 96 DPI is the 100% baseline. At 120 DPI the factor is 1.25, giving 20, 22 (22.5
             ' rounds to even) and 25.
             Dim DpiXScalingFactor As Double = .DpiX / 96
-            sedicino = (16 * DpiXScalingFactor)
-            diciottino = (18 * DpiXScalingFactor)
-            ventolino = (20 * DpiXScalingFactor)
+            sedicino = sedicino_base * DpiXScalingFactor
+            diciottino = diciottino_base * DpiXScalingFactor
+            ventolino = ventolino_base * DpiXScalingFactor
         End With
 
         MruList = New CalneZa.MRU(My.Application.Info.ProductName, OpenDatabase, 10)
