@@ -214,8 +214,7 @@ Public Class SyneBex
     Private oIp As String
 
     ''' <summary>
-    ''' Key of the virtual device. Its IDEFI ids are set to 244, the same value as
-    ''' IDInterfacciaParallela.
+    ''' Key of the virtual device. Its IDEFI ids are set to IDInterfacciaParallela.
     ''' </summary>
     Public Const VirtualDeviceName_InterfacciaParallela As String = "_PPCI_244_"
     Public Const IDInterfacciaParallela As Byte = 244
@@ -2997,8 +2996,8 @@ Download_From_ECU_Memory_bytes_error:
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).LineString_Application = "CAN"
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).LineString_Kernel = "CAN"
 
-        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Kernel_IDEFI = 244
-        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Application_IDEFI = 244
+        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Kernel_IDEFI = IDInterfacciaParallela
+        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Application_IDEFI = IDInterfacciaParallela
 
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).AddressMapLocation = 0
     End Sub
