@@ -1192,7 +1192,7 @@ Public Module EvneZa
     ''' True only for 255, 256 and 257.
     ''' </summary>
     Public Function IsSigned(ConversionANDType As Integer) As Boolean
-        Return Math.Abs(ConversionANDType - 256) <= 1
+        Return Math.Abs(ConversionANDType - CST_CONVERSION_ANDTYPE_signed) <= 1
     End Function
 
     Public Function IsFloat(ELVENOVarType As Byte) As Boolean
