@@ -214,8 +214,7 @@ Public Class SyneBex
     Private oIp As String
 
     ''' <summary>
-    ''' Key of the virtual device. Its IDEFI ids are set to 244, the same value as
-    ''' IDInterfacciaParallela.
+    ''' Key of the virtual device. Its IDEFI ids are set to IDInterfacciaParallela.
     ''' </summary>
     Public Const VirtualDeviceName_InterfacciaParallela As String = "_PPCI_244_"
     Public Const IDInterfacciaParallela As Byte = 244
@@ -1136,7 +1135,7 @@ scr05_exit:
                     If Me.log_is_enabled Then
                         Me.LOGFunctionCall("ecbObj_letturaBloccoMemoriaECU", New Object() {DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI, CUInt(IN_Indirizzo), CInt(IN_LunghezzaTotale), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(1)})
                     End If
-                    Dim j As Integer = CInt(0)
+                    Dim j As Integer = 0
                     ' Element 1 is passed by reference as the start of the buffer.
                     esito = ecbObj_letturaBloccoMemoriaECU(CByte(DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI), CUInt(IN_Indirizzo + j), CInt(IN_LunghezzaTotale - j), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(1 + j))
 
@@ -1203,7 +1202,7 @@ scr05_exit:
                     If Me.log_is_enabled Then
                         Me.LOGFunctionCall("ecbObj_letturaBloccoMemoriaECU", New Object() {DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI, CUInt(IN_Indirizzo), CInt(IN_LunghezzaTotale), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(0)})
                     End If
-                    Dim j As Integer = CInt(0)
+                    Dim j As Integer = 0
                     esito = ecbObj_letturaBloccoMemoriaECU(CByte(DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI), CUInt(IN_Indirizzo + j), CInt(IN_LunghezzaTotale - j), IN_DimBloccoLetturaStandard, OUT_Vettore_dati_letti_in_ECU(j))
 
                     If Me.log_is_enabled Then
@@ -2997,8 +2996,8 @@ Download_From_ECU_Memory_bytes_error:
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).LineString_Application = "CAN"
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).LineString_Kernel = "CAN"
 
-        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Kernel_IDEFI = 244
-        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Application_IDEFI = 244
+        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Kernel_IDEFI = IDInterfacciaParallela
+        DevIDVAR(VirtualDeviceName_InterfacciaParallela).AskBaseCANId_Application_IDEFI = IDInterfacciaParallela
 
         DevIDVAR(VirtualDeviceName_InterfacciaParallela).AddressMapLocation = 0
     End Sub
@@ -4123,10 +4122,10 @@ Download_From_ECU_Memory_bytes_error:
     ''' </summary>
     Private Sub LOGFunctionCall(functionName As String, args As Object())
         Dim filename = Directory_Log_File_ECT() & "\ServerDebug.log"
-        Dim d1ateString As String
+        Dim timeString As String
         Dim g As SYSTEMTIME
         GetLocalTime(g)
-        d1ateString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
+        timeString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
         Dim strarguments As String = ""
         For i = 0 To UBound(args)
             Dim astr As String
@@ -4155,7 +4154,7 @@ Download_From_ECU_Memory_bytes_error:
         strarguments = "(" & strarguments & ")"
 
         Try
-            System.IO.File.AppendAllText(filename, d1ateString & " " & UID & " " & functionName & strarguments & vbCrLf)
+            System.IO.File.AppendAllText(filename, timeString & " " & UID & " " & functionName & strarguments & vbCrLf)
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -4168,10 +4167,10 @@ Download_From_ECU_Memory_bytes_error:
     ''' </summary>
     Public Sub ServerCallResult(functionName As String, arg As Object())
         Dim filename = Directory_Log_File_ECT() & "\ServerDebug.log"
-        Dim d1ateString As String
+        Dim timeString As String
         Dim g As SYSTEMTIME
         GetLocalTime(g)
-        d1ateString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
+        timeString = VB6_Formatxx(g.wHour, "00") & ":" & VB6_Formatxx(g.wMinute, "00") & ":" & VB6_Formatxx(g.wSecond, "00") & "." & VB6_Formatxx(g.wMilliseconds, "000")
         Dim strarguments As String = ""
         For i = 0 To UBound(arg)
             Dim astr As String
@@ -4200,7 +4199,7 @@ Download_From_ECU_Memory_bytes_error:
         strarguments = "(" & strarguments & ")"
 
         Try
-            System.IO.File.AppendAllText(filename, d1ateString & "   " & UID & " " & functionName & " = " & strarguments & vbCrLf)
+            System.IO.File.AppendAllText(filename, timeString & "   " & UID & " " & functionName & " = " & strarguments & vbCrLf)
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
