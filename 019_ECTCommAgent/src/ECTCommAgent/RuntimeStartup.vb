@@ -1,4 +1,4 @@
-Namespace lJks9qng3MVfi5DqvVjq
+Namespace ECTCommAgent
 
     ''' <summary>
     ''' The start-of-run hook that RunWatchdog calls first; the agent needs nothing prepared before its

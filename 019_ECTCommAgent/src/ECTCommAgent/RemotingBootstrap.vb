@@ -7,7 +7,7 @@ Imports System.Runtime.Remoting.Channels
 Imports System.Runtime.Remoting.Channels.Tcp
 
 
-Namespace UtnUCyngADSZiyerdB39
+Namespace ECTCommAgent
 
 Friend Module RemotingBootstrap
 
@@ -35,7 +35,7 @@ Friend Module RemotingBootstrap
     ''' </summary>
     Public Sub RunWatchdog()
 
-        lJks9qng3MVfi5DqvVjq.RuntimeStartup.e17ngoiQcjL()
+        RuntimeStartup.e17ngoiQcjL()
 
         StartStopRemoting = New GallaNor.RemotableCOMMStartStopClass
         Call StartStopRemoting.InitRemoting(SrvCOMM2ECT)
