@@ -35,7 +35,7 @@ Friend Module RemotingBootstrap
     ''' </summary>
     Public Sub RunWatchdog()
 
-        RuntimeStartup.e17ngoiQcjL()
+        RuntimeStartup.Initialize()
 
         StartStopRemoting = New GallaNor.RemotableCOMMStartStopClass
         Call StartStopRemoting.InitRemoting(SrvCOMM2ECT)

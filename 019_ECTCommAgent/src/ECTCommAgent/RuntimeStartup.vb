@@ -6,7 +6,7 @@ Namespace ECTCommAgent
     ''' </summary>
     Friend Module RuntimeStartup
 
-        Public Sub e17ngoiQcjL()
+        Public Sub Initialize()
         End Sub
 
     End Module
