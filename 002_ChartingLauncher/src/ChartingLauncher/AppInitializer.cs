@@ -1,4 +1,4 @@
-namespace n5ZH0chCX6wXDPJIe47v
+namespace ChartingLauncher
 {
     internal static class AppInitializer
     {

@@ -29,7 +29,7 @@ namespace ChartingLauncher
 			System.Windows.Forms.Application.EnableVisualStyles();
 			// These must run before the first window is created.
 			System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(false);
-			n5ZH0chCX6wXDPJIe47v.AppInitializer.yXAhCpFeLZs();
+			AppInitializer.yXAhCpFeLZs();
 
 			MainForm = new WelneRex.FrmMDI(startupArgument);
 			System.Windows.Forms.Application.Run(MainForm);
