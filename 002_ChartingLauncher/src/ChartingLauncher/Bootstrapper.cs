@@ -29,7 +29,7 @@ namespace ChartingLauncher
 			System.Windows.Forms.Application.EnableVisualStyles();
 			// These must run before the first window is created.
 			System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(false);
-			AppInitializer.yXAhCpFeLZs();
+			AppInitializer.RecordStartTime();
 
 			MainForm = new WelneRex.FrmMDI(startupArgument);
 			System.Windows.Forms.Application.Run(MainForm);
