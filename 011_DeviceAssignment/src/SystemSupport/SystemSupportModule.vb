@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Namespace pEYq4ydgSxoTlD3y9PH
+Namespace SystemSupport
 Public Module SystemSupportModule
 
     Public ModeCode As Integer

@@ -1,6 +1,6 @@
 Imports CalneZa
 
-Namespace FmeJoyRIrOjpatE9Kh
+Namespace WindowMessaging
     ''' <summary>
     ''' Shared state for the main menu, plus helpers that find each companion tool by its window
     ''' name and send it a message. A lookup result of zero means the tool is not running, and that
