@@ -20,23 +20,23 @@ Public Module SystemSupportModule
     Public Declare Ansi Function SystemParametersInfoA Lib "user32" ( _
     ByVal p0 As Integer, _
     ByVal p1 As Integer, _
-    ByRef p2 As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord, _
+    ByRef p2 As EctMain.MainMenuStartup.NativeRect, _
     ByVal p3 As Integer) As Integer
 
     ''' <summary>
     ''' Fills e with the desktop work area; only these four fields of e are assigned, so any other
     ''' fields keep their values.
     ''' </summary>
-    Public Sub ReadSystemInfo(ByRef e As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord)
+    Public Sub ReadSystemInfo(ByRef e As EctMain.MainMenuStartup.NativeRect)
         Dim mretval As Integer
-        Dim mTempIDEInactivityPeriod As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord
+        Dim workArea As EctMain.MainMenuStartup.NativeRect
         ' &H30 is SPI_GETWORKAREA, which writes the work area rectangle into the record passed by
         ' reference.
-        mretval = SystemParametersInfoA(&H30, 1, mTempIDEInactivityPeriod, 0)
-        e.zZByXGnPMW = mTempIDEInactivityPeriod.zZByXGnPMW
-        e.nMKyk11tLu = mTempIDEInactivityPeriod.nMKyk11tLu
-        e.r5FyRsGcR5 = mTempIDEInactivityPeriod.r5FyRsGcR5
-        e.Whcygg8KTZ = mTempIDEInactivityPeriod.Whcygg8KTZ
+        mretval = SystemParametersInfoA(&H30, 1, workArea, 0)
+        e.Left = workArea.Left
+        e.Top = workArea.Top
+        e.Right = workArea.Right
+        e.Bottom = workArea.Bottom
     End Sub
 
     ''' <summary>
@@ -44,8 +44,8 @@ Public Module SystemSupportModule
     ''' then to the calibration window. Both sends share one Try, so a failure in the first also
     ''' skips the second, and nothing is reported.
     ''' </summary>
-    Public Sub BroadcastCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
-        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+    Public Sub BroadcastCalibrationData(e As CalibrationEditing.CalibrationEditorModule.CalibrationSession)
+        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.EditData
         Try
 #Region "DISPLAY"
             Dim windowHandle As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, CalneZa.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
@@ -91,8 +91,8 @@ Public Module SystemSupportModule
     ''' the modifier client ID matches the ID tested in its region: CLIENTID for the display,
     ''' MMClient2 for calibration.
     ''' </summary>
-    Public Sub RelayCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
-        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+    Public Sub RelayCalibrationData(e As CalibrationEditing.CalibrationEditorModule.CalibrationSession)
+        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.EditData
         Try
 #Region "DISPLAY"
             If Not (mData.ECTModifierClientID = clslocal.CLIENTID) Then
