@@ -827,52 +827,49 @@ Namespace CalibrationEditing
 
         ''' <summary>
         ''' Asks for a new table name and writes it, padded to size bytes, into the header area at
-        ''' address. Nothing is written when the prompt ends with dcYSevq0vh set or with an empty
+        ''' address. Nothing is written when the prompt is cancelled or ends with an empty
         ''' name.
         ''' </summary>
         Public Sub SaveBufferToFile(ByVal deviceKey As String, ByVal nameX As String, ByVal address As ULong, ByVal size As Integer, ByVal ByteUpdateDelay As Integer)
             Dim textToWrite As String
-            Dim dcYSevq0vh As Boolean
-            Dim OdogieuoPX As String = ""
+            Dim cancelled As Boolean
+            Dim timeStamp As String = ""
             Dim str02 As String = ""
             Dim indice As Integer
-            Dim Vodswu1tOK() As Byte
+            Dim headerBytes() As Byte
 
-            Dim sAuH9Ulufs1022 As String = ""
-
-            sAuH9Ulufs1022 = nameX
-            str02 = sAuH9Ulufs1022
+            str02 = nameX
 
             Dim writeFailed As Boolean
             Do
                 If Len(str02) > size Then str02 = Left(str02, size)
 
-                str02 = Trim(MainMenuStartup.ShowInputBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, 4, New String() {" 1->" & Trim(Str(size))}, str02, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_", dcYSevq0vh, False))
+                str02 = Trim(MainMenuStartup.ShowInputBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, 4, New String() {" 1->" & Trim(Str(size))}, str02, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_", cancelled, False))
                 ' And binds more tightly than Or. The loop ends on a valid Windows file name of 1
-                ' to size characters, or whenever dcYSevq0vh is set.
-                If FileModule.FilenameIsAValidWindowsFileName(str02) And Len(str02) > 0 And Len(str02) <= size Or dcYSevq0vh = True Then
+                ' to size characters, or whenever the prompt is cancelled.
+                If FileModule.FilenameIsAValidWindowsFileName(str02) And Len(str02) > 0 And Len(str02) <= size Or cancelled = True Then
                     Exit Do
                 End If
             Loop
 
-            If Trim(str02) <> "" And dcYSevq0vh = False Then
+            If Trim(str02) <> "" And cancelled = False Then
                 Dim DateX As String
                 DateX = StringModule.DataMeseGiornoAnno()
 
-                Dim Title6 As String = Format(CDate(TimeString), "HH:mm")
+                Dim TimeX As String = Format(CDate(TimeString), "HH:mm")
 
-                OdogieuoPX = DateX & " " & Title6
+                timeStamp = DateX & " " & TimeX
                 If str02.Length > size Then str02.Substring(0, size)
                 ' Names longer than size - 17 are written alone, padded with spaces to size; for
                 ' example, with size 32 a 16-character name gets no stamp. Shorter names are
                 ' padded so that the date and time stamp ends exactly at byte size.
                 If size - 17 < str02.Length Then
                     textToWrite = str02.PadRight(size)
-                    OdogieuoPX = ""
-                    Title6 = ""
+                    timeStamp = ""
+                    TimeX = ""
                     DateX = ""
                 Else
-                    textToWrite = str02.PadRight(size - Len(OdogieuoPX)) & OdogieuoPX
+                    textToWrite = str02.PadRight(size - Len(timeStamp)) & timeStamp
                 End If
 
                 ' Write enable covers both attempts, and SCO_DisWren runs whether or not the write
@@ -881,18 +878,18 @@ Namespace CalibrationEditing
 
                 ' One spare element. Only indices 0 to size - 1 are sent, and index 0 is reused
                 ' below as a one-byte buffer.
-                ReDim Vodswu1tOK(size)
+                ReDim headerBytes(size)
                 For indice = 0 To size - 1
-                    Vodswu1tOK(indice) = CByte(Asc(Mid(textToWrite, indice + 1, 1)))
+                    headerBytes(indice) = CByte(Asc(Mid(textToWrite, indice + 1, 1)))
                 Next
 
                 ' The whole header is tried first with page size 4. If its read-back does not
                 ' match, every byte is rewritten and verified on its own, stopping with message 33
                 ' at the first byte that fails.
-                If WriteBytesVerified(deviceKey, address, Vodswu1tOK, size, 4, ByteUpdateDelay) = False Then
+                If WriteBytesVerified(deviceKey, address, headerBytes, size, 4, ByteUpdateDelay) = False Then
                     For indice = 1 To size
-                        Vodswu1tOK(0) = CByte(Asc(Mid(textToWrite, indice, 1)))
-                        If WriteBytesVerified(deviceKey, indice - 1 + address, Vodswu1tOK, 1, 1, ByteUpdateDelay) = False Then
+                        headerBytes(0) = CByte(Asc(Mid(textToWrite, indice, 1)))
+                        If WriteBytesVerified(deviceKey, indice - 1 + address, headerBytes, 1, 1, ByteUpdateDelay) = False Then
                             ShowWriteError(deviceKey)
                             writeFailed = True
                             Exit For
@@ -1091,11 +1088,11 @@ Namespace CalibrationEditing
             ''' column. Zero or several matches set descriptor to Nothing and return False.
             ''' </summary>
             Public Function LoadValueInfo(ByVal containerDataSet As DataSet, ByVal deviceKey As String, ByRef descriptor As OggettoDescrittoreClass) As Boolean
-                Dim good1kT0SJ As Boolean
+                Dim found As Boolean
                 Dim descriptorText As String
                 descriptorText = New String(EditData.Descriptor)
                 descriptorText = descriptorText.Trim
-                good1kT0SJ = False
+                found = False
                 Dim validatedColumn As Boolean = False
                 If MainMenuStartup.ServerNodes(0).ECTCommObj.DevIDVAR(deviceKey).ElfOriented Then
                     If containerDataSet.Tables.Contains("CalibrationTypes") Then
@@ -1118,11 +1115,11 @@ Namespace CalibrationEditing
                     descriptor.byte_inizio.QByte = CInt(rows(0).Item("OffsetByte"))
                     descriptor.lunghezza_in_bytes.QByte = CInt(rows(0).Item("NByte"))
                     descriptor.SubType = CUShort(rows(0).Item("SubType"))
-                    good1kT0SJ = True
+                    found = True
                 Else
                     descriptor = Nothing
                 End If
-                Return good1kT0SJ
+                Return found
             End Function
 
             ''' <summary>
@@ -1686,7 +1683,7 @@ Namespace CalibrationEditing
                     fileName = Trim(Left(fileName & Space(OffsetMassimo), OffsetMassimo))
                 End If
 
-                Dim cc3ALewSa5 As String
+                Dim chosenName As String
                 Dim lastDirectory As String
                 Dim fileFilter As String
                 Dim EstensioniRichieste As String
@@ -1727,16 +1724,16 @@ Namespace CalibrationEditing
                 End If
                 Do
                     If DialogModule.SalvaFile(My.Forms.MainMenuForm, PercorsoScelto, EstensioniRichieste, fileName, Replace(defaultExtension, ".", ""), fileFilter, lastDirectory, False) = False Then Return ""
-                    cc3ALewSa5 = FileModule.GetFileWithoutExt(PercorsoScelto)
+                    chosenName = FileModule.GetFileWithoutExt(PercorsoScelto)
                     lastDirectory = IO.Path.GetDirectoryName(PercorsoScelto)
                     Dim nameLengthOk As Boolean
                     If EditData.CalibrationType = 2 Or maxLength = 0 Then
-                        nameLengthOk = Len(cc3ALewSa5) > 0
+                        nameLengthOk = Len(chosenName) > 0
                     Else
-                        nameLengthOk = Len(cc3ALewSa5) > 0 And Len(cc3ALewSa5) <= OffsetMassimo
+                        nameLengthOk = Len(chosenName) > 0 And Len(chosenName) <= OffsetMassimo
                     End If
                     If nameLengthOk Then
-                        If FileModule.FilenameIsAValidWindowsFileName(cc3ALewSa5) And Not StringModule.caratteri_proibiti(cc3ALewSa5, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then
+                        If FileModule.FilenameIsAValidWindowsFileName(chosenName) And Not StringModule.caratteri_proibiti(chosenName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then
                             If IO.File.Exists(PercorsoScelto) Then
                                 ' Invalid names reopen the dialog. Declining to overwrite ends the
                                 ' whole save instead of asking again.
