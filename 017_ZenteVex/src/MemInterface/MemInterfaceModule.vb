@@ -1,6 +1,6 @@
 Imports CalneZa
 
-Namespace vleIXjFUEjgZYcMFsxCE
+Namespace MemInterface
 Module MemInterfaceModule
 
     Public IsSessionActive As Boolean
