@@ -314,16 +314,16 @@ Public Class frmResetDiagnostica
                 Exit Sub
             End If
 
-            Dim tareEuro9x As DataTable = ds.Tables("TabDiagReset")
-            If tareEuro9x.Rows.Count = 0 Then
+            Dim diagResetTable As DataTable = ds.Tables("TabDiagReset")
+            If diagResetTable.Rows.Count = 0 Then
                 Call ds.Dispose()
                 Exit Sub
             End If
 
-            startAddress = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
+            startAddress = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", diagResetTable.Rows(0), "XA_Address", AddressResult)
             ' Val returns 0 for text that does not start with a number, so a blank ItemCount is
             ' rejected below. CShort raises an overflow above 32767, which goes to err_.
-            ItemSize = CShort(Val(tareEuro9x.Rows(0)("ItemCount")))
+            ItemSize = CShort(Val(diagResetTable.Rows(0)("ItemCount")))
             If (Not startAddress.IsOK) Or (ItemSize <= 0) Then
                 'Exit, campi obbligatori non presenti
                 Call ds.Dispose()
@@ -466,13 +466,13 @@ err_:
                     Exit Sub
                 End If
 
-                Dim tareEuro9x As DataTable = ds.Tables("TabDiagReset")
-                If tareEuro9x.Rows.Count = 0 Then
+                Dim diagResetTable As DataTable = ds.Tables("TabDiagReset")
+                If diagResetTable.Rows.Count = 0 Then
                     ds.Dispose()
                     Exit Sub
                 End If
 
-                AddressRequest = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
+                AddressRequest = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", diagResetTable.Rows(0), "XA_Address", AddressResult)
                 If Not AddressRequest.IsOK Then
                     ds.Dispose()
                     Exit Sub
