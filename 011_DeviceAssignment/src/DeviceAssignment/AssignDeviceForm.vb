@@ -239,7 +239,7 @@ Friend Class AssignDeviceForm
                         Dbn.EFIDtbSetActiveTable("WinCfg", 0, False)
 
                         Dim i2 As Integer
-                        Dim ToPaThex As String
+                        Dim filePath As String
                         Dim thisName As String
                         Dim thisName2 As String
                         Dim thisName3 As String
@@ -250,19 +250,19 @@ Friend Class AssignDeviceForm
                             Dbn.EFIDtbTableRecordsPointerOut = i2
 
 
-                            ToPaThex = UCase(Dbn.EFIDtbTableRecordSet("DBName"))
+                            filePath = UCase(Dbn.EFIDtbTableRecordSet("DBName"))
 
                             thisName = "" : thisName2 = "" : thisName3 = ""
-                            dividi_nome_file(ToPaThex, thisName, thisName2, thisName3)
+                            dividi_nome_file(filePath, thisName, thisName2, thisName3)
                             thisName2 = UCase(thisName2)
 
-                            If ToPaThex <> "" And thisName2 = "" Then
+                            If filePath <> "" And thisName2 = "" Then
                                 i = 1
                             End If
 
                             Dim myth As Integer
 
-                            If ToPaThex <> "" Then
+                            If filePath <> "" Then
                                 For myth = 0 To MappaDevice.Rows.Count - 1 Step 1
                                     ' Both sides are in upper case, so the lower case shown for a
                                     ' missing device file has no effect on matching.
@@ -277,7 +277,7 @@ Friend Class AssignDeviceForm
                                                 ' Example: thisName2 "PUMP" and new name "Valve"
                                                 ' turn "X\PUMPS\PUMP.DEV\PUMP.DDB" into
                                                 ' "X\PUMPS\Valve.DEV\Valve.DDB".
-                                                ToPaThex = Mid(Replace("\" & UCase(ToPaThex), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
+                                                filePath = Mid(Replace("\" & UCase(filePath), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
 
                                             End If
 
@@ -290,8 +290,8 @@ Friend Class AssignDeviceForm
                                                     ' empty. The new name goes in front of an extension
                                                     ' that directly follows a backslash, so "X\.DEV"
                                                     ' with "Valve" becomes "X\Valve.DEV".
-                                                    ToPaThex = Replace(UCase(ToPaThex), "\.DEV", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DEV")
-                                                    ToPaThex = Replace(UCase(ToPaThex), "\.DDB", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DDB")
+                                                    filePath = Replace(UCase(filePath), "\.DEV", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DEV")
+                                                    filePath = Replace(UCase(filePath), "\.DDB", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DDB")
                                                 End If
                                             End If
 
@@ -299,12 +299,12 @@ Friend Class AssignDeviceForm
 
 
                                         ' Writes only when the stored name is non-empty and
-                                        ' differs from ToPaThex both as stored and in upper
+                                        ' differs from filePath both as stored and in upper
                                         ' case. The row's address is written
                                         ' together with it, so a record whose path stays the same
                                         ' keeps its old CanAdr.
-                                        If Dbn.EFIDtbTableRecordSet("DBName") <> "" And Dbn.EFIDtbTableRecordSet("DBName") <> ToPaThex And UCase(Dbn.EFIDtbTableRecordSet("DBName")) <> ToPaThex Then
-                                            Dbn.EFIDtbTableRecordSet("DBName") = ToPaThex
+                                        If Dbn.EFIDtbTableRecordSet("DBName") <> "" And Dbn.EFIDtbTableRecordSet("DBName") <> filePath And UCase(Dbn.EFIDtbTableRecordSet("DBName")) <> filePath Then
+                                            Dbn.EFIDtbTableRecordSet("DBName") = filePath
 
                                             Dbn.EFIDtbTableRecordSet("CanAdr") = CanAddress(myth)
 
@@ -337,7 +337,7 @@ Friend Class AssignDeviceForm
                         Dbn.EFIDtbSetActiveTable("WinCfgInfo", 0, False)
 
                         Dim i2 As Integer
-                        Dim ToPaThex As String
+                        Dim filePath As String
                         Dim thisName As String
                         Dim thisName2 As String
                         Dim thisName3 As String
@@ -346,26 +346,26 @@ Friend Class AssignDeviceForm
                             Dbn.EFIDtbTableRecordsPointerOut = i2
 
 
-                            ToPaThex = UCase(Dbn.EFIDtbTableRecordSet("Device"))
+                            filePath = UCase(Dbn.EFIDtbTableRecordSet("Device"))
 
                             thisName = "" : thisName2 = "" : thisName3 = ""
-                            dividi_nome_file(ToPaThex, thisName, thisName2, thisName3)
+                            dividi_nome_file(filePath, thisName, thisName2, thisName3)
                             thisName2 = UCase(thisName2)
 
-                            If ToPaThex <> "" And thisName2 = "" Then
+                            If filePath <> "" And thisName2 = "" Then
                                 i = 1
                             End If
 
                             Dim myth As Integer
 
-                            If ToPaThex <> "" Then
+                            If filePath <> "" Then
                                 For myth = 0 To MappaDevice.Rows.Count - 1 Step 1
                                     If (UCase(Trim(CStr(MappaDevice.Rows.Item(myth).Cells(0).Value))) = thisName2) Then
 
                                         If (thisName2 <> "") Then
 
                                             If (CStr(MappaDevice.Rows.Item(myth).Cells(1).Value).ToUpper <> "_NOCHANGE") Then
-                                                ToPaThex = Mid(Replace("\" & UCase(ToPaThex), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
+                                                filePath = Mid(Replace("\" & UCase(filePath), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
 
                                             End If
 
@@ -374,16 +374,16 @@ Friend Class AssignDeviceForm
                                             If (CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) <> "") Then
                                                 If (CStr(MappaDevice.Rows.Item(myth).Cells(1).Value).ToUpper <> "_NOCHANGE") Then
 
-                                                    ToPaThex = Replace(UCase(ToPaThex), "\.DEV", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DEV")
-                                                    ToPaThex = Replace(UCase(ToPaThex), "\.DDB", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DDB")
+                                                    filePath = Replace(UCase(filePath), "\.DEV", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DEV")
+                                                    filePath = Replace(UCase(filePath), "\.DDB", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & ".DDB")
                                                 End If
                                             End If
 
                                         End If
 
 
-                                        If Dbn.EFIDtbTableRecordSet("Device") <> "" And Dbn.EFIDtbTableRecordSet("Device") <> ToPaThex Then
-                                            Dbn.EFIDtbTableRecordSet("Device") = ToPaThex
+                                        If Dbn.EFIDtbTableRecordSet("Device") <> "" And Dbn.EFIDtbTableRecordSet("Device") <> filePath Then
+                                            Dbn.EFIDtbTableRecordSet("Device") = filePath
                                         End If
 
                                         Exit For
