@@ -1543,12 +1543,12 @@ jumper:
                     Dim ECUValueA As UInt32 = &H10
                     AppState.Devices(0).ECTCommObj.WriteCAN_numero_versioni(devBaseName, ctw.VarAddressAndSize.VarSource.FullAddressProperty(True).ReadOnlyAddressValue, ECUValueA, ctw.VarAddressAndSize.VarSource.VariableDesignedSize(True), AppState.Devices(0).ECTCommObj.DevIDVAR(devBaseName).LSBMSB)
                     CalneZa.TimeModule.msPause(100)
-                    Dim ccksur2mz(-1) As Byte
+                    Dim replyBytes(-1) As Byte
                     Dim tempn As Integer
                     Dim readAddress As UInt64
-                    Dim readOk As Boolean = AppState.Devices(0).ECTCommObj.SCO_ReadDataCAN(True, devBaseName, ctw.VarAddressAndSize.VarSource.FullAddressProperty(True).ReadOnlyAddressValue, ctw.VarAddressAndSize.VarSource.VariableDesignedSize(True), tempn, readAddress, ccksur2mz)
+                    Dim readOk As Boolean = AppState.Devices(0).ECTCommObj.SCO_ReadDataCAN(True, devBaseName, ctw.VarAddressAndSize.VarSource.FullAddressProperty(True).ReadOnlyAddressValue, ctw.VarAddressAndSize.VarSource.VariableDesignedSize(True), tempn, readAddress, replyBytes)
 
-                    If ccksur2mz.Length > 2 AndAlso CLng(ccksur2mz(2)) = CLng(ECUValueA + &H80&) Then
+                    If replyBytes.Length > 2 AndAlso CLng(replyBytes(2)) = CLng(ECUValueA + &H80&) Then
                         AppState.ShowMessage(fp, ResourceStrings.TextDatabase, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.OkOnly, 76, New String() {})
                     Else
                         AppState.ShowMessage(fp, ResourceStrings.TextDatabase, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.OkOnly, 77, New String() {})
