@@ -53,7 +53,6 @@ Public Module ProfileFinder
                     mDataSet.Dispose()
                 Catch ex As Exception
                     CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
-                    '(+) PATCH KLLIFKOS939
                     Dim mFileBackUpName As String = FInfo.FullName & ".BAK"
                     ' Example: if p.xml.BAK exists, the name tries p.xml.BAK1, then p.xml.BAK2,
                     ' until one is free. A failed Move throws out of the Catch and ends the scan.
@@ -63,7 +62,6 @@ Public Module ProfileFinder
                         mFileBackUpName = FInfo.FullName & ".BAK" & ctr.ToString.Trim
                     End While
                     IO.File.Move(FInfo.FullName, mFileBackUpName)
-                    '(-) PATCH KLLIFKOS939
                 End Try
             End If
         Next
