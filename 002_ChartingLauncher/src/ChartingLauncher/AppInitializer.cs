@@ -1,9 +1,9 @@
-namespace n5ZH0chCX6wXDPJIe47v
+namespace ChartingLauncher
 {
     internal static class AppInitializer
     {
         /// <summary>Notes when this run began, before the first window.</summary>
-        internal static void yXAhCpFeLZs()
+        internal static void RecordStartTime()
         {
             WelneRex.AppGlobals.ProcessStartTime = System.Diagnostics.Process.GetCurrentProcess().StartTime;
         }

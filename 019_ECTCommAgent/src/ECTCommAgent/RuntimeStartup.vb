@@ -1,4 +1,4 @@
-Namespace lJks9qng3MVfi5DqvVjq
+Namespace ECTCommAgent
 
     ''' <summary>
     ''' The start-of-run hook that RunWatchdog calls first; the agent needs nothing prepared before its
@@ -6,7 +6,7 @@ Namespace lJks9qng3MVfi5DqvVjq
     ''' </summary>
     Friend Module RuntimeStartup
 
-        Public Sub e17ngoiQcjL()
+        Public Sub Initialize()
         End Sub
 
     End Module
