@@ -18,67 +18,67 @@ Public Class Asap3MainForm
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' The timer is stopped and the flag cleared before Close, so no later tick sees the
         ' request a second time.
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.p2gZEfPxnP Then
+        If Asap3Main.MainFormState.CloseRequested Then
             Timer1.Enabled = False
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.p2gZEfPxnP = False
+            Asap3Main.MainFormState.CloseRequested = False
             Me.Close()
             Return
         End If
 
-        ' Everything down to the alignment steps runs only once more than noHZfVEsUo ms have
-        ' passed since fY7Zk09JeL. With fY7Zk09JeL = 10000 and noHZfVEsUo = 500, the block first
+        ' Everything down to the alignment steps runs only once more than PassInterval ms have
+        ' passed since LastPassTick. With LastPassTick = 10000 and PassInterval = 500, the block first
         ' runs at TickCount 10501, although the timer ticks every 15 ms.
-        If (My.Computer.Clock.TickCount - av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.fY7Zk09JeL) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.noHZfVEsUo Then
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
+        If (My.Computer.Clock.TickCount - Asap3Main.MainFormState.LastPassTick) > Asap3Main.MainFormState.PassInterval Then
+            If Asap3Main.MainFormState.ReloadDevicesRequested Then
+                Asap3Main.MainFormState.ReloadDevicesIfRequested()
             End If
             ' Requests 1 and 2 are handled once and reset to 0. Re-enabling CommunicationLine
             ' undoes the disabling done in LineCommandCode.
-            Select Case av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk
+            Select Case Asap3Main.MainFormState.LineRequest
 
                 Case 1
 
                     ' Forms timer ticks arrive through the message loop. Disabling the timer keeps
-                    ' a second tick from running inside ri7ZnxIV85 if that call pumps messages.
+                    ' a second tick from running inside ConnectCommunicationServer if that call pumps messages.
                     Timer1.Enabled = False
-                    If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+                    If Not Asap3Main.MainFormState.LineConnected Then
 
                         StatoSemaforoComunicazione(1)
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ri7ZnxIV85(Me, False)
+                        Asap3Main.MainFormState.ConnectCommunicationServer(Me, False)
 
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        Asap3Main.MainFormState.LineRequest = 0
                         CommunicationLineEnabled = True
 
-                        ' RYWZSGJcCV is read again because ri7ZnxIV85 can change it. lDjfsUIjaZ
+                        ' LineConnected is read again because ConnectCommunicationServer can change it. LoadDevices
                         ' runs only when the line came up during that call.
-                        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-                            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.LoadDevices(False)
+                        If Asap3Main.MainFormState.LineConnected Then
+                            Asap3Main.MainFormState.LoadDevices(False)
                         End If
                     Else
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        Asap3Main.MainFormState.LineRequest = 0
                         CommunicationLineEnabled = True
                     End If
 
                     Timer1.Enabled = True
 
                 Case 2
-                    If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RRrZGt4KIL()
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                    If Asap3Main.MainFormState.LineConnected Then
+                        Asap3Main.MainFormState.DisconnectCommunicationServer()
+                        Asap3Main.MainFormState.LineRequest = 0
                         CommunicationLineEnabled = True
                         StatoSemaforoComunicazione(4)
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.AU2ZOUn2KD()
+                        Asap3Main.MainFormState.MarkPassDone()
 
                     Else
-                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        Asap3Main.MainFormState.LineRequest = 0
                         CommunicationLineEnabled = True
                     End If
             End Select
 
-            ' There are three display states. When RYWZSGJcCV is false, every button is off. When
-            ' XZtkhBn9EL is set, only Stop is on and the panel is shown. Otherwise both start
+            ' There are three display states. When LineConnected is false, every button is off. When
+            ' IsSessionOpen is set, only Stop is on and the panel is shown. Otherwise both start
             ' buttons are on.
-            If (Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV) Then
+            If (Not Asap3Main.MainFormState.LineConnected) Then
 
                 MainPanel.Visible = False
 
@@ -108,9 +108,9 @@ Public Class Asap3MainForm
                     ConnectionDetails.Text = SleepText
                 End If
 
-                ' While RYWZSGJcCV is false, this queues request 1 again, so the next pass through
+                ' While LineConnected is false, this queues request 1 again, so the next pass through
                 ' the block repeats case 1.
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+                Asap3Main.MainFormState.LineRequest = 1
             ElseIf Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
 
                 MainPanel.Visible = True
@@ -188,70 +188,70 @@ Public Class Asap3MainForm
 
             End If
 
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.AU2ZOUn2KD()
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.HoVZ5qZmjQ()
+            Asap3Main.MainFormState.MarkPassDone()
+            Asap3Main.MainFormState.RefreshGrids()
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SNEZYxwsdG Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SNEZYxwsdG = False
+            If Asap3Main.MainFormState.WindowStateRequested Then
+                Asap3Main.MainFormState.WindowStateRequested = False
                 Try
                     ' Only a change across the minimized boundary is applied. A stored Maximized
                     ' value while the form is Normal is left as it is here.
-                    If (Me.WindowState = FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb) <> FormWindowState.Minimized) Or (Me.WindowState <> FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb) = FormWindowState.Minimized) Then
-                        Me.WindowState = ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb)
+                    If (Me.WindowState = FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(Asap3Main.MainFormState.RequestedWindowState) <> FormWindowState.Minimized) Or (Me.WindowState <> FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(Asap3Main.MainFormState.RequestedWindowState) = FormWindowState.Minimized) Then
+                        Me.WindowState = ProcessAndWindowModule.NumeroInWindowState(Asap3Main.MainFormState.RequestedWindowState)
                     End If
                 Catch ex As Exception
-                    ' A failure to apply the stored state is logged and dropped. SNEZYxwsdG is
+                    ' A failure to apply the stored state is logged and dropped. WindowStateRequested is
                     ' already cleared, so it is not retried.
                     CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
             End If
 
-            ' State 2 sends u4ipXqD7eK(1) once and moves to 3. FormClosing sends u4ipXqD7eK(0)
+            ' State 2 sends NotifyRunning(1) once and moves to 3. FormClosing sends NotifyRunning(0)
             ' only from state 3, so the 0 call always follows an earlier 1 call.
-            Select Case av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF
+            Select Case Asap3Main.MainFormState.MainMenuNoticeState
                 Case 2
-                    R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.u4ipXqD7eK(1)
-                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 3
+                    Asap3Main.MainMenuNotifier.NotifyRunning(1)
+                    Asap3Main.MainFormState.MainMenuNoticeState = 3
 
             End Select
 
             ' Each one-shot flag is cleared before its layout call runs, so a call that throws is
             ' not repeated on later passes.
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.nEaZT3WKg0 Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.nEaZT3WKg0 = False
-                If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.DVgZckUiXw Then
-                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.DVgZckUiXw = False
-                    FormAndControlModule.maximizeFormWithCeiling(Screen.FromControl(Me), Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.QbqZPDEoHT)
+            If Asap3Main.MainFormState.MaximizeRequested Then
+                Asap3Main.MainFormState.MaximizeRequested = False
+                If Asap3Main.MainFormState.CeilingRequested Then
+                    Asap3Main.MainFormState.CeilingRequested = False
+                    FormAndControlModule.maximizeFormWithCeiling(Screen.FromControl(Me), Me, Asap3Main.MainFormState.Ceiling)
                 End If
 
             End If
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cCdZXWoUm9 Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cCdZXWoUm9 = False
-                FormAndControlModule.TryTopAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.R5mZy5OpRR)
+            If Asap3Main.MainFormState.TopAlignmentRequested Then
+                Asap3Main.MainFormState.TopAlignmentRequested = False
+                FormAndControlModule.TryTopAlignment(Me, Asap3Main.MainFormState.TopAlignment)
             End If
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MkJZ7RWQFt Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MkJZ7RWQFt = False
-                FormAndControlModule.TryLeftAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.r1MZbuQ0pS)
+            If Asap3Main.MainFormState.LeftAlignmentRequested Then
+                Asap3Main.MainFormState.LeftAlignmentRequested = False
+                FormAndControlModule.TryLeftAlignment(Me, Asap3Main.MainFormState.LeftAlignment)
             End If
 
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ty4ZBveAkM Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ty4ZBveAkM = False
-                FormAndControlModule.TryHeightAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.poYZRbhjug)
+            If Asap3Main.MainFormState.HeightAlignmentRequested Then
+                Asap3Main.MainFormState.HeightAlignmentRequested = False
+                FormAndControlModule.TryHeightAlignment(Me, Asap3Main.MainFormState.HeightAlignment)
             End If
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.Xa0Z1YSbc6 Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.Xa0Z1YSbc6 = False
-                FormAndControlModule.TryWidthAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MtUZJEN23t)
+            If Asap3Main.MainFormState.WidthAlignmentRequested Then
+                Asap3Main.MainFormState.WidthAlignmentRequested = False
+                FormAndControlModule.TryWidthAlignment(Me, Asap3Main.MainFormState.WidthAlignment)
             End If
 
         End If
 
         ' This check sits outside the throttle, so it is made on every 15 ms tick.
         If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
-            If (My.Computer.Clock.TickCount - Asap3ChannelSync.AsapDataSync.LastCheckTick) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ynvZZuNdFa Then
+            If (My.Computer.Clock.TickCount - Asap3ChannelSync.AsapDataSync.LastCheckTick) > Asap3Main.MainFormState.ClientCheckTimeout Then
                 Asap3ChannelSync.AsapDataSync.CloseAsapClient() 'close the socket for reopen
             End If
         End If
@@ -261,7 +261,7 @@ Public Class Asap3MainForm
 #Region "Toolliks. "
 
     Private Sub SettingsMenu2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SettingsMenu2.Click
-        ' Settings open only while XZtkhBn9EL is false. E0DpsEqegw is read after the dialog
+        ' Settings open only while IsSessionOpen is false. GlobalVariables.CalibrationEnabled is read after the dialog
         ' closes, and only 1 shows Panel2.
         If Not Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
             FrmSetCom.ShowDialog()
@@ -278,10 +278,10 @@ Public Class Asap3MainForm
     End Sub
 
     Private Sub AboutM_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutM.Click
-        ' The previous value of mxHZCJPYc3 is kept and restored once the modal dialog closes.
+        ' The previous value of enableTimer is kept and restored once the modal dialog closes.
         Dim flagdepra As Boolean = Globals.SessionState.enableTimer
         Globals.SessionState.enableTimer = True
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ypyZHFZJUK.ShowDialog()
+        Asap3Main.MainFormState.AboutDialog.ShowDialog()
         Globals.SessionState.enableTimer = flagdepra
     End Sub
 
@@ -290,20 +290,20 @@ Public Class Asap3MainForm
     ''' the UDP link, then close the line if it is open.
     ''' </summary>
     Private Sub Asap3MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF.Dispose()
+        Asap3Main.MainFormState.WindowMessaging.Dispose()
         WorkspaceTransfer.WorkspaceSyncModule.ClearWorkspaceFiles()
 
         If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
             Asap3ChannelSync.AsapDataSync.StopCommunication() 'close the udp
         End If
 
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RRrZGt4KIL()
+        If Asap3Main.MainFormState.LineConnected Then
+            Asap3Main.MainFormState.DisconnectCommunicationServer()
         End If
 
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 3 Then
-            R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.u4ipXqD7eK(0)
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 4
+        If Asap3Main.MainFormState.MainMenuNoticeState = 3 Then
+            Asap3Main.MainMenuNotifier.NotifyRunning(0)
+            Asap3Main.MainFormState.MainMenuNoticeState = 4
         End If
     End Sub
 
@@ -320,16 +320,16 @@ Public Class Asap3MainForm
     ''' </summary>
     Private Sub Asap3MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         CommonModuleAC.Register_WM_ECTDN_x()
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF = New ClsWindowMessaging()
+        Asap3Main.MainFormState.WindowMessaging = New ClsWindowMessaging()
         Change_BackgroundImage(My.Resources.logo_200_2015)
 
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+        If Asap3Main.MainFormState.LineConnected Then
             StatoSemaforoComunicazione(1)
         Else
             StatoSemaforoComunicazione(4)
         End If
 
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.we6ZK4yOBJ Then
+        If Asap3Main.MainFormState.ImportWorkspaceAtLoad Then
             WorkspaceTransfer.WorkspaceSyncModule.ImportWorkspace()
         End If
 
@@ -363,12 +363,12 @@ Public Class Asap3MainForm
     End Sub
 
     ''' <summary>
-    ''' This does nothing while RYWZSGJcCV is true. Otherwise the button stays disabled until the
+    ''' This does nothing while LineConnected is true. Otherwise the button stays disabled until the
     ''' timer handles request 1.
     ''' </summary>
     Public Sub LineCommandCode()
-        If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+        If Not Asap3Main.MainFormState.LineConnected Then
+            Asap3Main.MainFormState.LineRequest = 1
             CommunicationLine.Enabled = False
         End If
 
@@ -394,7 +394,7 @@ Public Class Asap3MainForm
 
     ''' <summary>
     ''' Only 1 (green) and 4 (red) are handled. Any other value leaves the image, tooltip and
-    ''' XhcZ2JZo7H unchanged.
+    ''' LightState unchanged.
     ''' </summary>
     Public Sub StatoSemaforoComunicazione(ByVal Flag As Integer)
         Select Case Flag
@@ -403,16 +403,16 @@ Public Class Asap3MainForm
 
                 Me.CommunicationLineImage = My.Resources.semaforoverde16x16
 
-                SetToolTipText(CommunicationLine, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ihWZil197b)
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.XhcZ2JZo7H = Flag
+                SetToolTipText(CommunicationLine, Asap3Main.MainFormState.OnLineToolTip)
+                Asap3Main.MainFormState.LightState = Flag
 
             Case 4
 
                 Me.CommunicationLineImage = My.Resources.semafororosso16x16
 
-                SetToolTipText(CommunicationLine, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.F8aZlfnKLk)
+                SetToolTipText(CommunicationLine, Asap3Main.MainFormState.OffLineToolTip)
 
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.XhcZ2JZo7H = Flag
+                Asap3Main.MainFormState.LightState = Flag
 
         End Select
     End Sub
@@ -424,7 +424,7 @@ Public Class Asap3MainForm
 
     Private Sub Asap3MainForm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' FormWindowState values are passed as integers: Normal 0, Minimized 1, Maximized 2.
-        R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.mZlpyT7se1(CInt(Me.WindowState))
+        Asap3Main.MainMenuNotifier.NotifyWindowState(CInt(Me.WindowState))
     End Sub
 
     Private Sub Asap3MainForm_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
@@ -434,26 +434,26 @@ Public Class Asap3MainForm
     End Sub
 
     Private Sub StartWithCurrentDeviceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartWithCurrentDeviceButton.Click
-        ' This is the same YrvZxlshdr and kODZqAcagQ pair that the timer runs before handling
+        ' This is the same ReloadDevicesRequested and ReloadDevicesIfRequested pair that the timer runs before handling
         ' requests.
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
+        Asap3Main.MainFormState.ReloadDevicesRequested = True
+        Asap3Main.MainFormState.ReloadDevicesIfRequested()
 
         Asap3ChannelSync.AsapDataSync.OpenMainDevice()
     End Sub
 
     Private Sub StopButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopButton.Click
-        ' Stop has an effect only while XZtkhBn9EL is set.
+        ' Stop has an effect only while IsSessionOpen is set.
         If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
             Asap3ChannelSync.AsapDataSync.StopCommunication()
         End If
     End Sub
 
     Private Sub SelectDeviceAndStartButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectDeviceAndStartButton.Click
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
-        ' Device selection starts only when RYWZSGJcCV is true and XZtkhBn9EL is false.
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV AndAlso Asap3ChannelSync.AsapDataSync.IsSessionOpen = False AndAlso (Asap3ChannelSync.AsapDataSync.IsSessionOpen = False) Then
+        Asap3Main.MainFormState.ReloadDevicesRequested = True
+        Asap3Main.MainFormState.ReloadDevicesIfRequested()
+        ' Device selection starts only when LineConnected is true and IsSessionOpen is false.
+        If Asap3Main.MainFormState.LineConnected AndAlso Asap3ChannelSync.AsapDataSync.IsSessionOpen = False AndAlso (Asap3ChannelSync.AsapDataSync.IsSessionOpen = False) Then
             Asap3ChannelSync.AsapDataSync.StartSession(Me, "", "")
 
 

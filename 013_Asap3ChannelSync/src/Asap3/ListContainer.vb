@@ -134,7 +134,7 @@ Public Class ListContainer
     ''' Runs every 500 ms. As soon as either flag is set, the dialog cancels itself.
     ''' </summary>
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.p2gZEfPxnP Or CalneZa.BriraLix.GetFreezeRayStatus() Then
+        If Asap3Main.MainFormState.CloseRequested Or CalneZa.BriraLix.GetFreezeRayStatus() Then
             Annulla()
         End If
     End Sub

@@ -11,7 +11,7 @@ Module Asap3MainFormModule
             If arg.ToUpper = "/ONLINE" Then
                 DeviceSession.AppContext.blockLayout = True
                 ' The first pass of the window's timer connects the communication line.
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+                Asap3Main.MainFormState.LineRequest = 1
             ElseIf arg.ToUpper = "/DEBUGFILE" Then
                 ' The suite's debug switch: the ASAP log (ECT_ASAPLogFile.log) and debug messages.
                 Asap3ChannelSync.AsapDataSync.IsReadOnly = True

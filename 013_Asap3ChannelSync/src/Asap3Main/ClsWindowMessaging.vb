@@ -1,4 +1,4 @@
-Imports AV = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA
+Imports State = Asap3Main.MainFormState
 Imports CalneZa
 
 Namespace Asap3
@@ -16,26 +16,26 @@ Public Class ClsWindowMessaging
     Protected Overrides Sub WndProc(ByRef m As Message)
         Select Case m.Msg
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AV.p2gZEfPxnP = True
+                State.CloseRequested = True
             Case CommonModuleAC.WM_ECTDN_WINDOWSTATE
-                AV.J5aZ3FU4vb = m.WParam.ToInt32
-                AV.SNEZYxwsdG = True
+                State.RequestedWindowState = m.WParam.ToInt32
+                State.WindowStateRequested = True
             Case CommonModuleAC.WM_ECTDN_CEILING
-                AV.QbqZPDEoHT = m.WParam.ToInt32
-                AV.DVgZckUiXw = True
-                AV.nEaZT3WKg0 = True
+                State.Ceiling = m.WParam.ToInt32
+                State.CeilingRequested = True
+                State.MaximizeRequested = True
             Case CommonModuleAC.WM_ECTDN_ALIGN_TOP
-                AV.R5mZy5OpRR = m.WParam.ToInt32
-                AV.cCdZXWoUm9 = True
+                State.TopAlignment = m.WParam.ToInt32
+                State.TopAlignmentRequested = True
             Case CommonModuleAC.WM_ECTDN_ALIGN_LEFT
-                AV.r1MZbuQ0pS = m.WParam.ToInt32
-                AV.MkJZ7RWQFt = True
+                State.LeftAlignment = m.WParam.ToInt32
+                State.LeftAlignmentRequested = True
             Case CommonModuleAC.WM_ECTDN_ALIGN_HEIGHT
-                AV.poYZRbhjug = m.WParam.ToInt32
-                AV.ty4ZBveAkM = True
+                State.HeightAlignment = m.WParam.ToInt32
+                State.HeightAlignmentRequested = True
             Case CommonModuleAC.WM_ECTDN_ALIGN_WIDTH
-                AV.MtUZJEN23t = m.WParam.ToInt32
-                AV.Xa0Z1YSbc6 = True
+                State.WidthAlignment = m.WParam.ToInt32
+                State.WidthAlignmentRequested = True
         End Select
         MyBase.WndProc(m)
     End Sub

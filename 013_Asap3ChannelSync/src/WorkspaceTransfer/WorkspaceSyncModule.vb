@@ -44,7 +44,7 @@ Module WorkspaceSyncModule
             .Rows.Clear()
             Dim drw As DataRow = .NewRow
             drw.Item("ID") = "Asap3"
-            drw.Item("OnLine") = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV
+            drw.Item("OnLine") = Asap3Main.MainFormState.LineConnected
             ' The state is stored as a number and turned back into a state by NumeroInWindowState
             ' on import.
             drw.Item("WindowState") = WindowStateInNumero(Asap3MainForm.WindowState)
@@ -108,13 +108,13 @@ Module WorkspaceSyncModule
                             If CStr(drw("ID")) = "Asap3" Then
                                 ' The error count is reset and the line enabled in both branches.
                                 ' The tool window is hidden only if the connection succeeded.
-                                If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+                                If Not Asap3Main.MainFormState.LineConnected Then
                                     Asap3MainForm.StatoSemaforoComunicazione(1)
-                                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ri7ZnxIV85(Asap3MainForm, False)
+                                    Asap3Main.MainFormState.ConnectCommunicationServer(Asap3MainForm, False)
                                     Asap3MainFormModule.CommunicationErrorCount = 0
                                     Asap3MainForm.CommunicationLineEnabled = True
-                                    If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-                                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SetToolWindowVisible(False)
+                                    If Asap3Main.MainFormState.LineConnected Then
+                                        Asap3Main.MainFormState.SetToolWindowVisible(False)
                                     End If
                                 Else
                                     Asap3MainFormModule.CommunicationErrorCount = 0
