@@ -256,10 +256,10 @@ Partial Module AsapDataSync
                 Device.deviceIsEncrypted = CurrentDeviceIsEncrypted
 
                 Dim msg_abort As Boolean
-                DeviceProperties.GetMainDevicePropertiesByDeviceIndex(DeviceSession.AppContext.SharedData, DeviceSession.AppContext.CommChannels(0).ECTCommObj, Dw41GI4Tq7, DeviceSession.AppContext.blockLayout, msg_abort, True, _
+                DeviceProperties.GetMainDevicePropertiesByDeviceIndex(DeviceSession.AppContext.SharedData, DeviceSession.AppContext.CommChannels(0).ECTCommObj, PossibleLines, DeviceSession.AppContext.blockLayout, msg_abort, True, _
                                                                       True, Device_Options, CurrentDeviceIsEncrypted, CurrentDeviceName, RealIndex)
-                If GHf1rMc6PI(CurrentDeviceName) = -1 Then
-                    ReF1H5csNT(CurrentDeviceName, DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).AnswerBaseCANId_Application)
+                If AnswerIdIndex(CurrentDeviceName) = -1 Then
+                    RegisterAnswerId(CurrentDeviceName, DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).AnswerBaseCANId_Application)
                 End If
                 ' The start address is read only when the stored one is not valid yet. The load is
                 ' counted below only if it ends up valid.

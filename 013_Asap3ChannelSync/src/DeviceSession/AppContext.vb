@@ -42,13 +42,13 @@ Module AppContext
     Public PasswordChecker As New CalibrationModifier(Nothing, "ECTASAP3", 0)
     ''' <summary>The answer CAN identifier registered for each device this server loaded.</summary>
     Private AnswerIds As New Dictionary(Of String, ULong)
-    Public Dw41GI4Tq7 As New List(Of String)
+    Public PossibleLines As New List(Of String)
 
-    Public Function GHf1rMc6PI(ByVal deviceName As String) As Integer
+    Public Function AnswerIdIndex(ByVal deviceName As String) As Integer
         Return If(AnswerIds.ContainsKey(deviceName), 0, -1)
     End Function
 
-    Public Sub ReF1H5csNT(ByVal deviceName As String, ByVal answerId As ULong)
+    Public Sub RegisterAnswerId(ByVal deviceName As String, ByVal answerId As ULong)
         AnswerIds(deviceName) = answerId
     End Sub
 
