@@ -498,7 +498,7 @@ Namespace Asap3ChannelSync
 
         Private Function ProcessCommand(ByVal data() As Byte, ByRef logLines As List(Of String)) As Short
             Dim result As Short = 0
-            Dim readOnlyMode As Boolean = IsReadOnly
+            Dim readOnlyMode As Boolean = DebugFileEnabled
             Asap3Shared.ParseCommand(DeviceSession.AppContext.CommChannels(0).ECTCommObj, Device, data, result, logLines, _
                                      Authorization.AuthorizationCheck.AccessLevel, readOnlyMode)
             ' Log lines are written after every command, not only when the log closes.

@@ -289,7 +289,7 @@ Partial Module AsapDataSync
 #Region "Debug asap window"
 
     Public Sub OpenAsapLog() 'sostituisce la riga di compilazione Debug
-        If IsReadOnly = False Then Exit Sub
+        If DebugFileEnabled = False Then Exit Sub
         Dim milocalFilePath As String
         milocalFilePath = CalneZa.EvneZa.Directory_Log_File_ECT()
         ' The log is recreated on every open. If the delete fails, the error is only printed, and
@@ -314,7 +314,7 @@ Partial Module AsapDataSync
     ''' </summary>
     Private Sub WriteLogLines(ByRef MyDebugList As List(Of String))
 
-        If IsReadOnly Then
+        If DebugFileEnabled Then
             For i = 0 To MyDebugList.Count - 1
                 Try
                     PrintLine(_logFileHandle, Trim(MyDebugList.Item(i)))
@@ -328,7 +328,7 @@ Partial Module AsapDataSync
     End Sub
 
     Private Sub CloseAsapLog() 'sostituisce la riga di compilazione Debug
-        If IsReadOnly = False Then Exit Sub
+        If DebugFileEnabled = False Then Exit Sub
         FileClose(_logFileHandle)
     End Sub
 

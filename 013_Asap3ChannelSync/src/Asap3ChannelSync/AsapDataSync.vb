@@ -47,7 +47,7 @@ Partial Module AsapDataSync
 
     Public DeviceIndex As Integer
 
-    Public IsReadOnly As Boolean
+    Public DebugFileEnabled As Boolean
 
     Public DeviceBaseName As String
 

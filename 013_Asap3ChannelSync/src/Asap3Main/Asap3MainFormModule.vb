@@ -14,7 +14,7 @@ Module Asap3MainFormModule
                 Asap3Main.MainFormState.LineRequest = 1
             ElseIf arg.ToUpper = "/DEBUGFILE" Then
                 ' The suite's debug switch: the ASAP log (ECT_ASAPLogFile.log) and debug messages.
-                Asap3ChannelSync.AsapDataSync.IsReadOnly = True
+                Asap3ChannelSync.AsapDataSync.DebugFileEnabled = True
             ElseIf arg.ToUpper.StartsWith("/LINE") Then
                 DeviceSession.AppContext.LineNumber = CInt(Val(arg.Substring(5)))
             End If
