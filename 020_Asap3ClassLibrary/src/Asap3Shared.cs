@@ -836,14 +836,13 @@ namespace Asap3ClassLibrary
         }
 
         /// <summary>
-        /// Map indices start at 1; names are trimmed before lookup so padded names match. Priority
-        /// holds the index, Code the LUN and Label the name.
+        /// Map indices start at 1; names are trimmed before lookup so padded names match.
         /// </summary>
         private static Int16 GetOrCreateMapIndex(Int16 emulator_lun, String variablename)
         {
             variablename = variablename.Trim();
             Int16 answer;
-            foreach (ChannelRecord existingmap in mapRegistry) { if (existingmap.Code == emulator_lun && existingmap.Label == variablename) { return existingmap.Priority; } }
+            foreach (ChannelRecord existingmap in mapRegistry) { if (existingmap.EmulatorLun == emulator_lun && existingmap.VariableName == variablename) { return existingmap.MapIndex; } }
             answer = lastMapIndex = (Int16)(lastMapIndex + 1);
             mapRegistry.Add(new ChannelRecord(emulator_lun, variablename, answer));
             return answer;
@@ -857,10 +856,10 @@ namespace Asap3ClassLibrary
         {
             foreach (ChannelRecord map in mapRegistry)
             {
-                if (map.Priority == mapnumber)
+                if (map.MapIndex == mapnumber)
                 {
-                    emulatorLun = map.Code;
-                    variableName = map.Label;
+                    emulatorLun = map.EmulatorLun;
+                    variableName = map.VariableName;
                     return true;
                 }
             }

@@ -12,13 +12,13 @@ class ChannelRecord
 
     /// <summary>
     /// Values are stored unchecked. Any Int16, including zero or negatives, is accepted, and a null
-    /// label is kept.
+    /// variable name is kept.
     /// </summary>
-    public ChannelRecord(Int16 code, string label, Int16 priority)
+    public ChannelRecord(Int16 emulatorLun, string variableName, Int16 mapIndex)
     {
-        recordNr = code;
-        blockId = label;
-        lun = priority;
+        this.emulatorLun = emulatorLun;
+        this.variableName = variableName;
+        this.mapIndex = mapIndex;
     }
 
     #endregion
@@ -26,28 +26,29 @@ class ChannelRecord
     #region Properties
 
     /// <summary>
-    /// Priority is the only member that can change after construction. Code and Label stay fixed.
+    /// MapIndex is the only member that can change after construction. EmulatorLun and
+    /// VariableName stay fixed.
     /// </summary>
-    public Int16 Priority
+    public Int16 MapIndex
     {
-        get { return lun; }
-        set { lun = value; }
+        get { return mapIndex; }
+        set { mapIndex = value; }
     }
-    public Int16 Code
+    public Int16 EmulatorLun
     {
-        get { return recordNr; }
+        get { return emulatorLun; }
     }
-    public string Label
+    public string VariableName
     {
-        get { return blockId; }
+        get { return variableName; }
     }
     #endregion
 
     #region Fields
 
-    private Int16 recordNr;
-    private string blockId;
-    private Int16 lun;
+    private Int16 emulatorLun;
+    private string variableName;
+    private Int16 mapIndex;
     #endregion
 
 
