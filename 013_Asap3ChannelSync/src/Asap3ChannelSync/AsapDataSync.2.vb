@@ -124,12 +124,12 @@ Namespace Asap3ChannelSync
             ' The dictionaries and LUN list are created before authorization and device loading.
             ' ClearSlots and SnapshotLuns therefore have objects to work on in every session.
             LoopReadChannels = New Dictionary(Of String, AsapValueEntry)
-            SecondaryLunSlots = New Dictionary(Of String, AsapValueEntry)
+            WriteChannels = New Dictionary(Of String, AsapValueEntry)
             ' The calibration dictionaries exist only when CalibrationMode is 1 and stay Nothing
             ' otherwise. Every Clear or sync of them must keep the same mode check.
             If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations = New Dictionary(Of String, CalibrationSnapshot)
-                SecondaryChannelSlots = New Dictionary(Of String, CalibrationSnapshot)
+                WriteCalibrations = New Dictionary(Of String, CalibrationSnapshot)
             End If
 
             _emulatorLuns = New List(Of Asap3EmulatorLUN)
@@ -488,10 +488,10 @@ Namespace Asap3ChannelSync
         ''' </summary>
         Private Sub ClearSlots()
             LoopReadChannels.Clear()
-            SecondaryLunSlots.Clear()
+            WriteChannels.Clear()
             If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations.Clear()
-                SecondaryChannelSlots.Clear()
+                WriteCalibrations.Clear()
             End If
 
         End Sub

@@ -93,13 +93,13 @@ Partial Module AsapDataSync
     ''' </summary>
     Private Sub SyncWriteChannels()
         'cancello dizionario chains perchè quelle scritte per ultime non vengono visualizzate mai'
-        If SecondaryLunSlots.Values.Count > WriteAsapChannels.Count Then
-            SecondaryLunSlots.Clear()
+        If WriteChannels.Values.Count > WriteAsapChannels.Count Then
+            WriteChannels.Clear()
         End If
 
         For i = 0 To WriteAsapChannels.Count - 1
             Dim channel = WriteAsapChannels(i)
-            If Not SecondaryLunSlots.ContainsKey(channel.channelname) Then
+            If Not WriteChannels.ContainsKey(channel.channelname) Then
                 Dim entry As New AsapValueEntry
                 entry.Metadata = AccessMode.F_WriteOnce
                 entry.Value = channel.value
@@ -139,14 +139,14 @@ Partial Module AsapDataSync
                                                                        0.0F,
                                                                        "0.#")
                 End If
-                SecondaryLunSlots.Add(channel.channelname, entry)
+                WriteChannels.Add(channel.channelname, entry)
             Else
-                Dim existing = SecondaryLunSlots(channel.channelname)
+                Dim existing = WriteChannels(channel.channelname)
                 existing.Value = channel.value
                 existing.Timestamp = channel.readWriteTime
                 existing.IsValid = channel.validValue
                 existing.Flags = channel.emulatorLUN
-                SecondaryLunSlots(channel.channelname) = existing
+                WriteChannels(channel.channelname) = existing
             End If
         Next
     End Sub
@@ -197,13 +197,13 @@ Partial Module AsapDataSync
     ''' </summary>
     Private Sub SyncWriteCalibrations()
         'cancello dizionario chains perchè quelle scritte per ultime non vengono visualizzate mai'
-        If SecondaryChannelSlots.Values.Count > WriteAsapCalibrationItems.Count Then
-            SecondaryChannelSlots.Clear()
+        If WriteCalibrations.Values.Count > WriteAsapCalibrationItems.Count Then
+            WriteCalibrations.Clear()
         End If
 
         For i = 0 To WriteAsapCalibrationItems.Count - 1
             Dim item = WriteAsapCalibrationItems(i)
-            If Not SecondaryChannelSlots.ContainsKey(item.calibrationitemname) Then
+            If Not WriteCalibrations.ContainsKey(item.calibrationitemname) Then
                 Dim entry As New CalibrationSnapshot
                 entry.Mode = AccessMode.F_WriteOnce
                 entry.Labels = item.FormattedStringValuesMatrix
@@ -217,14 +217,14 @@ Partial Module AsapDataSync
                 Else
                     entry.CalibrationItem = New Asap3ClassLibrary.Asap3CalibrationItem(0, 0UL, New OggettoDescrittoreClass())
                 End If
-                SecondaryChannelSlots.Add(item.calibrationitemname, entry)
+                WriteCalibrations.Add(item.calibrationitemname, entry)
             Else
-                Dim existing = SecondaryChannelSlots(item.calibrationitemname)
+                Dim existing = WriteCalibrations(item.calibrationitemname)
                 existing.Labels = item.FormattedStringValuesMatrix
                 existing.UpdatedAt = item.readWriteTime
                 existing.IsDirty = item.validValue
                 existing.Code = item.emulatorLUN
-                SecondaryChannelSlots(item.calibrationitemname) = existing
+                WriteCalibrations(item.calibrationitemname) = existing
             End If
         Next
     End Sub

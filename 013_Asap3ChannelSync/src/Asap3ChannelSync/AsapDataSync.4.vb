@@ -94,11 +94,11 @@ Partial Module AsapDataSync
 
         Try
 
-            If DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Count > SecondaryLunSlots.Values.Count Then
+            If DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Count > WriteChannels.Values.Count Then
                 DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Clear()
             End If
 
-            For Each Item In SecondaryLunSlots.Values
+            For Each Item In WriteChannels.Values
 
                 Dim Name_Item As String = Item.Definition.AsapName
                 Dim AppRow As DevComponents.DotNetBar.SuperGrid.GridRow = Nothing
@@ -217,11 +217,11 @@ Partial Module AsapDataSync
 
         Try
 
-            If DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Count > SecondaryChannelSlots.Values.Count Then
+            If DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Count > WriteCalibrations.Values.Count Then
                 DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Clear()
             End If
 
-            For Each Item In SecondaryChannelSlots.Values
+            For Each Item In WriteCalibrations.Values
 
                 Dim Name_Item As String = Item.CalibrationItem.AsapName
                 Dim AppRow As DevComponents.DotNetBar.SuperGrid.GridRow = Nothing

@@ -29,11 +29,11 @@ Partial Module AsapDataSync
 
     Private LoopReadChannels As Dictionary(Of String, AsapValueEntry)
 
-    Private SecondaryLunSlots As Dictionary(Of String, AsapValueEntry)
+    Private WriteChannels As Dictionary(Of String, AsapValueEntry)
 
     Private LoopReadCalibrations As Dictionary(Of String, CalibrationSnapshot)
 
-    Private SecondaryChannelSlots As Dictionary(Of String, CalibrationSnapshot)
+    Private WriteCalibrations As Dictionary(Of String, CalibrationSnapshot)
 
     Private _loadedDeviceCount As Integer
 
