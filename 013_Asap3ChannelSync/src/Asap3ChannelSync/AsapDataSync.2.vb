@@ -178,7 +178,7 @@ Namespace Asap3ChannelSync
                 SelectDevice(deviceName, description)
 
                 AppGlobals.LoadSettings()
-                If DeviceIndex Then
+                If SelectedDeviceCount Then
                     'Inizio lettura Database
                     Dim Catenamento As Integer = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Device.fullpath)
                     Dim xReadingDBDataSet As New System.Data.DataSet

@@ -45,7 +45,7 @@ Partial Module AsapDataSync
 
     Public Device As Asap3Device
 
-    Public DeviceIndex As Integer
+    Public SelectedDeviceCount As Integer
 
     Public DebugFileEnabled As Boolean
 
@@ -92,7 +92,7 @@ Partial Module AsapDataSync
         'in the parameters DeviceName and Description.
         'If they are empty, the device is chosen by the operator from the list of the available devices.
         _loadedDeviceCount = 0
-        DeviceIndex = 0
+        SelectedDeviceCount = 0
         Device = Nothing
         DeviceSession.AppContext.SharedData.LoadDeviceList(Asap3MainForm, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, Asap3.ClsWindowMessaging.ManagerName, False, True, False)
 
@@ -112,7 +112,7 @@ Partial Module AsapDataSync
                     Description = CStr(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(Index_DevicesDataSet)("Description")) Then
 
                     ' The first row matching both name and description wins.
-                    DeviceIndex = 1
+                    SelectedDeviceCount = 1
                     Device = New Asap3Device(UCase(DeviceSession.AppContext.SharedData.GetDevice_Path_DaStringa(DeviceName) & "\" & DeviceName & ".XML"), DeviceName, _
                                              DeviceSession.AppContext.CommChannels(0).ECTCommObj)
 
@@ -158,7 +158,7 @@ Partial Module AsapDataSync
                     Else
                         DeviceListContainer.Close()
                         DeviceListContainer.Dispose()
-                        DeviceIndex = 0
+                        SelectedDeviceCount = 0
                         Device = Nothing
                         Exit Sub
                     End If
@@ -169,7 +169,7 @@ Partial Module AsapDataSync
             If DeviceListContainer.ListaG.Rows.Count = 0 Then
                 DeviceListContainer.Close()
                 DeviceListContainer.Dispose()
-                DeviceIndex = 0
+                SelectedDeviceCount = 0
                 Device = Nothing
                 Exit Sub
             End If
@@ -192,15 +192,15 @@ Partial Module AsapDataSync
 
 
             If DeviceListContainer.ListContainer_SelectedCount = 0 Then
-                DeviceIndex = 0
+                SelectedDeviceCount = 0
                 Device = Nothing
             Else
                 ' MultiSelect is off, so the count is 1 here. The loop below stops after the first
                 ' entry, and EnsureDeviceLoaded compares its counter with this value.
-                DeviceIndex = CShort(DeviceListContainer.ListContainer_SelectedCount)
+                SelectedDeviceCount = CShort(DeviceListContainer.ListContainer_SelectedCount)
 
                 Dim IndexDevices As Integer
-                For IndexDevices = 0 To DeviceIndex - 1
+                For IndexDevices = 0 To SelectedDeviceCount - 1
                     CurrentDeviceName = Trim(DeviceListContainer.ListContainer_SelectedString(IndexDevices))
                     CurrentDeviceName = UCase(CurrentDeviceName)
                     ' The file path is the upper-cased folder, name and ".XML". Unlike the search
@@ -220,7 +220,7 @@ Partial Module AsapDataSync
         'This function loads the configuration, the channels and the calibrations of the device
         'selected by SelectDevice().
 
-        If _loadedDeviceCount = DeviceIndex Then
+        If _loadedDeviceCount = SelectedDeviceCount Then
             Return True
         End If
 
@@ -291,7 +291,7 @@ Partial Module AsapDataSync
             End If
         End If
 
-        If _loadedDeviceCount = DeviceIndex Then
+        If _loadedDeviceCount = SelectedDeviceCount Then
             Return True
         End If
         Return False

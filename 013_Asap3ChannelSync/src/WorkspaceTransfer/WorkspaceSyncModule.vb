@@ -67,7 +67,7 @@ Module WorkspaceSyncModule
             .Rows.Clear()
             ' At most one device row is written. With no device loaded, the table stays empty and
             ' import restores no device.
-            If Asap3ChannelSync.AsapDataSync.DeviceIndex > 0 Then
+            If Asap3ChannelSync.AsapDataSync.SelectedDeviceCount > 0 Then
                 Try
                     Dim drw As DataRow = .NewRow
                     Dim index As Integer = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Asap3ChannelSync.AsapDataSync.Device.fullpath)
