@@ -142,7 +142,7 @@ Namespace Asap3ChannelSync
             If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
                 TcpWorker = New System.ComponentModel.BackgroundWorker
                 AddHandler TcpWorker.DoWork, AddressOf RunTcpListener
-                AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnPrimaryWorkerCompleted
+                AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnTcpWorkerCompleted
                 TcpWorker.WorkerReportsProgress = True
                 TcpWorker.WorkerSupportsCancellation = True
 
@@ -151,7 +151,7 @@ Namespace Asap3ChannelSync
             ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
                 SerialWorker = New System.ComponentModel.BackgroundWorker
                 AddHandler SerialWorker.DoWork, AddressOf RunSerialListener
-                AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSecondaryWorkerCompleted
+                AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSerialWorkerCompleted
                 SerialWorker.WorkerReportsProgress = True
                 SerialWorker.WorkerSupportsCancellation = True
                 SerialWorker.RunWorkerAsync()

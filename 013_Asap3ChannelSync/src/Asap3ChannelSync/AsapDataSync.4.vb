@@ -273,14 +273,14 @@ Partial Module AsapDataSync
 
     End Sub
 
-    Private Sub OnPrimaryWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub OnTcpWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
         ' Clearing the field marks that this worker has finished.
         TcpWorker = Nothing
 
     End Sub
 
-    Private Sub OnSecondaryWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub OnSerialWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
         SerialWorker = Nothing
 
