@@ -85,7 +85,7 @@ namespace Asap3ClassLibrary
 
                         string UnUtilizedString = StringModule.FromOneBasedByteArrayToHexString(myAsap3Channel.Size, ECTCommunication.DevIDVAR[this.basename].LSBMSB, CANRxBuffer);
 
-                        value = (float)EvneZa.IngOrigToScaledIng_X_Single((float)(DoubleValue), myAsap3Channel.Gain1, myAsap3Channel.Offset1, myAsap3Channel.Gain2, myAsap3Channel.Offset2);
+                        value = EvneZa.IngOrigToScaledIng_X_Single((float)(DoubleValue), myAsap3Channel.Gain1, myAsap3Channel.Offset1, myAsap3Channel.Gain2, myAsap3Channel.Offset2);
                     }
                     else
                     {
@@ -101,7 +101,7 @@ namespace Asap3ClassLibrary
 
                         // The raw integer is passed through ForcePositive with the channel's size
                         // and sign before the two-stage gain/offset scaling.
-                        UInt64Tondouble = (double)EvneZa.ForcePositive((double)UI64Value, myAsap3Channel.Size, myAsap3Channel.IsSigned);
+                        UInt64Tondouble = EvneZa.ForcePositive(UI64Value, myAsap3Channel.Size, myAsap3Channel.IsSigned);
 
                         value = (float)EvneZa.Bintoing_X((ulong)UInt64Tondouble, myAsap3Channel.Gain1, myAsap3Channel.Offset1, myAsap3Channel.Gain2, myAsap3Channel.Offset2, myAsap3Channel.Size, myAsap3Channel.IsSigned);
                     }
@@ -369,7 +369,7 @@ namespace Asap3ClassLibrary
 
                             DoubleValue = ECTCommunication.GeneralReadFloatDataFromBuffer(CANRxBuffer, TempAsap3Channel.Size, ECTCommunication.DevIDVAR[this.basename].LSBMSB, ref somethingchanged);
 
-                            DoubleValue = (float)EvneZa.IngOrigToScaledIng_X_Single((float)(DoubleValue), TempAsap3Channel.Gain1, TempAsap3Channel.Offset1, TempAsap3Channel.Gain2, TempAsap3Channel.Offset2);
+                            DoubleValue = EvneZa.IngOrigToScaledIng_X_Single((float)(DoubleValue), TempAsap3Channel.Gain1, TempAsap3Channel.Offset1, TempAsap3Channel.Gain2, TempAsap3Channel.Offset2);
 
                             AsapChannelType myVar = LoopReadingAsapChannels[Count];
                             myVar.value = (float)DoubleValue;
@@ -387,7 +387,7 @@ namespace Asap3ClassLibrary
 
                             UI64Value = ECTCommunication.GeneralReadDataFromBuffer(CANRxBuffer, TempAsap3Channel.Size, ECTCommunication.DevIDVAR[this.basename].LSBMSB, ref somethingchanged);
 
-                            UInt64Tondouble = (double)EvneZa.ForcePositive((double)UI64Value, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
+                            UInt64Tondouble = EvneZa.ForcePositive(UI64Value, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
 
                             tempRetVal = (float)EvneZa.Bintoing_X((ulong)UInt64Tondouble, TempAsap3Channel.Gain1, TempAsap3Channel.Offset1, TempAsap3Channel.Gain2, TempAsap3Channel.Offset2, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
 

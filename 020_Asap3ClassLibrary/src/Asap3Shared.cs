@@ -259,12 +259,12 @@ namespace Asap3ClassLibrary
                 // The acknowledgment goes out before the state is cleared, so the reply reflects
                 // the command, not the reset.
                 case INIT_COMMAND:
-                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist);
+                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist);
                     ClearAllData();
                     break;
 
                 case EXIT_COMMAND:
-                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist);
+                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist);
                     break;
 
                 case IDENTIFY_COMAMND:
@@ -303,7 +303,7 @@ namespace Asap3ClassLibrary
 
                     Int16 indice_emulatore = (Int16)(formattedASAP3Datalength + 2 + lunghezza_dato_2);
                     if (!HasBytes(data, indice_emulatore, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                    Array.Reverse(data, indice_emulatore, 2); Int16 which_emulator_numeric = (Int16)(BitConverter.ToInt16(data, indice_emulatore));
+                    Array.Reverse(data, indice_emulatore, 2); Int16 which_emulator_numeric = BitConverter.ToInt16(data, indice_emulatore);
                     Int16 which_emulator_lun = 0;
                     // Only emulator number 0 is accepted; any other value answers
                     // DEVICE_NOT_FOUND.
@@ -345,9 +345,9 @@ namespace Asap3ClassLibrary
                 case PARAMETER_FOR_VALUE_ACQUISITION_COMMAND:
                     {
                         if (!HasBytes(data, 4, 6)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                        Int16 indice_lun = 4; Int16 indirizzo_lun_channel = 0; Array.Reverse(data, indice_lun, 2); indirizzo_lun_channel = (Int16)(BitConverter.ToInt16(data, indice_lun));
-                        Int16 indice_access = 6; int access_mode = 0; Array.Reverse(data, indice_access, 2); access_mode = (Int16)(BitConverter.ToInt16(data, indice_access));
-                        Int16 indice_list = 8; int number_of_channels_in_list = 0; Array.Reverse(data, indice_list, 2); number_of_channels_in_list = (Int16)(BitConverter.ToInt16(data, indice_list));
+                        Int16 indice_lun = 4; Int16 indirizzo_lun_channel = 0; Array.Reverse(data, indice_lun, 2); indirizzo_lun_channel = BitConverter.ToInt16(data, indice_lun);
+                        Int16 indice_access = 6; int access_mode = 0; Array.Reverse(data, indice_access, 2); access_mode = BitConverter.ToInt16(data, indice_access);
+                        Int16 indice_list = 8; int number_of_channels_in_list = 0; Array.Reverse(data, indice_list, 2); number_of_channels_in_list = BitConverter.ToInt16(data, indice_list);
 
                         // Only the most recently created LUN is accepted.
                         if (!IsValidLUN(indirizzo_lun_channel))
@@ -379,7 +379,7 @@ namespace Asap3ClassLibrary
                             LoopReadingAsapChannels.Clear();
                             WriteAsapChannels.Clear();
                         }
-                        MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist);
+                        MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist);
                     }
                     break;
 
@@ -387,8 +387,8 @@ namespace Asap3ClassLibrary
                     if (!HasBytes(data, 4, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
                     // The access mode is read but has no effect; the command is always
                     // acknowledged.
-                    int indice_lun_switch = 4; int access_mode_switch = 0; Array.Reverse(data, indice_lun_switch, 2); access_mode_switch = (Int16)(BitConverter.ToInt16(data, indice_lun_switch));
-                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist);
+                    int indice_lun_switch = 4; int access_mode_switch = 0; Array.Reverse(data, indice_lun_switch, 2); access_mode_switch = BitConverter.ToInt16(data, indice_lun_switch);
+                    MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist);
                     break;
 
                 // The device fills LoopReadingAsapChannels before the reply is built. Reply
@@ -432,7 +432,7 @@ namespace Asap3ClassLibrary
                         float minimum, maximum, relativerepresentation, physicalrepresentation;
 
                         if (!HasBytes(data, 4, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                        int indice_lun_get = 4; Int16 indirizzo_lun = 0; Array.Reverse(data, indice_lun_get, 2); indirizzo_lun = (Int16)(BitConverter.ToInt16(data, indice_lun_get));
+                        int indice_lun_get = 4; Int16 indirizzo_lun = 0; Array.Reverse(data, indice_lun_get, 2); indirizzo_lun = BitConverter.ToInt16(data, indice_lun_get);
                         // The string parse result is not checked; a failed parse leaves the length
                         // at 0, which the check below turns into VALUE_NOT_FOUND.
                         Int16 indice_nome_get = 6; Int16 lunghezza_nome_parametro = 0; Int16 che_se_ne_fa_della_lunghezza_lun_1 = 0; String parameter_name = ""; CaricaStringaDaBufferASAP3(data, indice_nome_get, ref lunghezza_nome_parametro, ref che_se_ne_fa_della_lunghezza_lun_1, ref parameter_name);
@@ -482,7 +482,7 @@ namespace Asap3ClassLibrary
                         int floatvalue_indice = 0;
 
                         if (!HasBytes(data, 4, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                        int indice_lun_set = 4; Int16 indirizzo_lun_set = 0; Array.Reverse(data, indice_lun_set, 2); indirizzo_lun_set = (Int16)(BitConverter.ToInt16(data, indice_lun_set));
+                        int indice_lun_set = 4; Int16 indirizzo_lun_set = 0; Array.Reverse(data, indice_lun_set, 2); indirizzo_lun_set = BitConverter.ToInt16(data, indice_lun_set);
                         Int16 indice_nome_set = 6; Int16 lunghezza_nome_set = 0; Int16 Lunghezza_del_nome_del_emulator = 0; String channel_name = ""; bool risultato = CaricaStringaDaBufferASAP3(data, indice_nome_set, ref lunghezza_nome_set, ref Lunghezza_del_nome_del_emulator, ref channel_name);
 
 
@@ -507,7 +507,7 @@ namespace Asap3ClassLibrary
                         // The write time and row are recorded even when the write fails.
                         DeviceForASAP.UpdateOrCreateWriteChannelGraphicRow(indirizzo_lun_set, channel_name, (float)value, set_time, connessione);
 
-                        if (answerstatus == Asap3EFIErrorCode.NoError) { MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist); }
+                        if (answerstatus == Asap3EFIErrorCode.NoError) { MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist); }
                         else { SendAsapErrorMessage(asapcommand, (Asap3EFIErrorCode)answerstatus, ref loglist); }
                     }
                     break;
@@ -520,7 +520,7 @@ namespace Asap3ClassLibrary
                         Int16 Mapindex = 0;
 
                         if (!HasBytes(data, 4, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                        int indice_lun = 4; Int16 indirizzo_lun = 0; Array.Reverse(data, indice_lun, 2); indirizzo_lun = (Int16)(BitConverter.ToInt16(data, indice_lun));
+                        int indice_lun = 4; Int16 indirizzo_lun = 0; Array.Reverse(data, indice_lun, 2); indirizzo_lun = BitConverter.ToInt16(data, indice_lun);
                         if (!IsValidLUN(indirizzo_lun))
                         {
                             // answerstatus is still NoError here.
@@ -552,7 +552,7 @@ namespace Asap3ClassLibrary
                             totodatabyte = BitConverter.GetBytes((UInt16)(number_of_columns)); Array.Reverse(totodatabyte); Array.Copy(totodatabyte, 0, datafobyte, 2, totodatabyte.Length);
                             totodatabyte = BitConverter.GetBytes((UInt16)(number_of_rows)); Array.Reverse(totodatabyte); Array.Copy(totodatabyte, 0, datafobyte, 4, totodatabyte.Length);
                             totodatabyte = BitConverter.GetBytes((UInt16)(0)); Array.Reverse(totodatabyte); Array.Copy(totodatabyte, 0, datafobyte, 6, totodatabyte.Length);
-                            Send_macro(BuildAnswer(asapcommand, (UInt16)(messaggio_di_stato_ASAP), datafobyte), ref loglist);
+                            Send_macro(BuildAnswer(asapcommand, messaggio_di_stato_ASAP, datafobyte), ref loglist);
                         }
                         else
                         {
@@ -566,7 +566,7 @@ namespace Asap3ClassLibrary
                 case GET_LOOK_UP_TABLE:
                     Asap3CalibrationItem calibrationvariable2 = null;
                     if (!HasBytes(data, 4, 2)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                    int indice_mapnumber = 4; Int16 map_index = 0; Array.Reverse(data, indice_mapnumber, 2); map_index = (Int16)(BitConverter.ToInt16(data, indice_mapnumber)); indice_mapnumber += 2;//questo è il map index
+                    int indice_mapnumber = 4; Int16 map_index = 0; Array.Reverse(data, indice_mapnumber, 2); map_index = BitConverter.ToInt16(data, indice_mapnumber); indice_mapnumber += 2;//questo è il map index
                     String variable_name = "";
                     Int16 which_emulator_lun_get_map = 0;
                     float[] X_Vector = new float[0];
@@ -627,7 +627,7 @@ namespace Asap3ClassLibrary
                                 totodatabyte = BitConverter.GetBytes(Z_Matrix[indice_z_maxtrix++]); Array.Reverse(totodatabyte); Array.Copy(totodatabyte, 0, datafobyte, posizione_buffer_x, totodatabyte.Length); posizione_buffer_x = posizione_buffer_x + 4;
                             }
                         }
-                        Send_macro(BuildAnswer(asapcommand, (UInt16)(messaggio_di_stato_ASAP), datafobyte), ref loglist);
+                        Send_macro(BuildAnswer(asapcommand, messaggio_di_stato_ASAP, datafobyte), ref loglist);
                         DeviceForASAP.UpdateOrCreateReadCalibrationItemGraphicRow(which_emulator_lun_get_map, variable_name, X_Vector, Y_Vector, Z_Matrix, formattedStringValuesMatrix, map_get_time, validmatrixvalues);
                     }
                     else
@@ -642,8 +642,8 @@ namespace Asap3ClassLibrary
                 case PUT_LOOK_UP_TABLE:
                     Asap3CalibrationItem calibrationvariable3 = null;
                     if (!HasBytes(data, 4, 4)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_MESSAGE_SYNTAX_ERROR, ref loglist); break; }
-                    int indice_mapnumber_set = 4; Int16 map_index_set = 0; Array.Reverse(data, indice_mapnumber_set, 2); map_index_set = (Int16)(BitConverter.ToInt16(data, indice_mapnumber_set)); indice_mapnumber_set += 2;//questo è il map index
-                    Array.Reverse(data, indice_mapnumber_set, 2); int length = (Int16)(BitConverter.ToInt16(data, indice_mapnumber_set)); indice_mapnumber_set += 2;
+                    int indice_mapnumber_set = 4; Int16 map_index_set = 0; Array.Reverse(data, indice_mapnumber_set, 2); map_index_set = BitConverter.ToInt16(data, indice_mapnumber_set); indice_mapnumber_set += 2;//questo è il map index
+                    Array.Reverse(data, indice_mapnumber_set, 2); int length = BitConverter.ToInt16(data, indice_mapnumber_set); indice_mapnumber_set += 2;
                     String variable_name_set = "";
                     Int16 which_emulator_lun_set_map = 0;
                     float[] X_Vector_Set = new float[0];
@@ -726,7 +726,7 @@ namespace Asap3ClassLibrary
 
                     if (answerstatus == Asap3EFIErrorCode.NoError)
                     {
-                        MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, (UInt16)(messaggio_di_stato_ASAP)), ref loglist);
+                        MC_Send_Acknowledgment(GetAcknwoledgmentBuffer(asapcommand, messaggio_di_stato_ASAP), ref loglist);
                         DeviceForASAP.UpdateOrCreateWriteCalibrationItemGraphicRow(which_emulator_lun_set_map, variable_name_set, X_Vector_Set, Y_Vector_Set, Z_Matrix_Set, formattedStringValuesMatrix_Set, map_set_time, validmatrixvalues_Set);
                     }
                     else
@@ -881,7 +881,7 @@ namespace Asap3ClassLibrary
                 dumstringlength = 0;
                 return false;
             }
-            Array.Reverse(data, index, 2); stringLength = (Int16)(BitConverter.ToInt16(data, index));
+            Array.Reverse(data, index, 2); stringLength = BitConverter.ToInt16(data, index);
             if (stringLength > 0)
             {
                 int last_index = index + 2;
@@ -889,7 +889,7 @@ namespace Asap3ClassLibrary
                 {
                     if (last_index + stringLength <= data.Length)
                     {
-                        stringatornata = (Encoding.UTF8.GetString(data, last_index, (int)stringLength)).Trim();
+                        stringatornata = (Encoding.UTF8.GetString(data, last_index, stringLength)).Trim();
                     }
                     else
                     {
@@ -991,7 +991,7 @@ namespace Asap3ClassLibrary
             totodatabyte = BitConverter.GetBytes(lunghezza_stringa); Array.Reverse(totodatabyte); Array.Copy(totodatabyte, 0, datafobyte, 2, totodatabyte.Length);
             Array.Copy(Encoding.UTF8.GetBytes(stringaerrore), 0, datafobyte, 4, lunghezza_stringa);
             UInt16 messaggio_di_stato_ASAP = 0xFFFF;
-            Send_macro(BuildAnswer(asapcommand, (UInt16)(messaggio_di_stato_ASAP), datafobyte), ref loglist);
+            Send_macro(BuildAnswer(asapcommand, messaggio_di_stato_ASAP, datafobyte), ref loglist);
         }
 
         public struct AsapChannelType
