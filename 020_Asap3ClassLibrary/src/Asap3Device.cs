@@ -997,7 +997,7 @@ DLVShared;
 
             double[,] ValDouble;
             long[,] ValLong;
-            int Eak;
+            int zIndex;
 
             ValDouble = new double[0, 0];
             ValLong = new long[0, 0];
@@ -1036,10 +1036,10 @@ DLVShared;
                     //copia i valori della matrice da double a float
                     yValues[0] = 1;
 
-                    for (int Eaflunghetto = 0; Eaflunghetto < calibrationItem.DescriptorItem.Bp1Count; Eaflunghetto++)
+                    for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; i++)
                     {
-                        xValues[Eaflunghetto] = (float)ValDouble[0, Eaflunghetto + 1];
-                        zValuesXY[Eaflunghetto] = (float)ValDouble[1, Eaflunghetto + 1];
+                        xValues[i] = (float)ValDouble[0, i + 1];
+                        zValuesXY[i] = (float)ValDouble[1, i + 1];
                     }
 
 
@@ -1080,13 +1080,13 @@ DLVShared;
                         yValues[i] = (float)ValDouble[i + 1, 0];
                     }
 
-                    Eak = 0;
+                    zIndex = 0;
 
                     for (int j = 0; j < calibrationItem.DescriptorItem.Bp2Count; ++j)
                     {
                         for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
                         {
-                            zValuesXY[Eak++] = (float)ValDouble[j + 1, i + 1];
+                            zValuesXY[zIndex++] = (float)ValDouble[j + 1, i + 1];
                         }
                     }
 
@@ -1113,7 +1113,7 @@ DLVShared;
 
             double[,] ValDouble;
             long[,] ValLong;
-            int Eak;
+            int zIndex;
 
             ValDouble = new double[0, 0];
             ValLong = new long[0, 0];
@@ -1142,10 +1142,10 @@ DLVShared;
                     ResizeMatrix<double>(ref ValDouble, yValues.Length + 1, xValues.Length + 1);
                     ResizeMatrix<long>(ref ValLong, yValues.Length + 1, xValues.Length + 1);
 
-                    for (int Eaflunghetto = 0; Eaflunghetto < calibrationItem.DescriptorItem.Bp1Count; ++Eaflunghetto)
+                    for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
                     {
-                        ValDouble[0, Eaflunghetto + 1] = xValues[Eaflunghetto];
-                        ValDouble[1, Eaflunghetto + 1] = zValuesXY[Eaflunghetto];
+                        ValDouble[0, i + 1] = xValues[i];
+                        ValDouble[1, i + 1] = zValuesXY[i];
                     }
 
                     if (calibrationItem.ASAP3UsesELFAddress == true)
@@ -1187,13 +1187,13 @@ DLVShared;
                     // Input zValuesXY is consumed in the same row-major-by-Y order that
                     // ReadCalibrationItemValues produces, so a read array can be written back
                     // unchanged.
-                    Eak = 0;
+                    zIndex = 0;
 
                     for (int j = 0; j < calibrationItem.DescriptorItem.Bp2Count; ++j)
                     {
                         for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
                         {
-                            ValDouble[j + 1, i + 1] = zValuesXY[Eak++];
+                            ValDouble[j + 1, i + 1] = zValuesXY[zIndex++];
                         }
                     }
 
