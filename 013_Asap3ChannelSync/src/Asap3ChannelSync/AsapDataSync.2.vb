@@ -124,12 +124,12 @@ Namespace Asap3ChannelSync
             ' The dictionaries and LUN list are created before authorization and device loading.
             ' ClearSlots and SnapshotLuns therefore have objects to work on in every session.
             LoopReadChannels = New Dictionary(Of String, AsapValueEntry)
-            SecondaryLunSlots = New Dictionary(Of String, AsapValueEntry)
+            WriteChannels = New Dictionary(Of String, AsapValueEntry)
             ' The calibration dictionaries exist only when CalibrationMode is 1 and stay Nothing
             ' otherwise. Every Clear or sync of them must keep the same mode check.
             If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations = New Dictionary(Of String, CalibrationSnapshot)
-                SecondaryChannelSlots = New Dictionary(Of String, CalibrationSnapshot)
+                WriteCalibrations = New Dictionary(Of String, CalibrationSnapshot)
             End If
 
             _emulatorLuns = New List(Of Asap3EmulatorLUN)
@@ -142,7 +142,7 @@ Namespace Asap3ChannelSync
             If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
                 TcpWorker = New System.ComponentModel.BackgroundWorker
                 AddHandler TcpWorker.DoWork, AddressOf RunTcpListener
-                AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnPrimaryWorkerCompleted
+                AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnTcpWorkerCompleted
                 TcpWorker.WorkerReportsProgress = True
                 TcpWorker.WorkerSupportsCancellation = True
 
@@ -151,7 +151,7 @@ Namespace Asap3ChannelSync
             ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
                 SerialWorker = New System.ComponentModel.BackgroundWorker
                 AddHandler SerialWorker.DoWork, AddressOf RunSerialListener
-                AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSecondaryWorkerCompleted
+                AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSerialWorkerCompleted
                 SerialWorker.WorkerReportsProgress = True
                 SerialWorker.WorkerSupportsCancellation = True
                 SerialWorker.RunWorkerAsync()
@@ -178,7 +178,7 @@ Namespace Asap3ChannelSync
                 SelectDevice(deviceName, description)
 
                 AppGlobals.LoadSettings()
-                If DeviceIndex Then
+                If SelectedDeviceCount Then
                     'Inizio lettura Database
                     Dim Catenamento As Integer = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Device.fullpath)
                     Dim xReadingDBDataSet As New System.Data.DataSet
@@ -488,17 +488,17 @@ Namespace Asap3ChannelSync
         ''' </summary>
         Private Sub ClearSlots()
             LoopReadChannels.Clear()
-            SecondaryLunSlots.Clear()
+            WriteChannels.Clear()
             If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations.Clear()
-                SecondaryChannelSlots.Clear()
+                WriteCalibrations.Clear()
             End If
 
         End Sub
 
         Private Function ProcessCommand(ByVal data() As Byte, ByRef logLines As List(Of String)) As Short
             Dim result As Short = 0
-            Dim readOnlyMode As Boolean = IsReadOnly
+            Dim readOnlyMode As Boolean = DebugFileEnabled
             Asap3Shared.ParseCommand(DeviceSession.AppContext.CommChannels(0).ECTCommObj, Device, data, result, logLines, _
                                      Authorization.AuthorizationCheck.AccessLevel, readOnlyMode)
             ' Log lines are written after every command, not only when the log closes.

@@ -94,11 +94,11 @@ Partial Module AsapDataSync
 
         Try
 
-            If DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Count > SecondaryLunSlots.Values.Count Then
+            If DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Count > WriteChannels.Values.Count Then
                 DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Clear()
             End If
 
-            For Each Item In SecondaryLunSlots.Values
+            For Each Item In WriteChannels.Values
 
                 Dim Name_Item As String = Item.Definition.AsapName
                 Dim AppRow As DevComponents.DotNetBar.SuperGrid.GridRow = Nothing
@@ -217,11 +217,11 @@ Partial Module AsapDataSync
 
         Try
 
-            If DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Count > SecondaryChannelSlots.Values.Count Then
+            If DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Count > WriteCalibrations.Values.Count Then
                 DeviceSession.AppContext.GridWriteCalibrations.PrimaryGrid.Rows.Clear()
             End If
 
-            For Each Item In SecondaryChannelSlots.Values
+            For Each Item In WriteCalibrations.Values
 
                 Dim Name_Item As String = Item.CalibrationItem.AsapName
                 Dim AppRow As DevComponents.DotNetBar.SuperGrid.GridRow = Nothing
@@ -273,14 +273,14 @@ Partial Module AsapDataSync
 
     End Sub
 
-    Private Sub OnPrimaryWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub OnTcpWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
         ' Clearing the field marks that this worker has finished.
         TcpWorker = Nothing
 
     End Sub
 
-    Private Sub OnSecondaryWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub OnSerialWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
         SerialWorker = Nothing
 
@@ -289,7 +289,7 @@ Partial Module AsapDataSync
 #Region "Debug asap window"
 
     Public Sub OpenAsapLog() 'sostituisce la riga di compilazione Debug
-        If IsReadOnly = False Then Exit Sub
+        If DebugFileEnabled = False Then Exit Sub
         Dim milocalFilePath As String
         milocalFilePath = CalneZa.EvneZa.Directory_Log_File_ECT()
         ' The log is recreated on every open. If the delete fails, the error is only printed, and
@@ -314,7 +314,7 @@ Partial Module AsapDataSync
     ''' </summary>
     Private Sub WriteLogLines(ByRef MyDebugList As List(Of String))
 
-        If IsReadOnly Then
+        If DebugFileEnabled Then
             For i = 0 To MyDebugList.Count - 1
                 Try
                     PrintLine(_logFileHandle, Trim(MyDebugList.Item(i)))
@@ -328,7 +328,7 @@ Partial Module AsapDataSync
     End Sub
 
     Private Sub CloseAsapLog() 'sostituisce la riga di compilazione Debug
-        If IsReadOnly = False Then Exit Sub
+        If DebugFileEnabled = False Then Exit Sub
         FileClose(_logFileHandle)
     End Sub
 
