@@ -311,8 +311,8 @@ Module ApplicationModule
     ' ZoomLevel is not persisted. Every load starts at 1.
     AppState.CalibrationGlobals.ZoomLevel = 1
 
-    jgHmrIxsLcG4nMgOK79.ChartInitializer.Initialize()
-    jgHmrIxsLcG4nMgOK79.ChartInitializer.Initialize()
+    ChartState.ChartInitializer.Initialize()
+    ChartState.ChartInitializer.Initialize()
     ' Carica_PermettiRampe itself calls Carica_PermetteEditSoftPoints, so this one call also loads
     ' the graph colours and chart alignment.
     Carica_PermettiRampe()

@@ -1,4 +1,4 @@
-Namespace jgHmrIxsLcG4nMgOK79
+Namespace ChartState
 ''' <summary>The charts' shared state: the object whose curve the charts show ("" none).</summary>
 Module ChartInitializer
     Public CurrentSelection As String = ""
