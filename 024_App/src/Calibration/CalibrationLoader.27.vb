@@ -364,7 +364,7 @@ Partial Friend Module CalibrationLoader
             End If
             CalibEditors(e).RegolaSplitteDistance3d()
             CalibrationParams(e, m).ThreeDChartIsVisible = True
-            FSXnaf8jLiSp0MZMGX.GridRefresh.ReloadAndRefresh(e, True)
+            Chart3D.GridRefresh.ReloadAndRefresh(e, True)
 
         Else
             CalibrationParams(e, m).ThreeDChartIsVisible = False

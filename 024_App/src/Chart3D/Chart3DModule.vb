@@ -1,7 +1,7 @@
 Imports Nevron.Chart
 Imports Nevron.GraphicsCore
 
-Namespace FSXnaf8jLiSp0MZMGX
+Namespace Chart3D
 Partial Module Chart3DModule
 
 #Region "Variabili"
