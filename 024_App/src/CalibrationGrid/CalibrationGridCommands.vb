@@ -780,7 +780,7 @@ Namespace CalibrationGrid
                     End If
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON19"
 
@@ -814,7 +814,7 @@ Namespace CalibrationGrid
                     End If
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON16"
 
@@ -848,7 +848,7 @@ Namespace CalibrationGrid
                     End If
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON17"
 
@@ -880,7 +880,7 @@ Namespace CalibrationGrid
                     End If
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
             End Select
 
@@ -2321,7 +2321,7 @@ Namespace CalibrationGrid
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = True
 
-                Chart3D.WnbbyQqbEjdlu3maPT.ReloadAndRefresh(controlInt32, True)
+                Chart3D.Chart3DModule.ReloadAndRefresh(controlInt32, True)
 
                 AppState.CalibEditors(controlInt32).SetToolbarItemVisibility(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"), False)
 
@@ -2655,7 +2655,7 @@ Namespace CalibrationGrid
 
                 CalibrationLoader.UpdateSelectionView(controlInt32)
                 ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
                 CalibrationLoader.UpdateCorrectionValues(controlInt32)
 
@@ -2769,7 +2769,7 @@ Namespace CalibrationGrid
             If CalibrationLoader.IsVectorFlagSet(controlInt32) Then
                 CalibrationLoader.UpdateSelectionView(controlInt32)
                 ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                Chart3D.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
             End If
 
