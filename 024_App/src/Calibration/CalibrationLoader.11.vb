@@ -295,7 +295,7 @@ Partial Module CalibrationLoader
             Dim dataset_temp As New DataSet
             If AppState.CalibEditors(e).CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(MainApp.AppShell.MainWindowHolder.frmMDI, AppConstants.VectorDisplayHost.DeviceManager, dataset_temp, AppState.GridStates(e).device_selezionato_indiceDevice, read_flag, 0, False, False, 0, 0, (AppConstants.VectorDisplayHost.SimulationMode = False), exclusive_use, False, False) = True Then
                 If CalibrationIO.TableSession.ValidateDataSet(dataset_temp, False) = True Then
-                    k48T3LkBP0iZxZ4yNA.CanDeviceSetup.ConfigureCanDevice(e, dataset_temp, exclusive_use, result_message, AppState.GridStates(e).device_selezionato_indiceDevice)
+                    CanDeviceMap.CanDeviceSetup.ConfigureCanDevice(e, dataset_temp, exclusive_use, result_message, AppState.GridStates(e).device_selezionato_indiceDevice)
 
 
                     ' Only online devices with TabelType 1 continue. Anything else exits without a

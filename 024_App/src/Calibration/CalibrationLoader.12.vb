@@ -1,4 +1,4 @@
-Imports k48T3LkBP0iZxZ4yNA
+Imports CanDeviceMap
 Imports CalneZa.EvneZa
 Namespace Calibration
 Partial Module CalibrationLoader

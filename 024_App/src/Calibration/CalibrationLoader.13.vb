@@ -55,7 +55,7 @@ Partial Module CalibrationLoader
         If CalibEditors(IndiceGruppo).CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(MainApp.AppShell.MainWindowHolder.frmMDI, DeviceManager, m_xmlTDS, GridStates(IndiceGruppo).device_selezionato_indiceDevice, displayerror, ItemIndex, ForceLocalRead, bforcedreadFromLocal, ReadParameterEcuCalIdFromLocal, ParameterEcuCalIdOnDevice, displaymessage, searchsubdirectories, m_Sourcebackgroundciclicthread, False) Then
             If CalibrationIO.TableSession.IsMemoryMapValid(m_xmlTDS, False) Then
 
-                k48T3LkBP0iZxZ4yNA.DeviceTableSetup.ConfigureCanDevice(IndiceGruppo, m_xmlTDS, searchsubdirectories, XMLPathandFileName, GridStates(IndiceGruppo).device_selezionato_indiceDevice)
+                CanDeviceMap.DeviceTableSetup.ConfigureCanDevice(IndiceGruppo, m_xmlTDS, searchsubdirectories, XMLPathandFileName, GridStates(IndiceGruppo).device_selezionato_indiceDevice)
 
 
                 If AppConfig.AppConfiguration.righe_rid_leggibili And GridStates(IndiceGruppo).Base.TabelType = 1 Then

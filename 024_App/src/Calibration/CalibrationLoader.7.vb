@@ -10,7 +10,7 @@ Imports CalibrationRefreshService
 Imports CalibrationViewService
 Imports CommunicationPolling
 Imports DataReaders
-Imports k48T3LkBP0iZxZ4yNA
+Imports CanDeviceMap
 Imports MainApp
 Imports MessageModule
 

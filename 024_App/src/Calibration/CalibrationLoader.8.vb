@@ -66,7 +66,7 @@ Namespace Calibration
                     AppContext.AppState.GridStates(e).device_della_calibrazione_Checksum = n1 * 256 + n2
                     AppContext.AppState.GridStates(e).device_della_calibrazione_indiceDevice = AppContext.AppState.GridStates(e).device_selezionato_indiceDevice
                     AppContext.AppState.GridStates(e).device_della_calibrazione_nome = deviceName_extended
-                    k48T3LkBP0iZxZ4yNA.CanDeviceSetup.ConfigureCanDevice(e, app, isEncrypted, dev, AppContext.AppState.GridStates(e).device_selezionato_indiceDevice)
+                    CanDeviceMap.CanDeviceSetup.ConfigureCanDevice(e, app, isEncrypted, dev, AppContext.AppState.GridStates(e).device_selezionato_indiceDevice)
                     AppContext.AppState.GridStates(e).Base.Devicename = dev
                     ' This overwrites the encryption flags stored a few lines above with the
                     ' values read after ConfigureCanDevice.

@@ -103,7 +103,7 @@ Partial Module CalibrationLoader
                 AppContext.AppState.CalibEditors(indice_canale).CalibECTDevicesXMLClassObj.ricavaInsiemi_download_upload_editable_exportable(Part_Number_Tables, 3, part_number_table_analog_not_writeable, part_number_table_analog_writeable, part_number_table_digital_writeable, part_number_table_digital_not_writeable)
 
                 ' verifiche di versione standard di mappa di calibrazione devono esserci comunque
-                k48T3LkBP0iZxZ4yNA.DeviceTables.ConfigureCanDevice(indice_canale, DATASET_calibration_on_device, deviceIsEncrypted, frm_txt, AppContext.AppState.GridStates(indice_canale).device_selezionato_indiceDevice)
+                CanDeviceMap.DeviceTables.ConfigureCanDevice(indice_canale, DATASET_calibration_on_device, deviceIsEncrypted, frm_txt, AppContext.AppState.GridStates(indice_canale).device_selezionato_indiceDevice)
 
                 ' Everything below reads element (0) of the digital writeable set, so an empty set
                 ' must stop the load here.

@@ -216,7 +216,7 @@ Partial Module CalibrationLoader
         AppContext.AppState.CalibEditors(indice_form).CalibECTDevicesXMLClassObj.GetDeviceIsEncrypted(AppContext.AppState.GridStates(indice_form).device_selezionato_indiceDevice, IsEncrypted, IsPP)
 
         Dim new_dev As String = ""
-        k48T3LkBP0iZxZ4yNA.CanDeviceSetup.ConfigureCanDevice(indice_form, DatasetPerOpenConas, IsEncrypted, new_dev, AppContext.AppState.GridStates(indice_form).device_selezionato_indiceDevice)
+        CanDeviceMap.CanDeviceSetup.ConfigureCanDevice(indice_form, DatasetPerOpenConas, IsEncrypted, new_dev, AppContext.AppState.GridStates(indice_form).device_selezionato_indiceDevice)
 
         AppContext.AppState.GridStates(indice_form).Base.Devicename = new_dev
 

@@ -9,7 +9,7 @@ Imports AppContext
 Imports MainApp
 Imports MessageHelpers
 
-Namespace k48T3LkBP0iZxZ4yNA
+Namespace CanDeviceMap
 ''' <summary>
 ''' Builds a DeviceMapClass for one calibration device and stores it in DevIDVAR of the first server
 ''' node, keyed by device name.
