@@ -20,7 +20,7 @@ Imports RemotableChartValueGetSetInterface
 Imports qBNnyW6iYYVmNCL75Ns
 Imports LtKHV42CHgLA7p87a7v
 
-Namespace f3vrBAIl2uqCJG1Pjtw
+Namespace MenuTexts
 Module MenuHelper
     Public Function GetMenuItemText(ByVal Apath As String, ByVal estenzione As String) As String
         Dim TemN0 As String = ""
