@@ -1,6 +1,6 @@
 Imports zEBJ5N1ucTLDPjwZcgq
 
-Namespace nME2lq1KdA82AW3bUtW
+Namespace GenericHelpers
 Module VBGeneric
     Public GenericFlag As Boolean
     Public GksCleared As Boolean
