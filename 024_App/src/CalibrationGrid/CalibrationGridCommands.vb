@@ -475,7 +475,7 @@ Namespace CalibrationGrid
 #End Region
 
         ''' <summary>
-        ''' Flips EditPointEnabled. Mc61QgumF6 is applied to BUTTON201 when it is off and VRm16KCmxJ
+        ''' Flips EditPointEnabled. UncheckItem is applied to BUTTON201 when it is off and VRm16KCmxJ
         ''' when it is on, as in SyncEditPointButton.
         ''' </summary>
         Public Sub ToggleEditPointButton(ByVal controlInt32 As Int32)
@@ -483,7 +483,7 @@ Namespace CalibrationGrid
             CalibrationLoader.EditPointEnabled = Not CalibrationLoader.EditPointEnabled
 
             If Not CalibrationLoader.EditPointEnabled Then
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
                 ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
@@ -496,7 +496,7 @@ Namespace CalibrationGrid
         Public Sub SyncEditPointButton(ByVal controlInt32 As Int32)
 
             If Not CalibrationLoader.EditPointEnabled Then
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
                 ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
@@ -663,7 +663,7 @@ Namespace CalibrationGrid
                 End If
 
                 CalibrationLoader.HighlightFoundCell(controlInt32, Indice_oggetto)
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
 
             Else
 
@@ -701,7 +701,7 @@ Namespace CalibrationGrid
 
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve Then
                         AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve = False
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     Else
                         AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve = True
                         ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
@@ -711,7 +711,7 @@ Namespace CalibrationGrid
 
                 Case "BUTTON32"
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON32"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON32"))
                     AppState.CalibEditors(controlInt32).ColoriGrafico2d()
 
                 ' BALH and BALV form a pair. Orientation.Horizontal stacks the grid and chart one
@@ -726,7 +726,7 @@ Namespace CalibrationGrid
                                 "Editor_2DChart_Alignment",
                                 "Vertical", "0", False, False)
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Horizontal
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
@@ -740,7 +740,7 @@ Namespace CalibrationGrid
                                "Editor_2DChart_Alignment",
                                "Vertical", "1", False, False)
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Vertical
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
@@ -2098,7 +2098,7 @@ Namespace CalibrationGrid
             Else
                 ' The 2D chart opens only when ChartViewService's QGyGP8YyAf returns True.
                 If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
             End If
@@ -2109,8 +2109,8 @@ Namespace CalibrationGrid
 
             If Not CalibrationLoader.Is2dViewVisible(controlInt32) Then
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                 ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
@@ -2121,7 +2121,7 @@ Namespace CalibrationGrid
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2159,7 +2159,7 @@ Namespace CalibrationGrid
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
                         ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
@@ -2167,18 +2167,18 @@ Namespace CalibrationGrid
                     End If
                 Else
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     End If
                 End If
             Else
                 If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                     Exit Sub
                 End If
             End If
 
-            ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+            ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
 
             If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = False
 
@@ -2190,8 +2190,8 @@ Namespace CalibrationGrid
 
                 ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                 ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
@@ -2200,7 +2200,7 @@ Namespace CalibrationGrid
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2233,7 +2233,7 @@ Namespace CalibrationGrid
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
                         ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
@@ -2247,12 +2247,12 @@ Namespace CalibrationGrid
                 End If
             Else
                 If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                     Exit Sub
                 End If
             End If
 
-            ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+            ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
 
             If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = False
 
@@ -2262,8 +2262,8 @@ Namespace CalibrationGrid
 
                 ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                 ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
@@ -2272,7 +2272,7 @@ Namespace CalibrationGrid
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2314,7 +2314,7 @@ Namespace CalibrationGrid
             Else
 
                 If Not CercaBpRiferimentoHeaderGrid(controlInt32, Indice_oggetto) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
                     Exit Sub
                 End If
 
@@ -2351,7 +2351,7 @@ Namespace CalibrationGrid
 
                 If CalibrationLoader.IsGridVisible(controlInt32) Then
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
                     CalibrationLoader.HighlightFoundCell(controlInt32, Indice_oggetto)
 
