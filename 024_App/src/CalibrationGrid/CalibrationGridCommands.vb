@@ -475,7 +475,7 @@ Namespace CalibrationGrid
 #End Region
 
         ''' <summary>
-        ''' Flips EditPointEnabled. UncheckItem is applied to BUTTON201 when it is off and VRm16KCmxJ
+        ''' Flips EditPointEnabled. UncheckItem is applied to BUTTON201 when it is off and CheckItem
         ''' when it is on, as in SyncEditPointButton.
         ''' </summary>
         Public Sub ToggleEditPointButton(ByVal controlInt32 As Int32)
@@ -485,7 +485,7 @@ Namespace CalibrationGrid
             If Not CalibrationLoader.EditPointEnabled Then
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
 
         End Sub
@@ -498,7 +498,7 @@ Namespace CalibrationGrid
             If Not CalibrationLoader.EditPointEnabled Then
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
 
         End Sub
@@ -672,7 +672,7 @@ Namespace CalibrationGrid
                 AppState.GridStates(controlInt32).LastDatoX_Grid(2) = ""
                 AppState.GridStates(controlInt32).LastBp2_trovato = 0
                 AppState.GridStates(controlInt32).LastBp1_trovato = 0
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
 
             End If
 
@@ -704,7 +704,7 @@ Namespace CalibrationGrid
                         ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     Else
                         AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve = True
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     End If
 
                     ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
@@ -2092,7 +2092,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
-                    ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                    ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
             Else
@@ -2111,7 +2111,7 @@ Namespace CalibrationGrid
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
@@ -2162,7 +2162,7 @@ Namespace CalibrationGrid
                         ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         Exit Sub
                     End If
                 Else
@@ -2192,7 +2192,7 @@ Namespace CalibrationGrid
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
@@ -2236,12 +2236,12 @@ Namespace CalibrationGrid
                         ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         Exit Sub
                     End If
                 Else
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2 Then
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     End If
                 End If
@@ -2264,7 +2264,7 @@ Namespace CalibrationGrid
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
@@ -2345,7 +2345,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.IsGridVisible(controlInt32) And Not CalibrationLoader.Is2dViewVisible(controlInt32) And Not CalibrationLoader.Is3dViewVisible(controlInt32) Then
 
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
             Else
 
@@ -2366,7 +2366,7 @@ Namespace CalibrationGrid
 
                 Else
 
-                    ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                    ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
                     If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).GridIsVisible = True
 
