@@ -2857,15 +2857,15 @@ Namespace CalibrationGrid
 
                     ' BUTTON20 and BUTTON04 states are captured before HandleCellEnter, which can
                     ' change them.
-                    Dim Button20Attivo As Boolean = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
-                    Dim Button04Attivo As Boolean = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"))
+                    Dim Button20Attivo As Boolean = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                    Dim Button04Attivo As Boolean = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"))
 
                     CalibrationLoader.SyncReferenceSelectedIndex(controlInt32)
                     CalibrationLoader.HandleCellEnter(controlInt32, AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV.SelectedNode, True)
 
                     ' If HandleCellEnter changed BUTTON20's state, DisabilitaAssiY toggles
                     ' WordValidFlags once more.
-                    If Not (Button20Attivo = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))) Then
+                    If Not (Button20Attivo = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))) Then
                         DisabilitaAssiY(controlInt32)
                     End If
 
