@@ -707,7 +707,7 @@ Namespace CalibrationGrid
                         ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 Case "BUTTON32"
 
@@ -729,7 +729,7 @@ Namespace CalibrationGrid
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Horizontal
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 Case "BALV"
 
@@ -743,7 +743,7 @@ Namespace CalibrationGrid
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Vertical
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 ' StripRC 1 is set by RigaFuncCode, 2 by ColonnaFuncCode and 3 by
                 ' Bp1_P_BPFuncCode. BUTTON18 and BUTTON19 step along Bp1 for StripRC 1 or 2 and
@@ -779,7 +779,7 @@ Namespace CalibrationGrid
                         End If
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON19"
@@ -813,7 +813,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON16"
@@ -847,7 +847,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON17"
@@ -879,7 +879,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
             End Select
@@ -2097,7 +2097,7 @@ Namespace CalibrationGrid
                 End If
             Else
                 ' The 2D chart opens only when ChartViewService's QGyGP8YyAf returns True.
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
+                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
@@ -2115,7 +2115,7 @@ Namespace CalibrationGrid
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 AppState.CalibEditors(controlInt32).SetToolbarItemVisibility(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"), False)
 
@@ -2140,8 +2140,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
         End Sub
@@ -2172,7 +2172,7 @@ Namespace CalibrationGrid
                     End If
                 End If
             Else
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
+                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                     Exit Sub
                 End If
@@ -2188,7 +2188,7 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
@@ -2217,8 +2217,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
         End Sub
@@ -2246,7 +2246,7 @@ Namespace CalibrationGrid
                     End If
                 End If
             Else
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
+                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                     Exit Sub
                 End If
@@ -2260,7 +2260,7 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
@@ -2289,8 +2289,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
         End Sub
@@ -2654,7 +2654,7 @@ Namespace CalibrationGrid
                 AppState.GridStates(controlInt32).LastDatoX_Grid(2) = ""
 
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                 Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
                 CalibrationLoader.UpdateCorrectionValues(controlInt32)
@@ -2768,7 +2768,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.IsVectorFlagSet(controlInt32) Then
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
                 Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
             End If
