@@ -2096,8 +2096,8 @@ Namespace CalibrationGrid
                     Exit Sub
                 End If
             Else
-                ' The 2D chart opens only when ChartViewService's QGyGP8YyAf returns True.
-                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
+                ' The 2D chart opens only when ChartViewService's IsChartAreaVisible returns True.
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
@@ -2172,7 +2172,7 @@ Namespace CalibrationGrid
                     End If
                 End If
             Else
-                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                     Exit Sub
                 End If
@@ -2246,7 +2246,7 @@ Namespace CalibrationGrid
                     End If
                 End If
             Else
-                If Not ChartViewService.ChartModeManager.QGyGP8YyAf(controlInt32) Then
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                     Exit Sub
                 End If
