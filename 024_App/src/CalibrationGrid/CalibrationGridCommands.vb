@@ -707,7 +707,7 @@ Namespace CalibrationGrid
                         ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     End If
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 Case "BUTTON32"
 
@@ -729,7 +729,7 @@ Namespace CalibrationGrid
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Horizontal
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 Case "BALV"
 
@@ -743,7 +743,7 @@ Namespace CalibrationGrid
                     ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Vertical
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 ' StripRC 1 is set by RigaFuncCode, 2 by ColonnaFuncCode and 3 by
                 ' Bp1_P_BPFuncCode. BUTTON18 and BUTTON19 step along Bp1 for StripRC 1 or 2 and
@@ -779,7 +779,7 @@ Namespace CalibrationGrid
                         End If
                     End If
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON19"
@@ -813,7 +813,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON16"
@@ -847,7 +847,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON17"
@@ -879,7 +879,7 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                     Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
             End Select
@@ -2115,7 +2115,7 @@ Namespace CalibrationGrid
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
-                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 AppState.CalibEditors(controlInt32).SetToolbarItemVisibility(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"), False)
 
@@ -2188,7 +2188,7 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2
 
-                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
@@ -2260,7 +2260,7 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3
 
-                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                 ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
@@ -2654,7 +2654,7 @@ Namespace CalibrationGrid
                 AppState.GridStates(controlInt32).LastDatoX_Grid(2) = ""
 
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                 Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
                 CalibrationLoader.UpdateCorrectionValues(controlInt32)
@@ -2768,7 +2768,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.IsVectorFlagSet(controlInt32) Then
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.ChartModeManager.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
                 Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
             End If
