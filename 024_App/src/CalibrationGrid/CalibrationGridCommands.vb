@@ -2140,7 +2140,7 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
                 ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
@@ -2217,7 +2217,7 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
                 ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
@@ -2289,7 +2289,7 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.ChartModeManager.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
                 ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
             End If
 
