@@ -2141,7 +2141,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
-                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
@@ -2218,7 +2218,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
-                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
@@ -2290,7 +2290,7 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
-                ChartViewService.ChartModeManager.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
