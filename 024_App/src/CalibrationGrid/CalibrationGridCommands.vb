@@ -2495,7 +2495,7 @@ Namespace CalibrationGrid
                 ' Recomputes the minimum width from the number of editors left open.
                 AggiornaDimensioneMinimaMDI()
 
-                If CalibrationEvents.AppState.vp8ZLCQGsB() = 0 And Not NonChiudereMDI Then
+                If CalibrationEvents.AppState.CountLoadedEditorWindows() = 0 And Not NonChiudereMDI Then
                     VectorDisplayHost.lQt5JZpF4O()
                 End If
 
@@ -2881,11 +2881,11 @@ Namespace CalibrationGrid
 
         Public Sub AggiornaDimensioneMinimaMDI()
 
-            If CalibrationEvents.AppState.vp8ZLCQGsB() > 0 Then
+            If CalibrationEvents.AppState.CountLoadedEditorWindows() > 0 Then
                 Dim Dimensione As System.Drawing.Size = AppShell.MainWindowHolder.frmMDI.MinimumSize
                 ' The minimum width is 350 per open editor, and never below 350. Example: 3
                 ' editors give 1050. Only the width changes.
-                Dimensione.Width = CalibrationEvents.AppState.vp8ZLCQGsB() * 350
+                Dimensione.Width = CalibrationEvents.AppState.CountLoadedEditorWindows() * 350
                 AppShell.MainWindowHolder.frmMDI.MinimumSize = Dimensione
             Else
                 Dim Dimensione As System.Drawing.Size = AppShell.MainWindowHolder.frmMDI.MinimumSize
