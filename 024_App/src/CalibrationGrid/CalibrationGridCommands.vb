@@ -2827,7 +2827,7 @@ Namespace CalibrationGrid
                 CaricaVettoreSelezionato = False
             Else
                 Dim Nodo As MemoryBlockReader.NodeTag = CType(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV.SelectedNode.DataKey, MemoryBlockReader.NodeTag)
-                Dim Indice_oggetto As Int32 = Nodo.piawS7VbfF
+                Dim Indice_oggetto As Int32 = Nodo.ManagementIndex
 
                 If Indice_oggetto = 0 Then
                     CaricaVettoreSelezionato = False
