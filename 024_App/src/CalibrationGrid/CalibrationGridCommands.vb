@@ -152,7 +152,7 @@ Namespace CalibrationGrid
                                AppState.AppTitle,
                                AppState.SessionData,
                                VectorDisplayHost.VectorDisplayService,
-                               AppState.BkVxqaX231,
+                               AppState.ModifiedBuffer,
                                bool_varCHANGE,
                                AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                CalibrationLoader.ByteOffsetLow,
@@ -181,7 +181,7 @@ Namespace CalibrationGrid
                             ' Runs only when Grid_key_filter returns True. On False, nothing is
                             ' read back and the vector is not refreshed.
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                              AppState.BkVxqaX231,
+                                              AppState.ModifiedBuffer,
                                               bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                             ' Also stores Indice_oggetto as MEMO_indice_oggetto_modificato, which
@@ -247,7 +247,7 @@ Namespace CalibrationGrid
                               AppState.AppTitle,
                               AppState.SessionData,
                               VectorDisplayHost.VectorDisplayService,
-                              AppState.BkVxqaX231,
+                              AppState.ModifiedBuffer,
                               bool_varCHANGE,
                               AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                               CalibrationLoader.ByteOffsetLow,
@@ -270,7 +270,7 @@ Namespace CalibrationGrid
                                  AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                              AppState.BkVxqaX231,
+                                              AppState.ModifiedBuffer,
                                               bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                             AggiornaVettoreModificato(controlInt32, Indice_oggetto, True)
@@ -334,7 +334,7 @@ Namespace CalibrationGrid
                                AppState.AppTitle,
                                AppState.SessionData,
                                VectorDisplayHost.VectorDisplayService,
-                               AppState.BkVxqaX231,
+                               AppState.ModifiedBuffer,
                                bool_varCHANGE,
                                AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                CalibrationLoader.ByteOffsetLow,
@@ -367,7 +367,7 @@ Namespace CalibrationGrid
                                  AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                                   AppState.BkVxqaX231,
+                                                   AppState.ModifiedBuffer,
                                                    bool_varCHANGE,
                                                    AppState.GridStates(controlInt32).StepChangedBufferInfo)
                             AggiornaVettoreModificato(controlInt32, Indice_oggetto, True)
@@ -1174,7 +1174,7 @@ Namespace CalibrationGrid
                                    AppState.AppTitle,
                                    AppState.SessionData,
                                    VectorDisplayHost.VectorDisplayService,
-                                   AppState.BkVxqaX231,
+                                   AppState.ModifiedBuffer,
                                    bool_varCHANGE,
                                    AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                    CalibrationLoader.ByteOffsetLow,
@@ -1197,7 +1197,7 @@ Namespace CalibrationGrid
                                    AppState.CalibEditors(controlInt32).correzione_percentuale_valore,
                                    AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
-                                VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService, AppState.BkVxqaX231, bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
+                                VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService, AppState.ModifiedBuffer, bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                                 AggiornaVettoreModificato(controlInt32, Index_Original_Oggetto, True)
 
