@@ -134,7 +134,7 @@ Namespace CalibrationGrid
                         ' flag is cleared only inside this If, after the edit.
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         ' EstraiDatiSelezione has just assigned NoBpValueChangeForNow from
                         ' CalibrationParams, so its Bp2Count and Bp1Count can be read here.
@@ -233,7 +233,7 @@ Namespace CalibrationGrid
 
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                               AppState.GridStates(controlInt32).Base,
@@ -320,7 +320,7 @@ Namespace CalibrationGrid
 
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                                AppState.GridStates(controlInt32).Base,
@@ -1160,7 +1160,7 @@ Namespace CalibrationGrid
 
                             AppState.GridStates(controlInt32).selchange_proibito = True
 
-                            Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                            Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                             VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                                    AppState.GridStates(controlInt32).Base,
