@@ -436,7 +436,7 @@ Namespace CalibrationGrid
 
                 Case "BUTTON07"
 
-                    CalibrationTreeBuilder.GJIZ08h8qS(controlInt32)
+                    CalibrationTreeBuilder.DeleteBreakpoint(controlInt32)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON05"
