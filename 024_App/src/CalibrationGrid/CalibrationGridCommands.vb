@@ -441,12 +441,12 @@ Namespace CalibrationGrid
 
                 Case "BUTTON05"
 
-                    CalibrationTreeBuilder.b0iZDQCWTC(controlInt32, False)
+                    CalibrationTreeBuilder.InterpolateBreakpointValues(controlInt32, False)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON06"
 
-                    CalibrationTreeBuilder.b0iZDQCWTC(controlInt32, True)
+                    CalibrationTreeBuilder.InterpolateBreakpointValues(controlInt32, True)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON21"
