@@ -719,7 +719,7 @@ Namespace CalibrationGrid
                 ' by side and is stored as "1".
                 Case "BALH"
 
-                    VectorDisplayHost.SW555LxqZm = False
+                    VectorDisplayHost.Vertical2DAlignment = False
 
                     VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
                                 MessageBoxer.ColourSectionName,
@@ -733,7 +733,7 @@ Namespace CalibrationGrid
 
                 Case "BALV"
 
-                    VectorDisplayHost.SW555LxqZm = True
+                    VectorDisplayHost.Vertical2DAlignment = True
 
                     VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
                                MessageBoxer.ColourSectionName,
