@@ -536,7 +536,7 @@ Namespace CalibrationGrid
                         CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Rows(Index_Riga - 1).Cells(0).Value = AppState.CalibEditors(controlInt32).Grid_Filter.GetBp1HeaderText(Index_Riga)
                     Next
 
-                    CalibrationLoader.sBPmbuin9o(controlInt32)
+                    CalibrationLoader.ResetColumnZeroHeaderHeight(controlInt32)
                     AppState.CalibEditors(controlInt32).Grid_layout.RowStyles(0).Height = 0
                     ' The column width scales with the font. Example: font size 8 gives 140 and
                     ' font size 10 gives 175.
@@ -609,7 +609,7 @@ Namespace CalibrationGrid
                         CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Rows(Index_Riga - 1).Cells(0).Value = AppState.CalibEditors(controlInt32).Grid_Filter.GetBp2HeaderText(Index_Riga)
                     Next
 
-                    CalibrationLoader.sBPmbuin9o(controlInt32)
+                    CalibrationLoader.ResetColumnZeroHeaderHeight(controlInt32)
                     AppState.CalibEditors(controlInt32).Grid_layout.RowStyles(0).Height = 0
                     AppState.CalibEditors(controlInt32).Grid_layout.ColumnStyles(0).Width = 140.0F * (CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Font.Size / 8.0F)
 
