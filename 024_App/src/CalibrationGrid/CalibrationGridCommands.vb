@@ -643,7 +643,7 @@ Namespace CalibrationGrid
                     If Not AppState.GridStates(controlInt32).SymbolClearingStatus Then
 
                         AppState.GridStates(controlInt32).SymbolClearingStatus = True
-                        AppState.GridStates(controlInt32).LastDatoX_Graph(ChartAnimation.ChannelAnimator.EcwPYIYaMi(controlInt32, Indice_oggetto)) = "no"
+                        AppState.GridStates(controlInt32).LastDatoX_Graph(ChartAnimation.ChannelAnimator.ResolveAxisSlot(controlInt32, Indice_oggetto)) = "no"
                         AppState.CalibEditors(controlInt32).StripGrafico.Labels(0).Text = ""
                         CType(AppState.CalibEditors(controlInt32).StripGrafico.Labels(0), Nevron.Chart.NContentPanel).Visible = False
 
