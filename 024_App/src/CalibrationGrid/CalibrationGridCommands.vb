@@ -1754,7 +1754,7 @@ Namespace CalibrationGrid
                 ' not turned into grid steps.
                 If Not MASKED_EDITOR And Not .Valore_input_diretto.Focused And Not .correzione_assoluta_valore.Focused And Not .correzione_percentuale_valore.Focused Then
 
-                    Dim timeNow As Long = AppShell.buW6ldHsO.Clock.TickCount
+                    Dim timeNow As Long = AppShell.Computer.Clock.TickCount
                     Dim MSECS_PER_STEP As Int32 = 500
 
                     Select Case Chiave
