@@ -1032,7 +1032,7 @@ Namespace CalibrationGrid
 
                 CompareLogic.RefreshReferenceCompare(INTind_cal_TAB, True)
 
-                MemoryBlockReader.v3nJNYx6kU(INTind_cal_TAB, AppState.CalibEditors(INTind_cal_TAB).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
+                MemoryBlockReader.LoadNodeDescriptors(INTind_cal_TAB, AppState.CalibEditors(INTind_cal_TAB).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
 
                 If CalibrationLoader.IsVectorFlagSet(INTind_cal_TAB) Then
                     Return CaricaVettoreSelezionato(INTind_cal_TAB)
