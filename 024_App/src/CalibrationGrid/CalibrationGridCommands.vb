@@ -2418,7 +2418,7 @@ Namespace CalibrationGrid
                                                             AppState.GridStates(controlInt32).DIRTROVATA_EDITOR, False, False)
             End If
 
-            StatoMenu = AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled
+            StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
 
             HookRunner.MkMAbyVoL4()
             HookRunner.yToAKF6fXK()
@@ -2508,10 +2508,10 @@ Namespace CalibrationGrid
 
             ' The menu is disabled while vqVsMvJ6Ux runs. Its earlier enabled state is then
             ' restored, not forced to True.
-            StatoMenu = AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled
-            AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = False
+            StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
+            AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = False
             DeviceViewController.vqVsMvJ6Ux(controlInt32)
-            AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = StatoMenu
+            AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = StatoMenu
 
             ' A cancelled close keeps the editor's communication objects and the server open.
             If Annulla Then Exit Sub
