@@ -2420,7 +2420,7 @@ Namespace CalibrationGrid
 
             StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
 
-            HookRunner.MkMAbyVoL4()
+            HookRunner.UpdateCalibrationMenus()
             HookRunner.yToAKF6fXK()
             CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
 
@@ -2561,7 +2561,7 @@ Namespace CalibrationGrid
         ''' </summary>
         Public Sub AggiornaTuttiGliEditor()
 
-            HookRunner.MkMAbyVoL4()
+            HookRunner.UpdateCalibrationMenus()
             HookRunner.yToAKF6fXK()
             CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
 
