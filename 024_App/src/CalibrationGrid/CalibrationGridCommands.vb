@@ -2421,7 +2421,7 @@ Namespace CalibrationGrid
             StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
 
             HookRunner.UpdateCalibrationMenus()
-            HookRunner.yToAKF6fXK()
+            HookRunner.UpdateMainMenuState()
             CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
 
         End Sub
@@ -2562,7 +2562,7 @@ Namespace CalibrationGrid
         Public Sub AggiornaTuttiGliEditor()
 
             HookRunner.UpdateCalibrationMenus()
-            HookRunner.yToAKF6fXK()
+            HookRunner.UpdateMainMenuState()
             CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
 
             For Index_Tab As Int32 = 0 To UBound(AppState.GridStates, 1)
