@@ -2422,7 +2422,7 @@ Namespace CalibrationGrid
 
             HookRunner.UpdateCalibrationMenus()
             HookRunner.UpdateMainMenuState()
-            CalibrationCloser.StatusBarUpdater.mPlPdL0Uuq()
+            CalibrationCloser.StatusBarUpdater.UpdateServerIpStatus()
 
         End Sub
 
@@ -2563,7 +2563,7 @@ Namespace CalibrationGrid
 
             HookRunner.UpdateCalibrationMenus()
             HookRunner.UpdateMainMenuState()
-            CalibrationCloser.StatusBarUpdater.mPlPdL0Uuq()
+            CalibrationCloser.StatusBarUpdater.UpdateServerIpStatus()
 
             For Index_Tab As Int32 = 0 To UBound(AppState.GridStates, 1)
                 If AppState.GridStates(Index_Tab).FormLoaded Then
