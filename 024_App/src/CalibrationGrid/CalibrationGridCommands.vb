@@ -2496,7 +2496,7 @@ Namespace CalibrationGrid
                 AggiornaDimensioneMinimaMDI()
 
                 If CalibrationEvents.AppState.CountLoadedEditorWindows() = 0 And Not NonChiudereMDI Then
-                    VectorDisplayHost.lQt5JZpF4O()
+                    VectorDisplayHost.ShowStartPanel()
                 End If
 
                 VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
