@@ -2506,11 +2506,11 @@ Namespace CalibrationGrid
                                                             AppState.GridStates(controlInt32).DIRTROVATA_EDITOR, False, False)
             End If
 
-            ' The menu is disabled while vqVsMvJ6Ux runs. Its earlier enabled state is then
+            ' The menu is disabled while ResetCommunication runs. Its earlier enabled state is then
             ' restored, not forced to True.
             StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
             AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = False
-            DeviceViewController.vqVsMvJ6Ux(controlInt32)
+            DeviceViewController.ResetCommunication(controlInt32)
             AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = StatoMenu
 
             ' A cancelled close keeps the editor's communication objects and the server open.
