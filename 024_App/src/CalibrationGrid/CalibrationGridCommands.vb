@@ -2058,7 +2058,7 @@ Namespace CalibrationGrid
         End Sub
 
         ''' <summary>
-        ''' Saves a loaded calibration. It passes True to THDtDWSY8P, where VerificaSalvataggio
+        ''' Saves a loaded calibration. It passes True to SendCalibrationCommand, where VerificaSalvataggio
         ''' passes False.
         ''' </summary>
         Public Sub SalvaCalibrazioneCorrente(ByVal index_tab_var As Int32)
@@ -2069,13 +2069,13 @@ Namespace CalibrationGrid
 
                 CalibrationLoader.ConfirmAndEditTable(AppShell.MainWindowHolder.frmMDI, index_tab_var, Indice_oggetto)
 
-                ' TabelType 0 prompts for a save and TabelType 1 goes through THDtDWSY8P. Other
+                ' TabelType 0 prompts for a save and TabelType 1 goes through SendCalibrationCommand. Other
                 ' types save nothing.
                 Select Case AppState.GridStates(index_tab_var).Base.TabelType
                     Case 0
                         CalibrationLoader.PromptSaveCalibration(index_tab_var, AppState.GridStates(index_tab_var).Base.TabelType)
                     Case 1
-                        CalibrationLoader.THDtDWSY8P(index_tab_var, True)
+                        CalibrationLoader.SendCalibrationCommand(index_tab_var, True)
                 End Select
 
             End If
@@ -2595,7 +2595,7 @@ Namespace CalibrationGrid
                     Case 0
                         CalibrationLoader.PromptSaveCalibration(controlInt32, AppState.GridStates(controlInt32).Base.TabelType)
                     Case 1
-                        CalibrationLoader.THDtDWSY8P(controlInt32, False)
+                        CalibrationLoader.SendCalibrationCommand(controlInt32, False)
                 End Select
 
                 ' Cleared after either branch, so the tab is no longer counted as modified once
