@@ -2602,7 +2602,7 @@ Namespace CalibrationGrid
                 ' this routine has run.
                 AppState.GridStates(controlInt32).StatoDatiModificati = False
 
-                CalibrationEvents.AppState.aydZXIhZNQ(controlInt32)
+                CalibrationEvents.AppState.SaveWindowDisplaySettings(controlInt32)
 
                 CalibrationLoader.HideDataViews(controlInt32)
 
