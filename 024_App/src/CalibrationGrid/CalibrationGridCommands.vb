@@ -2609,7 +2609,7 @@ Namespace CalibrationGrid
                 CalibrationLoader.IsAscending = True
                 CalibrationLoader.IsAscending = False
 
-                TableSession.q2uQdNu7bm(controlInt32)
+                TableSession.ResetCalibrationView(controlInt32)
 
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
