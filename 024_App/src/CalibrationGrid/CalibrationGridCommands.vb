@@ -2639,7 +2639,7 @@ Namespace CalibrationGrid
 
             Dim VettoreValido As Boolean = CalibrationLoader.IsVectorFlagSet(controlInt32)
 
-            CalibrationTreeBuilder.kLEZFe0A5f(controlInt32, Indice_oggetto, VettoreValido, False)
+            CalibrationTreeBuilder.RebuildSortedGrid(controlInt32, Indice_oggetto, VettoreValido, False)
             CalibrationTreeBuilder.JAEZwj8rng(controlInt32, Indice_oggetto, VettoreValido, False)
 
             If VettoreValido Then
