@@ -2640,7 +2640,7 @@ Namespace CalibrationGrid
             Dim VettoreValido As Boolean = CalibrationLoader.IsVectorFlagSet(controlInt32)
 
             CalibrationTreeBuilder.RebuildSortedGrid(controlInt32, Indice_oggetto, VettoreValido, False)
-            CalibrationTreeBuilder.JAEZwj8rng(controlInt32, Indice_oggetto, VettoreValido, False)
+            CalibrationTreeBuilder.UpdateBreakpointVisibility(controlInt32, Indice_oggetto, VettoreValido, False)
 
             If VettoreValido Then
 
@@ -2754,7 +2754,7 @@ Namespace CalibrationGrid
             AppState.CalibEditors(controlInt32).Grid_Filter.SetCurrentCellCoordinates(Indice_oggetto, 1, 1)
 
             CalibrationLoader.NormalizeGridCells(controlInt32)
-            CalibrationTreeBuilder.JAEZwj8rng(controlInt32, Indice_oggetto, True, False)
+            CalibrationTreeBuilder.UpdateBreakpointVisibility(controlInt32, Indice_oggetto, True, False)
             CalibrationLoader.ApplyViewVisibility(controlInt32, Indice_oggetto)
             CalibrationLoader.SetSelectionSilently(controlInt32)
 
