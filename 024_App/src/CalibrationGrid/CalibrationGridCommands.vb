@@ -996,7 +996,7 @@ Namespace CalibrationGrid
                         ' module exit at once on it.
                         AppState.GridStates(controlInt32).indice_oggetto = 0
 
-                        CalibrationTreeBuilder.VvNZgLsTPh(controlInt32, True, False)
+                        CalibrationTreeBuilder.ReviewObjectPlacement(controlInt32, True, False)
 
                         AppState.CalibEditors(controlInt32).Refresh()
 
