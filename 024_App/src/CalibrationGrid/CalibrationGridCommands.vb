@@ -1000,7 +1000,7 @@ Namespace CalibrationGrid
 
                         AppState.CalibEditors(controlInt32).Refresh()
 
-                        DeviceHelper.H3X9T2FCRN(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV)
+                        DeviceHelper.ResetTree(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV)
                         AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
 
                     End If
