@@ -257,7 +257,7 @@ Partial Module CalibrationGridHelper
             'imposto il primo byte
             data(0) = valore_da_scrivere
             'scrivo i byte
-            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
             ' The shown vector takes the same byte that was sent, and only after the write call.
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
         End With
@@ -295,7 +295,7 @@ Partial Module CalibrationGridHelper
             End If
             indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
             'scrivo i byte
-            JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+            WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
         End With
 
@@ -322,7 +322,7 @@ Partial Module CalibrationGridHelper
             'imposto il primo byte
             data(0) = valore_da_scrivere
             'scrivo i byte
-            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
         End With
 
@@ -346,7 +346,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -383,7 +383,7 @@ Partial Module CalibrationGridHelper
                     End If
                     indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+                    WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
             End Select
         End With
@@ -413,7 +413,7 @@ Partial Module CalibrationGridHelper
                 End If
                 indirizzo = .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1) + contatore_oggetti_ripetuti) * 2
                 'scrivo i byte
-                JV0MxUu9kp(index_device, indirizzo, data, 2)
+                WriteObjectBytes(index_device, indirizzo, data, 2)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -445,7 +445,7 @@ Partial Module CalibrationGridHelper
                     'imposto il primo byte
                     data(0) = valore_da_scrivere
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                    WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End Select
         End With
@@ -469,7 +469,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -500,7 +500,7 @@ Partial Module CalibrationGridHelper
                     'imposto il primo byte
                     data(0) = valore_da_scrivere
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                    WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End Select
         End With
@@ -523,7 +523,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -559,7 +559,7 @@ Partial Module CalibrationGridHelper
                     End If
                     indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+                    WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
             End Select
         End With
@@ -587,7 +587,7 @@ Partial Module CalibrationGridHelper
                 End If
                 indirizzo = .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1) + contatore_oggetti_ripetuti) * 2
                 'scrivo i byte
-                JV0MxUu9kp(index_device, indirizzo, data, 2)
+                WriteObjectBytes(index_device, indirizzo, data, 2)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -623,7 +623,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                         Case Else
                             start_byte = .Bp1Count
@@ -632,7 +632,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                     End Select
                 ' In modes 1 to 3, row 0 writes nothing. Every other row writes at byte_inizio +
@@ -648,7 +648,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                     End Select
             End Select

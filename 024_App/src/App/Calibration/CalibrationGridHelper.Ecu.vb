@@ -108,7 +108,7 @@ Partial Module CalibrationGridHelper
     Public Function Write_WideBand_ArrayByte(ByVal calIndex As Integer, ByVal offset As ULong, ByVal data As Byte(), ByVal count As Integer) As Boolean
         Return WriteTableBytes(calIndex, offset, data, count, True)
     End Function
-    Public Function JV0MxUu9kp(ByVal calIndex As Integer, ByVal offset As ULong, ByVal data As Byte(), ByVal count As Integer) As Boolean
+    Public Function WriteObjectBytes(ByVal calIndex As Integer, ByVal offset As ULong, ByVal data As Byte(), ByVal count As Integer) As Boolean
         Return WriteTableBytes(calIndex, offset, data, count, True)
     End Function
 
