@@ -196,14 +196,14 @@ Partial Module CalibrationLoader
         ' stile_gray, and value rows stile_same or stile_diff.
         AppState.CalibEditors(e).RootNode.Style = stile_base
 
-        Dim qSina9Short_D As String
+        Dim SignedLabel_D As String
         Dim qSina9Short_S As String
         ' The label goes into the compared strings, so its text must come from the same
         ' localization key on both sides for equal objects to match.
         If AppState.CalibrationParams(e, m).Signed Then
-            qSina9Short_D = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_SIGNED", Nothing)
+            SignedLabel_D = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_SIGNED", Nothing)
         Else
-            qSina9Short_D = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
+            SignedLabel_D = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
         End If
 
         qSina9Short_S = ""
@@ -242,7 +242,7 @@ Partial Module CalibrationLoader
                 ' Each row is shown as its four ParaDes values joined by commas, then a space and
                 ' the signed/unsigned label. The paired row is built with the same layout so the
                 ' two strings can be compared directly.
-                Dim str As String = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + qSina9Short_D
+                Dim str As String = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + SignedLabel_D
                 r1 = Nothing
 
                 Dim BPnode As New DevComponents.Tree.Node()
@@ -295,7 +295,7 @@ Partial Module CalibrationLoader
                 ' riga(2) is the content row. It is shown under the variable heading and compared
                 ' against riga(2) of the paired object.
                 Dim rv As RigaClass = AppState.CalibrationParams(e, m).riga(2)
-                Dim str As String = NUM_to_STRINGA_decimali_significativi(rv.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes4, 3, ".") + " " + qSina9Short_D
+                Dim str As String = NUM_to_STRINGA_decimali_significativi(rv.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(rv.ParaDes4, 3, ".") + " " + SignedLabel_D
                 rv = Nothing
 
                 Dim varnode As New DevComponents.Tree.Node()
@@ -342,7 +342,7 @@ Partial Module CalibrationLoader
                     ' riga(3) of the object at Bp1SharedAxes_Index in the same window, not from
                     ' this object's rows. That index must point to a valid object in window e.
                     Dim r1 As RigaClass = AppState.CalibrationParams(e, AppState.CalibrationParams(e, m).Bp1SharedAxes_Index).riga(3)
-                    str = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + qSina9Short_D
+                    str = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + SignedLabel_D
                     r1 = Nothing
 
                     Dim BPnode As New DevComponents.Tree.Node()
@@ -395,7 +395,7 @@ Partial Module CalibrationLoader
                         ' Bp2SharedAxes_Index. This is reached only when tipondim is 2, so
                         ' one-dimensional arrays never touch that index.
                         Dim r3 As RigaClass = AppState.CalibrationParams(e, AppState.CalibrationParams(e, m).Bp2SharedAxes_Index).riga(3)
-                        str = NUM_to_STRINGA_decimali_significativi(r3.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes4, 3, ".") + " " + qSina9Short_D
+                        str = NUM_to_STRINGA_decimali_significativi(r3.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes4, 3, ".") + " " + SignedLabel_D
                         r3 = Nothing
                         Dim bp2node As New DevComponents.Tree.Node()
                         bp2node.DragDropEnabled = False
@@ -440,7 +440,7 @@ Partial Module CalibrationLoader
                     ' Without shared axes, this object carries its own breakpoints: riga(3) holds
                     ' the first axis and riga(4) the second.
                     Dim r1 As RigaClass = AppState.CalibrationParams(e, m).riga(3)
-                    str = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + qSina9Short_D
+                    str = NUM_to_STRINGA_decimali_significativi(r1.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r1.ParaDes4, 3, ".") + " " + SignedLabel_D
                     r1 = Nothing
                     Dim BPnode As New DevComponents.Tree.Node()
                     BPnode.DragDropEnabled = False
@@ -488,7 +488,7 @@ Partial Module CalibrationLoader
                         ' section is not built at all.
                         Dim r4 As RigaClass = AppState.CalibrationParams(e, m).riga(4)
 
-                        str = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + qSina9Short_D
+                        str = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + SignedLabel_D
                         r4 = Nothing
                         Dim bp2node As New DevComponents.Tree.Node()
                         bp2node.DragDropEnabled = False
@@ -539,7 +539,7 @@ Partial Module CalibrationLoader
                 AppState.CalibEditors(e).RootNode.Nodes.Add(name_node)
 
                 Dim r2 As RigaClass = AppState.CalibrationParams(e, m).riga(2)
-                Dim str As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + qSina9Short_D
+                Dim str As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + SignedLabel_D
                 r2 = Nothing
                 Dim varnode As New DevComponents.Tree.Node()
                 varnode.DragDropEnabled = False
