@@ -197,7 +197,7 @@ Partial Module CalibrationLoader
         AppState.CalibEditors(e).RootNode.Style = stile_base
 
         Dim SignedLabel_D As String
-        Dim qSina9Short_S As String
+        Dim SignedLabel_S As String
         ' The label goes into the compared strings, so its text must come from the same
         ' localization key on both sides for equal objects to match.
         If AppState.CalibrationParams(e, m).Signed Then
@@ -206,15 +206,15 @@ Partial Module CalibrationLoader
             SignedLabel_D = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
         End If
 
-        qSina9Short_S = ""
+        SignedLabel_S = ""
 
-        ' qSina9Short_S stays empty when there is no pair. It is only read in branches where
+        ' SignedLabel_S stays empty when there is no pair. It is only read in branches where
         ' IndiceAccoppiato is not -1, so the empty value never enters a comparison.
         If IndiceAccoppiato > -1 Then
             If AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).Signed Then
-                qSina9Short_S = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_SIGNED", Nothing)
+                SignedLabel_S = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_SIGNED", Nothing)
             Else
-                qSina9Short_S = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
+                SignedLabel_S = LocalizationService.GetLocalizedText("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
             End If
         End If
 
@@ -269,7 +269,7 @@ Partial Module CalibrationLoader
                         new_node_bp.Style = stile_same
                     Else
                         Dim r2 As RigaClass = AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).riga(3)
-                        Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + qSina9Short_S
+                        Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + SignedLabel_S
                         ' The comparison is on the formatted text, not on the raw numbers. Two
                         ' value sets that format to the same string count as equal. The
                         ' signed/unsigned label is part of both strings, so a change in sign type
@@ -318,7 +318,7 @@ Partial Module CalibrationLoader
                         new_node_var.Style = stile_same
                     Else
                         Dim r3 As RigaClass = AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).riga(2)
-                        Dim str3 As String = NUM_to_STRINGA_decimali_significativi(r3.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes4, 3, ".") + " " + qSina9Short_S
+                        Dim str3 As String = NUM_to_STRINGA_decimali_significativi(r3.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r3.ParaDes4, 3, ".") + " " + SignedLabel_S
                         If (StrComp(str, str3) = 0) Then
                             new_node_var.Style = stile_same
                         Else
@@ -373,7 +373,7 @@ Partial Module CalibrationLoader
                             ' comparison window. Axes are therefore compared by content even when
                             ' the two files keep the axis object at different indexes.
                             Dim r2 As RigaClass = AppState.CalibrationParams(finestra_confronto, AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).Bp1SharedAxes_Index).riga(3)
-                            Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + qSina9Short_S
+                            Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + SignedLabel_S
                             If (StrComp(str, str2) = 0) Then
                                 new_node_bp1.Style = stile_same
                             Else
@@ -418,7 +418,7 @@ Partial Module CalibrationLoader
                                 ' Bp2SharedAxes_Index is followed in the comparison window.
                                 Dim r4 As RigaClass = AppState.CalibrationParams(finestra_confronto, AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).Bp2SharedAxes_Index).riga(3)
 
-                                Dim str4 As String = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + qSina9Short_S
+                                Dim str4 As String = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + SignedLabel_S
                                 If (StrComp(str, str4) = 0) Then
                                     new_node_bp2.Style = stile_same
                                 Else
@@ -465,7 +465,7 @@ Partial Module CalibrationLoader
                             new_node_bp1.Style = stile_same
                         Else
                             Dim r2 As RigaClass = AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).riga(3)
-                            Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + qSina9Short_S
+                            Dim str2 As String = NUM_to_STRINGA_decimali_significativi(r2.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r2.ParaDes4, 3, ".") + " " + SignedLabel_S
                             If (StrComp(str, str2) = 0) Then
                                 new_node_bp1.Style = stile_same
                             Else
@@ -511,7 +511,7 @@ Partial Module CalibrationLoader
                                 ' been found equal to this one, so it is also two-dimensional.
                                 Dim r5 As RigaClass = AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).riga(4)
 
-                                Dim str5 As String = NUM_to_STRINGA_decimali_significativi(r5.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes4, 3, ".") + " " + qSina9Short_S
+                                Dim str5 As String = NUM_to_STRINGA_decimali_significativi(r5.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r5.ParaDes4, 3, ".") + " " + SignedLabel_S
                                 If (StrComp(str, str5) = 0) Then
                                     new_node_bp2.Style = stile_same
                                 Else
@@ -560,7 +560,7 @@ Partial Module CalibrationLoader
                     Else
                         Dim r4 As RigaClass = AppState.CalibrationParams(finestra_confronto, IndiceAccoppiato).riga(2)
 
-                        Dim str4 As String = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + qSina9Short_S
+                        Dim str4 As String = NUM_to_STRINGA_decimali_significativi(r4.ParaDes1, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes2, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes3, 3, ".") + "," + NUM_to_STRINGA_decimali_significativi(r4.ParaDes4, 3, ".") + " " + SignedLabel_S
                         If (StrComp(str, str4) = 0) Then
                             new_node_var.Style = stile_same
                         Else
