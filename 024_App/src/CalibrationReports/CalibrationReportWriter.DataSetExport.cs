@@ -35,24 +35,24 @@ namespace CalibrationReports
             CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex];
             ///======== I FILTRI
             string filterText = "";
-            // Factory name, name and description are joined with zPlpZ6LO5f between them, so a
+            // Factory name, name and description are joined with Separator between them, so a
             // filter term could also match across the boundary of two joined fields.
             if (filterOnFactoryName)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
+                    filterText = filterText + Separator;
                 filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName;
             }
             if (filterOnName)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
+                    filterText = filterText + Separator;
                 filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
             }
             if (filterOnDescription)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
+                    filterText = filterText + Separator;
                 filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
             }
             // An entry passes only if each of the three upper-case filter terms is empty or found,
