@@ -47,13 +47,13 @@ namespace CalibrationReports
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
                     filterText = filterText + Separator;
-                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)];
             }
             if (filterOnDescription)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
                     filterText = filterText + Separator;
-                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)];
             }
             // An entry passes only if each of the three upper-case filter terms is empty or found,
             // case-sensitively, in the upper-cased joined text; so the terms must already be upper
@@ -79,8 +79,8 @@ namespace CalibrationReports
                             // goes into the table, since the table may be written out as XML.
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             // Text entries have no range, unit or scaling, so these fields stay
                             // empty and Var_ItemSize is left unset.
                             r["Var_MinEdit"] = "";
@@ -115,8 +115,8 @@ namespace CalibrationReports
                             });
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             // Bit entries format their limits with the row's own format and ignore
                             // useMaxFormat; only the current value honours it.
                             r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
@@ -151,8 +151,8 @@ namespace CalibrationReports
                             });
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format)));
                             r["Var_Value"] = "";
                             r["Var_BinValue"] = "";
