@@ -96,7 +96,7 @@ namespace CalibrationReports
                             // The text read reports success through readOk, and forceRead is
                             // passed on so a value already read (GiaLetto) can be read again when
                             // the caller asks for it.
-                            readOk = ObjectReader.u0qHEIwoIp(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
+                            readOk = ObjectReader.ReadCharString(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
                             r["Var_Value"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(textValue);
                             r["Var_BinValue"] = binaryText;
                         }
