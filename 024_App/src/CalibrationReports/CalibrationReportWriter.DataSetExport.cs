@@ -32,7 +32,7 @@ namespace CalibrationReports
             double scaledValue;
             string textValue = "";
             string binaryText = "";
-            CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex];
+            CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex];
             ///======== I FILTRI
             string filterText = "";
             // Factory name, name and description are joined with Separator between them, so a
@@ -96,7 +96,7 @@ namespace CalibrationReports
                             // The text read reports success through readOk, and forceRead is
                             // passed on so a value already read (GiaLetto) can be read again when
                             // the caller asks for it.
-                            readOk = ObjectReader.ReadCharString(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
+                            readOk = ObjectReader.ReadCharString(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
                             r["Var_Value"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(textValue);
                             r["Var_BinValue"] = binaryText;
                         }
@@ -131,7 +131,7 @@ namespace CalibrationReports
                             r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
                             // The read updates the descriptor held in OGGETTI_ARRAY by reference,
                             // not the local copy of the reference taken above.
-                            AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
+                            AppState.DeviceRegistry.Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Only the first raw byte is used for a bit entry; its bit count comes
                             // from QBit, not from the byte length.
                             scaledValue = descriptor.riga[2].Scaling.bintoing_edit_bit((uint)rawBytes[0], ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QBit, ((CalneZa.OggettoDescrittoreClass)descriptor).Signed);
@@ -163,7 +163,7 @@ namespace CalibrationReports
                             r["Var_ItemSize"] = ((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
                             r["Exportable"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Exportable;
                             r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
-                            AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
+                            AppState.DeviceRegistry.Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Always four bytes are decoded, whatever the item size; the bytes
                             // past the item's length are whatever the read left in rawBytes, which
                             // is why single-byte values are narrowed below.
