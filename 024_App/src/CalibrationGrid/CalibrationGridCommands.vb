@@ -1696,7 +1696,7 @@ Namespace CalibrationGrid
                         ' come back empty are therefore not marked as changed.
                         If Not (StringReadEDITTED = StringaNotes) Then
                             AppState.GridStates(controlInt32).Notes = StringReadEDITTED
-                            AppState.kCfAetueNG(controlInt32, True)
+                            AppState.SetTableModified(controlInt32, True)
                         End If
 
                     Catch ex As Exception
