@@ -2455,9 +2455,9 @@ Namespace CalibrationGrid
                 CalibrationLoader.UpdateToolbarVisibility()
 
                 If AppState.CalibEditors(controlInt32).Parent IsNot Nothing Then
-                    ' When vWRZTsHdWr is 0, editors sit in the two panels of CalibSplitter;
+                    ' When CalibrationLayoutMode is 0, editors sit in the two panels of CalibSplitter;
                     ' otherwise they sit in CalibTab pages.
-                    If CalibrationEvents.AppState.vWRZTsHdWr = 0 Then
+                    If CalibrationEvents.AppState.CalibrationLayoutMode = 0 Then
                         If AppState.CalibEditors(controlInt32).Parent.Equals(AppShell.MainWindowHolder.frmMDI.CalibSplitter.Panel1) Then
 
                             AppShell.MainWindowHolder.frmMDI.CalibSplitter.Panel1.Controls.Clear()
