@@ -312,7 +312,6 @@ Module ApplicationModule
     AppState.CalibrationGlobals.ZoomLevel = 1
 
     ChartState.ChartInitializer.Initialize()
-    ChartState.ChartInitializer.Initialize()
     ' Carica_PermettiRampe itself calls Carica_PermetteEditSoftPoints, so this one call also loads
     ' the graph colours and chart alignment.
     Carica_PermettiRampe()
