@@ -699,7 +699,7 @@ Namespace AppState2
                                                 ' 0x20, length 16 covers 0x1020-0x102F, so a 4-byte
                                                 ' change at 0x1024 (ending 0x1027) matches. A change
                                                 ' that spans two objects matches neither.
-                                                If Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) <= indirizzo_iniz_changed_area And Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QByte - 1 >= indirizzo_iniz_changed_area + size_changed_area - 1 Then
+                                                If Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i).byte_inizio.QByte) <= indirizzo_iniz_changed_area And Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i).byte_inizio.QByte) + AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i).lunghezza_in_bytes.QByte - 1 >= indirizzo_iniz_changed_area + size_changed_area - 1 Then
                                                     indice_var = i
                                                     Exit For
                                                 End If
@@ -715,12 +715,12 @@ Namespace AppState2
                                                     Dim old_ogg_index As Integer
                                                     old_ogg_index = AppState.CalibrationGlobals.Calibrations(jel).indice_oggetto
                                                     If old_ogg_index = indice_var Then
-                                                        CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                                                        AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var).GiaLetto = False
 
                                                         CalibrationEditor2.CalibrationFormHelper.TrySelectTreeObject(jel)
                                                     End If
                                                 Else
-                                                    CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                                                    AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var).GiaLetto = False
                                                     If App.Calibration.CalibrationGridHelper.LoadObjectDescriptor(jel, indice_var) Then
                                                         DescriptorReader.DescriptorLookup.RefreshTreeNode(jel, AppState.CalibrationGlobals.CalibrationMenus(jel).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
 

@@ -64,9 +64,9 @@ Partial Module CalibrationFormHelper
             If CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.ProtonicReversal Then
                 ' Reversal does not change the re-spacing; both branches read, re-space and write
                 ' back the BP1 labels the same way.
-                Array.Resize(myaaa, CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count)
+                Array.Resize(myaaa, CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     ' Header indexes are 1-based and the array is 0-based. Val always reads "." as
                     ' the decimal point and gives 0 for text that does not start with a number.
                     myaaa(w1 - 1) = Val(CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(w1))
@@ -74,21 +74,21 @@ Partial Module CalibrationFormHelper
 
                 InterpolateValues(myaaa)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     ' Writing with "." keeps the labels readable by Val on any locale.
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.SetBp1HeaderText(w1, StringModule.NUM_to_STRINGA_decimali_significativi(myaaa(w1 - 1), 10, "."))
                 Next
 
             Else
-                Array.Resize(myaaa, CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count)
+                Array.Resize(myaaa, CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     myaaa(w1 - 1) = Val(CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(w1))
                 Next
 
                 InterpolateValues(myaaa)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.SetBp1HeaderText(w1, StringModule.NUM_to_STRINGA_decimali_significativi(myaaa(w1 - 1), 10, "."))
                 Next
             End If
@@ -96,28 +96,28 @@ Partial Module CalibrationFormHelper
         ElseIf bp2_numelem_rel = 0 And CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = 0 And CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 0 Then
 
             If CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.ProtonicReversal Then
-                Array.Resize(myaaa, CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count)
+                Array.Resize(myaaa, CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                     myaaa(w1 - 1) = Val(CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(w1))
                 Next
 
                 InterpolateValues(myaaa)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.SetBp2HeaderText(w1, StringModule.NUM_to_STRINGA_decimali_significativi(myaaa(w1 - 1), 10, "."))
                 Next
 
             Else
-                Array.Resize(myaaa, CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count)
+                Array.Resize(myaaa, CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                     myaaa(w1 - 1) = Val(CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(w1))
                 Next
 
                 InterpolateValues(myaaa)
 
-                For w1 = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                For w1 = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.SetBp2HeaderText(w1, StringModule.NUM_to_STRINGA_decimali_significativi(myaaa(w1 - 1), 10, "."))
                 Next
             End If
@@ -215,9 +215,9 @@ Partial Module CalibrationFormHelper
                 CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Add(index, index)
                 CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
                 ' Bp1Count must be at least 1, because DataGridView rejects adding zero rows.
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count)
+                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count)
 
-                For k = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     ' Row headers number the breakpoints from 1, and the cell holds the current
                     ' label text.
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).HeaderCell.Value = k.ToString
@@ -241,7 +241,7 @@ Partial Module CalibrationFormHelper
                 CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Clear()
 
                 CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
-                For k = 0 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count - 1
+                For k = 0 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count - 1
                     ' The column name and header start as the 0-based k; the loop below replaces
                     ' the header with the 1-based number.
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Add(k, k)
@@ -252,7 +252,7 @@ Partial Module CalibrationFormHelper
                 ' Bp1Count must be at least 1.
                 CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Add(1)
 
-                For k = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp1Count
+                For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns(k - 1).HeaderText = k.ToString
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(k)
                 Next
@@ -283,14 +283,14 @@ Partial Module CalibrationFormHelper
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Clear()
 
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
-                    For k = 0 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count - 1
+                    For k = 0 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count - 1
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Add(k, k)
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Item(k).SortMode = DataGridViewColumnSortMode.NotSortable
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
                     Next
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Add(1)
 
-                    For k = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                    For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns(k - 1).HeaderText = k.ToString
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
                     Next
@@ -317,9 +317,9 @@ Partial Module CalibrationFormHelper
                     CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
 
                     ' Bp2Count must be at least 1, because DataGridView rejects adding zero rows.
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count)
+                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count)
 
-                    For k = 1 To CType(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1), OggettoDescrittoreClass).Bp2Count
+                    For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).HeaderCell.Value = k.ToString
                         CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).Cells(0).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
                     Next

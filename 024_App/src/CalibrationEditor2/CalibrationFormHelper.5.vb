@@ -172,7 +172,7 @@ Partial Module CalibrationFormHelper
                     If CalibrationGlobals.Calibrations(calibIndex).BPsInFaseEditazione Then 'Spostamento nel movimento
                         If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp2_Selezionato_Base1 = 0) Then
                             'Non sono editate le BP
-                            If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp1_Selezionato_Base1 < CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Bp1Count) Then
+                            If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp1_Selezionato_Base1 < CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Bp1Count) Then
                                 '-----------------------------------------------------'
                                 'Movimento possibile
 
@@ -185,7 +185,7 @@ Partial Module CalibrationFormHelper
 
                                 ' Walks forward up to Bp1Count inclusive. If none of those indexes
                                 ' is visible, the current cell is selected again.
-                                For iTmp As Integer = CalibrationGlobals.CalibrationMenus(calibIndex).Bp1_Selezionato_Base1 + 1 To CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Bp1Count
+                                For iTmp As Integer = CalibrationGlobals.CalibrationMenus(calibIndex).Bp1_Selezionato_Base1 + 1 To CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Bp1Count
                                     If CalibrationGlobals.CalibrationMenus(calibIndex).Grid_Filter.GetBp1IsVisible(iTmp) Then
                                         NextBp1Index_Base1 = iTmp
                                         Exit For
@@ -241,7 +241,7 @@ Partial Module CalibrationFormHelper
                     If CalibrationGlobals.Calibrations(calibIndex).BPsInFaseEditazione Then 'Spostamento nel movimento
                         If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp1_Selezionato_Base1 = 0) Then
                             'Non sono editate le BP
-                            If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp2_Selezionato_Base1 < CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Bp2Count) Then
+                            If (CalibrationGlobals.CalibrationMenus(calibIndex).Bp2_Selezionato_Base1 < CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Bp2Count) Then
                                 '-----------------------------------------------------'
                                 'Movimento possibile
 
@@ -253,7 +253,7 @@ Partial Module CalibrationFormHelper
                                 Dim lNextBPsIndexList As List(Of CalneZa.EvneZa.GridBPsIndexes)
                                 Dim mCurrGridBPsIndexes As CalneZa.EvneZa.GridBPsIndexes
 
-                                For iTmp As Integer = CalibrationGlobals.CalibrationMenus(calibIndex).Bp2_Selezionato_Base1 + 1 To CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Bp2Count
+                                For iTmp As Integer = CalibrationGlobals.CalibrationMenus(calibIndex).Bp2_Selezionato_Base1 + 1 To CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Bp2Count
                                     If CalibrationGlobals.CalibrationMenus(calibIndex).Grid_Filter.GetBp2IsVisible(iTmp) Then
                                         NextBp2Index_Base1 = iTmp
                                         Exit For
@@ -392,7 +392,7 @@ Partial Module CalibrationFormHelper
             End If
         End If
         ' StripRC 1 goes with the 2D view. UpdateChartStripToolbar uses 2 and 3.
-        CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 1
+        CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).StripRC = 1
         '---------------------------------------------------------'
         If Not CalibrationGridHelper.Is2DChartVisible(calibIndex) Then
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
@@ -400,13 +400,13 @@ Partial Module CalibrationFormHelper
             ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
             ' When objectIndex is below 0 no descriptor flag is written, and the filter grid is
             ' hidden at the end instead.
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = True
+            If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = True
             ChartModeManager.RefreshChartStrip(calibIndex)
             ' Reset is hidden while the 2D chart is shown, which also disables F9.
             CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), False) 'reset 
         Else
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
+            If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = False
             ' Reset comes back only when the current vector allows breakpoint changes, and then
             ' only if the calibration is not read-only. Otherwise its visibility is left as it
             ' was.
@@ -432,17 +432,17 @@ Partial Module CalibrationFormHelper
 
         If CalibrationGridHelper.Is2DChartVisible(calibIndex) Then
             If Not CalibrationGridHelper.IsGridVisible(calibIndex) Then
-                If (CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 3) Then
+                If (CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).StripRC = 3) Then
                     ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
-                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
+                    If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = False
                 Else
                     ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
                     Exit Sub
                 End If
             Else
-                If (CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 3) Then
+                If (CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).StripRC = 3) Then
                     ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
-                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
+                    If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = False
                 End If
             End If
         Else
@@ -453,21 +453,21 @@ Partial Module CalibrationFormHelper
         End If
         ' BUTTON14 and the 3D flag are cleared on every pass that gets past the early exits.
         ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON14"))
-        If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).ThreeDChartIsVisible = False
+        If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).ThreeDChartIsVisible = False
         '---------------------------------------------------------'
-        If Not CalibrationGridHelper.Is2DChartVisible(calibIndex) Or Not CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 2 Then
-            CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 2
+        If Not CalibrationGridHelper.Is2DChartVisible(calibIndex) Or Not CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).StripRC = 2 Then
+            CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).StripRC = 2
             ChartModeManager.RefreshChartStrip(calibIndex)
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
             ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = True
+            If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = True
             ' Reset is hidden while this strip is on, as in the 2D switch, so F9 is disabled too.
             CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), False) 'reset
 
         Else
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
+            If Not (objectIndex < 0) Then CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).TwoDChartIsVisible = False
             If CalibrationGlobals.Calibrations(calibIndex).BPModificabileNelVettoreCorrente Then CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), Not CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.ReadOnlyFlag) 'reset 
         End If
         If (objectIndex < 0) Then CalibrationGridHelper.HideFilterGrid(calibIndex) Else CalibrationGridHelper.UpdateChartVisibility(calibIndex, objectIndex)

@@ -26,11 +26,11 @@ Namespace CalibrationEditor2
                     ' With only the 2D chart shown, StripRC 2 re-enables BUTTON12 and clears the
                     ' 2D flag. Any other StripRC leaves the chart as is, disables BUTTON13 and
                     ' returns.
-                    If OldI >= 0 AndAlso CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
+                    If OldI >= 0 AndAlso CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).StripRC = 2 Then
                         Dim o As ToolStripItem
                         o = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON12")
                         ToolbarItemHelper.SetToolbarItemEnable(o)
-                        If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).TwoDChartIsVisible = False
+                        If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).TwoDChartIsVisible = False
                     Else
                         Dim o As ToolStripItem
                         o = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON13")
@@ -40,12 +40,12 @@ Namespace CalibrationEditor2
                 Else
                     ' With both the grid and the 2D chart shown, StripRC 2 disables BUTTON12 and
                     ' clears the 2D flag before the toggle below runs.
-                    If OldI >= 0 AndAlso CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 2 Then
+                    If OldI >= 0 AndAlso CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).StripRC = 2 Then
                         Dim o As ToolStripItem
 
                         o = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON12")
                         ToolbarItemHelper.SetToolbarItemDisable(o)
-                        If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).TwoDChartIsVisible = False
+                        If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).TwoDChartIsVisible = False
                     End If
                 End If
             Else
@@ -66,13 +66,13 @@ Namespace CalibrationEditor2
             ' first, so the two charts are not flagged visible together.
             ToolbarItemHelper.SetToolbarItemEnable(Old)
 
-            If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).ThreeDChartIsVisible = False
+            If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).ThreeDChartIsVisible = False
 
             ' If the 2D chart is hidden or StripRC is not 3, it is shown with StripRC 3. If it is
             ' shown with StripRC 3, it is hidden and BUTTON04 follows the read-only flag.
-            If Not CalibrationGridHelper.Is2DChartVisible(Form_index) OrElse OldI < 0 OrElse CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC <> 3 Then
+            If Not CalibrationGridHelper.Is2DChartVisible(Form_index) OrElse OldI < 0 OrElse CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).StripRC <> 3 Then
                 'metto i pulsanti da premuto a premibile, solo se sono nel menù tab a sinistra oppure se il pulsante è disattivato
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).StripRC = 3
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).StripRC = 3
                 ChartModeManager.Calib_Form_EnableButton(Form_index)
                 Old = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON11")
                 ToolbarItemHelper.SetToolbarItemEnable(Old)
@@ -81,14 +81,14 @@ Namespace CalibrationEditor2
                 Old = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON13")
                 ToolbarItemHelper.SetToolbarItemDisable(Old)
 
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).TwoDChartIsVisible = True
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).TwoDChartIsVisible = True
 
                 CalibrationGlobals.CalibrationMenus(Form_index).SetToolbarItemVisibility((CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON04")), False)
             Else
                 Old = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON13")
                 ToolbarItemHelper.SetToolbarItemEnable(Old)
 
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).TwoDChartIsVisible = False
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).TwoDChartIsVisible = False
 
                 If CalibrationGlobals.Calibrations(Form_index).BPModificabileNelVettoreCorrente Then
                     CalibrationGlobals.CalibrationMenus(Form_index).SetToolbarItemVisibility((CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON04")), Not (CalibrationGlobals.Calibrations(Form_index).BasicCalibrationInfo.ReadOnlyFlag))
@@ -120,7 +120,7 @@ Namespace CalibrationEditor2
             ' When the 3D view is already shown, the call hides it and lets BUTTON04 follow the
             ' read-only flag again.
             If CalibrationGridHelper.Is3DView(Form_index) Then
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).ThreeDChartIsVisible = False
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).ThreeDChartIsVisible = False
                 If CalibrationGlobals.Calibrations(Form_index).BPModificabileNelVettoreCorrente Then
                     CalibrationGlobals.CalibrationMenus(Form_index).SetToolbarItemVisibility((CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON04")), Not (CalibrationGlobals.Calibrations(Form_index).BasicCalibrationInfo.ReadOnlyFlag))
                 End If
@@ -134,8 +134,8 @@ Namespace CalibrationEditor2
                 End If
 
                 ' The 2D and 3D flags are set together so only one chart is flagged visible.
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).TwoDChartIsVisible = False
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).ThreeDChartIsVisible = True
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).TwoDChartIsVisible = False
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).ThreeDChartIsVisible = True
                 ChartVisibilityService.SetChart3DVisible(Form_index, True)
 
                 CalibrationGlobals.CalibrationMenus(Form_index).SetToolbarItemVisibility((CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON04")), False)
@@ -172,7 +172,7 @@ Namespace CalibrationEditor2
 
                 CalibrationGlobals.Calibrations(Form_index).LastBp2_trovato = 0
                 CalibrationGlobals.Calibrations(Form_index).LastBp1_trovato = 0
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).GridIsVisible = False
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).GridIsVisible = False
 
                 CalibrationGlobals.CalibrationMenus(Form_index).SetToolbarItemVisibility((CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON04")), False)
 
@@ -181,7 +181,7 @@ Namespace CalibrationEditor2
                 Actual = CalibrationGlobals.CalibrationMenus(Form_index).ToolStripVettore.Items("BUTTON10")
                 ToolbarItemHelper.SetToolbarItemDisable(Actual)
 
-                If OldI >= 0 Then CType(CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI), OggettoDescrittoreClass).GridIsVisible = True
+                If OldI >= 0 Then CalibrationGlobals.Calibrations(Form_index).OGGETTI_ARRAY(OldI).GridIsVisible = True
 
                 CalibrationGlobals.Calibrations(Form_index).MandatoryGridRefresh = True
 

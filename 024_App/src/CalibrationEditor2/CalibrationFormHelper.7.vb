@@ -105,7 +105,7 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDX1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp1HeaderText(i, _
                         CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value, String))
                 Next
@@ -113,7 +113,7 @@ Partial Module CalibrationFormHelper
 
                 'IDY1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp1HeaderText(i, _
                         CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value, String))
                 Next
@@ -122,14 +122,14 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDY2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp2HeaderText(i, _
                             CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value, String))
                 Next
             Else
                 'IDX2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp2HeaderText(i, _
                             CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value, String))
                 Next
@@ -170,13 +170,13 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDX1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp1HeaderText(i)
                 Next
             Else
                 'IDY1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp1HeaderText(i)
                 Next
             End If
@@ -185,13 +185,13 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDY2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp2HeaderText(i)
                 Next
             Else
                 'IDX2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
+                    AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp2HeaderText(i)
                 Next
             End If
@@ -251,7 +251,7 @@ Partial Module CalibrationFormHelper
 
                 ' Clears GiaLetto on the selected descriptor before the cell is entered and the
                 ' change is applied.
-                CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(indice_oggetto).GiaLetto = False
 
 
                 ' BUTTON20 is read before EnterGridCell. If entering the cell changes its checked

@@ -199,7 +199,7 @@ Partial Module CalibrationGridHelper
         ' The index is recorded before the type check, so it is kept even when no cell is entered.
         Calibrations(IndiceFinCalibr).indice_ultimo_oggetto_selezionato = IndiceOggetto
 
-        Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(IndiceOggetto), CalneZa.OggettoDescrittoreClass).tipo
+        Select Case Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(IndiceOggetto).tipo
             ' For these types, a cell is entered only from a grid enter-cell event and only when
             ' the calibration is not read-only.
             Case 1, 6, 9, 12, 13, 14, 15, 16, 17, 18, 19, 20, 22, 23, 24, 25, 26, 27, 28, 29, 30
@@ -245,12 +245,12 @@ Partial Module CalibrationGridHelper
         CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False
         CalibrationMenus(IndiceFinCalibr).EditOptions.Visible = False
 
-        If CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).AsseCondiviso Then
+        If Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto).AsseCondiviso Then
             CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False
             CalibrationMenus(IndiceFinCalibr).EditOptions.Visible = False
 
         Else
-            Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).tipo
+            Select Case Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto).tipo
                 Case 2, 3, 4, 5, 7, 8, 60, 61, 62, 63, 64, 65, 67, 68, 72, 73, 74, 75
                     If IsEditingBPs(IndiceFinCalibr) = True Then
                         CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False

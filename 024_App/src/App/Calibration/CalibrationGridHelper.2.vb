@@ -10,7 +10,7 @@ Partial Module CalibrationGridHelper
         ' The code groups as follows. 2, 4, 7, 62, 64, 67, 72 and 74 are curves. 3, 5, 8, 63, 65,
         ' 68, 73 and 75 are maps. 60 and 61 are shared axes. Within each family, 4, 5, 61, 64, 65,
         ' 74 and 75 get a 16-bit suffix and the rest an 8-bit one.
-        Select Case CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).tipo
+        Select Case AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).tipo
             Case 1, 6, 9, _
                 12, 13, 14, 15, 16, 17, 18, 19, 20, _
                 22, 23, 24, 25, 26, 27, 28, 29, 30
@@ -22,7 +22,7 @@ Partial Module CalibrationGridHelper
                 ' MaxRetries is exactly 1. Otherwise just the bare localized word is returned.
                 ' Every case below follows this rule.
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -32,7 +32,7 @@ Partial Module CalibrationGridHelper
             Case 61
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "SHAREDAXIS", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
@@ -42,7 +42,7 @@ Partial Module CalibrationGridHelper
             Case 2
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -52,7 +52,7 @@ Partial Module CalibrationGridHelper
             Case 4
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
@@ -62,7 +62,7 @@ Partial Module CalibrationGridHelper
             Case 62
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -76,7 +76,7 @@ Partial Module CalibrationGridHelper
             Case 64
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
@@ -89,14 +89,14 @@ Partial Module CalibrationGridHelper
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
 
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
                     End If
                     ' The " - 3D" suffix is decided inside the MaxRetries gate. A 3D map shows no
                     ' marker when the gate is off.
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).ThreeD_type Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).ThreeD_type Then
                         res = " - 3D"
                     End If
                 End If
@@ -107,12 +107,12 @@ Partial Module CalibrationGridHelper
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
 
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
                     End If
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).ThreeD_type Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).ThreeD_type Then
                         res = " - 3D"
                     End If
 
@@ -122,7 +122,7 @@ Partial Module CalibrationGridHelper
             Case 63
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -133,7 +133,7 @@ Partial Module CalibrationGridHelper
             Case 65
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
@@ -144,7 +144,7 @@ Partial Module CalibrationGridHelper
             Case 7
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -157,7 +157,7 @@ Partial Module CalibrationGridHelper
             Case 67
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -168,7 +168,7 @@ Partial Module CalibrationGridHelper
             Case 8
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -179,7 +179,7 @@ Partial Module CalibrationGridHelper
             Case 68
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -190,7 +190,7 @@ Partial Module CalibrationGridHelper
             Case 72
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -201,7 +201,7 @@ Partial Module CalibrationGridHelper
             Case 74
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "CURVE", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"
@@ -212,7 +212,7 @@ Partial Module CalibrationGridHelper
             Case 73
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int8"
                     Else
                         temp = temp + " UInt8"
@@ -223,7 +223,7 @@ Partial Module CalibrationGridHelper
             Case 75
                 Dim temp As String = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "MAP", Nothing)
                 If AppState.CalibrationGlobals.MaxRetries = 1 Then
-                    If CType(AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga), OggettoDescrittoreClass).Signed Then
+                    If AppState.CalibrationGlobals.Calibrations(index_Gruppo).OGGETTI_ARRAY(index_riga).Signed Then
                         temp = temp + " Int16"
                     Else
                         temp = temp + " UInt16"

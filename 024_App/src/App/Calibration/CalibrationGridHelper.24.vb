@@ -44,9 +44,9 @@ Partial Module CalibrationGridHelper
 
             ' The parent descriptor is loaded as well, so its Bp1Count, byte_inizio and
             ' BytesSingolaVar are set before the axis loop reads them.
-            If CType(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index > -1 Then
+            If CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).Bp1SharedAxes_Index > -1 Then
                 'sta cercando un'oggetto padre
-                LoadObjectDescriptor(idx_campo, CType(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index)
+                LoadObjectDescriptor(idx_campo, CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).Bp1SharedAxes_Index)
             End If
 
         End If
@@ -54,7 +54,7 @@ Partial Module CalibrationGridHelper
 
         ' The axis row comes from the object at Bp1SharedAxes_Index. The local object supplies
         ' only the value row and the row-1 header.
-        oggetto_link = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(CType(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index)
+        oggetto_link = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).Bp1SharedAxes_Index)
         oggetto_locale = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto)
 
         SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, CType(oggetto_locale.riga(2), RigaClass).Format)

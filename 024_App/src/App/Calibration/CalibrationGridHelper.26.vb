@@ -57,10 +57,10 @@ Partial Module CalibrationGridHelper
         If LoadObjectDescriptor(Indice, indice_oggetto) Then
             ' Descriptors load in a chain: the X axis only if the main object loaded, and the Y
             ' axis only if the X axis loaded.
-            If (CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index > -1) Then
-                If LoadObjectDescriptor(Indice, CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index) Then
-                    If (CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp2SharedAxes_Index > -1) Then
-                        LoadObjectDescriptor(Indice, CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp2SharedAxes_Index)
+            If (Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp1SharedAxes_Index > -1) Then
+                If LoadObjectDescriptor(Indice, Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp1SharedAxes_Index) Then
+                    If (Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp2SharedAxes_Index > -1) Then
+                        LoadObjectDescriptor(Indice, Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp2SharedAxes_Index)
                     End If
                 End If
             End If
@@ -69,8 +69,8 @@ Partial Module CalibrationGridHelper
         Dim oggetto_X_Asse As OggettoDescrittoreClass
         Dim oggetto_Y_Asse As OggettoDescrittoreClass
         Dim oggetto_principale As OggettoDescrittoreClass
-        oggetto_X_Asse = Calibrations(Indice).OGGETTI_ARRAY(CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index)
-        oggetto_Y_Asse = Calibrations(Indice).OGGETTI_ARRAY(CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp2SharedAxes_Index)
+        oggetto_X_Asse = Calibrations(Indice).OGGETTI_ARRAY(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp1SharedAxes_Index)
+        oggetto_Y_Asse = Calibrations(Indice).OGGETTI_ARRAY(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).Bp2SharedAxes_Index)
         oggetto_principale = Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto)
 
         ' Rows follow Bp2Count and columns follow Bp1Count, matching the i/k loops below.

@@ -230,7 +230,7 @@ Partial Module CalibrationGridHelper
         ' TabelType is 0. CanaliAnimazioni(1) must therefore always exist. Animation is enabled
         ' for TabelType 0, or for TabelType 1 when both axis factory names are valid for channel 1
         ' and the object is not 3D.
-        If CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOX) And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOY) And CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), OggettoDescrittoreClass).ThreeD_type = False) Then
+        If CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOX) And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOY) And CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).ThreeD_type = False) Then
             CalibrationGlobals.Calibrations(e).extern_animation_referenceOK = True
             SetAnimationActive(e, True)
             SetAnimationRequested(e, True)

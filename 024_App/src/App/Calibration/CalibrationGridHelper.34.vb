@@ -216,9 +216,9 @@ Partial Module CalibrationGridHelper
         Next
 
         'Pinto i valori nel grid_filter
-        For i = 1 To CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).Bp2Count
+        For i = 1 To CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).Bp2Count
 
-            For j = 1 To CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).Bp1Count
+            For j = 1 To CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).Bp1Count
                 CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(i, j, ECTConst.COLORE_VALORI)
             Next
 
@@ -284,7 +284,7 @@ Partial Module CalibrationGridHelper
             (CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.TabelType = TalvaLor.ENUM_CALIBRATION_ARRAY_MBx.MB1 And _
              CalibrationGlobals.Calibrations(deviceId).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(deviceId).CanaliAnimazioni(1).DbMisBasePuro_get(), MB1_add_sub_name) And _
              CalibrationGlobals.Calibrations(deviceId).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(deviceId).CanaliAnimazioni(1).DbMisBasePuro_get(), MB1_add_sub_descr)) And _
-             Not CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).ThreeD_type Then
+             Not CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).ThreeD_type Then
 
             CalibrationGlobals.Calibrations(deviceId).extern_animation_referenceOK = True
             SetAnimationActive(deviceId, True)
@@ -374,8 +374,8 @@ Partial Module CalibrationGridHelper
 
         ' Both loops include 0 and the count, so Vettore_colori must hold Bp2Count+1 by Bp1Count+1
         ' cells.
-        For ind00 = 0 To CType(CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num), OggettoDescrittoreClass).Bp2Count
-            For ind11 = 0 To CType(CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num), OggettoDescrittoreClass).Bp1Count
+        For ind00 = 0 To CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num).Bp2Count
+            For ind11 = 0 To CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num).Bp1Count
 
                 ' 1) Questa operazione ci permetterà di distinguere tutte le celle ....
                 If ind00 = 0 And ind11 = 0 Then

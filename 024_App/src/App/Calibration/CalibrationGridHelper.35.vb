@@ -59,13 +59,13 @@ Partial Friend Module CalibrationGridHelper
                 If OnlineEditing_OggLastColCalibSrc_Codice_intero > 0 Then
                 Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).CompareMode_Class
                     Case 2
-                        If CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).FactoryName <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).FactoryName Then
+                        If AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).FactoryName <> AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).FactoryName Then
                             bOggettiCompatibili = False
                         End If
 
 
                     Case 1
-                        If (CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) Then
+                        If (AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).byte_inizio.QByte <> AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).byte_inizio.QByte) Then
                             bOggettiCompatibili = False
                         End If
                 End Select
@@ -90,8 +90,8 @@ Partial Friend Module CalibrationGridHelper
                 ' Dimensions come from the comparison window's object: kk rows (Bp2Count) and k
                 ' columns (Bp1Count). Bounds are inclusive, so row 0 and column 0 hold the
                 ' breakpoints; e.g. 16 by 8 gives a 17 by 9 array.
-                kk = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp2Count
-                k = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp1Count
+                kk = AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).Bp2Count
+                k = AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).Bp1Count
 
                 ReDim tmp_bool_vettore(kk, k)
                 For j As Integer = 0 To kk
@@ -160,8 +160,8 @@ Partial Friend Module CalibrationGridHelper
 
             ' Here k is the row count (Bp2Count) and kk the column count (Bp1Count), the reverse
             ' of the pass above.
-            k = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp2Count
-            kk = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp1Count
+            k = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).Bp2Count
+            kk = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).Bp1Count
 
             ReDim tmp_bool_vettore(k, kk)
             For i As Integer = 0 To k
@@ -321,8 +321,8 @@ Partial Friend Module CalibrationGridHelper
             ' Valid positions run from 1 to Count. Row and column 0 hold breakpoints, so they are
             ' never highlighted. The row index is LastBp2_trovato and the column index is
             ' LastBp1_trovato.
-            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp2Count
-            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp1Count
+            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).Bp2Count
+            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).Bp1Count
             If bBp2_ok And bBp1_ok Then
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellForeColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, Color.Black)
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellBackColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, ApplicationModule.ContentArray.Vettore_colori(ind_calibr, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato))
@@ -338,7 +338,7 @@ Partial Friend Module CalibrationGridHelper
     ''' </summary>
     Function GetDataTypeCode(ByVal ind_calibr As Integer, ByVal indice_ogg As Integer, ByVal nj As Integer, ByVal ni As Integer) As Integer
         Dim il_NJ As Integer = 2
-        Dim tipondim As Byte = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipondim
+        Dim tipondim As Byte = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).tipondim
         If tipondim = 2 Then
 
             If ni = 0 And nj <> 0 Then
@@ -351,7 +351,7 @@ Partial Friend Module CalibrationGridHelper
                 End If
             End If
         Else
-            Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipo
+            Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).tipo
                 'Il volume e le var temperatura vanno messe a posto
                 Case 60, 61
                     il_NJ = 3

@@ -276,7 +276,7 @@ Partial Module CalibrationGridHelper
 		num_oggetti = Calibrations(calibIndex).num_oggetti
 		' Objects are stored from index 1. Entry 0 is never touched.
 		For i = 1 To num_oggetti
-			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).GiaLetto = True
+			Calibrations(calibIndex).OGGETTI_ARRAY(i).GiaLetto = True
 		Next
 	End Sub
 	'############################################################################################################
@@ -285,7 +285,7 @@ Partial Module CalibrationGridHelper
 		Dim num_oggetti As Integer
 		num_oggetti = Calibrations(calibIndex).num_oggetti
 		For i = 1 To num_oggetti
-			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+			Calibrations(calibIndex).OGGETTI_ARRAY(i).GiaLetto = False
 		Next
 	End Sub
 	'############################################################################################################

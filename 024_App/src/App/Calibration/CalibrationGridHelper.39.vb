@@ -561,9 +561,9 @@ Namespace App.Calibration
 
             ' Descriptions are indexed by LanguageId + 1, so language 0 reads entry 1. The tooltip
             ' uses the same index.
-            CalibrationGlobals.CalibrationMenus(IdTabMdi).GroupBoxPrincipaleArrayCalibrazione.Text = CType(CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).DescrizioneOggetto(CInt(CalibrationGlobals.LanguageId + 1)) + FormatUnitSuffix(CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto))
+            CalibrationGlobals.CalibrationMenus(IdTabMdi).GroupBoxPrincipaleArrayCalibrazione.Text = CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto).DescrizioneOggetto(CInt(CalibrationGlobals.LanguageId + 1)) + FormatUnitSuffix(CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto))
             CalibrationGlobals.CalibrationMenus(IdTabMdi).ToolTip_main.SetToolTip(CalibrationGlobals.CalibrationMenus(IdTabMdi).GroupBoxPrincipaleArrayCalibrazione,
-                                                                                 CType(CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).DisplayIdentifierOggetto(CInt(CalibrationGlobals.LanguageId + 1)))
+                                                                                 CalibrationGlobals.Calibrations(IdTabMdi).OGGETTI_ARRAY(mIndiceOggetto).DisplayIdentifierOggetto(CInt(CalibrationGlobals.LanguageId + 1)))
 
         End Sub
 

@@ -20,10 +20,10 @@ Partial Friend Module CalibrationGridHelper
 
         ' Per-language texts are indexed with LanguageId + 1, here and in every label and tooltip
         ' below.
-        AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Cells(0).Text = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+        AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Cells(0).Text = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
         Dim sr As New DevComponents.DotNetBar.SuperTooltipInfo
         sr.Color = CType(12, DevComponents.DotNetBar.eTooltipColor)
-        sr.BodyText = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+        sr.BodyText = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
         AppState.CalibrationGlobals.CalibrationMenus(e).SuperTooltipProvider().SetSuperTooltip(AppState.CalibrationGlobals.CalibrationMenus(e).RootNode, sr)
         Dim xNewCell As DevComponents.Tree.Cell
         Dim st_ As New DevComponents.Tree.ElementStyle
@@ -189,7 +189,7 @@ Partial Friend Module CalibrationGridHelper
         ' coloured style.
         AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Style = st_
 
-        If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).Signed Then
+        If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).Signed Then
             test_ = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_SIGNED", Nothing)
         Else
             test_ = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
@@ -200,7 +200,7 @@ Partial Friend Module CalibrationGridHelper
         ' The Signed flag is read from each side separately, so the compared label follows the
         ' compared object's own setting.
         If oggetto_idx > -1 Then
-            If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).Signed Then
+            If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).Signed Then
                 test_i = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_SIGNED", Nothing)
             Else
                 test_i = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_UNSIGNED", Nothing)
@@ -223,11 +223,11 @@ Partial Friend Module CalibrationGridHelper
 
         ' Only tipondim 1 and 2 get axis entries. The content node is attached inside these
         ' branches, not at creation, so other objects show no empty content section.
-        If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 1 Or CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 2 Then
+        If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 1 Or AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 2 Then
             AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Nodes.Add(new_node_inout)
             ' A shared-axis object shows only its own riga(3) scaling under a single BP entry.
             ' Other objects show riga(2) as the variable, followed by their axes.
-            If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).AsseCondiviso Then
+            If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).AsseCondiviso Then
 
                 Dim rigadb As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(3)
 
@@ -257,7 +257,7 @@ Partial Friend Module CalibrationGridHelper
                     ' strings are equal. It is coral only when the dimensions match and the
                     ' strings differ. A missing or differently sized counterpart is therefore
                     ' never marked.
-                    If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                    If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                         nc_inp.Style = f_s_
                     Else
                         Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).riga(3)
@@ -307,7 +307,7 @@ Partial Friend Module CalibrationGridHelper
                 If oggetto_idx = -1 Then
                     nc_inpvar.Style = f_s_
                 Else
-                    If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                    If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                         nc_inpvar.Style = f_s_
                     Else
                         Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).riga(2)
@@ -335,12 +335,12 @@ Partial Friend Module CalibrationGridHelper
                 ' ArrayConAssiCondivisi decides where the axis scalings are read from. When it is
                 ' set they come from the linked axis objects; otherwise they come from riga(3) and
                 ' riga(4) of the object itself.
-                If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).ArrayConAssiCondivisi Then
+                If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).ArrayConAssiCondivisi Then
 
                     ' With shared axes, the scalings are not read from the array itself. They come
                     ' from riga(3) of the axis objects at Bp1SharedAxes_Index and
                     ' Bp2SharedAxes_Index.
-                    Dim bpdb As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).Bp1SharedAxes_Index).riga(3)
+                    Dim bpdb As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).Bp1SharedAxes_Index).riga(3)
 
                     ' test_g is reassigned for every axis and read by the comparison that follows
                     ' it. Each comparison must stay between its own assignment and the next one.
@@ -354,7 +354,7 @@ Partial Friend Module CalibrationGridHelper
                     new_cell = New DevComponents.Tree.Cell()
                     ' A one-dimensional object labels its only axis BP. A two-dimensional one
                     ' labels the first axis BP1 and adds BP2 below it.
-                    If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 1 Then
+                    If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 1 Then
                         new_cell.Text = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_BP", Nothing)
                     Else
                         new_cell.Text = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_BP1", Nothing)
@@ -370,13 +370,13 @@ Partial Friend Module CalibrationGridHelper
                     If oggetto_idx = -1 Then
                         nc_inpCL1.Style = f_s_
                     Else
-                        If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                        If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                             nc_inpCL1.Style = f_s_
                         Else
                             ' The comparison side follows the compared object's own
                             ' Bp1SharedAxes_Index inside calibration w. It does not reuse the
                             ' index taken from calibration e.
-                            Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).Bp1SharedAxes_Index).riga(3)
+                            Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).Bp1SharedAxes_Index).riga(3)
 
                             test_f_ = rigadb_f_.Scaling.Show(test_i, ",")
                             If StrComp(test_g, test_f_) = 0 Then
@@ -400,10 +400,10 @@ Partial Friend Module CalibrationGridHelper
 
                     ' The second axis is added only for tipondim 2. For tipondim 1, the single
                     ' axis above completes the list.
-                    If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 2 Then
+                    If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 2 Then
 
 
-                        Dim bp1db As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).Bp2SharedAxes_Index).riga(3)
+                        Dim bp1db As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).Bp2SharedAxes_Index).riga(3)
 
                         test_g = bp1db.Scaling.Show(test_, ",")
                         bp1db = Nothing
@@ -422,12 +422,12 @@ Partial Friend Module CalibrationGridHelper
                         If oggetto_idx = -1 Then
                             nc_inp.Style = f_s_
                         Else
-                            If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                            If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                                 nc_inp.Style = f_s_
                             Else
                                 ' As for the first axis, the second axis of the compared side is
                                 ' reached through the compared object's own Bp2SharedAxes_Index.
-                                Dim riga_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).Bp2SharedAxes_Index).riga(3)
+                                Dim riga_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).Bp2SharedAxes_Index).riga(3)
 
                                 test_f_ = riga_.Scaling.Show(test_i, ",")
 
@@ -461,7 +461,7 @@ Partial Friend Module CalibrationGridHelper
                     nc_p.DragDropEnabled = False
                     nc_p.Style = f_st_
                     new_cell = New DevComponents.Tree.Cell()
-                    If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 1 Then
+                    If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 1 Then
                         new_cell.Text = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_BP", Nothing)
                     Else
                         new_cell.Text = Localization.LanguageStrings.GetLocalizedString("frmWinEditor", "RELATIONS_BP1", Nothing)
@@ -475,7 +475,7 @@ Partial Friend Module CalibrationGridHelper
                     If oggetto_idx = -1 Then
                         nc_inpCL1.Style = f_s_
                     Else
-                        If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                        If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                             nc_inpCL1.Style = f_s_
                         Else
                             Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).riga(3)
@@ -499,7 +499,7 @@ Partial Friend Module CalibrationGridHelper
                     nc_p.Nodes.Add(nc_inpCL1)
                     new_node_inout.Nodes.Add(nc_p)
 
-                    If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim = 2 Then
+                    If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim = 2 Then
 
                         Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(4)
 
@@ -520,7 +520,7 @@ Partial Friend Module CalibrationGridHelper
                         If oggetto_idx = -1 Then
                             nc_inp.Style = f_s_
                         Else
-                            If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                            If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                                 nc_inp.Style = f_s_
                             Else
                                 Dim bp2db As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).riga(4)
@@ -553,7 +553,7 @@ Partial Friend Module CalibrationGridHelper
         Else
             ' Objects that are neither tipondim 1 or 2 nor tipo 1 get no content section. In that
             ' case new_node_inout is built but never attached.
-            If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipo = 1 Then
+            If AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipo = 1 Then
                 AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Nodes.Add(new_node_inout)
 
                 Dim rigadb As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(2)
@@ -575,7 +575,7 @@ Partial Friend Module CalibrationGridHelper
                 If oggetto_idx = -1 Then
                     nc_inp.Style = f_s_
                 Else
-                    If CType(AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx), CalneZa.OggettoDescrittoreClass).tipondim <> CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipondim Then
+                    If AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).tipondim <> AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipondim Then
                         nc_inp.Style = f_s_
                     Else
                         Dim rigadb_f_ As CalneZa.RigaClass = AppState.CalibrationGlobals.Calibrations(w).OGGETTI_ARRAY(oggetto_idx).riga(2)
@@ -604,7 +604,7 @@ Partial Friend Module CalibrationGridHelper
 
         ' Only tipo 60 and 61 get an arrays section. Tipo 62, 64 and 67 are matched through their
         ' first axis link only; 63, 65 and 68 through both links.
-        Select Case CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).tipo
+        Select Case AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).tipo
             Case 60, 61
 
                 Dim new_node_arr, new_test_arr As DevComponents.Tree.Node
@@ -631,10 +631,10 @@ Partial Friend Module CalibrationGridHelper
                 For i = 1 To AppState.CalibrationGlobals.Calibrations(e).num_oggetti
 
 
-                    Select Case CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).tipo
+                    Select Case AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).tipo
                         Case 62, 64, 67
 
-                            Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).Bp1SharedAxes_Index)
+                            Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp1SharedAxes_Index)
                             ' An array belongs here when its linked axis object has the same
                             ' FactoryName as object m. Matching is by name, not by index.
                             If CType(z_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
@@ -643,10 +643,10 @@ Partial Friend Module CalibrationGridHelper
 
                                 new_test_arr.Style = f_sh_
                                 new_cell = New DevComponents.Tree.Cell()
-                                new_cell.Text = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                new_cell.Text = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 Dim sr_ As New DevComponents.DotNetBar.SuperTooltipInfo
                                 sr_.Color = CType(12, DevComponents.DotNetBar.eTooltipColor)
-                                sr_.BodyText = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                sr_.BodyText = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 AppState.CalibrationGlobals.CalibrationMenus(e).SuperTooltipProvider().SetSuperTooltip(new_test_arr, sr_)
                                 new_test_arr.Cells.Add(new_cell)
 
@@ -654,7 +654,7 @@ Partial Friend Module CalibrationGridHelper
                             End If
                         Case 63, 65, 68
 
-                            Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).Bp1SharedAxes_Index)
+                            Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp1SharedAxes_Index)
                             If CType(z_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
                                 new_test_arr = New DevComponents.Tree.Node
                                 new_test_arr.DragDropEnabled = False
@@ -662,10 +662,10 @@ Partial Friend Module CalibrationGridHelper
 
                                 new_test_arr.Style = f_sh_
                                 new_cell = New DevComponents.Tree.Cell()
-                                new_cell.Text = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                new_cell.Text = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 Dim sr_ As New DevComponents.DotNetBar.SuperTooltipInfo
                                 sr_.Color = CType(12, DevComponents.DotNetBar.eTooltipColor)
-                                sr_.BodyText = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                sr_.BodyText = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 AppState.CalibrationGlobals.CalibrationMenus(e).SuperTooltipProvider().SetSuperTooltip(new_test_arr, sr_)
                                 new_test_arr.Cells.Add(new_cell)
 
@@ -675,7 +675,7 @@ Partial Friend Module CalibrationGridHelper
                             ' Tipo 63, 65 and 68 are checked against both axis links separately.
                             ' An array whose two axes both resolve to m's FactoryName is therefore
                             ' listed twice.
-                            Dim z1_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).Bp2SharedAxes_Index)
+                            Dim z1_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp2SharedAxes_Index)
                             If CType(z1_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
                                 new_test_arr = New DevComponents.Tree.Node
                                 new_test_arr.DragDropEnabled = False
@@ -683,10 +683,10 @@ Partial Friend Module CalibrationGridHelper
 
                                 new_test_arr.Style = f_sh_
                                 new_cell = New DevComponents.Tree.Cell()
-                                new_cell.Text = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                new_cell.Text = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 Dim sr_ As New DevComponents.DotNetBar.SuperTooltipInfo
                                 sr_.Color = CType(12, DevComponents.DotNetBar.eTooltipColor)
-                                sr_.BodyText = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+                                sr_.BodyText = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1)
                                 AppState.CalibrationGlobals.CalibrationMenus(e).SuperTooltipProvider().SetSuperTooltip(new_test_arr, sr_)
                                 new_test_arr.Cells.Add(new_cell)
 
@@ -718,7 +718,7 @@ Partial Friend Module CalibrationGridHelper
         AppState.CalibrationGlobals.CalibrationMenus(e).RootNode.Nodes.Add(new_node_g)
         ' Group indices of 0 or below are skipped, and only positive values index GRUPPI_ARRAY.
         ' The groups section itself is added even when the list yields no entries.
-        For Each group_idx In CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass).groupNList
+        For Each group_idx In AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).groupNList
             If group_idx > 0 Then
                 new_test_g = New DevComponents.Tree.Node
                 new_test_g.DragDropEnabled = False

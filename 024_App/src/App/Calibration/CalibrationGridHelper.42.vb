@@ -90,11 +90,11 @@ Partial Module CalibrationGridHelper
                     ' Index 0 of OGGETTI_ARRAY is never examined, here or in the later scans;
                     ' descriptors are read from index 1.
                     For Kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).tipo = 50 Then
+                        If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq).tipo = 50 Then
 
-                            Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).FactoryName
-                            Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
-                            Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).ASAPName.Trim
+                            Dim nome_file_factory As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq).FactoryName
+                            Dim nome_file_var As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
+                            Dim nome_file_ASAP As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq).ASAPName.Trim
 
                             Dim nome_usato As String = ""
                             ' There is no Case Else, here or in the blocks below. A
@@ -197,10 +197,10 @@ Partial Module CalibrationGridHelper
                         ' The factory name is compared untrimmed and exactly, and the first
                         ' descriptor from index 1 on wins. With no match, tipo_variabile stays 0
                         ' and is written as VALUE, and no history is added.
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).FactoryName = nome_file_factory Then
 
 
-                            tipo_variabile = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).tipo
+                            tipo_variabile = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).tipo
                             indice_all_interno_matrice_generale = kq
 
                             Exit For
@@ -274,7 +274,7 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).FactoryName = nome_file_factory Then
 
 
                             indice_all_interno_matrice_generale = kq
@@ -361,12 +361,12 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).FactoryName = nome_file_factory Then
 
 
                             ' BpVirtuali turns the curve into a VAL_BLK, which also suppresses the
                             ' axis container below.
-                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).BpVirtuali Then
+                            If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).BpVirtuali Then
                                 tipo_variabile = "VAL_BLK"
                             End If
                             indice_all_interno_matrice_generale = kq
@@ -505,11 +505,11 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).FactoryName = nome_file_factory Then
 
 
                             ' BpVirtuali gives VAL_BLK here too, and that drops both axes.
-                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).BpVirtuali Then
+                            If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq).BpVirtuali Then
                                 tipo_variabile = "VAL_BLK"
                             End If
 
@@ -656,11 +656,11 @@ Partial Module CalibrationGridHelper
                 For fw = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
                     ' Only the first type-10 descriptor is exported. Its value is the
                     ' FirmwareVersion argument, not a value read from the dataset.
-                    If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).tipo = 10 Then
+                    If AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw).tipo = 10 Then
 
-                        Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).FactoryName
-                        Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
-                        Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).ASAPName.Trim
+                        Dim nome_file_factory As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw).FactoryName
+                        Dim nome_file_var As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
+                        Dim nome_file_ASAP As String = AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw).ASAPName.Trim
 
                         Dim nome_usato As String = ""
                         Select Case AppState.CalibrationGlobals.PrimaryKeyField

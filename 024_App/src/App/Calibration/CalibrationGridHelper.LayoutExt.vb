@@ -170,7 +170,7 @@ Partial Module CalibrationGridHelper
     UpdateGroupBoxText(eIndiceTabella, mIndiceOggetto)
 
     ' The display identifier is taken at LanguageId + 1, so LanguageId 0 picks entry 1.
-    AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).InfoAssiCondivisi.Text = Trim(CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).VarName) & "=" & CType(CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1), String)
+    AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).InfoAssiCondivisi.Text = Trim(CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).VarName) & "=" & CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1), String)
 
     'forzo a disegnare il chart dallo primo punto
     AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFirstDisplayedBp1(1)

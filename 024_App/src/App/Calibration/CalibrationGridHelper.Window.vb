@@ -60,7 +60,7 @@ Partial Module CalibrationGridHelper
         If Trim(objectName) = "" Then Return False
         Dim count As Integer = 0
         For i As Integer = 1 To Calibrations(calIndex).num_oggetti
-            If String.Equals(Trim(StringModule.StringaNonNull(CType(Calibrations(calIndex).OGGETTI_ARRAY(i), OggettoDescrittoreClass).FactoryName)), Trim(objectName), StringComparison.OrdinalIgnoreCase) Then count += 1
+            If String.Equals(Trim(StringModule.StringaNonNull(Calibrations(calIndex).OGGETTI_ARRAY(i).FactoryName)), Trim(objectName), StringComparison.OrdinalIgnoreCase) Then count += 1
         Next
         Return count > 1
     End Function

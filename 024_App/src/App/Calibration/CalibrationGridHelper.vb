@@ -465,7 +465,7 @@ Partial Module CalibrationGridHelper
             ' A groupIndex of 0 lists every object that ShouldShowObject accepts, without
             ' filtering by group. Object indices run from 1 to num_oggetti.
             If groupIndex > 0 Then
-                matches = ComparisonHelpers.ContainsGroupName(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(i), OggettoDescrittoreClass).groupList, _
+                matches = ComparisonHelpers.ContainsGroupName(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(i).groupList, _
                                 calIndex, groupDbId, groupIndex)
 
                 If matches Then
@@ -490,7 +490,7 @@ Partial Module CalibrationGridHelper
 
                 include = False
                 If groupIndex > 0 Then
-                    include = ComparisonHelpers.ContainsGroupName(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).groupList, _
+                    include = ComparisonHelpers.ContainsGroupName(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).groupList, _
                                     calIndex, groupDbId, groupIndex)
 
                     If include Then
@@ -505,7 +505,7 @@ Partial Module CalibrationGridHelper
                     backColor = Color.White
 
                     ' Objects flagged for reordering or for reassignment are drawn in red.
-                    If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).DaRiordinare = True Or CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).DaRiassegnareInBpNascosti = True Then
+                    If AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).DaRiordinare = True Or AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).DaRiassegnareInBpNascosti = True Then
                         foreColor = Color.Red
                     End If
 
@@ -543,7 +543,7 @@ Partial Module CalibrationGridHelper
 
                         ' Each object records every tree path it appears under, using ';' as the
                         ' separator. This is why ';' is replaced in cell text.
-                        CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).Places.Add(parentPath & ";" & childNode.Text)
+                        AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).Places.Add(parentPath & ";" & childNode.Text)
                     End If
 
                 End If

@@ -54,25 +54,25 @@ Partial Module ComparisonHelpers
                     ' finestra_confronto is used as the index of the other calibration, and
                     ' matchIndex indexes that calibration's OGGETTI_ARRAY. Text fields are indexed
                     ' by LanguageId + 1, so only the current language is compared.
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) Then
                         SetCellBackColor(.Cells(DefaultCompareMode), COLORE_VALORI)
                     Else
                         SetCellBackColor(.Cells(DefaultCompareMode), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                         allEqual = False
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) Then
                         SetCellBackColor(.Cells(ComparisonLimit), COLORE_VALORI)
                     Else
                         SetCellBackColor(.Cells(ComparisonLimit), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                         allEqual = False
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).Notes = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).Notes Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Notes = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).Notes Then
                         SetCellBackColor(.Cells(ClonedCount), COLORE_VALORI)
                     Else
                         SetCellBackColor(.Cells(ClonedCount), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                         allEqual = False
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).Unita = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).Unita Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Unita = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).Unita Then
                         SetCellBackColor(.Cells(MaxGroupCount), COLORE_VALORI)
                     Else
                         SetCellBackColor(.Cells(MaxGroupCount), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
@@ -164,22 +164,22 @@ Partial Module ComparisonHelpers
                     ' light colour instead of the plain one, which keeps the row marked as
                     ' different.
                     Dim otherIndex = CalibrationGlobals.Calibrations(calibIndex).finestra_confronto
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) Then
                         SetCellBackColor(.Cells(DefaultCompareMode), COLORE_VALORI_DIVERSI_CHIARO)
                     Else
                         SetCellBackColor(.Cells(DefaultCompareMode), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) Then
                         SetCellBackColor(.Cells(ComparisonLimit), COLORE_VALORI_DIVERSI_CHIARO)
                     Else
                         SetCellBackColor(.Cells(ComparisonLimit), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).Notes = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).Notes Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Notes = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).Notes Then
                         SetCellBackColor(.Cells(ClonedCount), COLORE_VALORI_DIVERSI_CHIARO)
                     Else
                         SetCellBackColor(.Cells(ClonedCount), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))
                     End If
-                    If CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).Unita = CType(CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex), OggettoDescrittoreClass).Unita Then
+                    If CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex).Unita = CalibrationGlobals.Calibrations(otherIndex).OGGETTI_ARRAY(matchIndex).Unita Then
                         SetCellBackColor(.Cells(MaxGroupCount), COLORE_VALORI_DIVERSI_CHIARO)
                     Else
                         SetCellBackColor(.Cells(MaxGroupCount), GetDifferenceColor(CalibrationGlobals.Calibrations(calibIndex).finestra_confronto))

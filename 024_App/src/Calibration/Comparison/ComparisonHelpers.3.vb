@@ -154,7 +154,7 @@ Partial Module ComparisonHelpers
                         ' LanguageId is shifted by one to index DisplayIdentifierOggetto. The cast
                         ' throws InvalidCastException if the element is not an
                         ' OggettoDescrittoreClass.
-                        key = Trim(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1))
+                        key = Trim(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1))
                         If key.Length > 0 Then
                             Dim foundIndex As Integer
                             If AppState.CalibrationGlobals.Calibrations(compareIndex).DisplayIdentifierDictionary.TryGetValue(key, foundIndex) Then Return foundIndex
@@ -323,18 +323,18 @@ Partial Module ComparisonHelpers
                 ' leaves result True.
                 lastOffset = AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte - 1
                 AppState.CalibrationGlobals.Calibrations(calIndex).AreeDiMemoriaPerXYZ(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), areaStart1, areaEnd1, areaStart2, areaEnd2, areaStart3, areaEnd3, areaStart4, areaEnd4)
-                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo = 9 Then
+                If AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).tipo = 9 Then
                     ' A type 9 object is handled as a single step at offset 0.
                     varStep = 1
                     lastOffset = 0
                 Else
                     ' Otherwise there is one step per variable. For example, 8 bytes with
                     ' BytesSingolaVar 2 gives offsets 0, 2, 4 and 6.
-                    varStep = CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).BytesSingolaVar
+                    varStep = AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).BytesSingolaVar
                 End If
                 ' Type 6 objects, and compare modes 3 and 5, compare raw samples instead of
                 ' scaled, formatted values.
-                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo = 6 Or compareMode = 3 Or compareMode = 5 Then
+                If AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).tipo = 6 Or compareMode = 3 Or compareMode = 5 Then
 
                     If Not App.Calibration.CalibrationGridHelper.ReadSampleArray(calIndex, AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), samples1, AppState.CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte, True, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based) Then
                         'error device value cannot be ignored

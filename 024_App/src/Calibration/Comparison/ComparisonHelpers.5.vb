@@ -25,16 +25,16 @@ Partial Module ComparisonHelpers
         Else
             'La compare può essere fatta solo se siamo stati in grado di stabilire una corrispondenza con la calibrazione di confronto
 
-            If (CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Stabile = True And Not CmdTypeClass) Then
+            If (CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_Stabile = True And Not CmdTypeClass) Then
                 ' Reuses the stored result. Passing CmdTypeClass = True skips this cache and
                 ' forces a fresh comparison.
-                Compare_indice_oggetto_finestra_confronto = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto
-                CompareResult = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Uguale
+                Compare_indice_oggetto_finestra_confronto = CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_indice_oggetto_finestra_confronto
+                CompareResult = CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_Uguale
             Else
 
                 ' Types 50, 51 and 52 always count as equal and leave the index at -1. Types not
                 ' listed also keep True and -1.
-                Select Case CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).tipo
+                Select Case CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).tipo
                     Case 50
                         CompareResult = True
 
@@ -56,9 +56,9 @@ Partial Module ComparisonHelpers
                 ' A result is cached only when a counterpart was found. Objects with no
                 ' counterpart, including types 50 to 52, are recomputed on every call.
                 If Compare_indice_oggetto_finestra_confronto > -1 Then
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Stabile = True
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Uguale = CompareResult
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto = Compare_indice_oggetto_finestra_confronto
+                    CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_Stabile = True
+                    CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_Uguale = CompareResult
+                    CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex).Compare_indice_oggetto_finestra_confronto = Compare_indice_oggetto_finestra_confronto
                 Else
 
                 End If
@@ -110,7 +110,7 @@ Partial Module ComparisonHelpers
                 OggettiFinestra = CalibrationGlobals.Calibrations(windowIndex).num_oggetti
                 ' Object slots are 1-based, up to num_oggetti.
                 For nconf = 1 To OggettiFinestra
-                    If CalibrationGlobals.Calibrations(windowIndex).GroupArrayINTContiene(CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(nconf), CalneZa.OggettoDescrittoreClass).groupNList, windowIndex, groupIndex) Then
+                    If CalibrationGlobals.Calibrations(windowIndex).GroupArrayINTContiene(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(nconf).groupNList, windowIndex, groupIndex) Then
                         ' CmdTypeClass = False lets cached per-object results be reused. The first
                         ' mismatch ends the scan.
                         If Not CompareObjectWithReference(windowIndex, False, nconf, dummyIndex) Then
@@ -186,23 +186,23 @@ Partial Module ComparisonHelpers
         For tem_DESC = 1 To num_oggetti
             ' A slot of type 0 on either side ends the scan. Slots checked before it decide the
             ' result, and if none differed the result is True.
-            If CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipo = 0 Or CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipo = 0 Then Exit For
+            If CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).tipo = 0 Or CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).tipo = 0 Then Exit For
 
             ' Type and start byte must match for every object. Or evaluates every operand.
-            If CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipo <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipo Or
-               CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).byte_inizio.QByte <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).byte_inizio.QByte Then Return False
+            If CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).tipo <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).tipo Or
+               CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).byte_inizio.QByte <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).byte_inizio.QByte Then Return False
 
             ' Type 51 objects are compared only by type and start byte.
-            If CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipo <> 51 Then
+            If CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).tipo <> 51 Then
 
-                If CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).lunghezza_in_bytes.QByte <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).lunghezza_in_bytes.QByte Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipondim <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipondim Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipoBP <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).tipoBP Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).Equispaziato <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).Equispaziato Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).Signed <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).Signed Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).ThreeD_type <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).ThreeD_type Or
-                   CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).BytesSingolaVar <> CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).BytesSingolaVar Or
-                   UCase(Trim(CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1))) <> UCase(Trim(CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC), OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1))) Then Return False
+                If CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).lunghezza_in_bytes.QByte <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).lunghezza_in_bytes.QByte Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).tipondim <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).tipondim Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).tipoBP <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).tipoBP Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).Equispaziato <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).Equispaziato Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).Signed <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).Signed Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).ThreeD_type <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).ThreeD_type Or
+                   CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).BytesSingolaVar <> CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).BytesSingolaVar Or
+                   UCase(Trim(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1))) <> UCase(Trim(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1))) Then Return False
 
                 ' Row variable names 1 to 4 are compared ignoring case and surrounding spaces.
                 For f2 = 1 To 4

@@ -173,7 +173,7 @@ Partial Module ComparisonHelpers
                     Next i
                     CalibrationGlobals.Calibrations(chartSaveTo).Leggi_descrittore_dtb(AppState2.CalibrationEditorModule.IsOnline, ApplicationModule.IsDirty, AppRoot.MainForms.MainWindow, CalibrationGlobals.CalibrationMenus(chartSaveTo).tutti.Text, ds, CalibrationGlobals.Calibrations(chartSaveTo).nome_descrittore, chartSaveTo, True)
                     For i As Integer = 1 To CalibrationGlobals.Calibrations(chartSaveTo).num_oggetti
-                        CType(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(i), OggettoDescrittoreClass).Places.AddRange(CType(oggetti_precedenti(i), OggettoDescrittoreClass).Places)
+                        CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(i).Places.AddRange(CType(oggetti_precedenti(i), OggettoDescrittoreClass).Places)
                     Next i
                     ds.Dispose()
                 End If

@@ -356,7 +356,7 @@ Partial Module ComparisonHelpers
 
         For i As Integer = 1 To num_objects
 
-            Select Case CType(AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY(i), OggettoDescrittoreClass).tipo
+            Select Case AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY(i).tipo
 
                 Case 51, 52
 
@@ -367,7 +367,7 @@ Partial Module ComparisonHelpers
 
             Dim object_name As String
 
-            object_name = CType(AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY(i), OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+            object_name = AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY(i).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
 
             If object_name Is Nothing Then
 
@@ -404,9 +404,9 @@ Partial Module ComparisonHelpers
 
         For i As Integer = 1 To num_objects
 
-            CType(AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i), OggettoDescrittoreClass).Compare_Stabile = False
-            CType(AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i), OggettoDescrittoreClass).Compare_Uguale = False
-            CType(AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i), OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto = -1
+            AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i).Compare_Stabile = False
+            AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i).Compare_Uguale = False
+            AppState.CalibrationGlobals.Calibrations(indice_calibrazione).OGGETTI_ARRAY(i).Compare_indice_oggetto_finestra_confronto = -1
 
         Next
 
