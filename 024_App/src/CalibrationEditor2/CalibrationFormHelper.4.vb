@@ -206,11 +206,11 @@ Namespace CalibrationEditor2
       End Select
 
       XScale = CType(OBJECTNode.riga(tipo_vettore_row).Scaling.Clone, GallaNor.ScaleConverter)
-      Minedit = CType(OBJECTNode.riga(tipo_vettore_row), RigaClass).MinEdit
-      Maxedit = CType(OBJECTNode.riga(tipo_vettore_row), RigaClass).MaxEdit
-      varName = CType(OBJECTNode.riga(tipo_vettore_row), RigaClass).VarName
-      VarFormat = CType(OBJECTNode.riga(tipo_vettore_row), RigaClass).Format
-      ImpVar = CType(OBJECTNode.riga(tipo_vettore_row), RigaClass).Unita
+      Minedit = OBJECTNode.riga(tipo_vettore_row).MinEdit
+      Maxedit = OBJECTNode.riga(tipo_vettore_row).MaxEdit
+      varName = OBJECTNode.riga(tipo_vettore_row).VarName
+      VarFormat = OBJECTNode.riga(tipo_vettore_row).Format
+      ImpVar = OBJECTNode.riga(tipo_vettore_row).Unita
 
       Dim bValoremax As ULong
       Dim bValoremin As ULong
@@ -325,9 +325,9 @@ Namespace CalibrationEditor2
             myconv_temp_XVar = CType(Oggetto_tabella_array_Appoggio.riga(ParamXIndex).Scaling.Clone, GallaNor.ScaleConverter)
 
 
-            XFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamXIndex), RigaClass).Format
-            XVarName = CType(OBJECTNode.riga(ParamXIndex), RigaClass).VarName
-            XImpVar = CType(OBJECTNode.riga(ParamXIndex), RigaClass).Unita
+            XFormat = Oggetto_tabella_array_Appoggio.riga(ParamXIndex).Format
+            XVarName = OBJECTNode.riga(ParamXIndex).VarName
+            XImpVar = OBJECTNode.riga(ParamXIndex).Unita
 
             'ROW AXES
             ReDim XvetConversionOriginal(Math.Abs(Bp1finale - Bp1iniziale))
@@ -371,9 +371,9 @@ Namespace CalibrationEditor2
               Dim ParamYIndex As Integer = App.Calibration.CalibrationGridHelper.GetDataTypeCode(Index, TableNr, Bp2iniziale, 0)
               Dim myconv_temp_YVar As New GallaNor.ScaleConverter
               myconv_temp_YVar = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex).Scaling.Clone, GallaNor.ScaleConverter)
-              YFormat = CType(Oggetto_tabella_array_Appoggio.riga(ParamYIndex), RigaClass).Format
-              YVarName = CType(OBJECTNode.riga(ParamYIndex), RigaClass).VarName
-              YImpVar = CType(OBJECTNode.riga(ParamYIndex), RigaClass).Unita
+              YFormat = Oggetto_tabella_array_Appoggio.riga(ParamYIndex).Format
+              YVarName = OBJECTNode.riga(ParamYIndex).VarName
+              YImpVar = OBJECTNode.riga(ParamYIndex).Unita
 
               ReDim YvetConversionOriginal(Math.Abs(Bp2finale - Bp2iniziale))
 

@@ -250,8 +250,8 @@ Module BreakpointGridEditor
                 fondo_scala_2 = min_val
             End If
 
-            minEd = CType(.riga(indice_scala), RigaClass).MinEdit
-            maxEd = CType(.riga(indice_scala), RigaClass).MaxEdit
+            minEd = .riga(indice_scala).MinEdit
+            maxEd = .riga(indice_scala).MaxEdit
 
             ' The range is then narrowed to the row's MinEdit and MaxEdit. With MinEdit -20, the
             ' example range becomes -20 to 100.
@@ -263,7 +263,7 @@ Module BreakpointGridEditor
                 fondo_scala_2 = maxEd
             End If
 
-            nome_variabile = CType(.riga(indice_scala), RigaClass).VarName
+            nome_variabile = .riga(indice_scala).VarName
 
         End With
 
@@ -283,11 +283,11 @@ Module BreakpointGridEditor
                     ' from its original cell rather than from slot 1.
                     valByte = CByte(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
-                    Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
+                    Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), .riga(indice_scala).VarName, .riga(indice_scala).Format, .riga(indice_scala).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
                     valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
-                    Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
+                    Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, "", .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), .riga(indice_scala).VarName, .riga(indice_scala).Format, .riga(indice_scala).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
 
                 ' Nothing has been written yet when this flag comes back set, so leaving here
@@ -322,11 +322,11 @@ Module BreakpointGridEditor
                 If .BytesSingolaVar = 1 Then
                     valByte = CByte(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2))
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valByte, .BytesSingolaVar, .Signed)
-                    Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
+                    Call CalibrationGridHelper.PromptForByteValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), .riga(indice_scala).VarName, .riga(indice_scala).Format, .riga(indice_scala).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 Else
                     valULong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(IdxDevice, old_val_bp1, old_val_bp2) And &HFFFFFFFFL)
                     nuovo_valore = .riga(indice_scala).Scaling.Bintoing_X(valULong, .BytesSingolaVar, .Signed)
-                    Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), CType(.riga(indice_scala), RigaClass).VarName, CType(.riga(indice_scala), RigaClass).Format, CType(.riga(indice_scala), RigaClass).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
+                    Call CalibrationGridHelper.PromptForIntegerValue(CalibrationGlobals.CalibrationMenus(IdxDevice), nuovo_valore, LanguageStrings.GetLocalizedString("InputBox", "INP19", Nothing) & vbCrLf, .DescrizioneOggetto(CalibrationGlobals.LanguageId + 1), CalibrationGlobals.Calibrations(IdxDevice).OGGETTI_ARRAY(index_descr), .riga(indice_scala).VarName, .riga(indice_scala).Format, .riga(indice_scala).Unita, .riga(indice_scala).Scaling, fondo_scala_1, fondo_scala_2, .Signed, display_filename, False, "")
                 End If
 
                 If display_filename Then

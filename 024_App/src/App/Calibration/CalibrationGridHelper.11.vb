@@ -38,7 +38,7 @@ Partial Module CalibrationGridHelper
                     valuelong = buffer(0)
                     With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass)
                         value = .riga(2).Scaling.bintoing_edit_bit(valuelong, .lunghezza_in_bytes.QBit, .Signed)
-                        Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                        Return FORMATTA_VALORE(value, .riga(2).Format)
                     End With
 
                 Case 1
@@ -50,7 +50,7 @@ Partial Module CalibrationGridHelper
                         If .FloatValue And .BytesSingolaVar = 4 Then
                             value = BitConverter.ToSingle(buffer, 0) 'conversione da 32 bit floating point a Double
                             value = .riga(2).Scaling.IngOrigToScaledIng_X_Double(value)
-                            Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                            Return FORMATTA_VALORE(value, .riga(2).Format)
                         Else
                             ' All four bytes form valuelong. Variables of two or more bytes pass
                             ' it to Bintoing_X with BytesSingolaVar and the sign flag.
@@ -63,7 +63,7 @@ Partial Module CalibrationGridHelper
                                 buffer1 = CType(valuelong, Byte)
                                 value = .riga(2).Scaling.Bintoing_X(buffer1, .BytesSingolaVar, .Signed)
                             End If
-                            Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                            Return FORMATTA_VALORE(value, .riga(2).Format)
                         End If
                     End With
 
@@ -72,7 +72,7 @@ Partial Module CalibrationGridHelper
                         ' These tipi read no device memory. The value shown is limiticalcolati at
                         ' index tipo, so tipo 15 shows limiticalcolati(15).
                         value = CType(AppState.CalibrationGlobals.Calibrations(index_device).limiticalcolati(.tipo), Double)
-                        Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                        Return FORMATTA_VALORE(value, .riga(2).Format)
                     End With
 
                 Case Else

@@ -229,7 +229,7 @@ Namespace App.Calibration
                     ' group; rows marked Assoluto are skipped.
                     Select Case DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).tipo
                         Case 1, 9
-                            If Not CType(.riga(2), RigaClass).Assoluto Then
+                            If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 2, DictionaryOfCalibrationValues, ConversionSent)
                                 ' The result is True when at least one recalculation reported
@@ -238,40 +238,40 @@ Namespace App.Calibration
                             End If
 
                         Case 64, 72
-                            If Not CType(.riga(2), RigaClass).Assoluto Then
+                            If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 2, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
                         Case 2, 4, 7, 62, 67
-                            If Not CType(.riga(2), RigaClass).Assoluto Then
+                            If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 2, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
-                            If Not CType(.riga(3), RigaClass).Assoluto Then
+                            If Not .riga(3).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 3, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
                         Case 73, 75
-                            If Not CType(.riga(2), RigaClass).Assoluto Then
+                            If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 2, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
                         Case 3, 5, 8, 63, 65, 68
-                            If Not CType(.riga(2), RigaClass).Assoluto Then
+                            If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 2, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
-                            If Not CType(.riga(3), RigaClass).Assoluto Then
+                            If Not .riga(3).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 3, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True
                             End If
-                            If Not CType(.riga(4), RigaClass).Assoluto Then
+                            If Not .riga(4).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre
                                 AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Calcola_conv_da_padre(IndiceDispositivo, obi, 4, DictionaryOfCalibrationValues, ConversionSent)
                                 If ConversionSent Then RecalculateRelativeConversions = True

@@ -41,7 +41,7 @@ Namespace App.Calibration
       myOggetto = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
 
       'rispetto a metodo standard, da inserire questo comando
-      SetBreakpointCount(e, 1, CType(myOggetto, OggettoDescrittoreClass).Bp1Count, CType(myOggetto.riga(2), RigaClass).Format)
+      SetBreakpointCount(e, 1, CType(myOggetto, OggettoDescrittoreClass).Bp1Count, myOggetto.riga(2).Format)
 
 
       PlaceholderHookA(e, True)
@@ -50,12 +50,12 @@ Namespace App.Calibration
 
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFilteredCellBackColor(0, 0, ECTConst.COLORE_VALORI)
 
-      cellValue = " " & Trim(CType(myOggetto.riga(3), RigaClass).VarName) & " "
+      cellValue = " " & Trim(myOggetto.riga(3).VarName) & " "
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetCelltext(0, 0, cellValue, "")
 
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFilteredCellBackColor(1, 0, ECTConst.COLORE_VALORI)
 
-      cellValue = " " & Trim(CType(myOggetto.riga(2), RigaClass).VarName) & " "
+      cellValue = " " & Trim(myOggetto.riga(2).VarName) & " "
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetCelltext(1, 0, cellValue, "")
 
       'definisce visibilita colonne
@@ -190,7 +190,7 @@ Namespace App.Calibration
 
 
       'sorgenti animazione
-      cellValue = CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(3), RigaClass).StatTabOFactoryName
+      cellValue = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(3).StatTabOFactoryName
       ' Animation is enabled for TabelType 0, or for TabelType 1 when the factory name passes the
       ' strict check against channel 1's base. Or and And do not short-circuit, so the name check
       ' runs even when TabelType is 0.

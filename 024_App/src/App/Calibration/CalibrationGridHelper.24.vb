@@ -57,7 +57,7 @@ Partial Module CalibrationGridHelper
         oggetto_link = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).Bp1SharedAxes_Index)
         oggetto_locale = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto)
 
-        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, CType(oggetto_locale.riga(2), RigaClass).Format)
+        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, oggetto_locale.riga(2).Format)
 
         PlaceholderHookA(idx_campo, True)
         PlaceholderHookB(idx_campo, True)
@@ -74,12 +74,12 @@ Partial Module CalibrationGridHelper
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(0, 0, ECTConst.COLORE_VALORI)
 
-        tmp_string = " " & Trim(CType(oggetto_locale.riga(3), RigaClass).VarName) & " "
+        tmp_string = " " & Trim(oggetto_locale.riga(3).VarName) & " "
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetCelltext(0, 0, tmp_string, "")
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(1, 0, ECTConst.COLORE_VALORI)
 
-        tmp_string = " " & Trim(CType(oggetto_locale.riga(2), RigaClass).VarName) & " "
+        tmp_string = " " & Trim(oggetto_locale.riga(2).VarName) & " "
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetCelltext(1, 0, tmp_string, "")
 
 
@@ -174,7 +174,7 @@ Partial Module CalibrationGridHelper
 
         ' The label reads "axis name=linked identifier". The identifier index is LanguageId + 1,
         ' so LanguageId 0 reads entry 1.
-        CalibrationGlobals.CalibrationMenus(idx_campo).InfoAssiCondivisi.Text = Trim(CType(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).riga(3), RigaClass).VarName) & "=" & CType(oggetto_link, OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
+        CalibrationGlobals.CalibrationMenus(idx_campo).InfoAssiCondivisi.Text = Trim(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).riga(3).VarName) & "=" & CType(oggetto_link, OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFirstDisplayedBp1(1)
 
@@ -219,7 +219,7 @@ Partial Module CalibrationGridHelper
         '----------------------------
         'per fare andare le animazioni devo cercare di capire chi è la X! da automation voglio che mi porti via la
 
-        tmp_str = CType(oggetto_link.riga(3), RigaClass).StatTabOFactoryName
+        tmp_str = oggetto_link.riga(3).StatTabOFactoryName
 
         ' VB Or and And do not short-circuit, so StoElfNameValidoRigido runs even when TabelType
         ' is 0. Type 0 always animates. Type 1 animates only when animation channel 1 matches the
@@ -322,7 +322,7 @@ Partial Module CalibrationGridHelper
         oggetto_locale = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto)
 
 
-        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, CType(oggetto_locale.riga(2), RigaClass).Format)
+        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, oggetto_locale.riga(2).Format)
         PlaceholderHookA(idx_campo, True)
         PlaceholderHookB(idx_campo, True)
 
@@ -338,7 +338,7 @@ Partial Module CalibrationGridHelper
         tmp_string = " #"
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetCelltext(0, i, tmp_string, "")
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
-        tmp_string = " " & Trim(CType(oggetto_locale.riga(2), RigaClass).VarName) & " "
+        tmp_string = " " & Trim(oggetto_locale.riga(2).VarName) & " "
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetCelltext(1, i, tmp_string, "")
 
         ' The vector must be sized to 1 x Bp1Count before ResetVectors and the loops write columns
@@ -450,7 +450,7 @@ Partial Module CalibrationGridHelper
 
         'ANIMAZIONI
         'per fare andare le animazioni devo cercare di capire chi è la X! da automation voglio che mi porti via la
-        tmp_str = CType(oggetto_link.riga(3), RigaClass).StatTabOFactoryName
+        tmp_str = oggetto_link.riga(3).StatTabOFactoryName
 
         ' A sequence has no linked axis to match, so animation is always off here.
         CalibrationGlobals.Calibrations(idx_campo).extern_animation_referenceOK = False

@@ -74,7 +74,7 @@ Partial Module CalibrationGridHelper
         oggetto_principale = Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto)
 
         ' Rows follow Bp2Count and columns follow Bp1Count, matching the i/k loops below.
-        SetBreakpointCount(Indice, CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count, CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count, CType(oggetto_principale.riga(2), RigaClass).Format)
+        SetBreakpointCount(Indice, CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count, CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count, oggetto_principale.riga(2).Format)
         'il primo oggetto è un oggetto 2D (con doppio asse condiviso)  
 
         PlaceholderHookB(Indice, True)
@@ -188,9 +188,9 @@ Partial Module CalibrationGridHelper
 
         ' The corner reads " X \ Y " when ProtonicReversal is set, otherwise " Y \ X ".
         If (CalibrationMenus(Indice).Grid_Filter.ProtonicReversal) Then
-            test_tot = " " & Trim(CType(oggetto_principale.riga(3), RigaClass).VarName) & " \ " & Trim(CType(oggetto_principale.riga(4), RigaClass).VarName) & " "
+            test_tot = " " & Trim(oggetto_principale.riga(3).VarName) & " \ " & Trim(oggetto_principale.riga(4).VarName) & " "
         Else
-            test_tot = " " & Trim(CType(oggetto_principale.riga(4), RigaClass).VarName) & " \ " & Trim(CType(oggetto_principale.riga(3), RigaClass).VarName) & " "
+            test_tot = " " & Trim(oggetto_principale.riga(4).VarName) & " \ " & Trim(oggetto_principale.riga(3).VarName) & " "
         End If
 
         CalibrationMenus(Indice).Grid_Filter.SetCelltext(0, 0, test_tot, "")
@@ -262,8 +262,8 @@ Partial Module CalibrationGridHelper
 
         CalibrationMenus(Indice).SetToolbarItemVisibility(CalibrationMenus(Indice).ToolStripVettore.Items("BUTTON40"), False)
 
-        Dim nome_tabella_X_asse As String = CType(oggetto_X_Asse.riga(3), RigaClass).StatTabOFactoryName
-        Dim nome_tabella_Y_asse As String = CType(oggetto_Y_Asse.riga(3), RigaClass).StatTabOFactoryName
+        Dim nome_tabella_X_asse As String = oggetto_X_Asse.riga(3).StatTabOFactoryName
+        Dim nome_tabella_Y_asse As String = oggetto_Y_Asse.riga(3).StatTabOFactoryName
 
         ' Or and And do not short-circuit, so both StoElfNameValidoRigido calls run even for a
         ' Sing table.

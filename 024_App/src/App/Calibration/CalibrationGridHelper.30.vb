@@ -29,7 +29,7 @@ Partial Module CalibrationGridHelper
         LoadObjectDescriptor(e, m)
         ClearAnimationChannelTitles(e)
         Dim objDesc As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
-        SetBreakpointCount(e, objDesc.Bp2Count, objDesc.Bp1Count, CType(objDesc.riga(2), RigaClass).Format)
+        SetBreakpointCount(e, objDesc.Bp2Count, objDesc.Bp1Count, objDesc.riga(2).Format)
         PlaceholderHookB(e, True)
         ResetFilterHeaderHeight(e)
         ApplicationModule.VectorView.Dimensioni_vettore_visualizzato(objDesc.Bp2Count, objDesc.Bp1Count, CalibrationGlobals.Calibrations(e).GridTotRows, CalibrationGlobals.Calibrations(e).GridTotCols)
@@ -95,9 +95,9 @@ Partial Module CalibrationGridHelper
                 Ing_value = ConvertRawValue(binValue, objDesc.riga(1), objDesc.BytesSingolaVar, objDesc.Signed)
                 ' GPaneltop is held in twips and converted to pixels for Grid_Filter.Top.
                 CalibrationGlobals.CalibrationMenus(e).Grid_Filter.Top = FormAndControlModule.TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(e), CalibrationGlobals.Calibrations(e).GPaneltop)
-                txtSupbar = CType(objDesc.riga(1), RigaClass).VarName + " :"
-                SetBp3dPanel(e, True, txtSupbar, StringModule.FORMATTA_VALORE(Ing_value, CType(objDesc.riga(1), RigaClass).Format))
-                UpdateGroupCells(e, m, "cdesc", objDesc.DescrizioneOggetto((CalibrationGlobals.LanguageId + 1)) + " - " + CType(objDesc.riga(1), RigaClass).VarName & " :" & StringModule.FORMATTA_VALORE(Ing_value, CType(objDesc.riga(1), RigaClass).Format), Nothing)
+                txtSupbar = objDesc.riga(1).VarName + " :"
+                SetBp3dPanel(e, True, txtSupbar, StringModule.FORMATTA_VALORE(Ing_value, objDesc.riga(1).Format))
+                UpdateGroupCells(e, m, "cdesc", objDesc.DescrizioneOggetto((CalibrationGlobals.LanguageId + 1)) + " - " + objDesc.riga(1).VarName & " :" & StringModule.FORMATTA_VALORE(Ing_value, objDesc.riga(1).Format), Nothing)
                 CalibrationGlobals.CalibrationMenus(e).LayOutVettore.RowStyles.Item(0).Height = 0
                 CalibrationGlobals.CalibrationMenus(e).LayOutVettore.Refresh()
                 For i As Integer = 0 To objDesc.Bp1Count - 1
@@ -187,9 +187,9 @@ Partial Module CalibrationGridHelper
         Dim celltext As String
         If CalibrationGlobals.CalibrationMenus(e).Grid_Filter.ProtonicReversal = True Then
             ' The caption reads "X \ Y" when ProtonicReversal is set and "Y \ X" otherwise.
-            celltext = " " & Trim(CType(objDesc.riga(3), RigaClass).VarName) & " \ " & Trim(CType(objDesc.riga(4), RigaClass).VarName) & " "
+            celltext = " " & Trim(objDesc.riga(3).VarName) & " \ " & Trim(objDesc.riga(4).VarName) & " "
         Else
-            celltext = " " & Trim(CType(objDesc.riga(4), RigaClass).VarName) & " \ " & Trim(CType(objDesc.riga(3), RigaClass).VarName) & " "
+            celltext = " " & Trim(objDesc.riga(4).VarName) & " \ " & Trim(objDesc.riga(3).VarName) & " "
         End If
         CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetCelltext(0, 0, celltext, "")
         For i As Integer = 1 To objDesc.Bp1Count
@@ -224,8 +224,8 @@ Partial Module CalibrationGridHelper
         CalibrationGlobals.CalibrationMenus(e).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items.Item("BUTTON21"), False)
         CalibrationGlobals.CalibrationMenus(e).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items.Item("BUTTON03"), Not CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.ReadOnlyFlag)
         CalibrationGlobals.CalibrationMenus(e).SetToolbarItemEnable(CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items.Item("BUTTON03"), False)
-        Dim testoFattoreOX As String = CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(3), RigaClass).StatTabOFactoryName
-        Dim testoFattoreOY As String = CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(4), RigaClass).StatTabOFactoryName
+        Dim testoFattoreOX As String = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(3).StatTabOFactoryName
+        Dim testoFattoreOY As String = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m).riga(4).StatTabOFactoryName
         ' VB Or/And do not short-circuit, so both StoElfNameValidoRigido calls run even when
         ' TabelType is 0. CanaliAnimazioni(1) must therefore always exist. Animation is enabled
         ' for TabelType 0, or for TabelType 1 when both axis factory names are valid for channel 1

@@ -62,12 +62,12 @@ Partial Module CalibrationGridHelper
 
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.SetFilteredCellBackColor(0, 0, ECTConst.COLORE_VALORI)
 
-        str = " " & Trim(CType(v_userCalClass2.riga(3), RigaClass).VarName) & " "
+        str = " " & Trim(v_userCalClass2.riga(3).VarName) & " "
 
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.SetCelltext(0, 0, str, "")
 
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.SetFilteredCellBackColor(1, 0, ECTConst.COLORE_VALORI)
-        str = " " & Trim(CType(v_userCalClass2.riga(2), RigaClass).VarName) & " "
+        str = " " & Trim(v_userCalClass2.riga(2).VarName) & " "
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.SetCelltext(1, 0, str, "")
 
         '' ------------------ limiti vettore visualizzato ------------------------
@@ -148,7 +148,7 @@ Partial Module CalibrationGridHelper
         UpdateGroupBoxText(i_cal, i_oggetto)
         '--------------------------------------------------
 
-        AppState.CalibrationGlobals.CalibrationMenus(i_cal).InfoAssiCondivisi.Text = Trim(CType(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).riga(3), RigaClass).VarName) & "=" & DirectCast(v_user_cal_class1, OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
+        AppState.CalibrationGlobals.CalibrationMenus(i_cal).InfoAssiCondivisi.Text = Trim(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).riga(3).VarName) & "=" & DirectCast(v_user_cal_class1, OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1)
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.SetFirstDisplayedBp1(1)
 
         CalibrationGridEditor.BreakpointGridEditor.UpdateBreakpointVisibility(i_cal, i_oggetto, True, False)
@@ -177,7 +177,7 @@ Partial Module CalibrationGridHelper
 
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(i_cal).ToolStripVettore.Items.Item("BUTTON40"), False)
 
-        NomeTab = CType(v_user_cal_class1.riga(3), RigaClass).StatTabOFactoryName
+        NomeTab = v_user_cal_class1.riga(3).StatTabOFactoryName
         ' Animation is switched on for a well-known binary image, or for a read-back binary whose
         ' axis factory name passes StoElfNameValidoRigido. Because Or and And do not
         ' short-circuit, StoElfNameValidoRigido is always called, even for a well-known binary.

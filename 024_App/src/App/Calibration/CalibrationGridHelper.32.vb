@@ -68,7 +68,7 @@ Partial Module CalibrationGridHelper
 
         MyTab = CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto)
 
-        SetBreakpointCount(ArrayIndex, MyTab.Bp2Count, MyTab.Bp1Count, CType(MyTab.riga(2), RigaClass).Format)
+        SetBreakpointCount(ArrayIndex, MyTab.Bp2Count, MyTab.Bp1Count, MyTab.riga(2).Format)
 
         PlaceholderHookB(ArrayIndex, True)
         ResetFilterHeaderHeight(ArrayIndex)
@@ -162,9 +162,9 @@ Partial Module CalibrationGridHelper
 
         ' The caption reads "row3 \ row4" when ProtonicReversal is set, otherwise "row4 \ row3".
         If CalibrationGlobals.CalibrationMenus(ArrayIndex).Grid_Filter.ProtonicReversal Then
-            capt = " " & Trim(CType(MyTab.riga(3), RigaClass).VarName) & " \ " & Trim(CType(MyTab.riga(4), RigaClass).VarName) & " "
+            capt = " " & Trim(MyTab.riga(3).VarName) & " \ " & Trim(MyTab.riga(4).VarName) & " "
         Else
-            capt = " " & Trim(CType(MyTab.riga(4), RigaClass).VarName) & " \ " & Trim(CType(MyTab.riga(3), RigaClass).VarName) & " "
+            capt = " " & Trim(MyTab.riga(4).VarName) & " \ " & Trim(MyTab.riga(3).VarName) & " "
         End If
         CalibrationGlobals.CalibrationMenus(ArrayIndex).Grid_Filter.SetCelltext(0, 0, capt, "")
 
@@ -198,7 +198,7 @@ Partial Module CalibrationGridHelper
 
         ' Reads the table's own row 3 and row 4 names, so it has to run before those rows are
         ' replaced by the shared-axis rows further down.
-        CalibrationGlobals.CalibrationMenus(ArrayIndex).InfoAssiCondivisi.Text = Trim(CType(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).riga(3), RigaClass).VarName) & "=" & MyTab1asse.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) & " ; " & Trim(CType(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).riga(4), RigaClass).VarName) & "=" & MyTab2asse.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
+        CalibrationGlobals.CalibrationMenus(ArrayIndex).InfoAssiCondivisi.Text = Trim(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).riga(3).VarName) & "=" & MyTab1asse.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1) & " ; " & Trim(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).riga(4).VarName) & "=" & MyTab2asse.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
         CalibrationGlobals.CalibrationMenus(ArrayIndex).Grid_Filter.SetFirstDisplayedBp2(1)
         BreakpointGridEditor.UpdateBreakpointVisibility(ArrayIndex, IndiceOggetto, True, False)
 
@@ -226,8 +226,8 @@ Partial Module CalibrationGridHelper
         Dim AssVertName As String
         Dim AssOrizzName As String
 
-        AssVertName = CType(MyTab1asse.riga(3), RigaClass).StatTabOFactoryName
-        AssOrizzName = CType(MyTab2asse.riga(3), RigaClass).StatTabOFactoryName
+        AssVertName = MyTab1asse.riga(3).StatTabOFactoryName
+        AssOrizzName = MyTab2asse.riga(3).StatTabOFactoryName
 
 
         ' VB Or and And evaluate both sides, so StoElfNameValidoRigido runs even when TabelType is

@@ -46,7 +46,7 @@ Partial Module CalibrationGridHelper
         '5) Visualizzo tutti i lock di controllo per andare poi a visualizzare i LABEL corrispondenti
         SetBreakpointCount(deviceId,
                          CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count,
-                         CType(riga.riga(2), RigaClass).Format
+                         riga.riga(2).Format
                          )
 
         '5A) Visualizzo i switch button se necessario
@@ -94,15 +94,15 @@ Partial Module CalibrationGridHelper
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.Top = TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(deviceId), CalibrationGlobals.Calibrations(deviceId).GPaneltop)
 
             'Visualizzazione del valore del ee 3D....
-            add_sub_name = CType(riga.riga(1), RigaClass).VarName & " :"
-            SetBp3dPanel(deviceId, True, add_sub_name, FORMATTA_VALORE(valore, CType(riga.riga(1), RigaClass).Format))
+            add_sub_name = riga.riga(1).VarName & " :"
+            SetBp3dPanel(deviceId, True, add_sub_name, FORMATTA_VALORE(valore, riga.riga(1).Format))
 
             UpdateGroupCells(deviceId,
                              mdi_id, "cdesc", _
                              CType(riga, OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) & _
                              " - " & _
-                             CType(riga.riga(1), RigaClass).VarName & " :" & _
-                             FORMATTA_VALORE(valore, CType(riga.riga(1), RigaClass).Format), Nothing)
+                             riga.riga(1).VarName & " :" & _
+                             FORMATTA_VALORE(valore, riga.riga(1).Format), Nothing)
 
 
             'Nascondo il pannello info in basso alla griglia errore
@@ -200,9 +200,9 @@ Partial Module CalibrationGridHelper
         ' ProtonicReversal was set at the start from ColumnCount = 1. It decides whether the
         ' corner label reads line \ column or column \ line.
         If CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.ProtonicReversal = True Then
-            qstring = " " & Trim(CType(riga.riga(3), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(4), RigaClass).VarName) & " "
+            qstring = " " & Trim(riga.riga(3).VarName) & " \ " & Trim(riga.riga(4).VarName) & " "
         Else
-            qstring = " " & Trim(CType(riga.riga(4), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(3), RigaClass).VarName) & " "
+            qstring = " " & Trim(riga.riga(4).VarName) & " \ " & Trim(riga.riga(3).VarName) & " "
         End If
         CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetCelltext(0, 0, qstring, "")
 
@@ -274,8 +274,8 @@ Partial Module CalibrationGridHelper
 
         'External Ree: start external animation if tables i/o name is valid
         'Update extern reference on MB1 system
-        Dim MB1_add_sub_name As String = CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(3), RigaClass).StatTabOFactoryName
-        Dim MB1_add_sub_descr As String = CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(4), RigaClass).StatTabOFactoryName
+        Dim MB1_add_sub_name As String = CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(3).StatTabOFactoryName
+        Dim MB1_add_sub_descr As String = CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(4).StatTabOFactoryName
 
         ' And binds tighter than Or, so an MB0 table enables animation even when it is 3D. The Not
         ' ThreeD_type test and both name checks apply only to MB1. Or and And do not

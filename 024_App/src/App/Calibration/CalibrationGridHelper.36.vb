@@ -63,8 +63,8 @@ Partial Module CalibrationGridHelper
 			IsPrinting = False
 		End If
 
-		LastFilterText = CType(OGG.riga(3), RigaClass).VarName
-		LastSearchText = CType(OGG.riga(4), RigaClass).VarName
+		LastFilterText = OGG.riga(3).VarName
+		LastSearchText = OGG.riga(4).VarName
 
 		If My.Forms.frmExport.ShowDialog(My.Forms.MainWindow) <> DialogResult.Cancel Then
 			Dim indice_righe As Integer, indice_colonne As Integer
@@ -320,8 +320,8 @@ Partial Module CalibrationGridHelper
 						ComputeScaledValues(calibIndex, objectIndex, row, col - 1, rigaIndex, valMin, valMax, rawMin, rawMax)
 						z = valMin
 					End If
-					testoMin = Trim(FORMATTA_VALORE(z, CType(OGG.riga(rigaIndex), RigaClass).Format))
-					testoValore = Trim(FORMATTA_VALORE(value, CType(OGG.riga(rigaIndex), RigaClass).Format))
+					testoMin = Trim(FORMATTA_VALORE(z, OGG.riga(rigaIndex).Format))
+					testoValore = Trim(FORMATTA_VALORE(value, OGG.riga(rigaIndex).Format))
 					parentesi = ""
 					' Breakpoint cells also get a range text. The first index opens with "[" and
 					' the others with "]". For breakpoints 10 and 20 this gives "[min , 10]" and
@@ -348,8 +348,8 @@ Partial Module CalibrationGridHelper
 						ComputeScaledValues(calibIndex, objectIndex, row - 1, col, rigaIndex, valMin, valMax, rawMin, rawMax)
 						z = valMin
 					End If
-					testoMin = Trim(FORMATTA_VALORE(z, CType(OGG.riga(rigaIndex), RigaClass).Format))
-					testoValore = Trim(FORMATTA_VALORE(value, CType(OGG.riga(rigaIndex), RigaClass).Format))
+					testoMin = Trim(FORMATTA_VALORE(z, OGG.riga(rigaIndex).Format))
+					testoValore = Trim(FORMATTA_VALORE(value, OGG.riga(rigaIndex).Format))
 					parentesi = ""
 					If row = 1 Then
 						parentesi = "["
@@ -358,10 +358,10 @@ Partial Module CalibrationGridHelper
 					End If
 					CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, testoValore, parentesi & testoMin & " , " & testoValore & "]")
 				Else
-					CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, FORMATTA_VALORE(value, CType(OGG.riga(rigaIndex), RigaClass).Format), "")
+					CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, FORMATTA_VALORE(value, OGG.riga(rigaIndex).Format), "")
 				End If
 			Case Else
-				Dim formato As String = CType(OGG.riga(rigaIndex), RigaClass).Format
+				Dim formato As String = OGG.riga(rigaIndex).Format
 				' With virtual breakpoints, every row except 2 is shown as a whole number.
 				If CType(OGG, CalneZa.OggettoDescrittoreClass).BpVirtuali And Not (rigaIndex = 2) Then formato = "0"
 				CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, FORMATTA_VALORE(value, formato), "")

@@ -50,7 +50,7 @@ Partial Module CalibrationGridHelper
     With AppState.CalibrationGlobals.Calibrations(eIndiceTabella)
 
       'stabilisce la dimensione del vettore
-      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, CType(.OGGETTI_ARRAY(mIndiceOggetto).riga(2), RigaClass).Format)
+      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
 
       PlaceholderHookA(eIndiceTabella, True)
       PlaceholderHookB(eIndiceTabella, True)
@@ -71,7 +71,7 @@ Partial Module CalibrationGridHelper
 
       AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(1, 0, ECTConst.COLORE_VALORI)
 
-      cellText = " " + Trim(CType(.OGGETTI_ARRAY(mIndiceOggetto).riga(2), RigaClass).VarName) + " "
+      cellText = " " + Trim(.OGGETTI_ARRAY(mIndiceOggetto).riga(2).VarName) + " "
       AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetCelltext(1, 0, cellText, "")
 
 
@@ -170,7 +170,7 @@ Partial Module CalibrationGridHelper
     UpdateGroupBoxText(eIndiceTabella, mIndiceOggetto)
 
     ' The display identifier is taken at LanguageId + 1, so LanguageId 0 picks entry 1.
-    AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).InfoAssiCondivisi.Text = Trim(CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).VarName) & "=" & CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1), String)
+    AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).InfoAssiCondivisi.Text = Trim(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3).VarName) & "=" & CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1), String)
 
     'forzo a disegnare il chart dallo primo punto
     AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFirstDisplayedBp1(1)
@@ -208,7 +208,7 @@ Partial Module CalibrationGridHelper
     AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).ToolStripVettore.Items("BUTTON40"), False)
 
     Dim StatTabOFactoryName As String
-    StatTabOFactoryName = CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).StatTabOFactoryName
+    StatTabOFactoryName = AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3).StatTabOFactoryName
 
     ' Animation is always off in the read-only view, whatever TabelType says.
     AppState.CalibrationGlobals.Calibrations(eIndiceTabella).extern_animation_referenceOK = False '20090128
@@ -289,7 +289,7 @@ Partial Module CalibrationGridHelper
     With AppState.CalibrationGlobals.Calibrations(eIndiceTabella)
 
       'stabilisce la dimensione del vettore
-      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, CType(.OGGETTI_ARRAY(mIndiceOggetto).riga(2), RigaClass).Format)
+      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
 
       PlaceholderHookA(eIndiceTabella, True)
       PlaceholderHookB(eIndiceTabella, True)
@@ -307,12 +307,12 @@ Partial Module CalibrationGridHelper
 
       ' The row 0 caption is the breakpoint name from riga(3), in place of the " #" used for
       ' generated indices.
-      Dim cellText As String = " " + Trim(CType(.OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).VarName) + " "
+      Dim cellText As String = " " + Trim(.OGGETTI_ARRAY(mIndiceOggetto).riga(3).VarName) + " "
       AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetCelltext(0, 0, cellText, "")
 
       AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(1, 0, ECTConst.COLORE_VALORI)
 
-      cellText = " " + Trim(CType(.OGGETTI_ARRAY(mIndiceOggetto).riga(2), RigaClass).VarName) + " "
+      cellText = " " + Trim(.OGGETTI_ARRAY(mIndiceOggetto).riga(2).VarName) + " "
       AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetCelltext(1, 0, cellText, "")
 
 
@@ -437,7 +437,7 @@ Partial Module CalibrationGridHelper
     AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).SetToolbarItemEnable(AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).ToolStripVettore.Items("BUTTON03"), False)
 
 
-    StatTabOFactoryName = CType(AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3), RigaClass).StatTabOFactoryName
+    StatTabOFactoryName = AppState.CalibrationGlobals.Calibrations(eIndiceTabella).OGGETTI_ARRAY(mIndiceOggetto).riga(3).StatTabOFactoryName
 
     ' Or and And here do not short-circuit, so StoElfNameValidoRigido is called and
     ' CanaliAnimazioni(1) is read even when TabelType = 0. Animation is on for TabelType 0, or for

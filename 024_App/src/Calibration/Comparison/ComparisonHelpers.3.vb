@@ -383,7 +383,7 @@ Partial Module ComparisonHelpers
                         With AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex)
                             ' Each side uses its own row format, so the two calibrations are
                             ' compared as they would be displayed.
-                            format1 = CType(.riga(rowIndex), CalneZa.RigaClass).Format
+                            format1 = .riga(rowIndex).Format
                             If App.Calibration.CalibrationGridHelper.ReadObjectBytes(calIndex, AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), buffer, .byte_inizio.QByte + byteOffset) Then
                                 If .tipo = 9 Then
                                     rawValue1 = buffer(0)
@@ -402,7 +402,7 @@ Partial Module ComparisonHelpers
 
                         '**********************************
                         With AppState.CalibrationGlobals.Calibrations(compareIndex).OGGETTI_ARRAY(foundIndex)
-                            format2 = CType(.riga(rowIndex), CalneZa.RigaClass).Format
+                            format2 = .riga(rowIndex).Format
                             If App.Calibration.CalibrationGridHelper.ReadObjectBytes(compareIndex, AppState.CalibrationGlobals.Calibrations(compareIndex).OGGETTI_ARRAY(foundIndex), buffer, .byte_inizio.QByte + byteOffset) Then
                                 If .tipo = 9 Then
                                     rawValue2 = buffer(0)

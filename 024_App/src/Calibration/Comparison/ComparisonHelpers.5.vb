@@ -206,7 +206,7 @@ Partial Module ComparisonHelpers
 
                 ' Row variable names 1 to 4 are compared ignoring case and surrounding spaces.
                 For f2 = 1 To 4
-                    If UCase(Trim(CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).riga(f2), RigaClass).VarName)) <> UCase(Trim(CType(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).riga(f2), RigaClass).VarName)) Then Return False
+                    If UCase(Trim(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(tem_DESC).riga(f2).VarName)) <> UCase(Trim(CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(tem_DESC).riga(f2).VarName)) Then Return False
                 Next
             End If
 

@@ -137,7 +137,7 @@ Partial Module ComparisonHelpers
                             ' byte_array, so the buffer can be shared.
                             hex_val = CalcolavaloreDaArray(byte_array)
                             cnv1 = obj_ricerca.riga(1).Scaling.Bintoing_X(hex_val, CType(.BytesSingolaVar, Integer), .Signed)
-                            Dim fmt As String = CType(DirectCast(obj_ricerca, OggettoDescrittoreClass).riga(1), RigaClass).Format
+                            Dim fmt As String = DirectCast(obj_ricerca, OggettoDescrittoreClass).riga(1).Format
                             stringa_tab1 = FORMATTA_VALORE(cnv1, fmt)
 
                             ' The compare table is read at its own start byte and scaled with its
@@ -147,7 +147,7 @@ Partial Module ComparisonHelpers
                              DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).byte_inizio.QByte)
                             hex_val1 = CalcolavaloreDaArray(byte_array)
                             cnv2 = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Scaling.Bintoing_X(hex_val1, CType(DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).BytesSingolaVar, Integer), DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).Signed)
-                            Dim fmt1 As String = CType(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1), RigaClass).Format
+                            Dim fmt1 As String = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Format
                             stringa_tab2 = FORMATTA_VALORE(cnv2, fmt1)
 
                         End If
