@@ -205,23 +205,23 @@ Partial Module CalibrationFormHelper
             ' and the other way round without it.
             If CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.ProtonicReversal Then
 
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Clear()
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Clear()
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows.Clear()
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Clear()
 
                 Dim index As Int32 = 0
 
                 ' With Int32 arguments, the column name and header become "0"; the single column
                 ' holds every label.
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Add(index, index)
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Add(index, index)
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
                 ' Bp1Count must be at least 1, because DataGridView rejects adding zero rows.
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count)
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count)
 
                 For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
                     ' Row headers number the breakpoints from 1, and the cell holds the current
                     ' label text.
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).HeaderCell.Value = k.ToString
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).Cells(0).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(k)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows(k - 1).HeaderCell.Value = k.ToString
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows(k - 1).Cells(0).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(k)
                 Next
 
                 Call CalibrationGridHelper.ResetColumnZeroHeaderHeight(IdObject)
@@ -230,31 +230,31 @@ Partial Module CalibrationFormHelper
                 CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = 0
                 ' Width follows the font, with 140 at size 8. Example: font size 12 gives 140 * 12
                 ' / 8 = 210.
-                CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 140 * (CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Font.Size / 8)
+                CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 140 * (CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Font.Size / 8)
 
                 'the label which indicates that this BP is not selected is not displayed
                 CalibrationGlobals.CalibrationMenus(IdObject).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(IdObject).ToolStripVettore.Items("BUTTON40"), False)
 
             Else
 
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Clear()
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Clear()
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows.Clear()
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Clear()
 
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                 For k = 0 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count - 1
                     ' The column name and header start as the 0-based k; the loop below replaces
                     ' the header with the 1-based number.
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Add(k, k)
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Item(k).SortMode = DataGridViewColumnSortMode.NotSortable
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Add(k, k)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Item(k).SortMode = DataGridViewColumnSortMode.NotSortable
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
                 Next
                 ' Adds one row that carries every label; this needs at least one column, so
                 ' Bp1Count must be at least 1.
-                CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Add(1)
+                CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows.Add(1)
 
                 For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp1Count
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns(k - 1).HeaderText = k.ToString
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(k)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns(k - 1).HeaderText = k.ToString
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp1HeaderText(k)
                 Next
 
                 Call CalibrationGridHelper.ResetRowZeroHeaderHeight(IdObject)
@@ -264,7 +264,7 @@ Partial Module CalibrationFormHelper
 
                 ' The height covers the header row, the one label row and 40 more. Example: 23 +
                 ' 22 + 40 = 85.
-                CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).ColumnHeadersHeight + CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Height + 40
+                CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.ColumnHeadersHeight + CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows(0).Height + 40
 
                 'the label which indicates that this BP is not selected is not displayed
                 CalibrationGlobals.CalibrationMenus(IdObject).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(IdObject).ToolStripVettore.Items("BUTTON40"), False)
@@ -279,20 +279,20 @@ Partial Module CalibrationFormHelper
 
                 If CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.ProtonicReversal Then
 
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Clear()
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Clear()
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows.Clear()
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Clear()
 
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.TopLeftHeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     For k = 0 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count - 1
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Add(k, k)
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns.Item(k).SortMode = DataGridViewColumnSortMode.NotSortable
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Add(k, k)
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns.Item(k).SortMode = DataGridViewColumnSortMode.NotSortable
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
                     Next
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows.Add(1)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows.Add(1)
 
                     For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Columns(k - 1).HeaderText = k.ToString
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Columns(k - 1).HeaderText = k.ToString
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows(0).Cells(k - 1).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
                     Next
 
                     Call CalibrationGridHelper.ResetRowZeroHeaderHeight(IdObject)
@@ -300,7 +300,7 @@ Partial Module CalibrationFormHelper
                     'set the cell 0,1 dimension on the basis of the default font size
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 0
 
-                    CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).ColumnHeadersHeight + CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0, DataGridView).Rows(0).Height + 40
+                    CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.ColumnHeadersHeight + CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Row0.Rows(0).Height + 40
 
                     'the label which indicates that this BP is not selected is not displayed
                     CalibrationGlobals.CalibrationMenus(IdObject).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(IdObject).ToolStripVettore.Items("BUTTON40"), False)
@@ -308,27 +308,27 @@ Partial Module CalibrationFormHelper
                 Else
                     'The BP2 header is on the Column0
 
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Clear()
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Clear()
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows.Clear()
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Clear()
 
                     Dim index As Int32 = 0
 
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Add(index, index)
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Add(index, index)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Columns.Item(index).SortMode = DataGridViewColumnSortMode.NotSortable
 
                     ' Bp2Count must be at least 1, because DataGridView rejects adding zero rows.
-                    CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count)
+                    CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows.Add(CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count)
 
                     For k = 1 To CalibrationGlobals.Calibrations(IdObject).OGGETTI_ARRAY(indice_bp1).Bp2Count
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).HeaderCell.Value = k.ToString
-                        CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Rows(k - 1).Cells(0).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows(k - 1).HeaderCell.Value = k.ToString
+                        CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Rows(k - 1).Cells(0).Value = CalibrationGlobals.CalibrationMenus(IdObject).Grid_Filter.GetBp2HeaderText(k)
                     Next
 
                     Call CalibrationGridHelper.ResetColumnZeroHeaderHeight(IdObject)
 
                     'set the cell 0,1 dimension on the basis of the default font size
                     CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.RowStyles(0).Height = 0
-                    CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 140 * (CType(CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0, DataGridView).Font.Size / 8)
+                    CalibrationGlobals.CalibrationMenus(IdObject).Grid_layout.ColumnStyles(0).Width = 140 * (CalibrationGlobals.CalibrationMenus(IdObject).BPGrid_Column0.Font.Size / 8)
 
                     'the label which indicates that this BP is not selected is not displayed
                     CalibrationGlobals.CalibrationMenus(IdObject).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(IdObject).ToolStripVettore.Items("BUTTON40"), False)
