@@ -86,7 +86,7 @@ Module DescriptorLookup
     Private Function FindObjectOfType(ByVal calIndex As Integer, ByVal objectType As Integer, ByRef found As OggettoDescrittoreClass) As Boolean
         With Calibrations(calIndex)
             For i As Integer = 1 To .num_oggetti
-                If CType(.OGGETTI_ARRAY(i), OggettoDescrittoreClass).tipo = objectType Then
+                If .OGGETTI_ARRAY(i).tipo = objectType Then
                     found = .OGGETTI_ARRAY(i)
                     Return True
                 End If

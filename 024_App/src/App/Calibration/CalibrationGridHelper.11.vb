@@ -28,7 +28,7 @@ Partial Module CalibrationGridHelper
                 Case 6
                     ' Text objects return Valuestring1 after ReadRangeAsText, with no scaling or
                     ' format applied.
-                    ReadSuccessfull = ReadRangeAsText(index_device, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).byte_inizio.QByte, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).GiaLetto, RepeatReadOperations)
+                    ReadSuccessfull = ReadRangeAsText(index_device, .OGGETTI_ARRAY(rowgridindex).byte_inizio.QByte, .OGGETTI_ARRAY(rowgridindex).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, .OGGETTI_ARRAY(rowgridindex).GiaLetto, RepeatReadOperations)
                     Return Valuestring1
 
                 Case 9

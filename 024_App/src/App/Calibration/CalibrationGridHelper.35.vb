@@ -484,7 +484,7 @@ Partial Friend Module CalibrationGridHelper
                 If IsVectorFlagSet(ind_calibr) Then
                     Dim indice_ultimo_ogg As Integer = AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato
                     If indice_ultimo_ogg > 0 Then
-                        Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim
+                        Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato).tipondim
                             Case 1, 2
                                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).ToolStripVettore.Items("BUTTON21"), True)
                                 ' The button stays visible with TargetForExport -1 when there is
@@ -495,7 +495,7 @@ Partial Friend Module CalibrationGridHelper
                                 If soft_version_calibr_comb > -1 Then
                                     Dim indice_ultimo_ogg_comb As Integer = AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato
                                     If indice_ultimo_ogg_comb > 0 Then
-                                        If CType(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim Then
+                                        If AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato).tipondim = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato).tipondim Then
                                             AppState.CalibrationGlobals.Calibrations(ind_calibr).TargetForExport = soft_version_calibr_comb
                                         End If
                                     End If

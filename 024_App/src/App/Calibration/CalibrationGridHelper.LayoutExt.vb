@@ -50,7 +50,7 @@ Partial Module CalibrationGridHelper
     With AppState.CalibrationGlobals.Calibrations(eIndiceTabella)
 
       'stabilisce la dimensione del vettore
-      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
+      SetBreakpointCount(eIndiceTabella, 1, .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
 
       PlaceholderHookA(eIndiceTabella, True)
       PlaceholderHookB(eIndiceTabella, True)
@@ -82,7 +82,7 @@ Partial Module CalibrationGridHelper
 
       'alloca  collezione array per riservare memoria
 
-      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .GridTotRows, .GridTotCols)
+      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count, .GridTotRows, .GridTotCols)
       ResetVectors(eIndiceTabella)
 
       ColorTableHeaders(eIndiceTabella, mIndiceOggetto)
@@ -103,7 +103,7 @@ Partial Module CalibrationGridHelper
       Dim valoreAsse As ULong
       ' With Bp1Count = 0 this loop and the ones below run no times, leaving only the captions in
       ' column 0.
-      For Indice_punto_dati As Integer = 0 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count - 1
+      For Indice_punto_dati As Integer = 0 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count - 1
         ' Axis values are not read from the device. They are the point index shifted by ZoomLevel:
         ' with ZoomLevel = 0 and Bp1Count = 4 the header row shows 0, 1, 2, 3. CULng throws
         ' OverflowException if the sum is negative, and CInt below throws if it is above
@@ -124,18 +124,18 @@ Partial Module CalibrationGridHelper
       Indice_punto_dati2 = 0
       ' Indice_punto_dati2 is 0 here, so the values start right at QByte and take 2 bytes each:
       ' with QByte = 40 the reads go to 40, 42, 44 ... A failed read shows 0 for that point.
-      For Indice_punto_dati As Integer = 0 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count - 1
+      For Indice_punto_dati As Integer = 0 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count - 1
 
 
         'valore pescato dal pc remoto
-        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
+        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
         End If
         ' The value row is scaled with the format of riga(2), the same row the caption name comes
         ' from.
         dvalue = ConvertRawValue(addr,
                .OGGETTI_ARRAY(mIndiceOggetto).riga(2),
-            CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
+            .OGGETTI_ARRAY(mIndiceOggetto).BytesSingolaVar, .OGGETTI_ARRAY(mIndiceOggetto).Signed)
 
         ' The raw addr goes into the content arrays, not the scaled dvalue, and displayed and
         ' default copies start equal. The low 32 bits of the raw value are kept.
@@ -148,15 +148,15 @@ Partial Module CalibrationGridHelper
 
       ' Only columns 1..Bp1Count are recoloured; column 0 keeps the COLORE_VALORI set with the
       ' captions.
-      For i = 1 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count
+      For i = 1 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count
         AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
       Next i
 
-      For i = 1 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count
+      For i = 1 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count
         AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
       Next i
       'è già stato letto
-      CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).GiaLetto = True
+      .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
 
     End With
 
@@ -289,7 +289,7 @@ Partial Module CalibrationGridHelper
     With AppState.CalibrationGlobals.Calibrations(eIndiceTabella)
 
       'stabilisce la dimensione del vettore
-      SetBreakpointCount(eIndiceTabella, 1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
+      SetBreakpointCount(eIndiceTabella, 1, .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count, .OGGETTI_ARRAY(mIndiceOggetto).riga(2).Format)
 
       PlaceholderHookA(eIndiceTabella, True)
       PlaceholderHookB(eIndiceTabella, True)
@@ -324,7 +324,7 @@ Partial Module CalibrationGridHelper
 
       'alloca  collezione array per riservare memoria
 
-      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count, .GridTotRows, .GridTotCols)
+      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count, .GridTotRows, .GridTotCols)
 
       ResetVectors(eIndiceTabella)
       ColorTableHeaders(eIndiceTabella, mIndiceOggetto)
@@ -338,10 +338,10 @@ Partial Module CalibrationGridHelper
       '###########################################################
       'indice_punto_dati è 0 based ovvero 0 , 1 ....
 
-      For Indice_punto_dati As Integer = 0 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count - 1
+      For Indice_punto_dati As Integer = 0 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count - 1
 
         'valore pescato dal pc remoto
-        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + Indice_punto_dati * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
+        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + Indice_punto_dati * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
         End If
 
@@ -349,7 +349,7 @@ Partial Module CalibrationGridHelper
         ' the format of riga(3).
         dvalue = ConvertRawValue(addr,
               .OGGETTI_ARRAY(mIndiceOggetto).riga(3),
-            CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
+            .OGGETTI_ARRAY(mIndiceOggetto).BytesSingolaVar, .OGGETTI_ARRAY(mIndiceOggetto).Signed)
 
         ' Same as the value row: raw value stored twice as its low 32 bits, scaled value only
         ' shown.
@@ -362,19 +362,19 @@ Partial Module CalibrationGridHelper
 
       '###########################################################
       'indice_punto_dati è 0 based ovvero 0 , 1 ....
-      Dim Indice_punto_dati2 As Integer = CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count
+      Dim Indice_punto_dati2 As Integer = .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count
       ' Values follow the Bp1Count breakpoints in the same block. With QByte = 40 and Bp1Count =
       ' 8, breakpoints take 40..54 and values 56..70. The stride is a fixed 2 bytes per point;
       ' BytesSingolaVar is only passed on to ConvertRawValue.
-      For Indice_punto_dati As Integer = 0 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count - 1
+      For Indice_punto_dati As Integer = 0 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count - 1
 
         'valore pescato dal pc remoto
-        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
+        If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
         End If
         dvalue = ConvertRawValue(addr,
                .OGGETTI_ARRAY(mIndiceOggetto).riga(2),
-            CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
+            .OGGETTI_ARRAY(mIndiceOggetto).BytesSingolaVar, .OGGETTI_ARRAY(mIndiceOggetto).Signed)
 
         CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
         CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = BitConverter.ToInt32(BitConverter.GetBytes(addr), 0)
@@ -385,16 +385,16 @@ Partial Module CalibrationGridHelper
 
       Next
 
-      For i = 1 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count
+      For i = 1 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count
         AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
       Next i
 
-      For i = 1 To CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Bp1Count
+      For i = 1 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count
         AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
       Next i
 
       'è già stato letto
-      CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).GiaLetto = True
+      .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
 
     End With
 
