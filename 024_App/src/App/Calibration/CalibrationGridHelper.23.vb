@@ -41,7 +41,7 @@ Namespace App.Calibration
       myOggetto = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
 
       'rispetto a metodo standard, da inserire questo comando
-      SetBreakpointCount(e, 1, CType(myOggetto, OggettoDescrittoreClass).Bp1Count, myOggetto.riga(2).Format)
+      SetBreakpointCount(e, 1, myOggetto.Bp1Count, myOggetto.riga(2).Format)
 
 
       PlaceholderHookA(e, True)
@@ -59,7 +59,7 @@ Namespace App.Calibration
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetCelltext(1, 0, cellValue, "")
 
       'definisce visibilita colonne
-      CalibrationEditor.ApplicationModule.VectorView.Dimensioni_vettore_visualizzato(1, CType(myOggetto, OggettoDescrittoreClass).Bp1Count, CalibrationGlobals.Calibrations(e).GridTotRows, CalibrationGlobals.Calibrations(e).GridTotCols)
+      CalibrationEditor.ApplicationModule.VectorView.Dimensioni_vettore_visualizzato(1, myOggetto.Bp1Count, CalibrationGlobals.Calibrations(e).GridTotRows, CalibrationGlobals.Calibrations(e).GridTotCols)
 
 
       ResetVectors(e)
@@ -83,11 +83,11 @@ Namespace App.Calibration
       CalibrationGlobals.CalibrationMenus(e).Grid_Filter.Top = TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(e), CalibrationGlobals.Calibrations(e).GPaneltop)
 
       '0based
-      For n = 0 To CType(myOggetto, OggettoDescrittoreClass).Bp1Count - 1
+      For n = 0 To myOggetto.Bp1Count - 1
         Try
           ' If the index falls outside the raw image, the exception is only logged and the cell
           ' gets 0, so the load continues instead of aborting.
-          Tipo_vet = CalibrationGlobals.Calibrations(e).Tabella_array_0based(CType(CType(myOggetto, OggettoDescrittoreClass).byte_inizio.QByte + n, Integer))
+          Tipo_vet = CalibrationGlobals.Calibrations(e).Tabella_array_0based(CType(myOggetto.byte_inizio.QByte + n, Integer))
         Catch ex As Exception
           SuperDebugPrint(ex.Message)
           Tipo_vet = 0
@@ -95,7 +95,7 @@ Namespace App.Calibration
 
         ' The raw byte is scaled with row 0's own descriptor, together with the object's element
         ' size and signedness.
-        value = ConvertRawValue(Tipo_vet, myOggetto.riga(3), CType(myOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(myOggetto, OggettoDescrittoreClass).Signed)
+        value = ConvertRawValue(Tipo_vet, myOggetto.riga(3), myOggetto.BytesSingolaVar, myOggetto.Signed)
 
         ' Grid column n + 1 is used because column 0 holds the row label. The displayed and
         ' default copies get the same raw byte, so the vector starts with no pending edits.
@@ -107,19 +107,19 @@ Namespace App.Calibration
 
       ' Row 1 starts right after row 0 in the image. For example, with QByte 100 and Bp1Count 8,
       ' row 0 reads bytes 100-107 and row 1 reads bytes 108-115.
-      x = CType(myOggetto, OggettoDescrittoreClass).Bp1Count
+      x = myOggetto.Bp1Count
 
-      For n = 0 To CType(myOggetto, OggettoDescrittoreClass).Bp1Count - 1
+      For n = 0 To myOggetto.Bp1Count - 1
 
         Try
-          Tipo_vet = CalibrationGlobals.Calibrations(e).Tabella_array_0based(CType(CType(myOggetto, OggettoDescrittoreClass).byte_inizio.QByte + n + x, Integer))
+          Tipo_vet = CalibrationGlobals.Calibrations(e).Tabella_array_0based(CType(myOggetto.byte_inizio.QByte + n + x, Integer))
         Catch ex As Exception
           SuperDebugPrint(ex.Message)
           Tipo_vet = 0
         End Try
 
         ' Row 1 uses the riga(2) descriptor, matching the label set in its column 0.
-        value = ConvertRawValue(Tipo_vet, myOggetto.riga(2), CType(myOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(myOggetto, OggettoDescrittoreClass).Signed)
+        value = ConvertRawValue(Tipo_vet, myOggetto.riga(2), myOggetto.BytesSingolaVar, myOggetto.Signed)
 
         CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(e, 1, n + 1) = Tipo_vet
         CalibrationEditor.ApplicationModule.VectorView.Vettore_default(e, 1, n + 1) = Tipo_vet
@@ -130,16 +130,16 @@ Namespace App.Calibration
 
       ' Column 0 of both rows was already coloured with the labels, so these loops start at 1. Row
       ' 0 takes the header colour and row 1 the value colour.
-      For n = 1 To CType(myOggetto, OggettoDescrittoreClass).Bp1Count
+      For n = 1 To myOggetto.Bp1Count
         CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFilteredCellBackColor(0, n, ECTConst.COLORE_INTESTAZIONI)
       Next
 
-      For n = 1 To CType(myOggetto, OggettoDescrittoreClass).Bp1Count
+      For n = 1 To myOggetto.Bp1Count
         CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFilteredCellBackColor(1, n, ECTConst.COLORE_VALORI)
       Next
 
       'evita altra lettura dello stesso vettore in caso di rinfresco pagina
-      CType(myOggetto, OggettoDescrittoreClass).GiaLetto = True
+      myOggetto.GiaLetto = True
 
       'evita errori
       myOggetto = Nothing

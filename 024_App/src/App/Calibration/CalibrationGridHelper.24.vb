@@ -57,7 +57,7 @@ Partial Module CalibrationGridHelper
         oggetto_link = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).Bp1SharedAxes_Index)
         oggetto_locale = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto)
 
-        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, oggetto_locale.riga(2).Format)
+        SetBreakpointCount(idx_campo, 1, oggetto_locale.Bp1Count, oggetto_locale.riga(2).Format)
 
         PlaceholderHookA(idx_campo, True)
         PlaceholderHookB(idx_campo, True)
@@ -85,7 +85,7 @@ Partial Module CalibrationGridHelper
 
         ' The displayed vector must be sized to 1 x Bp1Count before ResetVectors and the fill
         ' loops write columns 1..Bp1Count.
-        ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, CalibrationGlobals.Calibrations(idx_campo).GridTotRows, CalibrationGlobals.Calibrations(idx_campo).GridTotCols)
+        ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, oggetto_locale.Bp1Count, CalibrationGlobals.Calibrations(idx_campo).GridTotRows, CalibrationGlobals.Calibrations(idx_campo).GridTotCols)
 
         ResetVectors(idx_campo)
 
@@ -99,19 +99,19 @@ Partial Module CalibrationGridHelper
 
         bp1 = 0
 
-        For i = 0 To CType(oggetto_link, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To oggetto_link.Bp1Count - 1
 
             ' Each axis element sits at QByte + i * BytesSingolaVar; for example QByte 100, 2
             ' bytes, i = 3 gives 106. A failed read shows 0 for that element, as the value row
             ' does.
-            If ReadPackedValue(idx_campo, oggetto_link, CType(oggetto_link, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_link, OggettoDescrittoreClass).BytesSingolaVar, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), tmp_long, UtilizzareValoriTemp) = False Then
+            If ReadPackedValue(idx_campo, oggetto_link, oggetto_link.byte_inizio.QByte + i * oggetto_link.BytesSingolaVar, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), tmp_long, UtilizzareValoriTemp) = False Then
                 tmp_long = 0
             End If
 
             ' The axis is converted with the linked object's row 3 format, while the values below
             ' use the local row 2. The row index must match the header text taken from the same
             ' row.
-            tmp_valore = ConvertRawValue(tmp_long, oggetto_link.riga(3), CType(oggetto_link, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_link, OggettoDescrittoreClass).Signed)
+            tmp_valore = ConvertRawValue(tmp_long, oggetto_link.riga(3), oggetto_link.BytesSingolaVar, oggetto_link.Signed)
 
             ' Column 0 holds the header, so element i goes to column i + 1. The displayed and
             ' default arrays get the same raw value, so they match after a load.
@@ -124,19 +124,19 @@ Partial Module CalibrationGridHelper
 
         bp1 = 0
 
-        For i = 0 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To oggetto_locale.Bp1Count - 1
             Try
                 ' Values are read one byte per element at QByte + i, because bp1 stays 0; for
                 ' example QByte 200, i = 4 gives index 204. An out-of-range index is caught and
                 ' shows 0 instead of stopping the load.
-                Bt1 = CalibrationGlobals.Calibrations(idx_campo).Tabella_array_0based(CType(oggetto_locale, OggettoDescrittoreClass).byte_inizio.QByte + i + bp1)
+                Bt1 = CalibrationGlobals.Calibrations(idx_campo).Tabella_array_0based(oggetto_locale.byte_inizio.QByte + i + bp1)
             Catch ex As Exception
                 CommonModuleAC.SuperDebugPrint(ex.Message)
                 Bt1 = 0
             End Try
 
             ' Only one byte is passed per element, whatever BytesSingolaVar says.
-            tmp_valore = ConvertRawValue(Bt1, oggetto_locale.riga(2), CType(oggetto_locale, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_locale, OggettoDescrittoreClass).Signed)
+            tmp_valore = ConvertRawValue(Bt1, oggetto_locale.riga(2), oggetto_locale.BytesSingolaVar, oggetto_locale.Signed)
 
             ApplicationModule.ContentArray.Vettore_visualizzato(idx_campo, 1, i + 1) = CInt(Bt1)
             ApplicationModule.ContentArray.Vettore_default(idx_campo, 1, (i + 1)) = CInt(Bt1)
@@ -147,16 +147,16 @@ Partial Module CalibrationGridHelper
         Next
 
         'setta tutti i colori delle inteastazioni che sono gia stati settati dalla routine del set dimensioni
-        For i = 1 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_locale.Bp1Count
             CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
         Next
 
-        For i = 1 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_locale.Bp1Count
             CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
         Next
 
         ' The object is flagged as read only after both rows are filled.
-        CType(oggetto_locale, OggettoDescrittoreClass).GiaLetto = True
+        oggetto_locale.GiaLetto = True
 
         ' From here on oggetto_locale is Nothing, so later steps reach the object through
         ' OGGETTI_ARRAY(idx_oggetto).
@@ -174,7 +174,7 @@ Partial Module CalibrationGridHelper
 
         ' The label reads "axis name=linked identifier". The identifier index is LanguageId + 1,
         ' so LanguageId 0 reads entry 1.
-        CalibrationGlobals.CalibrationMenus(idx_campo).InfoAssiCondivisi.Text = Trim(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).riga(3).VarName) & "=" & CType(oggetto_link, OggettoDescrittoreClass).DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
+        CalibrationGlobals.CalibrationMenus(idx_campo).InfoAssiCondivisi.Text = Trim(CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto).riga(3).VarName) & "=" & oggetto_link.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFirstDisplayedBp1(1)
 
@@ -322,7 +322,7 @@ Partial Module CalibrationGridHelper
         oggetto_locale = CalibrationGlobals.Calibrations(idx_campo).OGGETTI_ARRAY(idx_oggetto)
 
 
-        SetBreakpointCount(idx_campo, 1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, oggetto_locale.riga(2).Format)
+        SetBreakpointCount(idx_campo, 1, oggetto_locale.Bp1Count, oggetto_locale.riga(2).Format)
         PlaceholderHookA(idx_campo, True)
         PlaceholderHookB(idx_campo, True)
 
@@ -343,7 +343,7 @@ Partial Module CalibrationGridHelper
 
         ' The vector must be sized to 1 x Bp1Count before ResetVectors and the loops write columns
         ' 1..Bp1Count.
-        ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count, CalibrationGlobals.Calibrations(idx_campo).GridTotRows, CalibrationGlobals.Calibrations(idx_campo).GridTotCols)
+        ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, oggetto_locale.Bp1Count, CalibrationGlobals.Calibrations(idx_campo).GridTotRows, CalibrationGlobals.Calibrations(idx_campo).GridTotCols)
 
         ResetVectors(idx_campo)
 
@@ -358,7 +358,7 @@ Partial Module CalibrationGridHelper
 
         bp1 = 0
 
-        For i = 0 To CType(oggetto_link, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To oggetto_link.Bp1Count - 1
 
             ' Numbering starts at ZoomLevel; for example ZoomLevel 1 and Bp1Count 5 give 1..5. The
             ' same number is both the raw and the displayed value.
@@ -373,18 +373,18 @@ Partial Module CalibrationGridHelper
 
         bp1 = 0
 
-        For i = 0 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To oggetto_locale.Bp1Count - 1
 
             Try
                 ' This uses the same one-byte-per-element read as the vector load, with a caught
                 ' index error giving 0.
-                Bt1 = CalibrationGlobals.Calibrations(idx_campo).Tabella_array_0based(CType(oggetto_locale, OggettoDescrittoreClass).byte_inizio.QByte + i + bp1)
+                Bt1 = CalibrationGlobals.Calibrations(idx_campo).Tabella_array_0based(oggetto_locale.byte_inizio.QByte + i + bp1)
             Catch ex As Exception
                 CommonModuleAC.SuperDebugPrint(ex.Message)
                 Bt1 = 0
             End Try
 
-            tmp_valore = ConvertRawValue(Bt1, oggetto_locale.riga(2), CType(oggetto_locale, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_locale, OggettoDescrittoreClass).Signed)
+            tmp_valore = ConvertRawValue(Bt1, oggetto_locale.riga(2), oggetto_locale.BytesSingolaVar, oggetto_locale.Signed)
 
             ApplicationModule.ContentArray.Vettore_visualizzato(idx_campo, 1, i + 1) = CInt(Bt1)
             ApplicationModule.ContentArray.Vettore_default(idx_campo, 1, (i + 1)) = CInt(Bt1)
@@ -395,17 +395,17 @@ Partial Module CalibrationGridHelper
 
         'setta tutti i colori delle inteastazioni che sono gia stati settati dalla routine del set dimensioni
 
-        For i = 1 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_locale.Bp1Count
             CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
         Next
 
-        For i = 1 To CType(oggetto_locale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_locale.Bp1Count
             CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
         Next
 
         ' Once this is set to Nothing, later steps reach the object through
         ' OGGETTI_ARRAY(idx_oggetto).
-        CType(oggetto_locale, OggettoDescrittoreClass).GiaLetto = True
+        oggetto_locale.GiaLetto = True
         oggetto_locale = Nothing
 
         PlaceholderHookB(idx_campo, False)

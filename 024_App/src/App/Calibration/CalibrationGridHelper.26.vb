@@ -74,14 +74,14 @@ Partial Module CalibrationGridHelper
         oggetto_principale = Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto)
 
         ' Rows follow Bp2Count and columns follow Bp1Count, matching the i/k loops below.
-        SetBreakpointCount(Indice, CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count, CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count, oggetto_principale.riga(2).Format)
+        SetBreakpointCount(Indice, oggetto_principale.Bp2Count, oggetto_principale.Bp1Count, oggetto_principale.riga(2).Format)
         'il primo oggetto è un oggetto 2D (con doppio asse condiviso)  
 
         PlaceholderHookB(Indice, True)
 
         ResetFilterHeaderHeight(Indice)
 
-        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count, CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count, Calibrations(Indice).GridTotRows, Calibrations(Indice).GridTotCols)
+        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(oggetto_principale.Bp2Count, oggetto_principale.Bp1Count, Calibrations(Indice).GridTotRows, Calibrations(Indice).GridTotCols)
 
         ResetVectors(Indice)
 
@@ -109,10 +109,10 @@ Partial Module CalibrationGridHelper
         j = 0 'OFFSET DI PARTENZA DA BP1 ERROR
         ' X-axis points go to row 0, columns 1..Bp1Count of the axis object. The address steps by
         ' the axis object's element size.
-        For i = 0 To CType(oggetto_X_Asse, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To oggetto_X_Asse.Bp1Count - 1
             ' A False return shows the cell as 0, as for an unreadable table cell further
             ' down.
-            If Not (ReadPackedValue(Indice, oggetto_X_Asse, CType(oggetto_X_Asse, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_X_Asse, OggettoDescrittoreClass).BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
+            If Not (ReadPackedValue(Indice, oggetto_X_Asse, oggetto_X_Asse.byte_inizio.QByte + i * oggetto_X_Asse.BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
                 word = 0
 
 
@@ -120,7 +120,7 @@ Partial Module CalibrationGridHelper
 
             ' The raw value is converted with the main table's riga(3) format, element size and
             ' sign, not the axis object's.
-            fvalue = ConvertRawValue(word, oggetto_principale.riga(3), CType(oggetto_principale, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_principale, OggettoDescrittoreClass).Signed)
+            fvalue = ConvertRawValue(word, oggetto_principale.riga(3), oggetto_principale.BytesSingolaVar, oggetto_principale.Signed)
             ' Displayed and default buffers start with the same raw word, so nothing counts as
             ' modified after loading.
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Indice, 0, i + 1) = word
@@ -136,14 +136,14 @@ Partial Module CalibrationGridHelper
         j = 0 ': OFFSET DI PARTENZA DA BP1 ERROR 
         ' The Y axis is a 1D object, so its length is its Bp1Count. Its points go to column 0,
         ' rows 1 onward.
-        For i = 0 To CType(oggetto_Y_Asse, OggettoDescrittoreClass).Bp1Count - 1
-            If Not (ReadPackedValue(Indice, oggetto_Y_Asse, CType(oggetto_Y_Asse, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_Y_Asse, OggettoDescrittoreClass).BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
+        For i = 0 To oggetto_Y_Asse.Bp1Count - 1
+            If Not (ReadPackedValue(Indice, oggetto_Y_Asse, oggetto_Y_Asse.byte_inizio.QByte + i * oggetto_Y_Asse.BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
                 word = 0
 
             End If
 
 
-            fvalue = ConvertRawValue(word, oggetto_principale.riga(4), CType(oggetto_principale, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_principale, OggettoDescrittoreClass).Signed)
+            fvalue = ConvertRawValue(word, oggetto_principale.riga(4), oggetto_principale.BytesSingolaVar, oggetto_principale.Signed)
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Indice, i + 1, 0) = word
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(Indice, i + 1, 0) = word
 
@@ -153,13 +153,13 @@ Partial Module CalibrationGridHelper
 
 
         j = 0
-        For i = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count
-            For k = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_principale.Bp2Count
+            For k = 1 To oggetto_principale.Bp1Count
                 ' Cells are stored row-major, with Bp1 changing fastest, and indexed per element
                 ' rather than per byte. For example, QByte=100, Bp1Count=4, i=2, k=3 gives
                 ' 100+0+4+2=106.
-                SubOggIndex = CType(oggetto_principale, OggettoDescrittoreClass).byte_inizio.QByte + j
-                SubOggIndex = SubOggIndex + (i - 1) * CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count
+                SubOggIndex = oggetto_principale.byte_inizio.QByte + j
+                SubOggIndex = SubOggIndex + (i - 1) * oggetto_principale.Bp1Count
                 SubOggIndex = SubOggIndex + (k - 1)
 
                 ' An index outside Tabella_array_0based logs the message and shows the cell as 0,
@@ -172,7 +172,7 @@ Partial Module CalibrationGridHelper
                     word = 0
                 End Try
 
-                fvalue = ConvertRawValue(word, oggetto_principale.riga(2), CType(oggetto_principale, OggettoDescrittoreClass).BytesSingolaVar, CType(oggetto_principale, OggettoDescrittoreClass).Signed)
+                fvalue = ConvertRawValue(word, oggetto_principale.riga(2), oggetto_principale.BytesSingolaVar, oggetto_principale.Signed)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(Indice, i, k) = word
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(Indice, i, k) = word
 
@@ -196,22 +196,22 @@ Partial Module CalibrationGridHelper
         CalibrationMenus(Indice).Grid_Filter.SetCelltext(0, 0, test_tot, "")
 
 
-        For i = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_principale.Bp1Count
             CalibrationMenus(Indice).Grid_Filter.SetFilteredCellBackColor(0, i, COLORE_INTESTAZIONI)
         Next
-        For i = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count
+        For i = 1 To oggetto_principale.Bp2Count
             CalibrationMenus(Indice).Grid_Filter.SetFilteredCellBackColor(i, 0, COLORE_INTESTAZIONI)
         Next
 
-        For i = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp2Count
-            For k = 1 To CType(oggetto_principale, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To oggetto_principale.Bp2Count
+            For k = 1 To oggetto_principale.Bp1Count
                 CalibrationMenus(Indice).Grid_Filter.SetFilteredCellBackColor(i, k, COLORE_VALORI)
             Next
         Next
 
 
         ' Marks the main object as already read.
-        CType(oggetto_principale, OggettoDescrittoreClass).GiaLetto = True
+        oggetto_principale.GiaLetto = True
 
         ' From here on the main object is reached through OGGETTI_ARRAY(indice_oggetto), not this
         ' variable.
@@ -227,7 +227,7 @@ Partial Module CalibrationGridHelper
 
         ' Shows each axis name with the identifier of the object that supplies it, in the current
         ' language.
-        CalibrationMenus(Indice).InfoAssiCondivisi.Text = Trim(CType((Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).riga(3)), RigaClass).VarName) & "=" & CType(oggetto_X_Asse, OggettoDescrittoreClass).DisplayIdentifierOggetto(LanguageId + 1) & " ; " & Trim(CType((Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).riga(4)), RigaClass).VarName) & "=" & CType(oggetto_Y_Asse, OggettoDescrittoreClass).DisplayIdentifierOggetto(LanguageId + 1)
+        CalibrationMenus(Indice).InfoAssiCondivisi.Text = Trim(CType((Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).riga(3)), RigaClass).VarName) & "=" & oggetto_X_Asse.DisplayIdentifierOggetto(LanguageId + 1) & " ; " & Trim(CType((Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto).riga(4)), RigaClass).VarName) & "=" & oggetto_Y_Asse.DisplayIdentifierOggetto(LanguageId + 1)
 
 
         'integration 25 ottobre 2018

@@ -45,7 +45,7 @@ Partial Module CalibrationGridHelper
 
         '5) Visualizzo tutti i lock di controllo per andare poi a visualizzare i LABEL corrispondenti
         SetBreakpointCount(deviceId,
-                         CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count,
+                         riga.Bp2Count, riga.Bp1Count,
                          riga.riga(2).Format
                          )
 
@@ -56,7 +56,7 @@ Partial Module CalibrationGridHelper
         ResetFilterHeaderHeight(deviceId)
 
         'Prendo le Dimensioni attuali del vettore per riscalarlo in modo appriopriato !
-        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count, CalibrationGlobals.Calibrations(deviceId).GridTotRows, CalibrationGlobals.Calibrations(deviceId).GridTotCols)
+        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(riga.Bp2Count, riga.Bp1Count, CalibrationGlobals.Calibrations(deviceId).GridTotRows, CalibrationGlobals.Calibrations(deviceId).GridTotCols)
 
         ResetVectors(deviceId)
 
@@ -74,12 +74,12 @@ Partial Module CalibrationGridHelper
         'Leggo il 3D DI RIFERIMENTO (se uso la mode senza camp) per evidenziarne la griglia....
         '****************************
         offset = 0
-        If CType(riga, OggettoDescrittoreClass).ThreeD_type = True Then
+        If riga.ThreeD_type = True Then
             ' i and offset are both still 0 here, so the 3D reference value is read from the first
             ' word of the table.
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
@@ -88,7 +88,7 @@ Partial Module CalibrationGridHelper
             End If
             ' Each part has its own descriptor: Item(1) the 3D reference, Item(3) the line
             ' breakpoints, Item(4) the column breakpoints, Item(2) the values.
-            valore = ConvertRawValue(buffer_to_read, riga.riga(1), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(1), riga.BytesSingolaVar, riga.Signed)
 
             'Setto il top del grid_filter
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.Top = TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(deviceId), CalibrationGlobals.Calibrations(deviceId).GPaneltop)
@@ -99,7 +99,7 @@ Partial Module CalibrationGridHelper
 
             UpdateGroupCells(deviceId,
                              mdi_id, "cdesc", _
-                             CType(riga, OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) & _
+                             riga.DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) & _
                              " - " & _
                              riga.riga(1).VarName & " :" & _
                              FORMATTA_VALORE(valore, riga.riga(1).Format), Nothing)
@@ -115,17 +115,17 @@ Partial Module CalibrationGridHelper
         End If
 
         '5) Leggo i Bp della linea ######################################################################################
-        For i = 0 To CType(riga, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To riga.Bp1Count - 1
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
                 buffer_to_read = 0
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga(3), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(3), riga.BytesSingolaVar, riga.Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -136,21 +136,21 @@ Partial Module CalibrationGridHelper
         Next
 
         ' The column breakpoints start right after the Bp1Count line breakpoints.
-        offset += CType(riga, OggettoDescrittoreClass).Bp1Count
+        offset += riga.Bp1Count
 
 
         '4) Leggo i Bp della colonna
-        For i = 0 To CType(riga, OggettoDescrittoreClass).Bp2Count - 1
+        For i = 0 To riga.Bp2Count - 1
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
                 buffer_to_read = 0
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga(4), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(4), riga.BytesSingolaVar, riga.Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -161,28 +161,28 @@ Partial Module CalibrationGridHelper
         Next
 
         ' The values start right after the Bp2Count column breakpoints.
-        offset += CType(riga, OggettoDescrittoreClass).Bp2Count
+        offset += riga.Bp2Count
 
         '3) Leggo tutta la tabella *****************************************************************************************
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp2Count
-            For j = 1 To CType(riga, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To riga.Bp2Count
+            For j = 1 To riga.Bp1Count
                 ' Values follow the breakpoints as Bp2Count rows of Bp1Count 2-byte words. Example
                 ' for a 3D table with Bp1Count 4 and Bp2Count 3: the reference is word 0, line
                 ' breakpoints are words 1-4 and column breakpoints words 5-7. So offset is 8, and
                 ' cell (2,3) is word 8 + 4 + 2 = 14, byte 28 from QByte.
                 offset_assoluto = offset
-                offset_assoluto += (i - 1) * CType(riga, OggettoDescrittoreClass).Bp1Count
+                offset_assoluto += (i - 1) * riga.Bp1Count
                 offset_assoluto += (j - 1)
                 If Not ReadPackedValue(deviceId,
                                        CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                       (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + offset_assoluto * 2),
+                                       (riga.byte_inizio.QByte + offset_assoluto * 2),
                                        CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                        CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                        buffer_to_read,
                                        visualizza_aree_riscalatura_flag) Then
                     buffer_to_read = 0
                 End If
-                valore = ConvertRawValue(buffer_to_read, riga.riga(2), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+                valore = ConvertRawValue(buffer_to_read, riga.riga(2), riga.BytesSingolaVar, riga.Signed)
 
                 'Aggiorno il vettore array locale
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i, j) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -207,11 +207,11 @@ Partial Module CalibrationGridHelper
         CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetCelltext(0, 0, qstring, "")
 
         'pinto l'intestazione della LINEA e della COLONNA dell'MDI selezionato
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To riga.Bp1Count
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
         Next
 
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp2Count
+        For i = 1 To riga.Bp2Count
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(i, 0, ECTConst.COLORE_INTESTAZIONI)
         Next
 
@@ -225,7 +225,7 @@ Partial Module CalibrationGridHelper
         Next
 
         '8) Nello storico che l'oggetto è stato letto...
-        CType(riga, OggettoDescrittoreClass).GiaLetto = True
+        riga.GiaLetto = True
         ' The descriptor is still reachable as OGGETTI_ARRAY(mdi_id), which the code below uses
         ' directly.
         riga = Nothing

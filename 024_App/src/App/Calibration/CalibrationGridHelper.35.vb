@@ -378,7 +378,7 @@ Partial Friend Module CalibrationGridHelper
             Dim tmp_DescrOggetto As OggettoDescrittoreClass
             tmp_DescrOggetto = AppState.CalibrationGlobals.Calibrations(Gu).OGGETTI_ARRAY(indice_ogg)
 
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BpVirtuali Then
+            If tmp_DescrOggetto.BpVirtuali Then
                 ' For virtual breakpoints outside riga 2, the raw byte is returned unscaled in zs,
                 ' Wg and Kg; V4 is not assigned on this path.
                 If nt <> 2 Then
@@ -392,18 +392,18 @@ Partial Friend Module CalibrationGridHelper
 
             ' One-byte variables are narrowed with CByte before scaling; a value outside 0 to 255
             ' throws and ends up in the Catch.
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+            If tmp_DescrOggetto.BytesSingolaVar = 1 Then
                 valore_ulong = CByte(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni))
-                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 valore_letto = CByte(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni))
-                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 Wg = valore_ulong
                 Kg = valore_letto
             Else
                 valore_ulong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL)
-                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 valore_letto = CULng(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni) And &HFFFFFFFFL)
-                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 Wg = valore_ulong
                 Kg = valore_letto
             End If
@@ -428,16 +428,16 @@ Partial Friend Module CalibrationGridHelper
 
         ' For virtual-breakpoint objects only body cells (il_NJ = 2) are rescaled; header cells
         ' are left as they are.
-        If Not (CType(tmp_DescrOggetto, OggettoDescrittoreClass).BpVirtuali And Not (il_NJ = 2)) Then
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+        If Not (tmp_DescrOggetto.BpVirtuali And Not (il_NJ = 2)) Then
+            If tmp_DescrOggetto.BytesSingolaVar = 1 Then
                 tmp_val_char = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi)
 
-                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
 
             Else
                 tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi) And &HFFFFFFFFL
 
-                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
 
             End If
             ' Unless the vector flag is set for this window, the value is written only when the
@@ -462,12 +462,12 @@ Partial Friend Module CalibrationGridHelper
         il_NJ = GetDataTypeCode(Gu, nt, nj, ni)
         tmp_DescrOggetto = AppState.CalibrationGlobals.Calibrations(Gu).OGGETTI_ARRAY(nt)
 
-        If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+        If tmp_DescrOggetto.BytesSingolaVar = 1 Then
             tmp_val_char = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni)
-            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
         Else
             tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL
-            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
         End If
 
     End Function

@@ -308,10 +308,10 @@ Partial Module CalibrationGridHelper
 						' bound is the minimum engineering value the variable's scaling and size
 						' allow.
 						Dim Scmm = OGG.riga(rigaIndex).Scaling
-						Dim f1 = CType(OGG, CalneZa.OggettoDescrittoreClass).BytesSingolaVar
-						Dim fBitLenght = CType(OGG, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
-						Dim Sign = CType(OGG, CalneZa.OggettoDescrittoreClass).Signed
-						Dim Float = CType(OGG, CalneZa.OggettoDescrittoreClass).FloatValue
+						Dim f1 = OGG.BytesSingolaVar
+						Dim fBitLenght = OGG.lunghezza_in_bytes.QBit
+						Dim Sign = OGG.Signed
+						Dim Float = OGG.FloatValue
 						Dim num_elementi2 As ULong = 0
 						Dim num_elementi3 As ULong = 0
 						CalneZa.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
@@ -336,10 +336,10 @@ Partial Module CalibrationGridHelper
 				ElseIf col = 0 Then
 					If row = GetFirstBp2Visible(calibIndex, objectIndex) Then
 						Dim Scmm = OGG.riga(rigaIndex).Scaling
-						Dim f1 = CType(OGG, CalneZa.OggettoDescrittoreClass).BytesSingolaVar
-						Dim fBitLenght = CType(OGG, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
-						Dim Sign = CType(OGG, CalneZa.OggettoDescrittoreClass).Signed
-						Dim Float = CType(OGG, CalneZa.OggettoDescrittoreClass).FloatValue
+						Dim f1 = OGG.BytesSingolaVar
+						Dim fBitLenght = OGG.lunghezza_in_bytes.QBit
+						Dim Sign = OGG.Signed
+						Dim Float = OGG.FloatValue
 						Dim num_elementi2 As ULong = 0
 						Dim num_elementi3 As ULong = 0
 						CalneZa.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
@@ -363,7 +363,7 @@ Partial Module CalibrationGridHelper
 			Case Else
 				Dim formato As String = OGG.riga(rigaIndex).Format
 				' With virtual breakpoints, every row except 2 is shown as a whole number.
-				If CType(OGG, CalneZa.OggettoDescrittoreClass).BpVirtuali And Not (rigaIndex = 2) Then formato = "0"
+				If OGG.BpVirtuali And Not (rigaIndex = 2) Then formato = "0"
 				CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, FORMATTA_VALORE(value, formato), "")
 		End Select
 		OGG = Nothing
@@ -389,20 +389,20 @@ Partial Module CalibrationGridHelper
 		Dim b1 As Byte, b0 As Byte
 		ReadObjectBytes = False
 		Dim i As Integer, j As Integer, start As Integer, finish As Integer, inc As Integer
-		If (CType(oggetto, CalneZa.OggettoDescrittoreClass).tipo = 9) Then
+		If (oggetto.tipo = 9) Then
 			If Not ReadValueFromBytes(calibIndex, address, b0) Then Exit Function
 			' A bit field that runs past bit 7 spans two bytes. For example, start bit 6 with
 			' length 4 reaches bit 9, so the next address is read as well.
-			If (CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit) > 8 Then
+			If (oggetto.byte_inizio.QBit + oggetto.lunghezza_in_bytes.QBit) > 8 Then
 				If Not ReadValueFromBytes(calibIndex, address + 1, b1) Then Exit Function
 			Else
 				b1 = 0
 			End If
 			' Only buffer(0) is written for a bit field. The rest of the buffer is left as it was.
-			buffer(0) = valore_dei_bit_integer(b0, b1, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit - 1, Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB)
+			buffer(0) = valore_dei_bit_integer(b0, b1, oggetto.byte_inizio.QBit, oggetto.byte_inizio.QBit + oggetto.lunghezza_in_bytes.QBit - 1, Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB)
 		Else
 
-			Dim byteCount As Integer = CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar)
+			Dim byteCount As Integer = CalneZa.MathModule.LimitaIntegerA(4, oggetto.BytesSingolaVar)
 			' Single-byte values need no byte order. Wider values are placed by the device's
 			' LSBMSB setting.
 			Select Case byteCount

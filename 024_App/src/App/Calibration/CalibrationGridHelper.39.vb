@@ -236,14 +236,14 @@ Namespace App.Calibration
 
         Public Function FormatUnitSuffix(ByVal AppoggioEdt As OggettoDescrittoreClass) As String
 
-            If CType(AppoggioEdt, OggettoDescrittoreClass).Unita = "" Then
+            If AppoggioEdt.Unita = "" Then
 
                 FormatUnitSuffix = ""
 
             Else
 
                 ' A unit "V" gives " [V]". An empty unit adds nothing.
-                FormatUnitSuffix = " [" & CType(AppoggioEdt, OggettoDescrittoreClass).Unita & "]"
+                FormatUnitSuffix = " [" & AppoggioEdt.Unita & "]"
 
             End If
 
@@ -449,9 +449,9 @@ Namespace App.Calibration
 
             ' For an empty groupList UBound is -1, so the loop does not run and the result is
             ' False.
-            Dim indice As Integer = UBound(CType(oggetto_descrittore, OggettoDescrittoreClass).groupList, 1)
+            Dim indice As Integer = UBound(oggetto_descrittore.groupList, 1)
             For i As Integer = 0 To indice
-                Dim app_gruppo As String = CType(oggetto_descrittore, OggettoDescrittoreClass).groupList(i)
+                Dim app_gruppo As String = oggetto_descrittore.groupList(i)
                 If Not app_gruppo Is Nothing Then
                     If app_gruppo <> "" Then
                         Dim num_gruppi As Integer = CalibrationGlobals.Calibrations(IdTabMdi).num_gruppi

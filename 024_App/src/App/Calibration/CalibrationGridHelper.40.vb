@@ -637,7 +637,7 @@ Partial Friend Module CalibrationGridHelper
                             Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp1SharedAxes_Index)
                             ' An array belongs here when its linked axis object has the same
                             ' FactoryName as object m. Matching is by name, not by index.
-                            If CType(z_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
+                            If z_.FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
                                 new_test_arr = New DevComponents.Tree.Node
                                 new_test_arr.DragDropEnabled = False
 
@@ -655,7 +655,7 @@ Partial Friend Module CalibrationGridHelper
                         Case 63, 65, 68
 
                             Dim z_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp1SharedAxes_Index)
-                            If CType(z_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
+                            If z_.FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
                                 new_test_arr = New DevComponents.Tree.Node
                                 new_test_arr.DragDropEnabled = False
 
@@ -676,7 +676,7 @@ Partial Friend Module CalibrationGridHelper
                             ' An array whose two axes both resolve to m's FactoryName is therefore
                             ' listed twice.
                             Dim z1_ As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(i).Bp2SharedAxes_Index)
-                            If CType(z1_, CalneZa.OggettoDescrittoreClass).FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
+                            If z1_.FactoryName = CType(CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), CalneZa.OggettoDescrittoreClass), CalneZa.OggettoDescrittoreClass).FactoryName Then
                                 new_test_arr = New DevComponents.Tree.Node
                                 new_test_arr.DragDropEnabled = False
 

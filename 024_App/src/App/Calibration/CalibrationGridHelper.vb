@@ -36,7 +36,7 @@ Partial Module CalibrationGridHelper
             ' Bytes come from consecutive addresses starting at byte_inizio.QByte. values must
             ' hold at least count entries.
             value = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, _
-                CType(descriptor, OggettoDescrittoreClass).byte_inizio.QByte + i, CType(descriptor, OggettoDescrittoreClass).GiaLetto, reload, ok, _
+                descriptor.byte_inizio.QByte + i, descriptor.GiaLetto, reload, ok, _
                                table)
 
             If ok = False Then
@@ -47,7 +47,7 @@ Partial Module CalibrationGridHelper
         Next
         ' GiaLetto is set only after every byte has been read. A failed read returns earlier and
         ' leaves it unchanged.
-        CType(descriptor, OggettoDescrittoreClass).GiaLetto = True
+        descriptor.GiaLetto = True
         Return True
 
     End Function
@@ -70,7 +70,7 @@ Partial Module CalibrationGridHelper
         Dim ok As Boolean
         Dim byteCount As Integer
 
-        byteCount = LimitaIntegerA(4, CType(descriptor, OggettoDescrittoreClass).BytesSingolaVar)
+        byteCount = LimitaIntegerA(4, descriptor.BytesSingolaVar)
 
         Select Case byteCount
             Case 1
@@ -103,7 +103,7 @@ Partial Module CalibrationGridHelper
         offset = -1
         For i = first To last Step direction
             offset += 1
-            byteValue = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, address + offset, CType(descriptor, OggettoDescrittoreClass).GiaLetto, reload, ok, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based)
+            byteValue = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, address + offset, descriptor.GiaLetto, reload, ok, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based)
 
             ' On the first failed read this returns False and leaves result as it was.
             If ok = False Then
@@ -231,17 +231,17 @@ Partial Module CalibrationGridHelper
         'il carattere ; disturbava nella visualizzazione dell'albero:
         'sostituisco il carattere ; con la virgola
 
-        node.Cells(0).Text = Replace(CType(descriptor, OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
+        node.Cells(0).Text = Replace(descriptor.DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
 
-        node.Cells(1).Text = EllipsisIfNotEmpty(CType(descriptor, OggettoDescrittoreClass).Notes)
+        node.Cells(1).Text = EllipsisIfNotEmpty(descriptor.Notes)
 
         node.Cells(2).Text = typeLabel
         ' The cdata cell holds the object index as text. It is the hidden column that ties a row
         ' back to OGGETTI_ARRAY.
         node.Cells(3).Text = CStr(objectIndex).Trim
-        node.Cells(4).Text = Replace(CType(descriptor, OggettoDescrittoreClass).Unita, ";", ",")
+        node.Cells(4).Text = Replace(descriptor.Unita, ";", ",")
         ' Descriptions and display identifiers are indexed by LanguageId + 1.
-        node.Cells(5).Text = Replace(CType(descriptor, OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
+        node.Cells(5).Text = Replace(descriptor.DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
 
 
         ' The comparison cell starts empty for every new row.

@@ -277,15 +277,15 @@ Partial Module ComparisonHelpers
     ''' and both objects must cast to OggettoDescrittoreClass.
     ''' </summary>
     Function AreObjectDescriptorsEqual(ByVal o1 As OggettoDescrittoreClass, ByVal o2 As OggettoDescrittoreClass) As Boolean
-        Return CStr(CType(o1, OggettoDescrittoreClass).FactoryName) = CStr(CType(o2, OggettoDescrittoreClass).FactoryName) And _
-                CType(o1, OggettoDescrittoreClass).tipo = CType(o2, OggettoDescrittoreClass).tipo And _
-                CType(o1, OggettoDescrittoreClass).tipondim = CType(o2, OggettoDescrittoreClass).tipondim And _
-                CType(o1, OggettoDescrittoreClass).tipoBP = CType(o2, OggettoDescrittoreClass).tipoBP And _
-                CType(o1, OggettoDescrittoreClass).ThreeD_type = CType(o2, OggettoDescrittoreClass).ThreeD_type And _
-                 CType(o1, OggettoDescrittoreClass).lunghezza_in_bytes.QByte = CType(o2, OggettoDescrittoreClass).lunghezza_in_bytes.QByte And _
-                 CType(o1, OggettoDescrittoreClass).lunghezza_in_bytes.QBit = CType(o2, OggettoDescrittoreClass).lunghezza_in_bytes.QBit And _
-                  CType(o1, OggettoDescrittoreClass).BytesSingolaVar = CType(o2, OggettoDescrittoreClass).BytesSingolaVar And _
-                 CType(o1, OggettoDescrittoreClass).Signed = CType(o2, OggettoDescrittoreClass).Signed
+        Return CStr(o1.FactoryName) = CStr(o2.FactoryName) And _
+                o1.tipo = o2.tipo And _
+                o1.tipondim = o2.tipondim And _
+                o1.tipoBP = o2.tipoBP And _
+                o1.ThreeD_type = o2.ThreeD_type And _
+                 o1.lunghezza_in_bytes.QByte = o2.lunghezza_in_bytes.QByte And _
+                 o1.lunghezza_in_bytes.QBit = o2.lunghezza_in_bytes.QBit And _
+                  o1.BytesSingolaVar = o2.BytesSingolaVar And _
+                 o1.Signed = o2.Signed
 
 
     End Function
@@ -301,24 +301,24 @@ Partial Module ComparisonHelpers
         ' Both arrays have QByte + 1 elements and are used from index 1, leaving index 0 unused.
         ' The destination array is also sized from the source length, which relies on compatible
         ' objects having equal length.
-        Dim memory_array_0based_source(CType(o_Source, OggettoDescrittoreClass).lunghezza_in_bytes.QByte) As Byte
-        Dim memory_array_0based_dest(CType(o_Source, OggettoDescrittoreClass).lunghezza_in_bytes.QByte) As Byte
+        Dim memory_array_0based_source(o_Source.lunghezza_in_bytes.QByte) As Byte
+        Dim memory_array_0based_dest(o_Source.lunghezza_in_bytes.QByte) As Byte
 
         ' A TabelType 0 table is only updated in memory. There is no device write and no change
         ' record, and the function returns False.
         If CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.TabelType = 0 Then
             CopyObjectBytes(chartSourceAssignedIndexValue, chartDestinationAssignedIndexValue, o_Source, o_Dest, number_selected_object_source, number_selected_object_dest, memory_array_0based_dest, memory_array_0based_source, 1)
 
-            For j As Integer = 0 To CType(o_Source, OggettoDescrittoreClass).lunghezza_in_bytes.QByte - 1
+            For j As Integer = 0 To o_Source.lunghezza_in_bytes.QByte - 1
                 ' The source array is 1-based and the table is 0-based, so table byte byte_inizio
                 ' + j takes source byte j + 1.
-                CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).Tabella_array_0based(CType(o_Dest, OggettoDescrittoreClass).byte_inizio.QByte + j) = memory_array_0based_source(j + 1)
+                CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).Tabella_array_0based(o_Dest.byte_inizio.QByte + j) = memory_array_0based_source(j + 1)
 
             Next j
         Else
             ' Zero-length objects are skipped, so nothing is written or recorded for them, and the
             ' function returns False.
-            If CType(o_Source, OggettoDescrittoreClass).lunghezza_in_bytes.QByte > 0 Then
+            If o_Source.lunghezza_in_bytes.QByte > 0 Then
                 CopyObjectBytes(chartSourceAssignedIndexValue, chartDestinationAssignedIndexValue, o_Source, o_Dest, number_selected_object_source, number_selected_object_dest, memory_array_0based_dest, memory_array_0based_source, 1)
                 Dim first_different As Integer = 0, last_different As Integer = 0
 
@@ -326,7 +326,7 @@ Partial Module ComparisonHelpers
                 ' The whole span between them is written, including any unchanged bytes inside it.
                 ' Example: a length of 8 with bytes 3 and 6 different gives first 3, last 6, an
                 ' offset of 2 and 4 bytes to write.
-                For j As Integer = 1 To CType(o_Source, OggettoDescrittoreClass).lunghezza_in_bytes.QByte
+                For j As Integer = 1 To o_Source.lunghezza_in_bytes.QByte
                     If memory_array_0based_source(j) <> memory_array_0based_dest(j) Then
                         If first_different = 0 Then
                             first_different = j
@@ -354,7 +354,7 @@ Partial Module ComparisonHelpers
                     Dim dummyarrayvalue((n_bytes_to_be_saved)) As Byte
 
                     For j As Integer = first_different To last_different
-                        FileCopyStepChangedBufferValue(original_len + j - first_different).offset = CType(o_Dest, OggettoDescrittoreClass).byte_inizio.QByte + j - 1
+                        FileCopyStepChangedBufferValue(original_len + j - first_different).offset = o_Dest.byte_inizio.QByte + j - 1
                         FileCopyStepChangedBufferValue(original_len + j - first_different).valueBefore = memory_array_0based_dest(j)
                         dummyarrayvalue(j - first_different + 1) = memory_array_0based_source(j)
                     Next j
@@ -365,7 +365,7 @@ Partial Module ComparisonHelpers
                     ' example above, with the object at table byte 100, table bytes 102 to 105 are
                     ' written. The delay flag is true only when DD_ByteUpdateDelay is positive.
                     ' The write result becomes the return value.
-                    CercaOggettoCorrispondente_e_Transfer = mancfile.ScritturaMemoriaAPagine(Nothing, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue() + CType(o_Dest, OggettoDescrittoreClass).byte_inizio.QByte + abs_byte_to_be_saved, ULong), CULng(n_bytes_to_be_saved), dummyarrayvalue, CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_ByteUpdateDelay > 0, Boolean), CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_ByteUpdateDelay, Double), CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_PageSize, "", Tracking_lo_As_Int1_hi_As_Int2Value, Iteration_numberValue, FileCopyStepChangedBufferValue, FileCopyPositionInBufferInSDValue)
+                    CercaOggettoCorrispondente_e_Transfer = mancfile.ScritturaMemoriaAPagine(Nothing, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue() + o_Dest.byte_inizio.QByte + abs_byte_to_be_saved, ULong), CULng(n_bytes_to_be_saved), dummyarrayvalue, CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_ByteUpdateDelay > 0, Boolean), CType(CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_ByteUpdateDelay, Double), CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).BasicCalibrationInfo.DD_PageSize, "", Tracking_lo_As_Int1_hi_As_Int2Value, Iteration_numberValue, FileCopyStepChangedBufferValue, FileCopyPositionInBufferInSDValue)
                     ' This advances by the same n as the buffer grew, so it stays equal to the
                     ' number of records added so far, whatever the write returned.
                     FileCopyPositionInBufferInSDValue += n_bytes_to_be_saved
