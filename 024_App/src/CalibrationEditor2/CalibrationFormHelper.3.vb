@@ -18,7 +18,7 @@ Partial Module CalibrationFormHelper
 
             ' The chart label and marker cleanup runs only for objects with StripRC > 0.
             ' SymbolClearingStatus makes it run once until something else resets the flag.
-            If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC > 0 Then
+            If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC > 0 Then
                 If Not CalibrationGlobals.Calibrations(NumeroStrumento).SymbolClearingStatus Then
                     CalibrationGlobals.Calibrations(NumeroStrumento).SymbolClearingStatus = True
                     CalibrationGlobals.Calibrations(NumeroStrumento).LastDatoX_Graph(ChartAnimation.ChannelAnimator.ResolveAxisSlot(NumeroStrumento, indice_oggetto)) = "no"
@@ -88,15 +88,15 @@ Partial Module CalibrationFormHelper
             Case "BUTTON15"
                 'One curve
 
-                If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).OneCurve Then
+                If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).OneCurve Then
 
-                    DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).OneCurve = False
+                    CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).OneCurve = False
 
                     ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(NumeroStrumento).MenuStrip2d.Items("BUTTON15"))
 
                 Else
 
-                    DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).OneCurve = True
+                    CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).OneCurve = True
 
                     ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(NumeroStrumento).MenuStrip2d.Items("BUTTON15"))
                 End If
@@ -140,7 +140,7 @@ Partial Module CalibrationFormHelper
             Case "BUTTON18"
 
                 'Shift Down sopra - con controllo estremi
-                If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 2 Or DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 1 Then
+                If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 2 Or CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 1 Then
 
                     ' Indexes are 1-based. Here BP2 stays within 1..Bp1Count and BP1 within
                     ' 1..Bp2Count, so each move stops at the grid edge.
@@ -173,9 +173,9 @@ Partial Module CalibrationFormHelper
 
             Case "BUTTON19"
                 'Shift Down sotto - con controllo estremi
-                If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 2 Or DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 1 Then
+                If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 2 Or CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 1 Then
 
-                    If BP2 < DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp1Count Then
+                    If BP2 < CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp1Count Then
 
                         CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, BP1, BP2 + 1)
                         If Not CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp1IsDisplayed(BP2) Then
@@ -186,7 +186,7 @@ Partial Module CalibrationFormHelper
 
                 Else
 
-                    If BP1 < DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp2Count Then
+                    If BP1 < CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp2Count Then
 
                         CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, BP1 + 1, BP2)
                         If Not CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp2IsDisplayed(BP1) Then
@@ -201,7 +201,7 @@ Partial Module CalibrationFormHelper
             Case "BUTTON16"
 
                 ' With StripRC 2, left/right moves change BP1. Any other StripRC value moves BP2.
-                If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 2 Then
+                If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 2 Then
 
                     'Shift Right
                     If BP1 > 1 Then
@@ -230,10 +230,10 @@ Partial Module CalibrationFormHelper
 
             Case "BUTTON17"
 
-                If DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).StripRC = 2 Then
+                If CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).StripRC = 2 Then
 
                     'Shift Left
-                    If BP1 < DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp2Count Then
+                    If BP1 < CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp2Count Then
 
                         CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, BP1 + 1, BP2)
                         If Not CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp2IsDisplayed(BP1) Then
@@ -245,7 +245,7 @@ Partial Module CalibrationFormHelper
                 Else
 
                     'Shift Left
-                    If BP2 < DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp1Count Then
+                    If BP2 < CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp1Count Then
 
                         CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, BP1, BP2 + 1)
                         If Not CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp1IsDisplayed(BP2) Then
@@ -277,14 +277,14 @@ Partial Module CalibrationFormHelper
         Dim S1 As Int16 = 0
         Dim S2 As Int16 = 0
 
-        For [iS] = 1 To DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp1Count - 1
+        For [iS] = 1 To CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp1Count - 1
 
             If CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp1IsVisible([iS]) Then
                 S1 += 1
             End If
         Next
 
-        For [iS] = 1 To DirectCast(CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).Bp2Count - 1
+        For [iS] = 1 To CalibrationGlobals.Calibrations(NumeroStrumento).OGGETTI_ARRAY(indice_oggetto).Bp2Count - 1
 
             If CalibrationGlobals.CalibrationMenus(NumeroStrumento).Grid_Filter.GetBp2IsVisible([iS]) Then
                 S2 += 1

@@ -67,8 +67,8 @@ Partial Module CalibrationGridHelper
         End If
 
         ' 9/07/2012
-        Dim tipo_dato As Integer = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).tipo
-        Dim ndim As Byte = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).tipondim
+        Dim tipo_dato As Integer = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).tipo
+        Dim ndim As Byte = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).tipondim
 
         Calibrations(calIndex).Dentro_Grid_EnterCell = True
 
@@ -79,7 +79,7 @@ Partial Module CalibrationGridHelper
         UpdateGridPanelVisibility(calIndex, objectIndex)
 
         ' 23/08/2012
-        If DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).AsseCondiviso = True Then
+        If Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).AsseCondiviso = True Then
             ' For a shared axis, the top row of LayOutVettore is always collapsed.
             SetBp3dPanel(calIndex, False, "", "")
 
@@ -94,7 +94,7 @@ Partial Module CalibrationGridHelper
 
             ' The 25-pixel top row is shown only for arrays with shared axes. The panel is reset
             ' on every entry, whatever the array kind.
-            If DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).ArrayConAssiCondivisi = True Then
+            If Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).ArrayConAssiCondivisi = True Then
                 CalibrationMenus(calIndex).LayOutVettore.RowStyles(0).Height = 25
             Else
                 CalibrationMenus(calIndex).LayOutVettore.RowStyles(0).Height = 0
@@ -245,7 +245,7 @@ Partial Module CalibrationGridHelper
                 ' its Scaling, MinEdit, MaxEdit and Format. This call stays ahead of
                 ' LoadIncrementControls, which copies the object's increment values into the
                 ' controls.
-                DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).CalcolaParametriBasePerModifiche(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx).Scaling, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).MinEdit, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).MaxEdit, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).Format)
+                Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).CalcolaParametriBasePerModifiche(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx).Scaling, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).MinEdit, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).MaxEdit, DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).riga(myidx), RigaClass).Format)
 
                 ' inserito qua il codice seguente per risolvere baco 
                 ' background non impostato correttamente dopo spostamento con alert vettoriale 
@@ -264,31 +264,31 @@ Partial Module CalibrationGridHelper
     Sub LoadIncrementControls(calIndex As Integer, objectIndex As Integer)
         ' The absolute and percent checkboxes are always set opposite each other from
         ' PercentChange.
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsCheckBox.Checked = Not DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).PercentChange
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercCheckBox.Checked = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).PercentChange
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsIncDI.Value = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngBase
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsIncDI.Increment = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngMinimo
+        CalibrationMenus(calIndex).AbsCheckBox.Checked = Not Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).PercentChange
+        CalibrationMenus(calIndex).PercCheckBox.Checked = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).PercentChange
+        CalibrationMenus(calIndex).AbsIncDI.Value = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngBase
+        CalibrationMenus(calIndex).AbsIncDI.Increment = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngMinimo
         ' The minimum is the minimum increment, so the spinner cannot step below one increment.
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsIncDI.MinValue = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngMinimo
+        CalibrationMenus(calIndex).AbsIncDI.MinValue = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngMinimo
         ' "0.####" shows up to four decimals with no trailing zeros, for example 1.5 as "1.5" and
         ' 2 as "2".
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsIncDI.DisplayFormat = "0.####"
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsShiftIncDI.Value = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngShift
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsShiftIncDI.Increment = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngMinimo
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsShiftIncDI.MinValue = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoIngMinimo
-        DirectCast(CalibrationMenus(calIndex), CalibC).AbsShiftIncDI.DisplayFormat = "0.####"
+        CalibrationMenus(calIndex).AbsIncDI.DisplayFormat = "0.####"
+        CalibrationMenus(calIndex).AbsShiftIncDI.Value = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngShift
+        CalibrationMenus(calIndex).AbsShiftIncDI.Increment = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngMinimo
+        CalibrationMenus(calIndex).AbsShiftIncDI.MinValue = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoIngMinimo
+        CalibrationMenus(calIndex).AbsShiftIncDI.DisplayFormat = "0.####"
 
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercDI.Value = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercBase
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercDI.Increment = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercMinimo
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercDI.MinValue = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercMinimo
+        CalibrationMenus(calIndex).PercDI.Value = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercBase
+        CalibrationMenus(calIndex).PercDI.Increment = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercMinimo
+        CalibrationMenus(calIndex).PercDI.MinValue = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercMinimo
         ' Percent increments are capped at 100.
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercDI.MaxValue = 100
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercDI.DisplayFormat = "0.####"
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercShiftDI.Value = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercShift
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercShiftDI.Increment = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercMinimo
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercShiftDI.MinValue = DirectCast(Calibrations(calIndex).OGGETTI_ARRAY(objectIndex), OggettoDescrittoreClass).IncrementoPercMinimo
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercShiftDI.MaxValue = 100
-        DirectCast(CalibrationMenus(calIndex), CalibC).PercShiftDI.DisplayFormat = "0.####"
+        CalibrationMenus(calIndex).PercDI.MaxValue = 100
+        CalibrationMenus(calIndex).PercDI.DisplayFormat = "0.####"
+        CalibrationMenus(calIndex).PercShiftDI.Value = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercShift
+        CalibrationMenus(calIndex).PercShiftDI.Increment = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercMinimo
+        CalibrationMenus(calIndex).PercShiftDI.MinValue = Calibrations(calIndex).OGGETTI_ARRAY(objectIndex).IncrementoPercMinimo
+        CalibrationMenus(calIndex).PercShiftDI.MaxValue = 100
+        CalibrationMenus(calIndex).PercShiftDI.DisplayFormat = "0.####"
     End Sub
 
     ''' <summary>

@@ -176,12 +176,12 @@ Namespace App.Calibration
             ' OGGETTI_ARRAY is walked from index 1 up to num_oggetti inclusive; index 0 is never
             ' visited.
             While obi <= num_oggetti
-                tipo = DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).tipo
+                tipo = AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi).tipo
                 Select Case tipo
                     Case 1
                         ' Only type 1 objects whose FactoryName is among the formula variables are
                         ' read; other entries keep whatever RicavaVariabiliFormule stored.
-                        If DictionaryOfCalibrationValues IsNot Nothing AndAlso DictionaryOfCalibrationValues.ContainsKey(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName) Then
+                        If DictionaryOfCalibrationValues IsNot Nothing AndAlso DictionaryOfCalibrationValues.ContainsKey(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi).FactoryName) Then
                             ' The upper bound 3 gives four bytes, indices 0 to 3, which is exactly
                             ' what BitConverter.ToSingle and BitConverter.ToUInt32 read from
                             ' offset 0.
@@ -194,7 +194,7 @@ Namespace App.Calibration
                                     ' width goes through the integer path.
                                     Dim Valore As Single = BitConverter.ToSingle(ValoreDaTabellaAByte, 0)
                                     Dim ValoreEng As Double = .riga(2).Scaling.IngOrigToScaledIng_X_Single(Valore)
-                                    DictionaryOfCalibrationValues(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName).Value = ValoreEng
+                                    DictionaryOfCalibrationValues(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi).FactoryName).Value = ValoreEng
                                 Else
                                     Dim Valore As UInt32 = BitConverter.ToUInt32(ValoreDaTabellaAByte, 0)
                                     Dim ValoreEng As Double
@@ -209,7 +209,7 @@ Namespace App.Calibration
                                     End If
                                     ' The scaled engineering value is stored as is, so fractional
                                     ' and negative results are kept.
-                                    DictionaryOfCalibrationValues(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName).Value = ValoreEng
+                                    DictionaryOfCalibrationValues(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi).FactoryName).Value = ValoreEng
                                 End If
                             End With
                         End If
@@ -227,7 +227,7 @@ Namespace App.Calibration
                     ' Non-absolute rows are recalculated through their parent: only row 2 for the
                     ' first groups, rows 2 and 3 for the middle group, rows 2 to 4 for the last
                     ' group; rows marked Assoluto are skipped.
-                    Select Case DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).tipo
+                    Select Case AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi).tipo
                         Case 1, 9
                             If Not .riga(2).Assoluto Then
                                 ' Cambiato con Calcola_conv_da_padre in modo che tenga conto del Padre

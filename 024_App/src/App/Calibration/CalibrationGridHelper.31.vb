@@ -40,14 +40,14 @@ Partial Module CalibrationGridHelper
         If LoadObjectDescriptor(i_cal, i_oggetto) Then
             ' The shared table's descriptor is loaded only when this table's descriptor loaded and
             ' it names a shared axis.
-            If (DirectCast(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index > -1) Then
-                LoadObjectDescriptor(i_cal, DirectCast(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index)
+            If (AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).Bp1SharedAxes_Index > -1) Then
+                LoadObjectDescriptor(i_cal, AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).Bp1SharedAxes_Index)
             End If
         End If
 
         ' The axis row always comes from the table at Bp1SharedAxes_Index, not from the table
         ' being shown.
-        v_user_cal_class1 = AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(DirectCast(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index) '--- asse y
+        v_user_cal_class1 = AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).Bp1SharedAxes_Index) '--- asse y
 
         Dim NomeTab As String
 

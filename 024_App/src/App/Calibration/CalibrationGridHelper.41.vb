@@ -70,7 +70,7 @@ Partial Module CalibrationGridHelper
         End If
 
         ' Only objects with tipondim 1 or 2 are edited; any other value returns without change.
-        Select Case DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).tipondim
+        Select Case CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).tipondim
             Case 1, 2
                 'OK
             Case Else
@@ -125,7 +125,7 @@ Partial Module CalibrationGridHelper
                     ' 0x1000 + 0x20 = 0x1020, and lunghezza_in_bytes bytes are sent from there.
                     If CalibrationEditorModule.IsOnline And CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.TabelType = 1 Then
                         'ASSOLUTE: SCRIVO DIRETTAMENTE SULLA MAPPA
-                        SendCalibrationMessage(calibIndex, (CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).byte_inizio.QByte), DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).lunghezza_in_bytes.QByte)
+                        SendCalibrationMessage(calibIndex, (CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).byte_inizio.QByte), CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte)
                     End If
                 End If
                 ' ApplyObjectChange runs after either answer, once the editor reported a change.
@@ -178,13 +178,13 @@ Partial Module CalibrationGridHelper
             NrDimX = 0
             ' For a tipondim other than 1 or 2 both sizes stay 0, because this method does not
             ' filter object types as EditCalibrationObject does.
-            Select Case DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).tipondim
+            Select Case CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).tipondim
                 Case 1
                     NrDimY = 1
-                    NrDimX = DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).Bp1Count
+                    NrDimX = CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).Bp1Count
                 Case 2
-                    NrDimY = DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).Bp2Count
-                    NrDimX = DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).Bp1Count
+                    NrDimY = CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).Bp2Count
+                    NrDimX = CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).Bp1Count
             End Select
 
             ' Only the object currently selected in the grid starts at its first visible
@@ -227,8 +227,8 @@ Partial Module CalibrationGridHelper
                 CalibrationGlobals.SetTableModified(calibIndex, aVettoreCorrente)
                 If CalibrationEditorModule.IsOnline And CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.TabelType = 1 Then
                     'ASSOLUTE: SCRIVO DIRETTAMENTE SULLA MAPPA
-                    SendCalibrationMessage(calibIndex, CUInt(CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).byte_inizio.QByte), _
-                    DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), OggettoDescrittoreClass).lunghezza_in_bytes.QByte)
+                    SendCalibrationMessage(calibIndex, CUInt(CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).byte_inizio.QByte), _
+                    CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte)
                 End If
             End If
 
@@ -252,7 +252,7 @@ Partial Module CalibrationGridHelper
     Public Sub SelectPlacedNodes(ByVal calibIndex As Integer, ByVal objIndex As Integer, ByVal showNodes As Boolean)
         'cerco tutti i places relativi ad 1 oggetto e li mostro
         'evidentemente in questo caso dovrò avere caso mai + di un  device principale
-        For Each place As String In DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).Places
+        For Each place As String In CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).Places
             Dim node As DevComponents.AdvTree.Node = FindDeviceNode(calibIndex, place)
             ' Places with no matching node are skipped; for a match, the parent node's comparison
             ' columns are updated.
@@ -304,7 +304,7 @@ Partial Module CalibrationGridHelper
     Public Function IsEditableObjectType(ByVal calibIndex As Integer, ByVal objIndex As Integer) As Boolean
         ' The listed tipo codes cannot be edited; any other code, including one not listed here,
         ' counts as editable.
-        Select Case DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo
+        Select Case CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex).tipo
             Case 1, 6, 9, 12, 13, 14, 15, 16, 17, 18, 19, 20, _
             22, 23, 24, 25, 26, 27, 28, 29, 30
                 Return False

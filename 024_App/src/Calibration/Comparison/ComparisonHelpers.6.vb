@@ -144,9 +144,9 @@ Partial Module ComparisonHelpers
                             ' own row 1 settings, so both tables must hold an object at the same
                             ' object_index, but its layout may differ between them.
                             b2 = App.Calibration.CalibrationGridHelper.ReadSocket(i_Compare, AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), byte_array, _
-                             DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).byte_inizio.QByte)
+                             AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).byte_inizio.QByte)
                             hex_val1 = CalcolavaloreDaArray(byte_array)
-                            cnv2 = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Scaling.Bintoing_X(hex_val1, CType(DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).BytesSingolaVar, Integer), DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).Signed)
+                            cnv2 = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Scaling.Bintoing_X(hex_val1, CType(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).BytesSingolaVar, Integer), AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).Signed)
                             Dim fmt1 As String = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Format
                             stringa_tab2 = FORMATTA_VALORE(cnv2, fmt1)
 

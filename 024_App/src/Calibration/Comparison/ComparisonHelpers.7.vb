@@ -99,8 +99,8 @@ Partial Module ComparisonHelpers
                     End If
                 End If
                 If XXThereIsStringValue10 Then
-                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo > 0 Then
-                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo
+                    If CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object).tipo > 0 Then
+                        Select Case CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object).tipo
                             Case 12 To 20, 22 To 30
 
                                 ' A transfer needs three things: the lookup returns False, it
@@ -113,7 +113,7 @@ Partial Module ComparisonHelpers
 
                                             CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                                            CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object).GiaLetto = False
                                             resync_needed = True
                                         End If
                                     End If
@@ -121,7 +121,7 @@ Partial Module ComparisonHelpers
                             Case 1
                                 ' The dictionary is filled only when the source descriptor read
                                 ' succeeds.
-                                If IndipendeteList IsNot Nothing AndAlso IndipendeteList.ContainsKey(DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).FactoryName) Then
+                                If IndipendeteList IsNot Nothing AndAlso IndipendeteList.ContainsKey(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object).FactoryName) Then
                                     If Not CercaOggettoCorrispondente_e_Save_in_temp(chart_to_be_noticed, False, number_selected_object, dummy_number_selected_object) Then
                                         If dummy_number_selected_object > -1 Then
                                             If AreObjectsCompatible(chart_to_be_noticed, CalibrationGlobals.Calibrations(chart_to_be_noticed).finestra_confronto, number_selected_object, dummy_number_selected_object) Then
@@ -129,7 +129,7 @@ Partial Module ComparisonHelpers
 
                                                 CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                                DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                                                CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object).GiaLetto = False
                                                 resync_needed = True
                                             End If
                                         End If
@@ -200,8 +200,8 @@ Partial Module ComparisonHelpers
                     End If
                 End If
                 If XXThereIsStringValue11 Then
-                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo > 0 Then
-                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo
+                    If CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object).tipo > 0 Then
+                        Select Case CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object).tipo
                             Case 12 To 20, 22 To 30
                             Case Else
                                 If Not CercaOggettoCorrispondente_e_Save_in_temp(chart_to_be_noticed, False, number_selected_object, dummy_number_selected_object) Then
@@ -211,7 +211,7 @@ Partial Module ComparisonHelpers
 
                                             CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
+                                            CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object).GiaLetto = False
                                         End If
                                     End If
                                 End If
