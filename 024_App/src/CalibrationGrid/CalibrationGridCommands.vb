@@ -134,7 +134,7 @@ Namespace CalibrationGrid
                         ' flag is cleared only inside this If, after the edit.
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         ' EstraiDatiSelezione has just assigned NoBpValueChangeForNow from
                         ' CalibrationParams, so its Bp2Count and Bp1Count can be read here.
@@ -147,12 +147,12 @@ Namespace CalibrationGrid
                                AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj,
                                AppState.CalibEditors(controlInt32),
                                NoBpValueChangeForNow,
-                               VectorDisplayHost.stX5V8LEyS,
-                               VectorDisplayHost.Wa65p8uXcd,
-                               AppState.gP4xmEe9Es,
-                               AppState.RUix6iZXO9,
+                               VectorDisplayHost.MessagesTable,
+                               VectorDisplayHost.LanguageId,
+                               AppState.AppTitle,
+                               AppState.SessionData,
                                VectorDisplayHost.VectorDisplayService,
-                               AppState.BkVxqaX231,
+                               AppState.ModifiedBuffer,
                                bool_varCHANGE,
                                AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                CalibrationLoader.ByteOffsetLow,
@@ -181,7 +181,7 @@ Namespace CalibrationGrid
                             ' Runs only when Grid_key_filter returns True. On False, nothing is
                             ' read back and the vector is not refreshed.
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                              AppState.BkVxqaX231,
+                                              AppState.ModifiedBuffer,
                                               bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                             ' Also stores Indice_oggetto as MEMO_indice_oggetto_modificato, which
@@ -233,7 +233,7 @@ Namespace CalibrationGrid
 
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                               AppState.GridStates(controlInt32).Base,
@@ -242,12 +242,12 @@ Namespace CalibrationGrid
                               AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj,
                               AppState.CalibEditors(controlInt32),
                               NoBpValueChangeForNow,
-                              VectorDisplayHost.stX5V8LEyS,
-                              VectorDisplayHost.Wa65p8uXcd,
-                              AppState.gP4xmEe9Es,
-                              AppState.RUix6iZXO9,
+                              VectorDisplayHost.MessagesTable,
+                              VectorDisplayHost.LanguageId,
+                              AppState.AppTitle,
+                              AppState.SessionData,
                               VectorDisplayHost.VectorDisplayService,
-                              AppState.BkVxqaX231,
+                              AppState.ModifiedBuffer,
                               bool_varCHANGE,
                               AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                               CalibrationLoader.ByteOffsetLow,
@@ -270,7 +270,7 @@ Namespace CalibrationGrid
                                  AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                              AppState.BkVxqaX231,
+                                              AppState.ModifiedBuffer,
                                               bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                             AggiornaVettoreModificato(controlInt32, Indice_oggetto, True)
@@ -320,7 +320,7 @@ Namespace CalibrationGrid
 
                         AppState.GridStates(controlInt32).selchange_proibito = True
 
-                        Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                        Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                         VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                                AppState.GridStates(controlInt32).Base,
@@ -329,12 +329,12 @@ Namespace CalibrationGrid
                                AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj,
                                AppState.CalibEditors(controlInt32),
                                NoBpValueChangeForNow,
-                               VectorDisplayHost.stX5V8LEyS,
-                               VectorDisplayHost.Wa65p8uXcd,
-                               AppState.gP4xmEe9Es,
-                               AppState.RUix6iZXO9,
+                               VectorDisplayHost.MessagesTable,
+                               VectorDisplayHost.LanguageId,
+                               AppState.AppTitle,
+                               AppState.SessionData,
                                VectorDisplayHost.VectorDisplayService,
-                               AppState.BkVxqaX231,
+                               AppState.ModifiedBuffer,
                                bool_varCHANGE,
                                AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                CalibrationLoader.ByteOffsetLow,
@@ -367,7 +367,7 @@ Namespace CalibrationGrid
                                  AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
                             VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService,
-                                                   AppState.BkVxqaX231,
+                                                   AppState.ModifiedBuffer,
                                                    bool_varCHANGE,
                                                    AppState.GridStates(controlInt32).StepChangedBufferInfo)
                             AggiornaVettoreModificato(controlInt32, Indice_oggetto, True)
@@ -436,17 +436,17 @@ Namespace CalibrationGrid
 
                 Case "BUTTON07"
 
-                    CalibrationTreeBuilder.GJIZ08h8qS(controlInt32)
+                    CalibrationTreeBuilder.DeleteBreakpoint(controlInt32)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON05"
 
-                    CalibrationTreeBuilder.b0iZDQCWTC(controlInt32, False)
+                    CalibrationTreeBuilder.InterpolateBreakpointValues(controlInt32, False)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON06"
 
-                    CalibrationTreeBuilder.b0iZDQCWTC(controlInt32, True)
+                    CalibrationTreeBuilder.InterpolateBreakpointValues(controlInt32, True)
                     CalibrationLoader.UpdateToolbarButtons(controlInt32, AppState.GridStates(controlInt32).MEMO_indice_oggetto_modificato)
 
                 Case "BUTTON21"
@@ -475,7 +475,7 @@ Namespace CalibrationGrid
 #End Region
 
         ''' <summary>
-        ''' Flips EditPointEnabled. Mc61QgumF6 is applied to BUTTON201 when it is off and VRm16KCmxJ
+        ''' Flips EditPointEnabled. UncheckItem is applied to BUTTON201 when it is off and CheckItem
         ''' when it is on, as in SyncEditPointButton.
         ''' </summary>
         Public Sub ToggleEditPointButton(ByVal controlInt32 As Int32)
@@ -483,9 +483,9 @@ Namespace CalibrationGrid
             CalibrationLoader.EditPointEnabled = Not CalibrationLoader.EditPointEnabled
 
             If Not CalibrationLoader.EditPointEnabled Then
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
 
         End Sub
@@ -496,9 +496,9 @@ Namespace CalibrationGrid
         Public Sub SyncEditPointButton(ByVal controlInt32 As Int32)
 
             If Not CalibrationLoader.EditPointEnabled Then
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             Else
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON201"))
             End If
 
         End Sub
@@ -536,7 +536,7 @@ Namespace CalibrationGrid
                         CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Rows(Index_Riga - 1).Cells(0).Value = AppState.CalibEditors(controlInt32).Grid_Filter.GetBp1HeaderText(Index_Riga)
                     Next
 
-                    CalibrationLoader.sBPmbuin9o(controlInt32)
+                    CalibrationLoader.ResetColumnZeroHeaderHeight(controlInt32)
                     AppState.CalibEditors(controlInt32).Grid_layout.RowStyles(0).Height = 0
                     ' The column width scales with the font. Example: font size 8 gives 140 and
                     ' font size 10 gives 175.
@@ -609,7 +609,7 @@ Namespace CalibrationGrid
                         CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Rows(Index_Riga - 1).Cells(0).Value = AppState.CalibEditors(controlInt32).Grid_Filter.GetBp2HeaderText(Index_Riga)
                     Next
 
-                    CalibrationLoader.sBPmbuin9o(controlInt32)
+                    CalibrationLoader.ResetColumnZeroHeaderHeight(controlInt32)
                     AppState.CalibEditors(controlInt32).Grid_layout.RowStyles(0).Height = 0
                     AppState.CalibEditors(controlInt32).Grid_layout.ColumnStyles(0).Width = 140.0F * (CType(AppState.CalibEditors(controlInt32).BPGrid_Column0, DataGridView).Font.Size / 8.0F)
 
@@ -643,7 +643,7 @@ Namespace CalibrationGrid
                     If Not AppState.GridStates(controlInt32).SymbolClearingStatus Then
 
                         AppState.GridStates(controlInt32).SymbolClearingStatus = True
-                        AppState.GridStates(controlInt32).LastDatoX_Graph(RQj0mwCH3sEayKvF7V.pQEJlf2ktVCxSA5nxb.EcwPYIYaMi(controlInt32, Indice_oggetto)) = "no"
+                        AppState.GridStates(controlInt32).LastDatoX_Graph(ChartAnimation.ChannelAnimator.ResolveAxisSlot(controlInt32, Indice_oggetto)) = "no"
                         AppState.CalibEditors(controlInt32).StripGrafico.Labels(0).Text = ""
                         CType(AppState.CalibEditors(controlInt32).StripGrafico.Labels(0), Nevron.Chart.NContentPanel).Visible = False
 
@@ -663,7 +663,7 @@ Namespace CalibrationGrid
                 End If
 
                 CalibrationLoader.HighlightFoundCell(controlInt32, Indice_oggetto)
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
 
             Else
 
@@ -672,7 +672,7 @@ Namespace CalibrationGrid
                 AppState.GridStates(controlInt32).LastDatoX_Grid(2) = ""
                 AppState.GridStates(controlInt32).LastBp2_trovato = 0
                 AppState.GridStates(controlInt32).LastBp1_trovato = 0
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
 
             End If
 
@@ -701,17 +701,17 @@ Namespace CalibrationGrid
 
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve Then
                         AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve = False
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     Else
                         AppState.CalibrationParams(controlInt32, Indice_oggetto_corrente).OneCurve = True
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON15"))
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 Case "BUTTON32"
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON32"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BUTTON32"))
                     AppState.CalibEditors(controlInt32).ColoriGrafico2d()
 
                 ' BALH and BALV form a pair. Orientation.Horizontal stacks the grid and chart one
@@ -719,31 +719,31 @@ Namespace CalibrationGrid
                 ' by side and is stored as "1".
                 Case "BALH"
 
-                    VectorDisplayHost.SW555LxqZm = False
+                    VectorDisplayHost.Vertical2DAlignment = False
 
                     VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
                                 MessageBoxer.ColourSectionName,
                                 "Editor_2DChart_Alignment",
                                 "Vertical", "0", False, False)
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALV"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Horizontal
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 Case "BALV"
 
-                    VectorDisplayHost.SW555LxqZm = True
+                    VectorDisplayHost.Vertical2DAlignment = True
 
                     VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
                                MessageBoxer.ColourSectionName,
                                "Editor_2DChart_Alignment",
                                "Vertical", "1", False, False)
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).MenuStrip2d.Items("BALH"))
                     AppState.CalibEditors(controlInt32).SplitGridE2D.Orientation = Orientation.Vertical
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 ' StripRC 1 is set by RigaFuncCode, 2 by ColonnaFuncCode and 3 by
                 ' Bp1_P_BPFuncCode. BUTTON18 and BUTTON19 step along Bp1 for StripRC 1 or 2 and
@@ -779,8 +779,8 @@ Namespace CalibrationGrid
                         End If
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON19"
 
@@ -813,8 +813,8 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON16"
 
@@ -847,8 +847,8 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
                 Case "BUTTON17"
 
@@ -879,8 +879,8 @@ Namespace CalibrationGrid
 
                     End If
 
-                    ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                    FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                    ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                    Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
 
             End Select
 
@@ -996,11 +996,11 @@ Namespace CalibrationGrid
                         ' module exit at once on it.
                         AppState.GridStates(controlInt32).indice_oggetto = 0
 
-                        CalibrationTreeBuilder.VvNZgLsTPh(controlInt32, True, False)
+                        CalibrationTreeBuilder.ReviewObjectPlacement(controlInt32, True, False)
 
                         AppState.CalibEditors(controlInt32).Refresh()
 
-                        DeviceHelper.H3X9T2FCRN(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV)
+                        DeviceHelper.ResetTree(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV)
                         AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
 
                     End If
@@ -1032,7 +1032,7 @@ Namespace CalibrationGrid
 
                 CompareLogic.RefreshReferenceCompare(INTind_cal_TAB, True)
 
-                MemoryBlockReader.v3nJNYx6kU(INTind_cal_TAB, AppState.CalibEditors(INTind_cal_TAB).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
+                MemoryBlockReader.LoadNodeDescriptors(INTind_cal_TAB, AppState.CalibEditors(INTind_cal_TAB).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
 
                 If CalibrationLoader.IsVectorFlagSet(INTind_cal_TAB) Then
                     Return CaricaVettoreSelezionato(INTind_cal_TAB)
@@ -1160,7 +1160,7 @@ Namespace CalibrationGrid
 
                             AppState.GridStates(controlInt32).selchange_proibito = True
 
-                            Dim bool_varCHANGE As Boolean = AppState.w7VAOi6J0Y(controlInt32)
+                            Dim bool_varCHANGE As Boolean = AppState.GetOnlineState(controlInt32)
 
                             VectorDisplayHost.DataManager.InizializzaDati(controlInt32,
                                    AppState.GridStates(controlInt32).Base,
@@ -1169,12 +1169,12 @@ Namespace CalibrationGrid
                                    AppState.CalibEditors(controlInt32).CalibECTDevicesXMLClassObj,
                                    AppState.CalibEditors(controlInt32),
                                    NoBpValueChangeForNow,
-                                   VectorDisplayHost.stX5V8LEyS,
-                                   VectorDisplayHost.Wa65p8uXcd,
-                                   AppState.gP4xmEe9Es,
-                                   AppState.RUix6iZXO9,
+                                   VectorDisplayHost.MessagesTable,
+                                   VectorDisplayHost.LanguageId,
+                                   AppState.AppTitle,
+                                   AppState.SessionData,
                                    VectorDisplayHost.VectorDisplayService,
-                                   AppState.BkVxqaX231,
+                                   AppState.ModifiedBuffer,
                                    bool_varCHANGE,
                                    AppState.CalibEditors(controlInt32).servernodeslist(0).ECTCommObj.DevIDVAR(AppState.GridStates(controlInt32).Base.Devicename).LSBMSB,
                                    CalibrationLoader.ByteOffsetLow,
@@ -1197,7 +1197,7 @@ Namespace CalibrationGrid
                                    AppState.CalibEditors(controlInt32).correzione_percentuale_valore,
                                    AppState.CalibEditors(controlInt32).Valore_input_diretto) Then
 
-                                VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService, AppState.BkVxqaX231, bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
+                                VectorDisplayHost.DataManager.RecuperaDatiModificati(VectorDisplayHost.VectorDisplayService, AppState.ModifiedBuffer, bool_varCHANGE, AppState.GridStates(controlInt32).StepChangedBufferInfo)
 
                                 AggiornaVettoreModificato(controlInt32, Index_Original_Oggetto, True)
 
@@ -1696,7 +1696,7 @@ Namespace CalibrationGrid
                         ' come back empty are therefore not marked as changed.
                         If Not (StringReadEDITTED = StringaNotes) Then
                             AppState.GridStates(controlInt32).Notes = StringReadEDITTED
-                            AppState.kCfAetueNG(controlInt32, True)
+                            AppState.SetTableModified(controlInt32, True)
                         End If
 
                     Catch ex As Exception
@@ -1754,7 +1754,7 @@ Namespace CalibrationGrid
                 ' not turned into grid steps.
                 If Not MASKED_EDITOR And Not .Valore_input_diretto.Focused And Not .correzione_assoluta_valore.Focused And Not .correzione_percentuale_valore.Focused Then
 
-                    Dim timeNow As Long = AppShell.buW6ldHsO.Clock.TickCount
+                    Dim timeNow As Long = AppShell.Computer.Clock.TickCount
                     Dim MSECS_PER_STEP As Int32 = 500
 
                     Select Case Chiave
@@ -2058,7 +2058,7 @@ Namespace CalibrationGrid
         End Sub
 
         ''' <summary>
-        ''' Saves a loaded calibration. It passes True to THDtDWSY8P, where VerificaSalvataggio
+        ''' Saves a loaded calibration. It passes True to SendCalibrationCommand, where VerificaSalvataggio
         ''' passes False.
         ''' </summary>
         Public Sub SalvaCalibrazioneCorrente(ByVal index_tab_var As Int32)
@@ -2069,13 +2069,13 @@ Namespace CalibrationGrid
 
                 CalibrationLoader.ConfirmAndEditTable(AppShell.MainWindowHolder.frmMDI, index_tab_var, Indice_oggetto)
 
-                ' TabelType 0 prompts for a save and TabelType 1 goes through THDtDWSY8P. Other
+                ' TabelType 0 prompts for a save and TabelType 1 goes through SendCalibrationCommand. Other
                 ' types save nothing.
                 Select Case AppState.GridStates(index_tab_var).Base.TabelType
                     Case 0
                         CalibrationLoader.PromptSaveCalibration(index_tab_var, AppState.GridStates(index_tab_var).Base.TabelType)
                     Case 1
-                        CalibrationLoader.THDtDWSY8P(index_tab_var, True)
+                        CalibrationLoader.SendCalibrationCommand(index_tab_var, True)
                 End Select
 
             End If
@@ -2092,13 +2092,13 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
-                    ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                    ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
             Else
-                ' The 2D chart opens only when ChartViewService's QGyGP8YyAf returns True.
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ' The 2D chart opens only when ChartViewService's IsChartAreaVisible returns True.
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
                     Exit Sub
                 End If
             End If
@@ -2109,19 +2109,19 @@ Namespace CalibrationGrid
 
             If Not CalibrationLoader.Is2dViewVisible(controlInt32) Then
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
                 AppState.CalibEditors(controlInt32).SetToolbarItemVisibility(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"), False)
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2140,8 +2140,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
@@ -2159,26 +2159,26 @@ Namespace CalibrationGrid
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         Exit Sub
                     End If
                 Else
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     End If
                 End If
             Else
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                     Exit Sub
                 End If
             End If
 
-            ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+            ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
 
             If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = False
 
@@ -2188,11 +2188,11 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
@@ -2200,7 +2200,7 @@ Namespace CalibrationGrid
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2217,8 +2217,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
@@ -2233,26 +2233,26 @@ Namespace CalibrationGrid
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
                 If Not CalibrationLoader.IsGridVisible(controlInt32) Then
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2 Then
-                        ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     Else
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                         Exit Sub
                     End If
                 Else
                     If AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 2 Then
-                        ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                        ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
                         If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                     End If
                 End If
             Else
-                If Not ChartViewService.xpT9NlWNBotmyElaY3.QGyGP8YyAf(controlInt32) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                If Not ChartViewService.ChartModeManager.IsChartAreaVisible(controlInt32) Then
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
                     Exit Sub
                 End If
             End If
 
-            ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+            ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
 
             If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = False
 
@@ -2260,11 +2260,11 @@ Namespace CalibrationGrid
 
                 AppState.CalibrationParams(controlInt32, Indice_oggetto).StripRC = 3
 
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON11"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON12"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = True
 
@@ -2272,7 +2272,7 @@ Namespace CalibrationGrid
 
             Else
 
-                ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
+                ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON13"))
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
 
@@ -2289,8 +2289,8 @@ Namespace CalibrationGrid
             End If
 
             If CalibrationLoader.Is2dViewVisible(controlInt32) Then
-                ChartViewService.xpT9NlWNBotmyElaY3.iAYJ4yUXHS(controlInt32, MouseButtons.Left)
-                ChartViewService.xpT9NlWNBotmyElaY3.V12JlTm5Kc(controlInt32)
+                ChartViewService.ChartModeManager.ActivateChartTool(controlInt32, MouseButtons.Left)
+                ChartViewService.ChartModeManager.RedrawChart(controlInt32)
             End If
 
         End Sub
@@ -2314,14 +2314,14 @@ Namespace CalibrationGrid
             Else
 
                 If Not CercaBpRiferimentoHeaderGrid(controlInt32, Indice_oggetto) Then
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON14"))
                     Exit Sub
                 End If
 
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).TwoDChartIsVisible = False
                 If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).ThreeDChartIsVisible = True
 
-                FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.ReloadAndRefresh(controlInt32, True)
+                Chart3D.Chart3DModule.ReloadAndRefresh(controlInt32, True)
 
                 AppState.CalibEditors(controlInt32).SetToolbarItemVisibility(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"), False)
 
@@ -2345,13 +2345,13 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.IsGridVisible(controlInt32) And Not CalibrationLoader.Is2dViewVisible(controlInt32) And Not CalibrationLoader.Is3dViewVisible(controlInt32) Then
 
-                ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
             Else
 
                 If CalibrationLoader.IsGridVisible(controlInt32) Then
 
-                    ToolbarItemHelper.Mc61QgumF6(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                    ToolbarItemHelper.UncheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
                     CalibrationLoader.HighlightFoundCell(controlInt32, Indice_oggetto)
 
@@ -2366,7 +2366,7 @@ Namespace CalibrationGrid
 
                 Else
 
-                    ToolbarItemHelper.VRm16KCmxJ(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
+                    ToolbarItemHelper.CheckItem(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON10"))
 
                     If Not (Indice_oggetto < 0) Then AppState.CalibrationParams(controlInt32, Indice_oggetto).GridIsVisible = True
 
@@ -2418,11 +2418,11 @@ Namespace CalibrationGrid
                                                             AppState.GridStates(controlInt32).DIRTROVATA_EDITOR, False, False)
             End If
 
-            StatoMenu = AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled
+            StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
 
-            HookRunner.MkMAbyVoL4()
-            HookRunner.yToAKF6fXK()
-            CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
+            HookRunner.UpdateCalibrationMenus()
+            HookRunner.UpdateMainMenuState()
+            CalibrationCloser.StatusBarUpdater.UpdateServerIpStatus()
 
         End Sub
 
@@ -2455,9 +2455,9 @@ Namespace CalibrationGrid
                 CalibrationLoader.UpdateToolbarVisibility()
 
                 If AppState.CalibEditors(controlInt32).Parent IsNot Nothing Then
-                    ' When vWRZTsHdWr is 0, editors sit in the two panels of CalibSplitter;
+                    ' When CalibrationLayoutMode is 0, editors sit in the two panels of CalibSplitter;
                     ' otherwise they sit in CalibTab pages.
-                    If CalibrationEvents.AppState.vWRZTsHdWr = 0 Then
+                    If CalibrationEvents.AppState.CalibrationLayoutMode = 0 Then
                         If AppState.CalibEditors(controlInt32).Parent.Equals(AppShell.MainWindowHolder.frmMDI.CalibSplitter.Panel1) Then
 
                             AppShell.MainWindowHolder.frmMDI.CalibSplitter.Panel1.Controls.Clear()
@@ -2495,8 +2495,8 @@ Namespace CalibrationGrid
                 ' Recomputes the minimum width from the number of editors left open.
                 AggiornaDimensioneMinimaMDI()
 
-                If CalibrationEvents.AppState.vp8ZLCQGsB() = 0 And Not NonChiudereMDI Then
-                    VectorDisplayHost.lQt5JZpF4O()
+                If CalibrationEvents.AppState.CountLoadedEditorWindows() = 0 And Not NonChiudereMDI Then
+                    VectorDisplayHost.ShowStartPanel()
                 End If
 
                 VectorDisplayHost.SharedData.Salva_Settaggi(VectorDisplayHost.DeviceManager,
@@ -2506,12 +2506,12 @@ Namespace CalibrationGrid
                                                             AppState.GridStates(controlInt32).DIRTROVATA_EDITOR, False, False)
             End If
 
-            ' The menu is disabled while vqVsMvJ6Ux runs. Its earlier enabled state is then
+            ' The menu is disabled while ResetCommunication runs. Its earlier enabled state is then
             ' restored, not forced to True.
-            StatoMenu = AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled
-            AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = False
-            DeviceViewController.vqVsMvJ6Ux(controlInt32)
-            AppShell.MainWindowHolder.frmMDI.zDpBzI1TwJ().Enabled = StatoMenu
+            StatoMenu = AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled
+            AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = False
+            DeviceViewController.ResetCommunication(controlInt32)
+            AppShell.MainWindowHolder.frmMDI.SideMenuShortCut().Enabled = StatoMenu
 
             ' A cancelled close keeps the editor's communication objects and the server open.
             If Annulla Then Exit Sub
@@ -2561,9 +2561,9 @@ Namespace CalibrationGrid
         ''' </summary>
         Public Sub AggiornaTuttiGliEditor()
 
-            HookRunner.MkMAbyVoL4()
-            HookRunner.yToAKF6fXK()
-            CalibrationCloser.KoJWG9bGJCjf2qgtYH.mPlPdL0Uuq()
+            HookRunner.UpdateCalibrationMenus()
+            HookRunner.UpdateMainMenuState()
+            CalibrationCloser.StatusBarUpdater.UpdateServerIpStatus()
 
             For Index_Tab As Int32 = 0 To UBound(AppState.GridStates, 1)
                 If AppState.GridStates(Index_Tab).FormLoaded Then
@@ -2595,21 +2595,21 @@ Namespace CalibrationGrid
                     Case 0
                         CalibrationLoader.PromptSaveCalibration(controlInt32, AppState.GridStates(controlInt32).Base.TabelType)
                     Case 1
-                        CalibrationLoader.THDtDWSY8P(controlInt32, False)
+                        CalibrationLoader.SendCalibrationCommand(controlInt32, False)
                 End Select
 
                 ' Cleared after either branch, so the tab is no longer counted as modified once
                 ' this routine has run.
                 AppState.GridStates(controlInt32).StatoDatiModificati = False
 
-                CalibrationEvents.AppState.aydZXIhZNQ(controlInt32)
+                CalibrationEvents.AppState.SaveWindowDisplaySettings(controlInt32)
 
                 CalibrationLoader.HideDataViews(controlInt32)
 
                 CalibrationLoader.IsAscending = True
                 CalibrationLoader.IsAscending = False
 
-                TableSession.q2uQdNu7bm(controlInt32)
+                TableSession.ResetCalibrationView(controlInt32)
 
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
@@ -2639,8 +2639,8 @@ Namespace CalibrationGrid
 
             Dim VettoreValido As Boolean = CalibrationLoader.IsVectorFlagSet(controlInt32)
 
-            CalibrationTreeBuilder.kLEZFe0A5f(controlInt32, Indice_oggetto, VettoreValido, False)
-            CalibrationTreeBuilder.JAEZwj8rng(controlInt32, Indice_oggetto, VettoreValido, False)
+            CalibrationTreeBuilder.RebuildSortedGrid(controlInt32, Indice_oggetto, VettoreValido, False)
+            CalibrationTreeBuilder.UpdateBreakpointVisibility(controlInt32, Indice_oggetto, VettoreValido, False)
 
             If VettoreValido Then
 
@@ -2654,8 +2654,8 @@ Namespace CalibrationGrid
                 AppState.GridStates(controlInt32).LastDatoX_Grid(2) = ""
 
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
                 CalibrationLoader.UpdateCorrectionValues(controlInt32)
 
@@ -2754,7 +2754,7 @@ Namespace CalibrationGrid
             AppState.CalibEditors(controlInt32).Grid_Filter.SetCurrentCellCoordinates(Indice_oggetto, 1, 1)
 
             CalibrationLoader.NormalizeGridCells(controlInt32)
-            CalibrationTreeBuilder.JAEZwj8rng(controlInt32, Indice_oggetto, True, False)
+            CalibrationTreeBuilder.UpdateBreakpointVisibility(controlInt32, Indice_oggetto, True, False)
             CalibrationLoader.ApplyViewVisibility(controlInt32, Indice_oggetto)
             CalibrationLoader.SetSelectionSilently(controlInt32)
 
@@ -2768,8 +2768,8 @@ Namespace CalibrationGrid
 
             If CalibrationLoader.IsVectorFlagSet(controlInt32) Then
                 CalibrationLoader.UpdateSelectionView(controlInt32)
-                ChartViewService.xpT9NlWNBotmyElaY3.PVpJuAv7Hu(controlInt32)
-                FSXnaf8jLiSp0MZMGX.WnbbyQqbEjdlu3maPT.RefreshIfValid(controlInt32)
+                ChartViewService.ChartModeManager.Chart2DSyncGraph(controlInt32)
+                Chart3D.Chart3DModule.RefreshIfValid(controlInt32)
                 CalibrationLoader.UpdateToolbarButtons(controlInt32, Indice_oggetto)
             End If
 
@@ -2827,7 +2827,7 @@ Namespace CalibrationGrid
                 CaricaVettoreSelezionato = False
             Else
                 Dim Nodo As MemoryBlockReader.NodeTag = CType(AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV.SelectedNode.DataKey, MemoryBlockReader.NodeTag)
-                Dim Indice_oggetto As Int32 = Nodo.piawS7VbfF
+                Dim Indice_oggetto As Int32 = Nodo.ManagementIndex
 
                 If Indice_oggetto = 0 Then
                     CaricaVettoreSelezionato = False
@@ -2857,15 +2857,15 @@ Namespace CalibrationGrid
 
                     ' BUTTON20 and BUTTON04 states are captured before HandleCellEnter, which can
                     ' change them.
-                    Dim Button20Attivo As Boolean = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
-                    Dim Button04Attivo As Boolean = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"))
+                    Dim Button20Attivo As Boolean = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))
+                    Dim Button04Attivo As Boolean = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON04"))
 
                     CalibrationLoader.SyncReferenceSelectedIndex(controlInt32)
                     CalibrationLoader.HandleCellEnter(controlInt32, AppState.CalibEditors(controlInt32).ElencoGruppiEOggettiTreeDEV.SelectedNode, True)
 
                     ' If HandleCellEnter changed BUTTON20's state, DisabilitaAssiY toggles
                     ' WordValidFlags once more.
-                    If Not (Button20Attivo = ToolbarItemHelper.FFF1G3QFMa(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))) Then
+                    If Not (Button20Attivo = ToolbarItemHelper.IsItemChecked(AppState.CalibEditors(controlInt32).ToolStripVettore.Items("BUTTON20"))) Then
                         DisabilitaAssiY(controlInt32)
                     End If
 
@@ -2881,11 +2881,11 @@ Namespace CalibrationGrid
 
         Public Sub AggiornaDimensioneMinimaMDI()
 
-            If CalibrationEvents.AppState.vp8ZLCQGsB() > 0 Then
+            If CalibrationEvents.AppState.CountLoadedEditorWindows() > 0 Then
                 Dim Dimensione As System.Drawing.Size = AppShell.MainWindowHolder.frmMDI.MinimumSize
                 ' The minimum width is 350 per open editor, and never below 350. Example: 3
                 ' editors give 1050. Only the width changes.
-                Dimensione.Width = CalibrationEvents.AppState.vp8ZLCQGsB() * 350
+                Dimensione.Width = CalibrationEvents.AppState.CountLoadedEditorWindows() * 350
                 AppShell.MainWindowHolder.frmMDI.MinimumSize = Dimensione
             Else
                 Dim Dimensione As System.Drawing.Size = AppShell.MainWindowHolder.frmMDI.MinimumSize

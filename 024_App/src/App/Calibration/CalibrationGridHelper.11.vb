@@ -28,7 +28,7 @@ Partial Module CalibrationGridHelper
                 Case 6
                     ' Text objects return Valuestring1 after ReadRangeAsText, with no scaling or
                     ' format applied.
-                    ReadSuccessfull = ReadRangeAsText(index_device, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).byte_inizio.QByte, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).GiaLetto, RepeatReadOperations)
+                    ReadSuccessfull = ReadRangeAsText(index_device, .OGGETTI_ARRAY(rowgridindex).byte_inizio.QByte, .OGGETTI_ARRAY(rowgridindex).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, .OGGETTI_ARRAY(rowgridindex).GiaLetto, RepeatReadOperations)
                     Return Valuestring1
 
                 Case 9
@@ -38,7 +38,7 @@ Partial Module CalibrationGridHelper
                     valuelong = buffer(0)
                     With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass)
                         value = .riga(2).Scaling.bintoing_edit_bit(valuelong, .lunghezza_in_bytes.QBit, .Signed)
-                        Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                        Return FORMATTA_VALORE(value, .riga(2).Format)
                     End With
 
                 Case 1
@@ -50,7 +50,7 @@ Partial Module CalibrationGridHelper
                         If .FloatValue And .BytesSingolaVar = 4 Then
                             value = BitConverter.ToSingle(buffer, 0) 'conversione da 32 bit floating point a Double
                             value = .riga(2).Scaling.IngOrigToScaledIng_X_Double(value)
-                            Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                            Return FORMATTA_VALORE(value, .riga(2).Format)
                         Else
                             ' All four bytes form valuelong. Variables of two or more bytes pass
                             ' it to Bintoing_X with BytesSingolaVar and the sign flag.
@@ -63,7 +63,7 @@ Partial Module CalibrationGridHelper
                                 buffer1 = CType(valuelong, Byte)
                                 value = .riga(2).Scaling.Bintoing_X(buffer1, .BytesSingolaVar, .Signed)
                             End If
-                            Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                            Return FORMATTA_VALORE(value, .riga(2).Format)
                         End If
                     End With
 
@@ -72,7 +72,7 @@ Partial Module CalibrationGridHelper
                         ' These tipi read no device memory. The value shown is limiticalcolati at
                         ' index tipo, so tipo 15 shows limiticalcolati(15).
                         value = CType(AppState.CalibrationGlobals.Calibrations(index_device).limiticalcolati(.tipo), Double)
-                        Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
+                        Return FORMATTA_VALORE(value, .riga(2).Format)
                     End With
 
                 Case Else
@@ -257,7 +257,7 @@ Partial Module CalibrationGridHelper
             'imposto il primo byte
             data(0) = valore_da_scrivere
             'scrivo i byte
-            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
             ' The shown vector takes the same byte that was sent, and only after the write call.
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
         End With
@@ -295,7 +295,7 @@ Partial Module CalibrationGridHelper
             End If
             indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
             'scrivo i byte
-            JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+            WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
         End With
 
@@ -322,7 +322,7 @@ Partial Module CalibrationGridHelper
             'imposto il primo byte
             data(0) = valore_da_scrivere
             'scrivo i byte
-            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
         End With
 
@@ -346,7 +346,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -383,7 +383,7 @@ Partial Module CalibrationGridHelper
                     End If
                     indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+                    WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
             End Select
         End With
@@ -413,7 +413,7 @@ Partial Module CalibrationGridHelper
                 End If
                 indirizzo = .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1) + contatore_oggetti_ripetuti) * 2
                 'scrivo i byte
-                JV0MxUu9kp(index_device, indirizzo, data, 2)
+                WriteObjectBytes(index_device, indirizzo, data, 2)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -445,7 +445,7 @@ Partial Module CalibrationGridHelper
                     'imposto il primo byte
                     data(0) = valore_da_scrivere
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                    WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End Select
         End With
@@ -469,7 +469,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -500,7 +500,7 @@ Partial Module CalibrationGridHelper
                     'imposto il primo byte
                     data(0) = valore_da_scrivere
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                    WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End Select
         End With
@@ -523,7 +523,7 @@ Partial Module CalibrationGridHelper
                 'imposto il primo byte
                 data(0) = valore_da_scrivere
                 'scrivo i byte
-                JV0MxUu9kp(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
+                WriteObjectBytes(index_device, .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1)) + start_byte, data, 1)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -559,7 +559,7 @@ Partial Module CalibrationGridHelper
                     End If
                     indirizzo = .byte_inizio.QByte + (indice + contatore_bytes_array) * 2
                     'scrivo i byte
-                    JV0MxUu9kp(index_device, indirizzo, ArrayByte, 2)
+                    WriteObjectBytes(index_device, indirizzo, ArrayByte, 2)
                     CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valorereale16
             End Select
         End With
@@ -587,7 +587,7 @@ Partial Module CalibrationGridHelper
                 End If
                 indirizzo = .byte_inizio.QByte + ((indicevettoredati - 1) * .Bp1Count + (IndiceParametro - 1) + contatore_oggetti_ripetuti) * 2
                 'scrivo i byte
-                JV0MxUu9kp(index_device, indirizzo, data, 2)
+                WriteObjectBytes(index_device, indirizzo, data, 2)
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
             End If
         End With
@@ -623,7 +623,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                         Case Else
                             start_byte = .Bp1Count
@@ -632,7 +632,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                     End Select
                 ' In modes 1 to 3, row 0 writes nothing. Every other row writes at byte_inizio +
@@ -648,7 +648,7 @@ Partial Module CalibrationGridHelper
                             'imposto il primo byte
                             data(0) = valore_da_scrivere
                             'scrivo i byte
-                            JV0MxUu9kp(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
+                            WriteObjectBytes(index_device, .byte_inizio.QByte + indice + start_byte, data, 1)
                             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(index_device, indicevettoredati, IndiceParametro) = valore_da_scrivere
                     End Select
             End Select

@@ -45,8 +45,8 @@ Partial Module CalibrationGridHelper
 
         '5) Visualizzo tutti i lock di controllo per andare poi a visualizzare i LABEL corrispondenti
         SetBreakpointCount(deviceId,
-                         CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count,
-                         CType(riga.riga(2), RigaClass).Format
+                         riga.Bp2Count, riga.Bp1Count,
+                         riga.riga(2).Format
                          )
 
         '5A) Visualizzo i switch button se necessario
@@ -56,7 +56,7 @@ Partial Module CalibrationGridHelper
         ResetFilterHeaderHeight(deviceId)
 
         'Prendo le Dimensioni attuali del vettore per riscalarlo in modo appriopriato !
-        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count, CalibrationGlobals.Calibrations(deviceId).GridTotRows, CalibrationGlobals.Calibrations(deviceId).GridTotCols)
+        CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(riga.Bp2Count, riga.Bp1Count, CalibrationGlobals.Calibrations(deviceId).GridTotRows, CalibrationGlobals.Calibrations(deviceId).GridTotCols)
 
         ResetVectors(deviceId)
 
@@ -74,12 +74,12 @@ Partial Module CalibrationGridHelper
         'Leggo il 3D DI RIFERIMENTO (se uso la mode senza camp) per evidenziarne la griglia....
         '****************************
         offset = 0
-        If CType(riga, OggettoDescrittoreClass).ThreeD_type = True Then
+        If riga.ThreeD_type = True Then
             ' i and offset are both still 0 here, so the 3D reference value is read from the first
             ' word of the table.
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
@@ -88,21 +88,21 @@ Partial Module CalibrationGridHelper
             End If
             ' Each part has its own descriptor: Item(1) the 3D reference, Item(3) the line
             ' breakpoints, Item(4) the column breakpoints, Item(2) the values.
-            valore = ConvertRawValue(buffer_to_read, riga.riga(1), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(1), riga.BytesSingolaVar, riga.Signed)
 
             'Setto il top del grid_filter
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.Top = TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(deviceId), CalibrationGlobals.Calibrations(deviceId).GPaneltop)
 
             'Visualizzazione del valore del ee 3D....
-            add_sub_name = CType(riga.riga(1), RigaClass).VarName & " :"
-            SetBp3dPanel(deviceId, True, add_sub_name, FORMATTA_VALORE(valore, CType(riga.riga(1), RigaClass).Format))
+            add_sub_name = riga.riga(1).VarName & " :"
+            SetBp3dPanel(deviceId, True, add_sub_name, FORMATTA_VALORE(valore, riga.riga(1).Format))
 
             UpdateGroupCells(deviceId,
                              mdi_id, "cdesc", _
-                             CType(riga, OggettoDescrittoreClass).DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) & _
+                             riga.DescrizioneOggetto(CalibrationGlobals.LanguageId + 1) & _
                              " - " & _
-                             CType(riga.riga(1), RigaClass).VarName & " :" & _
-                             FORMATTA_VALORE(valore, CType(riga.riga(1), RigaClass).Format), Nothing)
+                             riga.riga(1).VarName & " :" & _
+                             FORMATTA_VALORE(valore, riga.riga(1).Format), Nothing)
 
 
             'Nascondo il pannello info in basso alla griglia errore
@@ -115,17 +115,17 @@ Partial Module CalibrationGridHelper
         End If
 
         '5) Leggo i Bp della linea ######################################################################################
-        For i = 0 To CType(riga, OggettoDescrittoreClass).Bp1Count - 1
+        For i = 0 To riga.Bp1Count - 1
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
                 buffer_to_read = 0
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga(3), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(3), riga.BytesSingolaVar, riga.Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -136,21 +136,21 @@ Partial Module CalibrationGridHelper
         Next
 
         ' The column breakpoints start right after the Bp1Count line breakpoints.
-        offset += CType(riga, OggettoDescrittoreClass).Bp1Count
+        offset += riga.Bp1Count
 
 
         '4) Leggo i Bp della colonna
-        For i = 0 To CType(riga, OggettoDescrittoreClass).Bp2Count - 1
+        For i = 0 To riga.Bp2Count - 1
             If Not ReadPackedValue(deviceId,
                                    CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                   (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + (i + offset) * 2),
+                                   (riga.byte_inizio.QByte + (i + offset) * 2),
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                    CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                    buffer_to_read,
                                    visualizza_aree_riscalatura_flag) Then
                 buffer_to_read = 0
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga(4), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(4), riga.BytesSingolaVar, riga.Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -161,28 +161,28 @@ Partial Module CalibrationGridHelper
         Next
 
         ' The values start right after the Bp2Count column breakpoints.
-        offset += CType(riga, OggettoDescrittoreClass).Bp2Count
+        offset += riga.Bp2Count
 
         '3) Leggo tutta la tabella *****************************************************************************************
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp2Count
-            For j = 1 To CType(riga, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To riga.Bp2Count
+            For j = 1 To riga.Bp1Count
                 ' Values follow the breakpoints as Bp2Count rows of Bp1Count 2-byte words. Example
                 ' for a 3D table with Bp1Count 4 and Bp2Count 3: the reference is word 0, line
                 ' breakpoints are words 1-4 and column breakpoints words 5-7. So offset is 8, and
                 ' cell (2,3) is word 8 + 4 + 2 = 14, byte 28 from QByte.
                 offset_assoluto = offset
-                offset_assoluto += (i - 1) * CType(riga, OggettoDescrittoreClass).Bp1Count
+                offset_assoluto += (i - 1) * riga.Bp1Count
                 offset_assoluto += (j - 1)
                 If Not ReadPackedValue(deviceId,
                                        CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id),
-                                       (CType(riga, OggettoDescrittoreClass).byte_inizio.QByte + offset_assoluto * 2),
+                                       (riga.byte_inizio.QByte + offset_assoluto * 2),
                                        CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.Devicename,
                                        CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(),
                                        buffer_to_read,
                                        visualizza_aree_riscalatura_flag) Then
                     buffer_to_read = 0
                 End If
-                valore = ConvertRawValue(buffer_to_read, riga.riga(2), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+                valore = ConvertRawValue(buffer_to_read, riga.riga(2), riga.BytesSingolaVar, riga.Signed)
 
                 'Aggiorno il vettore array locale
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i, j) = BitConverter.ToInt32(BitConverter.GetBytes(buffer_to_read), 0)
@@ -200,32 +200,32 @@ Partial Module CalibrationGridHelper
         ' ProtonicReversal was set at the start from ColumnCount = 1. It decides whether the
         ' corner label reads line \ column or column \ line.
         If CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.ProtonicReversal = True Then
-            qstring = " " & Trim(CType(riga.riga(3), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(4), RigaClass).VarName) & " "
+            qstring = " " & Trim(riga.riga(3).VarName) & " \ " & Trim(riga.riga(4).VarName) & " "
         Else
-            qstring = " " & Trim(CType(riga.riga(4), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(3), RigaClass).VarName) & " "
+            qstring = " " & Trim(riga.riga(4).VarName) & " \ " & Trim(riga.riga(3).VarName) & " "
         End If
         CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetCelltext(0, 0, qstring, "")
 
         'pinto l'intestazione della LINEA e della COLONNA dell'MDI selezionato
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp1Count
+        For i = 1 To riga.Bp1Count
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(0, i, ECTConst.COLORE_INTESTAZIONI)
         Next
 
-        For i = 1 To CType(riga, OggettoDescrittoreClass).Bp2Count
+        For i = 1 To riga.Bp2Count
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(i, 0, ECTConst.COLORE_INTESTAZIONI)
         Next
 
         'Pinto i valori nel grid_filter
-        For i = 1 To CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).Bp2Count
+        For i = 1 To CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).Bp2Count
 
-            For j = 1 To CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).Bp1Count
+            For j = 1 To CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).Bp1Count
                 CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetFilteredCellBackColor(i, j, ECTConst.COLORE_VALORI)
             Next
 
         Next
 
         '8) Nello storico che l'oggetto è stato letto...
-        CType(riga, OggettoDescrittoreClass).GiaLetto = True
+        riga.GiaLetto = True
         ' The descriptor is still reachable as OGGETTI_ARRAY(mdi_id), which the code below uses
         ' directly.
         riga = Nothing
@@ -274,8 +274,8 @@ Partial Module CalibrationGridHelper
 
         'External Ree: start external animation if tables i/o name is valid
         'Update extern reference on MB1 system
-        Dim MB1_add_sub_name As String = CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(3), RigaClass).StatTabOFactoryName
-        Dim MB1_add_sub_descr As String = CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(4), RigaClass).StatTabOFactoryName
+        Dim MB1_add_sub_name As String = CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(3).StatTabOFactoryName
+        Dim MB1_add_sub_descr As String = CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).riga(4).StatTabOFactoryName
 
         ' And binds tighter than Or, so an MB0 table enables animation even when it is 3D. The Not
         ' ThreeD_type test and both name checks apply only to MB1. Or and And do not
@@ -284,7 +284,7 @@ Partial Module CalibrationGridHelper
             (CalibrationGlobals.Calibrations(deviceId).BasicCalibrationInfo.TabelType = TalvaLor.ENUM_CALIBRATION_ARRAY_MBx.MB1 And _
              CalibrationGlobals.Calibrations(deviceId).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(deviceId).CanaliAnimazioni(1).DbMisBasePuro_get(), MB1_add_sub_name) And _
              CalibrationGlobals.Calibrations(deviceId).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(deviceId).CanaliAnimazioni(1).DbMisBasePuro_get(), MB1_add_sub_descr)) And _
-             Not CType(CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id), OggettoDescrittoreClass).ThreeD_type Then
+             Not CalibrationGlobals.Calibrations(deviceId).OGGETTI_ARRAY(mdi_id).ThreeD_type Then
 
             CalibrationGlobals.Calibrations(deviceId).extern_animation_referenceOK = True
             SetAnimationActive(deviceId, True)
@@ -374,8 +374,8 @@ Partial Module CalibrationGridHelper
 
         ' Both loops include 0 and the count, so Vettore_colori must hold Bp2Count+1 by Bp1Count+1
         ' cells.
-        For ind00 = 0 To CType(CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num), OggettoDescrittoreClass).Bp2Count
-            For ind11 = 0 To CType(CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num), OggettoDescrittoreClass).Bp1Count
+        For ind00 = 0 To CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num).Bp2Count
+            For ind11 = 0 To CalibrationGlobals.Calibrations(Tabind).OGGETTI_ARRAY(indice_mdi_num).Bp1Count
 
                 ' 1) Questa operazione ci permetterà di distinguere tutte le celle ....
                 If ind00 = 0 And ind11 = 0 Then

@@ -59,13 +59,13 @@ Partial Friend Module CalibrationGridHelper
                 If OnlineEditing_OggLastColCalibSrc_Codice_intero > 0 Then
                 Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).CompareMode_Class
                     Case 2
-                        If CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).FactoryName <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).FactoryName Then
+                        If AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).FactoryName <> AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).FactoryName Then
                             bOggettiCompatibili = False
                         End If
 
 
                     Case 1
-                        If (CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) Then
+                        If (AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).byte_inizio.QByte <> AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).byte_inizio.QByte) Then
                             bOggettiCompatibili = False
                         End If
                 End Select
@@ -90,8 +90,8 @@ Partial Friend Module CalibrationGridHelper
                 ' Dimensions come from the comparison window's object: kk rows (Bp2Count) and k
                 ' columns (Bp1Count). Bounds are inclusive, so row 0 and column 0 hold the
                 ' breakpoints; e.g. 16 by 8 gives a 17 by 9 array.
-                kk = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp2Count
-                k = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp1Count
+                kk = AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).Bp2Count
+                k = AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero).Bp1Count
 
                 ReDim tmp_bool_vettore(kk, k)
                 For j As Integer = 0 To kk
@@ -160,8 +160,8 @@ Partial Friend Module CalibrationGridHelper
 
             ' Here k is the row count (Bp2Count) and kk the column count (Bp1Count), the reverse
             ' of the pass above.
-            k = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp2Count
-            kk = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp1Count
+            k = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).Bp2Count
+            kk = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg).Bp1Count
 
             ReDim tmp_bool_vettore(k, kk)
             For i As Integer = 0 To k
@@ -321,8 +321,8 @@ Partial Friend Module CalibrationGridHelper
             ' Valid positions run from 1 to Count. Row and column 0 hold breakpoints, so they are
             ' never highlighted. The row index is LastBp2_trovato and the column index is
             ' LastBp1_trovato.
-            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp2Count
-            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp1Count
+            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).Bp2Count
+            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).Bp1Count
             If bBp2_ok And bBp1_ok Then
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellForeColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, Color.Black)
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellBackColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, ApplicationModule.ContentArray.Vettore_colori(ind_calibr, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato))
@@ -338,7 +338,7 @@ Partial Friend Module CalibrationGridHelper
     ''' </summary>
     Function GetDataTypeCode(ByVal ind_calibr As Integer, ByVal indice_ogg As Integer, ByVal nj As Integer, ByVal ni As Integer) As Integer
         Dim il_NJ As Integer = 2
-        Dim tipondim As Byte = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipondim
+        Dim tipondim As Byte = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).tipondim
         If tipondim = 2 Then
 
             If ni = 0 And nj <> 0 Then
@@ -351,7 +351,7 @@ Partial Friend Module CalibrationGridHelper
                 End If
             End If
         Else
-            Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipo
+            Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg).tipo
                 'Il volume e le var temperatura vanno messe a posto
                 Case 60, 61
                     il_NJ = 3
@@ -378,7 +378,7 @@ Partial Friend Module CalibrationGridHelper
             Dim tmp_DescrOggetto As OggettoDescrittoreClass
             tmp_DescrOggetto = AppState.CalibrationGlobals.Calibrations(Gu).OGGETTI_ARRAY(indice_ogg)
 
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BpVirtuali Then
+            If tmp_DescrOggetto.BpVirtuali Then
                 ' For virtual breakpoints outside riga 2, the raw byte is returned unscaled in zs,
                 ' Wg and Kg; V4 is not assigned on this path.
                 If nt <> 2 Then
@@ -392,18 +392,18 @@ Partial Friend Module CalibrationGridHelper
 
             ' One-byte variables are narrowed with CByte before scaling; a value outside 0 to 255
             ' throws and ends up in the Catch.
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+            If tmp_DescrOggetto.BytesSingolaVar = 1 Then
                 valore_ulong = CByte(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni))
-                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 valore_letto = CByte(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni))
-                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 Wg = valore_ulong
                 Kg = valore_letto
             Else
                 valore_ulong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL)
-                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 valore_letto = CULng(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni) And &HFFFFFFFFL)
-                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
                 Wg = valore_ulong
                 Kg = valore_letto
             End If
@@ -428,16 +428,16 @@ Partial Friend Module CalibrationGridHelper
 
         ' For virtual-breakpoint objects only body cells (il_NJ = 2) are rescaled; header cells
         ' are left as they are.
-        If Not (CType(tmp_DescrOggetto, OggettoDescrittoreClass).BpVirtuali And Not (il_NJ = 2)) Then
-            If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+        If Not (tmp_DescrOggetto.BpVirtuali And Not (il_NJ = 2)) Then
+            If tmp_DescrOggetto.BytesSingolaVar = 1 Then
                 tmp_val_char = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi)
 
-                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
 
             Else
                 tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi) And &HFFFFFFFFL
 
-                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+                tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
 
             End If
             ' Unless the vector flag is set for this window, the value is written only when the
@@ -462,12 +462,12 @@ Partial Friend Module CalibrationGridHelper
         il_NJ = GetDataTypeCode(Gu, nt, nj, ni)
         tmp_DescrOggetto = AppState.CalibrationGlobals.Calibrations(Gu).OGGETTI_ARRAY(nt)
 
-        If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar = 1 Then
+        If tmp_DescrOggetto.BytesSingolaVar = 1 Then
             tmp_val_char = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni)
-            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
         Else
             tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL
-            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
+            GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, tmp_DescrOggetto.BytesSingolaVar, tmp_DescrOggetto.Signed)
         End If
 
     End Function
@@ -484,7 +484,7 @@ Partial Friend Module CalibrationGridHelper
                 If IsVectorFlagSet(ind_calibr) Then
                     Dim indice_ultimo_ogg As Integer = AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato
                     If indice_ultimo_ogg > 0 Then
-                        Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim
+                        Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato).tipondim
                             Case 1, 2
                                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).ToolStripVettore.Items("BUTTON21"), True)
                                 ' The button stays visible with TargetForExport -1 when there is
@@ -495,7 +495,7 @@ Partial Friend Module CalibrationGridHelper
                                 If soft_version_calibr_comb > -1 Then
                                     Dim indice_ultimo_ogg_comb As Integer = AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato
                                     If indice_ultimo_ogg_comb > 0 Then
-                                        If CType(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim Then
+                                        If AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato).tipondim = AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato).tipondim Then
                                             AppState.CalibrationGlobals.Calibrations(ind_calibr).TargetForExport = soft_version_calibr_comb
                                         End If
                                     End If

@@ -36,7 +36,7 @@ Partial Module CalibrationGridHelper
             ' Bytes come from consecutive addresses starting at byte_inizio.QByte. values must
             ' hold at least count entries.
             value = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, _
-                CType(descriptor, OggettoDescrittoreClass).byte_inizio.QByte + i, CType(descriptor, OggettoDescrittoreClass).GiaLetto, reload, ok, _
+                descriptor.byte_inizio.QByte + i, descriptor.GiaLetto, reload, ok, _
                                table)
 
             If ok = False Then
@@ -47,7 +47,7 @@ Partial Module CalibrationGridHelper
         Next
         ' GiaLetto is set only after every byte has been read. A failed read returns earlier and
         ' leaves it unchanged.
-        CType(descriptor, OggettoDescrittoreClass).GiaLetto = True
+        descriptor.GiaLetto = True
         Return True
 
     End Function
@@ -70,7 +70,7 @@ Partial Module CalibrationGridHelper
         Dim ok As Boolean
         Dim byteCount As Integer
 
-        byteCount = LimitaIntegerA(4, CType(descriptor, OggettoDescrittoreClass).BytesSingolaVar)
+        byteCount = LimitaIntegerA(4, descriptor.BytesSingolaVar)
 
         Select Case byteCount
             Case 1
@@ -103,7 +103,7 @@ Partial Module CalibrationGridHelper
         offset = -1
         For i = first To last Step direction
             offset += 1
-            byteValue = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, address + offset, CType(descriptor, OggettoDescrittoreClass).GiaLetto, reload, ok, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based)
+            byteValue = ReadByteValue(AppState2.CalibrationEditorModule.IsOnline, calIndex, deviceKey, deviceSerial, address + offset, descriptor.GiaLetto, reload, ok, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based)
 
             ' On the first failed read this returns False and leaves result as it was.
             If ok = False Then
@@ -231,17 +231,17 @@ Partial Module CalibrationGridHelper
         'il carattere ; disturbava nella visualizzazione dell'albero:
         'sostituisco il carattere ; con la virgola
 
-        node.Cells(0).Text = Replace(CType(descriptor, OggettoDescrittoreClass).DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
+        node.Cells(0).Text = Replace(descriptor.DescrizioneOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
 
-        node.Cells(1).Text = EllipsisIfNotEmpty(CType(descriptor, OggettoDescrittoreClass).Notes)
+        node.Cells(1).Text = EllipsisIfNotEmpty(descriptor.Notes)
 
         node.Cells(2).Text = typeLabel
         ' The cdata cell holds the object index as text. It is the hidden column that ties a row
         ' back to OGGETTI_ARRAY.
         node.Cells(3).Text = CStr(objectIndex).Trim
-        node.Cells(4).Text = Replace(CType(descriptor, OggettoDescrittoreClass).Unita, ";", ",")
+        node.Cells(4).Text = Replace(descriptor.Unita, ";", ",")
         ' Descriptions and display identifiers are indexed by LanguageId + 1.
-        node.Cells(5).Text = Replace(CType(descriptor, OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
+        node.Cells(5).Text = Replace(descriptor.DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1) + suffix, ";", ",")
 
 
         ' The comparison cell starts empty for every new row.
@@ -465,7 +465,7 @@ Partial Module CalibrationGridHelper
             ' A groupIndex of 0 lists every object that ShouldShowObject accepts, without
             ' filtering by group. Object indices run from 1 to num_oggetti.
             If groupIndex > 0 Then
-                matches = ComparisonHelpers.ContainsGroupName(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(i), OggettoDescrittoreClass).groupList, _
+                matches = ComparisonHelpers.ContainsGroupName(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(i).groupList, _
                                 calIndex, groupDbId, groupIndex)
 
                 If matches Then
@@ -490,7 +490,7 @@ Partial Module CalibrationGridHelper
 
                 include = False
                 If groupIndex > 0 Then
-                    include = ComparisonHelpers.ContainsGroupName(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).groupList, _
+                    include = ComparisonHelpers.ContainsGroupName(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).groupList, _
                                     calIndex, groupDbId, groupIndex)
 
                     If include Then
@@ -505,7 +505,7 @@ Partial Module CalibrationGridHelper
                     backColor = Color.White
 
                     ' Objects flagged for reordering or for reassignment are drawn in red.
-                    If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).DaRiordinare = True Or CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).DaRiassegnareInBpNascosti = True Then
+                    If AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).DaRiordinare = True Or AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).DaRiassegnareInBpNascosti = True Then
                         foreColor = Color.Red
                     End If
 
@@ -543,7 +543,7 @@ Partial Module CalibrationGridHelper
 
                         ' Each object records every tree path it appears under, using ';' as the
                         ' separator. This is why ';' is replaced in cell text.
-                        CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j), OggettoDescrittoreClass).Places.Add(parentPath & ";" & childNode.Text)
+                        AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(j).Places.Add(parentPath & ";" & childNode.Text)
                     End If
 
                 End If

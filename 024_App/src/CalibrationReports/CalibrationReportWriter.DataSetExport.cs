@@ -32,28 +32,28 @@ namespace CalibrationReports
             double scaledValue;
             string textValue = "";
             string binaryText = "";
-            CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex];
+            CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex];
             ///======== I FILTRI
             string filterText = "";
-            // Factory name, name and description are joined with zPlpZ6LO5f between them, so a
+            // Factory name, name and description are joined with Separator between them, so a
             // filter term could also match across the boundary of two joined fields.
             if (filterOnFactoryName)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
+                    filterText = filterText + Separator;
                 filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName;
             }
             if (filterOnName)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
-                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                    filterText = filterText + Separator;
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)];
             }
             if (filterOnDescription)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
-                    filterText = filterText + zPlpZ6LO5f;
-                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                    filterText = filterText + Separator;
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)];
             }
             // An entry passes only if each of the three upper-case filter terms is empty or found,
             // case-sensitively, in the upper-cased joined text; so the terms must already be upper
@@ -79,8 +79,8 @@ namespace CalibrationReports
                             // goes into the table, since the table may be written out as XML.
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             // Text entries have no range, unit or scaling, so these fields stay
                             // empty and Var_ItemSize is left unset.
                             r["Var_MinEdit"] = "";
@@ -96,7 +96,7 @@ namespace CalibrationReports
                             // The text read reports success through readOk, and forceRead is
                             // passed on so a value already read (GiaLetto) can be read again when
                             // the caller asks for it.
-                            readOk = ObjectReader.u0qHEIwoIp(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
+                            readOk = ObjectReader.ReadCharString(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
                             r["Var_Value"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(textValue);
                             r["Var_BinValue"] = binaryText;
                         }
@@ -115,8 +115,8 @@ namespace CalibrationReports
                             });
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             // Bit entries format their limits with the row's own format and ignore
                             // useMaxFormat; only the current value honours it.
                             r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
@@ -131,7 +131,7 @@ namespace CalibrationReports
                             r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
                             // The read updates the descriptor held in OGGETTI_ARRAY by reference,
                             // not the local copy of the reference taken above.
-                            AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.gKjr1kAC8O, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
+                            AppState.DeviceRegistry.Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Only the first raw byte is used for a bit entry; its bit count comes
                             // from QBit, not from the byte length.
                             scaledValue = descriptor.riga[2].Scaling.bintoing_edit_bit((uint)rawBytes[0], ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QBit, ((CalneZa.OggettoDescrittoreClass)descriptor).Signed);
@@ -151,8 +151,8 @@ namespace CalibrationReports
                             });
                             r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
                             r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.LanguageId + 1)]);
                             r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format)));
                             r["Var_Value"] = "";
                             r["Var_BinValue"] = "";
@@ -163,7 +163,7 @@ namespace CalibrationReports
                             r["Var_ItemSize"] = ((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
                             r["Exportable"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Exportable;
                             r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
-                            AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.gKjr1kAC8O, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
+                            AppState.DeviceRegistry.Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.IsOnline, deviceIndex, ref AppState.DeviceRegistry.Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.Devicename, AppState.DeviceRegistry.Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Always four bytes are decoded, whatever the item size; the bytes
                             // past the item's length are whatever the read left in rawBytes, which
                             // is why single-byte values are narrowed below.
