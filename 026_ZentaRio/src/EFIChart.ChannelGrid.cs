@@ -67,7 +67,7 @@ namespace ZentaRio
                     IsSyncing = true;
 
                     // Values other than 0 and 1 move neither cursor.
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -99,7 +99,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -144,7 +144,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -189,7 +189,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -822,7 +822,7 @@ namespace ZentaRio
                     // PlayingStartTime and PlayingStartX return them.
                     lastPollTicks = Environment.TickCount;
 
-                    if (DOcOYkkPHIK == 0)
+                    if (lastUsedCursorIndex == 0)
                     {
                         pixelsPerUnit = primaryCursor.ValueAtXAxis;
                         // All four cursors stop taking mouse input while playing and get it back

@@ -71,10 +71,10 @@ namespace ZentaRio
             {
                 marker2 = this.Cursor2.ValueAtXAxis;
             }
-            // The annotation is pinned to the last used cursor, DOcOYkkPHIK 0 meaning the primary
+            // The annotation is pinned to the last used cursor, lastUsedCursorIndex 0 meaning the primary
             // one.
             double snapmarker;
-            if (this.DOcOYkkPHIK == 0)
+            if (this.lastUsedCursorIndex == 0)
             {
                 snapmarker = marker1;
             }
@@ -91,7 +91,7 @@ namespace ZentaRio
             this.mainChart.ViewXY.YAxes[0].CoordToValue(posy, out posyround, true);
             annotation.TargetAxisValues.X = snapmarker;
             annotation.TargetAxisValues.Y = posyround;
-            annotation.TextStyle.Font = new Font("Lucida console", scale * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.c4ROJF6vINu, FontStyle.Regular);
+            annotation.TextStyle.Font = new Font("Lucida console", scale * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.fontScale, FontStyle.Regular);
 
             if (this.SeriesData.Count() > 0)
             {
@@ -226,7 +226,7 @@ namespace ZentaRio
             SizeF size = CalneZa.StringModule.DimensionestringaGenerico(this.CreateGraphics(), "Ag", font);
             // Line height is measured on "Ag" to cover ascenders and descenders, then divided by
             // the same factor used for the title fonts.
-            int lineheight = (int)((float)size.Height / this.c4ROJF6vINu);
+            int lineheight = (int)((float)size.Height / this.fontScale);
             int xStart = 10 + padding;
             // Min, max, average and difference are computed only if at least one of their columns
             // is shown.
@@ -420,7 +420,7 @@ namespace ZentaRio
                         lholdTitle_1.MoveByMouse = false;
                         // The title shows the value of the last used cursor and is aligned right
                         // for cursor 1 and left for cursor 2.
-                        if (DOcOYkkPHIK == 0)
+                        if (lastUsedCursorIndex == 0)
                         {
                             // The padding keeps names, values and units in columns in the
                             // monospaced Lucida Console font. Values longer than 8 characters push
@@ -472,7 +472,7 @@ namespace ZentaRio
                             lholdTitle_1.Color = System.Drawing.Color.White;
                             lholdTitle_1.Fill.Color = ChartTools.CalcGradient(System.Drawing.Color.FromArgb(200, System.Drawing.Color.White), System.Drawing.Color.FromArgb(200, cref), 50d);
                             lholdTitle_1.Fill.GradientColor = ChartTools.CalcGradient(System.Drawing.Color.FromArgb(200, System.Drawing.Color.Black), System.Drawing.Color.FromArgb(200, cref), 50d);
-                            lholdTitle_1.Font = new Font("Lucida console", scale * (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.c4ROJF6vINu, FontStyle.Regular);
+                            lholdTitle_1.Font = new Font("Lucida console", scale * (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.fontScale, FontStyle.Regular);
                             // Titles stack downward from the middle of their segment, one line per
                             // visible channel of that segment, in grid row order.
                             PointIntXY point = new Arction.WinForms.Charting.PointIntXY(0, -(this.SegmentOffsets[segment] / 2) + margintop + xStart + pos[segment] * lineheight);
@@ -541,10 +541,10 @@ namespace ZentaRio
         /// </summary>
         public void SetLastUsedCursorIndex(int cursorindex)
         {
-            if (this.DOcOYkkPHIK != cursorindex)
+            if (this.lastUsedCursorIndex != cursorindex)
             {
                 this.IsChangingCursor = true;
-                this.DOcOYkkPHIK = cursorindex;
+                this.lastUsedCursorIndex = cursorindex;
 
                 if (this.SeriesData.Count() > 0)
                 {
@@ -557,12 +557,12 @@ namespace ZentaRio
                 switch (cursorindex)
                 {
                     case 0:
-                        this.Cursor1ValueLabel.Font = new System.Drawing.Font(this.Cursor1ValueLabel.Font.FontFamily, 13F / this.c4ROJF6vINu, System.Drawing.FontStyle.Bold);
+                        this.Cursor1ValueLabel.Font = new System.Drawing.Font(this.Cursor1ValueLabel.Font.FontFamily, 13F / this.fontScale, System.Drawing.FontStyle.Bold);
                         this.Cursor2ValueLabel.Font = new System.Drawing.Font(this.Cursor2ValueLabel.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier), System.Drawing.FontStyle.Regular);
                         break;
                     case 1:
                         this.Cursor1ValueLabel.Font = new System.Drawing.Font(this.Cursor1ValueLabel.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier), System.Drawing.FontStyle.Regular);
-                        this.Cursor2ValueLabel.Font = new System.Drawing.Font(this.Cursor2ValueLabel.Font.FontFamily, 13F / this.c4ROJF6vINu, System.Drawing.FontStyle.Bold);
+                        this.Cursor2ValueLabel.Font = new System.Drawing.Font(this.Cursor2ValueLabel.Font.FontFamily, 13F / this.fontScale, System.Drawing.FontStyle.Bold);
                         break;
                     default:
                         break;
@@ -767,7 +767,7 @@ namespace ZentaRio
                                 // The clicked cell is stored so the menu handler applies it later,
                                 // even if the selection or current cell changes in the meantime.
                                 this.ApplyColumnIndex = columnIndex;
-                                this.EitOJuos1d4 = rowIndex;
+                                this.ApplyRowIndex = rowIndex;
                                 // Calls ToString on the cell value, so an empty (null) cell would
                                 // throw here.
                                 GridContextMenu.Items.Add(LanguageAndUIStaticClass.Tr("ApplyCellValueToAllSelectedChannels") + " (" + this.seriesGrid.Columns[columnIndex].HeaderText + " = " + this.seriesGrid.Rows[rowIndex].Cells[columnIndex].Value.ToString() + ")").Click += ApplyCellValueToAllSelectedChannels;
@@ -795,10 +795,10 @@ namespace ZentaRio
                 return;
             }
 
-            if (this.ApplyColumnIndex >= 0 && this.EitOJuos1d4 >= 0)
+            if (this.ApplyColumnIndex >= 0 && this.ApplyRowIndex >= 0)
             {
                 string columnName = this.seriesGrid.Columns[this.ApplyColumnIndex].Name;
-                object cellValue = this.seriesGrid.Rows[this.EitOJuos1d4].Cells[this.ApplyColumnIndex].Value;
+                object cellValue = this.seriesGrid.Rows[this.ApplyRowIndex].Cells[this.ApplyColumnIndex].Value;
                 ApplyGridChangesToSeries(selectedRows, columnName, cellValue);
             }
         }

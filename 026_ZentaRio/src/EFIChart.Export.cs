@@ -28,14 +28,14 @@ namespace ZentaRio {
             string targetfile = "";
             // The dialog fills targetfile. The chosen folder is remembered under EBLDirectory for
             // the next export.
-            if (DialogModule.SalvaFile(JjcOYXWmDEP, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_EBL_TITLE", ""), targetfile, "EBL", "EBL (*.EBL)|*.EBL", DefaultDir, true)) {
+            if (DialogModule.SalvaFile(ownerForm, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_EBL_TITLE", ""), targetfile, "EBL", "EBL (*.EBL)|*.EBL", DefaultDir, true)) {
                 SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EBLDirectory", new JalroTec(FileModule.GetPath(targetfile)));
                 PartClass NuovaParte = new PartClass(CommonEnums.dataFileTypeEnum.ebl);
                 BuildExportParts(ref NuovaParte, Duration[0]);
                 // An empty time channel means no samples were built. Message 55 is shown and the
                 // export is cancelled without creating a file.
                 if (NuovaParte.CanaleTempi.Length == 0) {
-                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(JjcOYXWmDEP, MsgBoxStyle.OkOnly, 55, null);
+                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 55, null);
                     return MsgBoxResult.Cancel;
                 }
                 SessionClass Sessione = new SessionClass();
@@ -64,7 +64,7 @@ namespace ZentaRio {
                 // When the last opened log was MDF, MF4 or DAT, message 40 is shown before the
                 // dialog.
                 if (LogFileType == "MDF" || LogFileType == "MF4" || LogFileType == "DAT") {
-                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(JjcOYXWmDEP, MsgBoxStyle.OkOnly, 40, null);
+                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 40, null);
                 }
                 string nomefile = FileModule.GetFileWithoutExt(this.ChartName[0].ToUpper());
                 string DefaultDir = FileModule.GetPath(this.ChartName[0].ToUpper());
@@ -90,7 +90,7 @@ namespace ZentaRio {
                         filters = lastlogfileext + " (*." + lastlogfileext + ")|" + "*." + lastlogfileext + "|" + secondfiltertodisplay + " (*." + secondfiltertodisplay + ")|" + "*." + secondfiltertodisplay;
                         break;
                 }
-                if (DialogModule.SalvaFile(JjcOYXWmDEP, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_MDF_TITLE", ""), nomefile, lastlogfileext, filters, DefaultDir, true)) {
+                if (DialogModule.SalvaFile(ownerForm, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_MDF_TITLE", ""), nomefile, lastlogfileext, filters, DefaultDir, true)) {
                     SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("MDFDirectory", new JalroTec(FileModule.GetPath(targetfile)));
                 } else {
                     return "";
@@ -98,7 +98,7 @@ namespace ZentaRio {
             }
             PartClass NuovaParte = new PartClass(CommonEnums.dataFileTypeEnum.mf4);
             BuildExportParts(ref NuovaParte, Duration[0]);
-            MDFUtility.GeneraMDF2(JjcOYXWmDEP, VkrOYAUDcvY, targetfile, NuovaParte, silent);
+            MDFUtility.GeneraMDF2(ownerForm, mainChart, targetfile, NuovaParte, silent);
             // The extension is stored without its dot, for example "DAT", so it matches the case
             // labels above.
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("LastSavedMDFLogFileExt", new JalroTec(Path.GetExtension(targetfile).Replace(".", "")));
@@ -118,7 +118,7 @@ namespace ZentaRio {
                 swf.Write(EBLversion);
                 swf.Write(LogSession.Count);
                 for (Int32 k = 0; k < LogSession.Count; k++) {
-                    LogSession[k].WriteToEBLFile(JjcOYXWmDEP, swf);
+                    LogSession[k].WriteToEBLFile(ownerForm, swf);
                 }
                 swf.Close();
                 return MsgBoxResult.Ok;
@@ -138,13 +138,13 @@ namespace ZentaRio {
             switch (GeneraCSV(Xaxisisdate, targetfile, silent)) {
                 case MsgBoxResult.Ok:
                     if (silent == false) {
-                        LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(JjcOYXWmDEP, MsgBoxStyle.OkOnly, 1, null);
+                        LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 1, null);
                     }
                     ret = true;
                     break;
                 case MsgBoxResult.No:
                     if (silent == false) {
-                        LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(JjcOYXWmDEP, MsgBoxStyle.OkOnly, 10, null);
+                        LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 10, null);
                     }
                     ret = false;
                     break;
@@ -164,7 +164,7 @@ namespace ZentaRio {
                 // exported column. Only channels matching this same filter are exported.
                 if ((SeriesData.GetManaged(key)) && (SeriesData.GetSeriesVisible(key)) && (SeriesData.GetSide(key) == CommonEnums.SIDE.LEFT)) {
                     RiferimentoPerCercaAsseTempi = key;
-                    XvalueOfSeries = GetXValuesFromGUID(VkrOYAUDcvY, key);
+                    XvalueOfSeries = GetXValuesFromGUID(mainChart, key);
                     break;
                 }
             }
@@ -173,7 +173,7 @@ namespace ZentaRio {
             // ExportToCSVFile turns into false with no message.
             if (RiferimentoPerCercaAsseTempi == "") {
                 if (silent == false) {
-                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(JjcOYXWmDEP, MsgBoxStyle.OkOnly, 55, null);
+                    LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 55, null);
                 }
                 return MsgBoxResult.Cancel;
             }
@@ -185,7 +185,7 @@ namespace ZentaRio {
                 string DefaultDir = FileModule.GetPath(this.ChartName[0].ToUpper());
                 if (DefaultDir == "")
                     DefaultDir = SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CSVDirectory", "").settingValue;
-                if (DialogModule.SalvaFile(JjcOYXWmDEP, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_CSV_TITLE", ""), nomefile, "CSV", "CSV (*.CSV)|*.CSV", DefaultDir, true)) {
+                if (DialogModule.SalvaFile(ownerForm, ref targetfile, LanguageAndUIStaticClass.Determina_titolo_filedialog("EXPORT_CSV_TITLE", ""), nomefile, "CSV", "CSV (*.CSV)|*.CSV", DefaultDir, true)) {
                     SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVDirectory", new JalroTec(FileModule.GetPath(targetfile)));
                 }
                 else {
@@ -261,15 +261,15 @@ namespace ZentaRio {
                     // Time header
                     for (int k = 0; k < XvalueOfSeries.Length; k++) {
                         double valtoset = XvalueOfSeries[k];
-                        if (valtoset >= VkrOYAUDcvY.ViewXY.XAxes[0].Minimum && valtoset <= VkrOYAUDcvY.ViewXY.XAxes[0].Maximum) {
+                        if (valtoset >= mainChart.ViewXY.XAxes[0].Minimum && valtoset <= mainChart.ViewXY.XAxes[0].Maximum) {
                             if (Xaxisisdate == true) {
                                 TimeSpan t = TimeSpan.FromSeconds(valtoset);
-                                double diffinseconds = t.TotalSeconds - gTvOYNVc7Og.ViewXY.XAxes[0].DateTimeToAxisValue(YeYOYG6NLgM.DataInizioParte);
-                                date = this.YeYOYG6NLgM.DataInizioParte.AddSeconds(diffinseconds).ToString("yyyy/MM/dd HH:mm:ss.ffffff", System.Globalization.CultureInfo.InvariantCulture);
+                                double diffinseconds = t.TotalSeconds - mainChart.ViewXY.XAxes[0].DateTimeToAxisValue(mainLogPart.DataInizioParte);
+                                date = this.mainLogPart.DataInizioParte.AddSeconds(diffinseconds).ToString("yyyy/MM/dd HH:mm:ss.ffffff", System.Globalization.CultureInfo.InvariantCulture);
                                 break;
                             }
                             else {
-                                date = YeYOYG6NLgM.DataInizioParte.AddSeconds(valtoset).ToString("yyyy/MM/dd HH:mm:ss.ffffff", System.Globalization.CultureInfo.InvariantCulture);
+                                date = mainLogPart.DataInizioParte.AddSeconds(valtoset).ToString("yyyy/MM/dd HH:mm:ss.ffffff", System.Globalization.CultureInfo.InvariantCulture);
                                 break;
                             }
                         }
@@ -343,17 +343,17 @@ namespace ZentaRio {
                 }
                 for (int k = 0; k < XvalueOfSeries.Length; k++) {
                     double valtoset = XvalueOfSeries[k];
-                    if (valtoset >= VkrOYAUDcvY.ViewXY.XAxes[0].Minimum && valtoset <= VkrOYAUDcvY.ViewXY.XAxes[0].Maximum) {
+                    if (valtoset >= mainChart.ViewXY.XAxes[0].Minimum && valtoset <= mainChart.ViewXY.XAxes[0].Maximum) {
                         totaleighdaemettere++;
                         if (Xaxisisdate == true) {
                             // This splits the offset from the start of the part into whole and
                             // fractional seconds. For example, 12.25 s gives 12 s added to the
                             // start date and "25" appended, as in "...:12.25". A negative or zero
                             // fraction appends no decimals.
-                            double diffinseconds = valtoset - VkrOYAUDcvY.ViewXY.XAxes[0].DateTimeToAxisValue(YeYOYG6NLgM.DataInizioParte);
+                            double diffinseconds = valtoset - mainChart.ViewXY.XAxes[0].DateTimeToAxisValue(mainLogPart.DataInizioParte);
                             double tokeep = diffinseconds % 1;
                             TimeSpan t = TimeSpan.FromSeconds(diffinseconds - tokeep);
-                            DateTime newDT = YeYOYG6NLgM.DataInizioParte.AddSeconds(t.TotalSeconds);
+                            DateTime newDT = mainLogPart.DataInizioParte.AddSeconds(t.TotalSeconds);
                             string adatetime = newDT.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
                             string mildec = "";
                             if (tokeep > 0) {
@@ -431,52 +431,52 @@ namespace ZentaRio {
         /// </summary>
         public void CercaTesto() {
 
-            if (TBfO3f92tGA.Rows.Count == 0) {
+            if (seriesGrid.Rows.Count == 0) {
                 return;
             }
 
-            if (TBfO3f92tGA.CurrentCell != null) {
-                CIcOYTyQoTT = TBfO3f92tGA.CurrentCell.RowIndex;
-                XnAOYP3E6DX = TBfO3f92tGA.CurrentCell.ColumnIndex;
+            if (seriesGrid.CurrentCell != null) {
+                CIcOYTyQoTT = seriesGrid.CurrentCell.RowIndex;
+                XnAOYP3E6DX = seriesGrid.CurrentCell.ColumnIndex;
             }
             string value = SearchTextBox.Text;
             bool trovato = false;
             // The outer loop runs Rows.Count + 1 times so the scan can wrap around and come back
             // to the starting row.
             int row = CIcOYTyQoTT - 1;
-            for (int k = 0; k <= TBfO3f92tGA.Rows.Count; k++) {
+            for (int k = 0; k <= seriesGrid.Rows.Count; k++) {
                 row = row + 1;
-                if (row == TBfO3f92tGA.Rows.Count) {
+                if (row == seriesGrid.Rows.Count) {
                     row = 0;
                     XnAOYP3E6DX = 0;
                 }
                 // Only the first row scanned resumes after the starting column. Every later row
                 // starts at column 0, because XnAOYP3E6DX is reset after each row.
                 int col = XnAOYP3E6DX - 1;
-                for (int j = 0; j < TBfO3f92tGA.Columns.Count; j++) {
+                for (int j = 0; j < seriesGrid.Columns.Count; j++) {
                     col = col + 1;
-                    if (col == TBfO3f92tGA.Columns.Count) {
+                    if (col == seriesGrid.Columns.Count) {
                         col = 0;
                         row = row + 1;
-                        if (row == TBfO3f92tGA.Rows.Count) {
+                        if (row == seriesGrid.Rows.Count) {
                             row = 0;
                         }
                     }
                     // The starting cell is skipped, so pressing Enter again moves to the next
                     // match instead of finding the same cell.
                     if (row != CIcOYTyQoTT || col != XnAOYP3E6DX) {
-                        if (TBfO3f92tGA.Rows[row].Visible && TBfO3f92tGA.Columns[col].Visible) {
-                            string colName = TBfO3f92tGA.Columns[col].Name;
+                        if (seriesGrid.Rows[row].Visible && seriesGrid.Columns[col].Visible) {
+                            string colName = seriesGrid.Columns[col].Name;
                             // Only text box cells are compared. Combo and check cells are never
                             // matched. The comparison is case-insensitive because both sides are
                             // upper-cased.
-                            if (TBfO3f92tGA.Rows[row].Cells[col].GetType() == typeof(DataGridViewTextBoxCell)) {
-                                string cstring = TBfO3f92tGA.Rows[row].Cells[col].Value?.ToString();
+                            if (seriesGrid.Rows[row].Cells[col].GetType() == typeof(DataGridViewTextBoxCell)) {
+                                string cstring = seriesGrid.Rows[row].Cells[col].Value?.ToString();
                                 if (cstring != null) {
                                     if (StringModule.Likely(cstring.ToUpper(), value.ToUpper()) == true) {
                                         trovato = true;
-                                        TBfO3f92tGA.CurrentCell = TBfO3f92tGA.Rows[row].Cells[colName];
-                                        TBfO3f92tGA.FirstDisplayedScrollingRowIndex = row;
+                                        seriesGrid.CurrentCell = seriesGrid.Rows[row].Cells[colName];
+                                        seriesGrid.FirstDisplayedScrollingRowIndex = row;
                                         CIcOYTyQoTT = row;
                                         XnAOYP3E6DX = col;
                                         break;
@@ -485,7 +485,7 @@ namespace ZentaRio {
                             }
                         }
                     }
-                    if (col == TBfO3f92tGA.Columns.Count - 1) {
+                    if (col == seriesGrid.Columns.Count - 1) {
                         break;
                     }
                 }
@@ -524,7 +524,7 @@ namespace ZentaRio {
                 HashSet<int> grossezza = new HashSet<int>();
                 HashSet<int> tipolinea = new HashSet<int>();
                 for (int k = 0; k < selectedRows.Count; k++) {
-                    DataGridViewRow row = TBfO3f92tGA.Rows[selectedRows[k]];
+                    DataGridViewRow row = seriesGrid.Rows[selectedRows[k]];
                     // Hidden rows are ignored. If every selected row is hidden, the visibility
                     // boxes end up Unchecked and the other fields are cleared.
                     if (row.Visible) {
@@ -565,68 +565,68 @@ namespace ZentaRio {
 
 
                 if (yvis > 0 && nvis > 0) {
-                    tG4O3zBcO5s.ChannelVisibility = CheckState.Indeterminate;
+                    channelProperties.ChannelVisibility = CheckState.Indeterminate;
                 }
                 else if (yvis > 0) {
-                    tG4O3zBcO5s.ChannelVisibility = CheckState.Checked;
+                    channelProperties.ChannelVisibility = CheckState.Checked;
                 }
                 else {
-                    tG4O3zBcO5s.ChannelVisibility = CheckState.Unchecked;
+                    channelProperties.ChannelVisibility = CheckState.Unchecked;
                 }
                 if (yaxvis > 0 && naxvis > 0) {
-                    tG4O3zBcO5s.AxisVisibility = CheckState.Indeterminate;
+                    channelProperties.AxisVisibility = CheckState.Indeterminate;
                 }
                 else if (yaxvis > 0) {
-                    tG4O3zBcO5s.AxisVisibility = CheckState.Checked;
+                    channelProperties.AxisVisibility = CheckState.Checked;
                 }
                 else {
-                    tG4O3zBcO5s.AxisVisibility = CheckState.Unchecked;
+                    channelProperties.AxisVisibility = CheckState.Unchecked;
                 }
                 if (format.Count == 1) {
-                    tG4O3zBcO5s.Format = format.ElementAt(0);
+                    channelProperties.Format = format.ElementAt(0);
                 }
                 else {
-                    tG4O3zBcO5s.FormatClear();
+                    channelProperties.FormatClear();
                 }
                 // The format is displayed using the first distinct value even when the selection
                 // holds several different formats.
                 if (format.Count > 0) {
-                    tG4O3zBcO5s.DisplayFormat(format.ElementAt(0));
+                    channelProperties.DisplayFormat(format.ElementAt(0));
                 }
                 if (riduzione_min.Count == 1) {
-                    tG4O3zBcO5s.MinimumString = StringModule.NUM_to_STRINGA_decimali_significativi(riduzione_min.ElementAt(0), 6, ".");
+                    channelProperties.MinimumString = StringModule.NUM_to_STRINGA_decimali_significativi(riduzione_min.ElementAt(0), 6, ".");
                 }
                 else {
-                    tG4O3zBcO5s.MinimumClear();
+                    channelProperties.MinimumClear();
                 }
                 if (riduzione_max.Count == 1) {
-                    tG4O3zBcO5s.MaximumString = StringModule.NUM_to_STRINGA_decimali_significativi(riduzione_max.ElementAt(0), 6, ".");
+                    channelProperties.MaximumString = StringModule.NUM_to_STRINGA_decimali_significativi(riduzione_max.ElementAt(0), 6, ".");
                 }
                 else {
-                    tG4O3zBcO5s.MaximumClear();
+                    channelProperties.MaximumClear();
                 }
                 if (segmentovisibile.Count == 1) {
-                    tG4O3zBcO5s.SegmentValue = segmentovisibile.ElementAt(0);
+                    channelProperties.SegmentValue = segmentovisibile.ElementAt(0);
                 }
                 else {
-                    tG4O3zBcO5s.SegmentClear();
+                    channelProperties.SegmentClear();
                 }
                 if (grossezza.Count == 1) {
-                    tG4O3zBcO5s.LineThicknessValue = grossezza.ElementAt(0);
+                    channelProperties.LineThicknessValue = grossezza.ElementAt(0);
                 }
                 else {
-                    tG4O3zBcO5s.LineThicknessClear();
+                    channelProperties.LineThicknessClear();
                 }
                 if (tipolinea.Count == 1) {
-                    tG4O3zBcO5s.LineTypeIndex = tipolinea.ElementAt(0);
+                    channelProperties.LineTypeIndex = tipolinea.ElementAt(0);
                 }
                 else {
-                    tG4O3zBcO5s.LineTypeClear();
+                    channelProperties.LineTypeClear();
                 }
-                tG4O3zBcO5s.SetBarVisibility(true);
+                channelProperties.SetBarVisibility(true);
             }
             else {
-                tG4O3zBcO5s.SetBarVisibility(false);
+                channelProperties.SetBarVisibility(false);
             }
             EnableQuickPropertiesEvents();
         }
@@ -637,29 +637,29 @@ namespace ZentaRio {
         /// method.
         /// </summary>
         public void DisableQuickPropertiesEvents() {
-            tG4O3zBcO5s.Enabled = false;
-            tG4O3zBcO5s.Public_ChannelVisibilityValue_CheckedChanged -= new System.EventHandler(this.OnChannelVisibilityChanged);
-            tG4O3zBcO5s.Public_AxisVisibilityValue_CheckedChanged -= new System.EventHandler(this.OnAxisVisibilityChanged);
-            tG4O3zBcO5s.Public_MinimumValue_ValueChanged -= new System.EventHandler(this.OnMinimumChanged);
-            tG4O3zBcO5s.Public_MaximumValue_ValueChanged -= new System.EventHandler(this.OnMaximumChanged);
-            tG4O3zBcO5s.Public_FormatValue_TextChanged -= new System.EventHandler(this.OnFormatChanged);
-            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged -= new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
-            tG4O3zBcO5s.Public_LineThicknessValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineThicknessChanged);
-            tG4O3zBcO5s.Public_LineTypeValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineTypeChanged);
+            channelProperties.Enabled = false;
+            channelProperties.Public_ChannelVisibilityValue_CheckedChanged -= new System.EventHandler(this.OnChannelVisibilityChanged);
+            channelProperties.Public_AxisVisibilityValue_CheckedChanged -= new System.EventHandler(this.OnAxisVisibilityChanged);
+            channelProperties.Public_MinimumValue_ValueChanged -= new System.EventHandler(this.OnMinimumChanged);
+            channelProperties.Public_MaximumValue_ValueChanged -= new System.EventHandler(this.OnMaximumChanged);
+            channelProperties.Public_FormatValue_TextChanged -= new System.EventHandler(this.OnFormatChanged);
+            channelProperties.Public_SegmentValue_SelectedIndexChanged -= new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
+            channelProperties.Public_LineThicknessValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineThicknessChanged);
+            channelProperties.Public_LineTypeValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineTypeChanged);
 
         }
         public void EnableQuickPropertiesEvents() {
-            tG4O3zBcO5s.Public_ChannelVisibilityValue_CheckedChanged += new System.EventHandler(this.OnChannelVisibilityChanged);
-            tG4O3zBcO5s.Public_AxisVisibilityValue_CheckedChanged += new System.EventHandler(this.OnAxisVisibilityChanged);
-            tG4O3zBcO5s.Public_MinimumValue_ValueChanged += new System.EventHandler(this.OnMinimumChanged);
-            tG4O3zBcO5s.Public_MaximumValue_ValueChanged += new System.EventHandler(this.OnMaximumChanged);
-            tG4O3zBcO5s.Public_FormatValue_TextChanged += new System.EventHandler(this.OnFormatChanged);
-            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged += new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
-            tG4O3zBcO5s.Public_LineThicknessValue_SelectedIndexChanged += new System.EventHandler(this.OnLineThicknessChanged);
-            tG4O3zBcO5s.Public_LineTypeValue_SelectedIndexChanged += new System.EventHandler(this.OnLineTypeChanged);
+            channelProperties.Public_ChannelVisibilityValue_CheckedChanged += new System.EventHandler(this.OnChannelVisibilityChanged);
+            channelProperties.Public_AxisVisibilityValue_CheckedChanged += new System.EventHandler(this.OnAxisVisibilityChanged);
+            channelProperties.Public_MinimumValue_ValueChanged += new System.EventHandler(this.OnMinimumChanged);
+            channelProperties.Public_MaximumValue_ValueChanged += new System.EventHandler(this.OnMaximumChanged);
+            channelProperties.Public_FormatValue_TextChanged += new System.EventHandler(this.OnFormatChanged);
+            channelProperties.Public_SegmentValue_SelectedIndexChanged += new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
+            channelProperties.Public_LineThicknessValue_SelectedIndexChanged += new System.EventHandler(this.OnLineThicknessChanged);
+            channelProperties.Public_LineTypeValue_SelectedIndexChanged += new System.EventHandler(this.OnLineTypeChanged);
             // The bar is enabled only when at least one row is selected, even after events are
             // reattached.
-            tG4O3zBcO5s.Enabled = (TBfO3f92tGA.SelectedRows.Count > 0);
+            channelProperties.Enabled = (seriesGrid.SelectedRows.Count > 0);
         }
     }
 

@@ -24,7 +24,7 @@ namespace ZentaRio
         {
             mainChart = new LightningChartUltimate();
             mainChart.Visible = false;
-            mainChart.Font = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / c4ROJF6vINu), FontStyle.Regular);
+            mainChart.Font = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale), FontStyle.Regular);
             // All setup happens between Begin and End update calls, so the chart is not redrawn
             // while it is half configured.
             BeginPrimaryChartUpdate();
@@ -99,7 +99,7 @@ namespace ZentaRio
         {
             mainChart.ViewXY.XAxes[0].Title.Text = "";
             mainChart.ViewXY.XAxes[0].Title.Visible = false;
-            mainChart.ViewXY.XAxes[0].LabelsFont = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / c4ROJF6vINu), FontStyle.Regular);
+            mainChart.ViewXY.XAxes[0].LabelsFont = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale), FontStyle.Regular);
             // The setting is stored as text, so the comparison is against "True".
             if (SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("DateAxis", false).settingValue == bool.TrueString)
                 mainChart.ViewXY.XAxes[0].ValueType = AxisValueType.DateTime;
@@ -416,9 +416,9 @@ namespace ZentaRio
         {
             if (SeriesData.Count() > 0)
             {
-                // Only the cursor selected by DOcOYkkPHIK is stepped. Values other than 0 and 1 do
+                // Only the cursor selected by lastUsedCursorIndex is stepped. Values other than 0 and 1 do
                 // nothing.
-                if (DOcOYkkPHIK == 0)
+                if (lastUsedCursorIndex == 0)
                 {
                     System.Drawing.Point point = Cursor.Position;
                     double oldXposOnInfCursor = primaryCursor.ValueAtXAxis;
@@ -448,7 +448,7 @@ namespace ZentaRio
                     NativeMethods.ClientToScreen(mainChart.Handle, ref DwordPointNewPosOnScreen);
                     Cursor.Position = new Point(DwordPointNewPosOnScreen.X, point.Y);
                 }
-                else if (DOcOYkkPHIK == 1)
+                else if (lastUsedCursorIndex == 1)
                 {
                     System.Drawing.Point point = Cursor.Position;
                     double oldXposOnInfCursor = Cursor2.ValueAtXAxis;
@@ -611,7 +611,7 @@ namespace ZentaRio
             mainChart.ViewXY.XAxes[0].CoordsToValues(PointersPositionOnX, out VortexPositionOnX, true);
             // The clicked pixel becomes an axis value, and the selected cursor is snapped to the
             // nearest real sample with no boundary check.
-            AdjustCursorPositionOnActuallyUsedX(DOcOYkkPHIK, VortexPositionOnX[0], false);
+            AdjustCursorPositionOnActuallyUsedX(lastUsedCursorIndex, VortexPositionOnX[0], false);
         }
 
         /// <summary>
@@ -788,7 +788,7 @@ namespace ZentaRio
         private void OnChartMouseWheel(object sender, MouseEventArgs e)
         {
             double XcursorPosCopy = 0.0;
-            switch (DOcOYkkPHIK)
+            switch (lastUsedCursorIndex)
             {
                 case 0:
                     {

@@ -8,28 +8,11 @@ using ElneTix;
 namespace ZentaRio
 {
     /// <summary>
-    /// The members of EFIChart that its files use and no file holds: other names of its fields,
+    /// The members of EFIChart that its files use and no file holds:
     /// the search position in the series grid, and the grid and layout refreshes.
     /// </summary>
     public partial class EFIChart
     {
-        private ChannelPropertiesControl2 tG4O3zBcO5s => channelProperties;
-        private DevComponents.DotNetBar.Controls.DataGridViewX TBfO3f92tGA => seriesGrid;
-        private Form JjcOYXWmDEP => ownerForm;
-        private LightningChartUltimate VkrOYAUDcvY => mainChart;
-        private LightningChartUltimate gTvOYNVc7Og => mainChart;
-        private PartClass YeYOYG6NLgM => mainLogPart;
-        private LineSeriesCursor ThirdCursor => Cursor2;
-        private ToolStripButton MGMO3Loiott => filterButton;
-        /// <summary>The cursor the user works with: 0 the first, 1 the second.</summary>
-        private int DOcOYkkPHIK { get => lastUsedCursorIndex; set => lastUsedCursorIndex = value; }
-        /// <summary>The system font scale the chart fonts are divided by.</summary>
-        private float c4ROJF6vINu => fontScale;
-        private float SuperTooltip_fontScaleMultiplier => fontScale;
-        private float screenBasedMultiplier => fontScale;
-        private int O5EOJKUlyan => defaultPanelWidth;
-        /// <summary>The row whose cell the grid's context menu applies to all selected rows.</summary>
-        private int EitOJuos1d4 { get => auxiliaryIndex; set => auxiliaryIndex = value; }
         private bool nFPO3EnUcin;
         /// <summary>Row and column of the last match of the search box in the series grid.</summary>
         private int CIcOYTyQoTT, XnAOYP3E6DX;

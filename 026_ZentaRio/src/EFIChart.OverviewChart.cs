@@ -123,8 +123,8 @@ private void InitializeOverviewChart()
 	overviewChart = new LightningChartUltimate();
 	overviewChart.Visible = false;
 	// The overview uses a smaller font than the tooltip, scaled down by
-	// SuperTooltip_fontScaleMultiplier.
-	overviewChart.Font = new Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / SuperTooltip_fontScaleMultiplier, FontStyle.Regular);
+	// fontScale.
+	overviewChart.Font = new Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, FontStyle.Regular);
 	BeginSecondaryChartUpdate();
 	//Clear all elements created by default
 	overviewChart.ViewXY.SampleDataSeries.Clear();
@@ -185,7 +185,7 @@ private void ConfigureXAxis2()
 	overviewChart.ViewXY.XAxes[0].ScrollMode = XAxisScrollMode.None;
 	overviewChart.ViewXY.XAxes[0].Title.Text = "";
 	overviewChart.ViewXY.XAxes[0].Title.Visible = false;
-	overviewChart.ViewXY.XAxes[0].LabelsFont = new System.Drawing.Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / SuperTooltip_fontScaleMultiplier, FontStyle.Regular);
+	overviewChart.ViewXY.XAxes[0].LabelsFont = new System.Drawing.Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, FontStyle.Regular);
 	// The setting is stored as text and compared with bool.TrueString, so the X axis shows dates
 	// only when the stored value equals it exactly.
 	if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("DateAxis", false).settingValue == bool.TrueString)
@@ -460,9 +460,9 @@ public void SetBackgroundColor()
 	this.primaryCursor.LineStyle.Color = GetSeriesColor(0);	
 	this.primaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.primaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
-	this.ThirdCursor.LineStyle.Color = GetSeriesColor(1);
-	this.ThirdCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
-	this.ThirdCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
+	this.Cursor2.LineStyle.Color = GetSeriesColor(1);
+	this.Cursor2.TrackPoint.Color1 = GetBackgroundInverseColor();
+	this.Cursor2.TrackPoint.Color2 = GetBackgroundInverseColor();
 	
 	this.secondaryCursor.LineStyle.Color = GetSeriesColor(0);	
 	this.secondaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();

@@ -405,7 +405,7 @@ namespace ZentaRio
             // The combo takes whatever width the other toolstrip items leave, minus a 10 px
             // margin. For example, items of 190 px give 200 px used, so a 500 px strip leaves a
             // 300 px combo. A strip no wider than that gives the combo zero width.
-            int usedWidth = CursorButton.Width + ExportTemplateButton.Width + RemoveTemplateButton.Width + MGMO3Loiott.Width + RightSeparator.Width + 10;
+            int usedWidth = CursorButton.Width + ExportTemplateButton.Width + RemoveTemplateButton.Width + filterButton.Width + RightSeparator.Width + 10;
             if (MainToolStrip.Width > usedWidth)
                 TemplateComboBox.Size = new Size(MainToolStrip.Width - usedWidth, TemplateComboBox.Height);
             else
@@ -429,13 +429,13 @@ namespace ZentaRio
                     // The minimum split position scales with the custom font size, on a base of
                     // 11. For example, a minimum of 220 with a font size of 9 gives 220 / 11 * 9 =
                     // 180. A bottom-docked splitter uses minPanelWidth, any other dock uses
-                    // O5EOJKUlyan.
+                    // defaultPanelWidth.
                     if (DetailsSplitter.SplitPosition < (int)(minPanelWidth / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier)))
                         DetailsSplitter.SplitPosition = (int)(minPanelWidth / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
                 }
-                else if (DetailsSplitter.SplitPosition < (int)(O5EOJKUlyan / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier)))
+                else if (DetailsSplitter.SplitPosition < (int)(defaultPanelWidth / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier)))
                 {
-                    DetailsSplitter.SplitPosition = (int)(O5EOJKUlyan / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
+                    DetailsSplitter.SplitPosition = (int)(defaultPanelWidth / 11 * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
                 }
             }
             // The expanded state is stored on every change, so OnSplitOrientationChanged can

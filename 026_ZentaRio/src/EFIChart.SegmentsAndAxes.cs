@@ -502,7 +502,7 @@ namespace ZentaRio
                     LabelsNumberFormat = "0",
                     LabelsAngle = 90,
                     LabelsVisible = false,
-                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / screenBasedMultiplier, System.Drawing.FontStyle.Regular),
+                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, System.Drawing.FontStyle.Regular),
                     Minimum = 0,
                     Maximum = 1,
                     MajorDivTickStyle = { Visible = false },

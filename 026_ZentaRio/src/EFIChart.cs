@@ -111,7 +111,7 @@ namespace ZentaRio
 
         private string channelFileId;
         private int ApplyColumnIndex;
-        private int auxiliaryIndex;
+        private int ApplyRowIndex;
 
         private bool isPaused ;
         private int defaultPanelWidth;

@@ -91,7 +91,7 @@ namespace ZentaRio
 
                         aRow = seriesGrid.Rows[rowIndex];
 
-                        aRow.DefaultCellStyle.Font = new Font(seriesGrid.Font.FontFamily, seriesGrid.Font.Size / c4ROJF6vINu);
+                        aRow.DefaultCellStyle.Font = new Font(seriesGrid.Font.FontFamily, seriesGrid.Font.Size / fontScale);
 
                         aRow.Cells["GUIDC"].Value = GUIDKEY;
                         aRow.Cells["SideC"].Value = s.ToString().Trim();
@@ -469,14 +469,14 @@ namespace ZentaRio
             DetailsSplitter.Dock = DockStyle.Right;
             channelProperties.Dock = DockStyle.Right;
 
-            DetailsSplitter.MinSize = (int)((O5EOJKUlyan / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
-            DetailsSplitter.SplitPosition = (int)((O5EOJKUlyan / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
+            DetailsSplitter.MinSize = (int)((defaultPanelWidth / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
+            DetailsSplitter.SplitPosition = (int)((defaultPanelWidth / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
             DetailsSplitter.Expanded = (SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonPropertiesSplitterIsExpanded", bool.FalseString).settingValue == bool.TrueString);
             DetailsSplitter.Refresh();
             // MinSize and SplitPosition are written again after Expanded and Refresh, so they hold
             // these values once the expand state has been applied.
-            DetailsSplitter.MinSize = (int)((O5EOJKUlyan / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
-            DetailsSplitter.SplitPosition = (int)((O5EOJKUlyan / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
+            DetailsSplitter.MinSize = (int)((defaultPanelWidth / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
+            DetailsSplitter.SplitPosition = (int)((defaultPanelWidth / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
             DetailsSplitter.ExpandedChanged += ApplyDetailsSplitterLimits;
 
             isPaused = true;

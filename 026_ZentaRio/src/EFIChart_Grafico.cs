@@ -39,7 +39,7 @@ namespace ZentaRio
 			axisY.AutoDivSeparationPercent = 5.0;
 			axisY.LabelsNumberFormat = "0";
 			axisY.LabelsAngle = 90.0;
-			axisY.LabelsFont = new Font(Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.c4ROJF6vINu, FontStyle.Regular);
+			axisY.LabelsFont = new Font(Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.fontScale, FontStyle.Regular);
 			axisY.AxisColor = this.AdjustColorForBackground(AxisColor);
 			axisY.Title.Color = this.AxisTitleColor();
 			axisY.LabelsColor = this.AxisTitleColor();
