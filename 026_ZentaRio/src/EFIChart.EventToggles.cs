@@ -183,11 +183,11 @@ namespace ZentaRio
 			{
 				this.mainChart.SizeChanged -= new EventHandler(this.OnFormSizeChanged);
 			}
-			else if (!this.isAutoScaled)
+			else if (!this.sizeChangedAttached)
 			{
 				this.mainChart.SizeChanged += new EventHandler(this.OnFormSizeChanged);
 			}
-			this.isAutoScaled = enabled;
+			this.sizeChangedAttached = enabled;
 		}
 
 		private void SetZoomedEnabled(bool enabled)
@@ -196,11 +196,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.Zoomed -= new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
 			}
-			else if (!this.isMoveInProgress)
+			else if (!this.zoomedAttached)
 			{
 				this.mainChart.ViewXY.Zoomed += new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
 			}
-			this.isMoveInProgress = enabled;
+			this.zoomedAttached = enabled;
 		}
 
 		private void SetXAxisRangeChangedEnabled(bool enabled)
@@ -209,11 +209,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.XAxes[0].RangeChanged -= new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
 			}
-			else if (!this.isScrollLocked)
+			else if (!this.xAxisRangeChangedAttached)
 			{
 				this.mainChart.ViewXY.XAxes[0].RangeChanged += new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
 			}
-			this.isScrollLocked = enabled;
+			this.xAxisRangeChangedAttached = enabled;
 		}
 
 		private void SetPrimaryMouseDownEnabled(bool enabled)
@@ -222,11 +222,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseDown -= new MouseEventHandler(this.OnChartMouseDown);
 			}
-			else if (!this.isRedrawPending)
+			else if (!this.primaryMouseDownAttached)
 			{
 				this.mainChart.MouseDown += new MouseEventHandler(this.OnChartMouseDown);
 			}
-			this.isRedrawPending = enabled;
+			this.primaryMouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryMouseUpEnabled(bool enabled)
@@ -235,11 +235,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseUp -= new MouseEventHandler(this.OnChartMouseUp);
 			}
-			else if (!this.isSelectionChanged)
+			else if (!this.primaryMouseUpAttached)
 			{
 				this.mainChart.MouseUp += new MouseEventHandler(this.OnChartMouseUp);
 			}
-			this.isSelectionChanged = enabled;
+			this.primaryMouseUpAttached = enabled;
 		}
 
 		private void SetPrimaryMouseMoveEnabled(bool enabled)
@@ -248,11 +248,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseMove -= new MouseEventHandler(this.OnChartMouseMove);
 			}
-			else if (!this.isChannelsCompacted)
+			else if (!this.primaryMouseMoveAttached)
 			{
 				this.mainChart.MouseMove += new MouseEventHandler(this.OnChartMouseMove);
 			}
-			this.isChannelsCompacted = enabled;
+			this.primaryMouseMoveAttached = enabled;
 		}
 
 		private void SetPrimaryMouseWheelEnabled(bool enabled)
@@ -261,11 +261,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseWheel -= new MouseEventHandler(this.OnChartMouseWheel);
 			}
-			else if (!this.isDetailsCompacted)
+			else if (!this.primaryMouseWheelAttached)
 			{
 				this.mainChart.MouseWheel += new MouseEventHandler(this.OnChartMouseWheel);
 			}
-			this.isDetailsCompacted = enabled;
+			this.primaryMouseWheelAttached = enabled;
 		}
 
 		private void SetPrimaryMouseDoubleClickEnabled(bool enabled)
@@ -274,11 +274,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartClick);
 			}
-			else if (!this.isGridFocused)
+			else if (!this.primaryMouseDoubleClickAttached)
 			{
 				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartClick);
 			}
-			this.isGridFocused = enabled;
+			this.primaryMouseDoubleClickAttached = enabled;
 		}
 
 		private void SetPrimaryPreviewKeyDownEnabled(bool enabled)
@@ -287,11 +287,11 @@ namespace ZentaRio
 			{
 				this.mainChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
 			}
-			else if (!this.isTooltipVisible)
+			else if (!this.primaryPreviewKeyDownAttached)
 			{
 				this.mainChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
 			}
-			this.isTooltipVisible = enabled;
+			this.primaryPreviewKeyDownAttached = enabled;
 		}
 
 		/// <summary>
@@ -303,11 +303,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			else if (!this.isEventLineVisible)
+			else if (!this.primaryCursor0PositionAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			this.isEventLineVisible = enabled;
+			this.primaryCursor0PositionAttached = enabled;
 		}
 
 		private void SetPrimaryCursor0MouseDownEnabled(bool enabled)
@@ -316,11 +316,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownFirst);
 			}
-			else if (!this.isAnnotationVisible)
+			else if (!this.primaryCursor0MouseDownAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownFirst);
 			}
-			this.isAnnotationVisible = enabled;
+			this.primaryCursor0MouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryCursor0MouseUpEnabled(bool enabled)
@@ -329,11 +329,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownFirst);
 			}
-			else if (!this.isPanelCollapsed)
+			else if (!this.primaryCursor0MouseUpAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownFirst);
 			}
-			this.isPanelCollapsed = enabled;
+			this.primaryCursor0MouseUpAttached = enabled;
 		}
 
 		/// <summary>
@@ -345,11 +345,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			else if (!this.isNavigationEnabled)
+			else if (!this.primaryCursor1PositionAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			this.isNavigationEnabled = enabled;
+			this.primaryCursor1PositionAttached = enabled;
 		}
 
 		private void SetPrimaryCursor1MouseDownEnabled(bool enabled)
@@ -358,11 +358,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownSecond);
 			}
-			else if (!this.isZoomResetNeeded)
+			else if (!this.primaryCursor1MouseDownAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownSecond);
 			}
-			this.isZoomResetNeeded = enabled;
+			this.primaryCursor1MouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryCursor1MouseUpEnabled(bool enabled)
@@ -371,11 +371,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownSecond);
 			}
-			else if (!this.isLegendVisible)
+			else if (!this.primaryCursor1MouseUpAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownSecond);
 			}
-			this.isLegendVisible = enabled;
+			this.primaryCursor1MouseUpAttached = enabled;
 		}
 
 		private void SetSecondaryMouseDoubleClickEnabled(bool enabled)
@@ -384,11 +384,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDown);
 			}
-			else if (!this.isAxisLabelsVisible)
+			else if (!this.secondaryMouseDoubleClickAttached)
 			{
 				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDown);
 			}
-			this.isAxisLabelsVisible = enabled;
+			this.secondaryMouseDoubleClickAttached = enabled;
 		}
 
 		private void SetSecondaryPreviewKeyDownEnabled(bool enabled)
@@ -397,11 +397,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
 			}
-			else if (!this.isTitleVisible)
+			else if (!this.secondaryPreviewKeyDownAttached)
 			{
 				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
 			}
-			this.isTitleVisible = enabled;
+			this.secondaryPreviewKeyDownAttached = enabled;
 		}
 
 		private void SetSecondaryResizeEnabled(bool enabled)
@@ -410,11 +410,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.Resize -= new EventHandler(this.OnCursorSyncRequested);
 			}
-			else if (!this.isToolbarEnabled)
+			else if (!this.secondaryResizeAttached)
 			{
 				this.overviewChart.Resize += new EventHandler(this.OnCursorSyncRequested);
 			}
-			this.isToolbarEnabled = enabled;
+			this.secondaryResizeAttached = enabled;
 		}
 
 		/// <summary>
@@ -427,11 +427,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
 			}
-			else if (!this.isSaveEnabled)
+			else if (!this.secondaryCursor0PositionAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
 			}
-			this.isSaveEnabled = enabled;
+			this.secondaryCursor0PositionAttached = enabled;
 		}
 
 		private void SetSecondaryCursor0MouseClickEnabled(bool enabled)
@@ -440,11 +440,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownFirst);
 			}
-			else if (!this.isExportEnabled)
+			else if (!this.secondaryCursor0MouseClickAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownFirst);
 			}
-			this.isExportEnabled = enabled;
+			this.secondaryCursor0MouseClickAttached = enabled;
 		}
 
 		private void SetSecondaryCursor1PositionEnabled(bool enabled)
@@ -453,11 +453,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
 			}
-			else if (!this.isPrintEnabled)
+			else if (!this.secondaryCursor1PositionAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
 			}
-			this.isPrintEnabled = enabled;
+			this.secondaryCursor1PositionAttached = enabled;
 		}
 
 		private void SetSecondaryCursor1MouseClickEnabled(bool enabled)
@@ -466,11 +466,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownSecond);
 			}
-			else if (!this.isUndoEnabled)
+			else if (!this.secondaryCursor1MouseClickAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownSecond);
 			}
-			this.isUndoEnabled = enabled;
+			this.secondaryCursor1MouseClickAttached = enabled;
 		}
 
 		/// <summary>
@@ -483,11 +483,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.Bands[0].ValuesChanged -= new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
 			}
-			else if (!this.isHighlightEnabled)
+			else if (!this.secondaryBand0ValuesChangedAttached)
 			{
 				this.overviewChart.ViewXY.Bands[0].ValuesChanged += new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
 			}
-			this.isHighlightEnabled = enabled;
+			this.secondaryBand0ValuesChangedAttached = enabled;
 		}
 
 		private void SetSecondaryBand0MouseClickEnabled(bool enabled)
@@ -496,11 +496,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnMouseWheelCommitZoom);
 			}
-			else if (!this.isGridVisible)
+			else if (!this.secondaryBand0MouseClickAttached)
 			{
 				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnMouseWheelCommitZoom);
 			}
-			this.isGridVisible = enabled;
+			this.secondaryBand0MouseClickAttached = enabled;
 		}
 
 		/// <summary>
@@ -514,11 +514,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			else if (!this.isChartRefreshing)
+			else if (!this.primaryMarkerMovedAttached)
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			this.isChartRefreshing = enabled;
+			this.primaryMarkerMovedAttached = enabled;
 		}
 
 		/// <summary>
@@ -531,11 +531,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			else if (!this.isSplitterMoving)
+			else if (!this.secondaryMarkerMovedAttached)
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			this.isSplitterMoving = enabled;
+			this.secondaryMarkerMovedAttached = enabled;
 		}
 
 		private void SetPrimaryMarkerMouseClickEnabled(bool enabled)
@@ -544,11 +544,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
-			else if (!this.isChannelSelected)
+			else if (!this.primaryMarkerMouseClickAttached)
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
-			this.isChannelSelected = enabled;
+			this.primaryMarkerMouseClickAttached = enabled;
 		}
 
 		private void SetSecondaryMarkerMouseClickEnabled(bool enabled)
@@ -557,11 +557,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
-			else if (!this.nFPO3EnUcin)
+			else if (!this.secondaryMarkerMouseClickAttached)
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
-			this.nFPO3EnUcin = enabled;
+			this.secondaryMarkerMouseClickAttached = enabled;
 		}
 
 		/// <summary>

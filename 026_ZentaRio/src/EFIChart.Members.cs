@@ -13,7 +13,7 @@ namespace ZentaRio
     /// </summary>
     public partial class EFIChart
     {
-        private bool nFPO3EnUcin;
+        private bool secondaryMarkerMouseClickAttached;
         /// <summary>Row and column of the last match of the search box in the series grid.</summary>
         private int CIcOYTyQoTT, XnAOYP3E6DX;
 
