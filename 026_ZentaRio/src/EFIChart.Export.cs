@@ -436,23 +436,23 @@ namespace ZentaRio {
             }
 
             if (seriesGrid.CurrentCell != null) {
-                CIcOYTyQoTT = seriesGrid.CurrentCell.RowIndex;
-                XnAOYP3E6DX = seriesGrid.CurrentCell.ColumnIndex;
+                searchRowIndex = seriesGrid.CurrentCell.RowIndex;
+                searchColumnIndex = seriesGrid.CurrentCell.ColumnIndex;
             }
             string value = SearchTextBox.Text;
             bool trovato = false;
             // The outer loop runs Rows.Count + 1 times so the scan can wrap around and come back
             // to the starting row.
-            int row = CIcOYTyQoTT - 1;
+            int row = searchRowIndex - 1;
             for (int k = 0; k <= seriesGrid.Rows.Count; k++) {
                 row = row + 1;
                 if (row == seriesGrid.Rows.Count) {
                     row = 0;
-                    XnAOYP3E6DX = 0;
+                    searchColumnIndex = 0;
                 }
                 // Only the first row scanned resumes after the starting column. Every later row
-                // starts at column 0, because XnAOYP3E6DX is reset after each row.
-                int col = XnAOYP3E6DX - 1;
+                // starts at column 0, because searchColumnIndex is reset after each row.
+                int col = searchColumnIndex - 1;
                 for (int j = 0; j < seriesGrid.Columns.Count; j++) {
                     col = col + 1;
                     if (col == seriesGrid.Columns.Count) {
@@ -464,7 +464,7 @@ namespace ZentaRio {
                     }
                     // The starting cell is skipped, so pressing Enter again moves to the next
                     // match instead of finding the same cell.
-                    if (row != CIcOYTyQoTT || col != XnAOYP3E6DX) {
+                    if (row != searchRowIndex || col != searchColumnIndex) {
                         if (seriesGrid.Rows[row].Visible && seriesGrid.Columns[col].Visible) {
                             string colName = seriesGrid.Columns[col].Name;
                             // Only text box cells are compared. Combo and check cells are never
@@ -477,8 +477,8 @@ namespace ZentaRio {
                                         trovato = true;
                                         seriesGrid.CurrentCell = seriesGrid.Rows[row].Cells[colName];
                                         seriesGrid.FirstDisplayedScrollingRowIndex = row;
-                                        CIcOYTyQoTT = row;
-                                        XnAOYP3E6DX = col;
+                                        searchRowIndex = row;
+                                        searchColumnIndex = col;
                                         break;
                                     }
                                 }
@@ -492,7 +492,7 @@ namespace ZentaRio {
                 if (trovato == true) {
                     break;
                 }
-                XnAOYP3E6DX = 0;
+                searchColumnIndex = 0;
             }
 
         }

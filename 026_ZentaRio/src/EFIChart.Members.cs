@@ -15,7 +15,7 @@ namespace ZentaRio
     {
         private bool secondaryMarkerMouseClickAttached;
         /// <summary>Row and column of the last match of the search box in the series grid.</summary>
-        private int CIcOYTyQoTT, XnAOYP3E6DX;
+        private int searchRowIndex, searchColumnIndex;
 
         /// <summary>Shows the series' axis range in its grid row, in the series' format.</summary>
         private void UpdateRowRangeCells(int rowIndex, string guid)
