@@ -126,7 +126,7 @@ namespace CurveLoading
                 // Rows that are not exportable are skipped quietly, with no check and no report.
                 if (curve.IsExportable)
                 {
-                    // A row is rejected if its name fails the PacaL3WHK06 pattern, its size is 0,
+                    // A row is rejected if its name fails the StaticClass.AnsiCrule pattern, its size is 0,
                     // its type is outside 2, 4, 62, 64, 72 and 74, Var_ScalingID is empty, or both
                     // BreakPoint1_FactoryName and BreakPoint1_ScalingID are empty.
                     if (!Regex.Match(curve.FactoryName, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success || (curve.ByteSize == (uint)0) || (((curve.DataType != (uint)2) && (curve.DataType != (uint)4) && (curve.DataType != (uint)62) && (curve.DataType != (uint)64) && (curve.DataType != (uint)72) && (curve.DataType != (uint)74)) || (string.IsNullOrEmpty(curve.ScalingId) || (string.IsNullOrEmpty(curve.BreakPoint1FactoryName) && string.IsNullOrEmpty(curve.BreakPoint1ScalingId)))))

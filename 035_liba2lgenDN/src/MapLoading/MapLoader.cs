@@ -144,7 +144,7 @@ namespace MapLoading
                 // report.
                 if (map.IsSigned)
                 {
-                    // A row is rejected if its name fails PacaL3WHK06, Address (NByte) is 0, Flags
+                    // A row is rejected if its name fails StaticClass.AnsiCrule, Address (NByte) is 0, Flags
                     // (Type) is outside 3, 5, 63, 65, 73 and 75, RecordLayout (Var_ScalingID) is
                     // empty, or either axis has both its factory name and its scaling ID empty.
                     if (!Regex.Match(map.Name, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success || (map.Address == (uint)0) || (((map.Flags != (uint)3) && (map.Flags != (uint)5) && (map.Flags != (uint)63) && (map.Flags != (uint)65) && (map.Flags != (uint)73) && (map.Flags != (uint)75)) || (string.IsNullOrEmpty(map.RecordLayout) || (string.IsNullOrEmpty(map.XAxisName) && string.IsNullOrEmpty(map.BkpXScalingId)) || (string.IsNullOrEmpty(map.Tag) && string.IsNullOrEmpty(map.Source)))))

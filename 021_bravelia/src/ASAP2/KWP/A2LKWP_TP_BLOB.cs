@@ -8,7 +8,7 @@ namespace bravelia.ASAP2.KWP
 {
     /// <summary>
     /// Transport settings for the KWP protocol, filled from one parameter token list. Which
-    /// properties end up set depends on which layout sr2nn0tCsef detects. Properties from the other
+    /// properties end up set depends on which layout parseInternal detects. Properties from the other
     /// layout keep their defaults.
     /// </summary>
     public sealed class A2LKWP_TP_BLOB : A2LKWP_NODE
