@@ -820,11 +820,11 @@ namespace ZentaRio
                 {
                     // The start tick and the active cursor's X position are recorded.
                     // PlayingStartTime and PlayingStartX return them.
-                    lastPollTicks = Environment.TickCount;
+                    playingStartTicks = Environment.TickCount;
 
                     if (lastUsedCursorIndex == 0)
                     {
-                        pixelsPerUnit = primaryCursor.ValueAtXAxis;
+                        playingStartX = primaryCursor.ValueAtXAxis;
                         // All four cursors stop taking mouse input while playing and get it back
                         // when play stops.
                         primaryCursor.MouseInteraction = false;
@@ -834,7 +834,7 @@ namespace ZentaRio
                     }
                     else
                     {
-                        pixelsPerUnit = Cursor2.ValueAtXAxis;
+                        playingStartX = Cursor2.ValueAtXAxis;
                         primaryCursor.MouseInteraction = false;
                         Cursor2.MouseInteraction = false;
                         secondaryCursor.MouseInteraction = false;
@@ -860,12 +860,12 @@ namespace ZentaRio
 
         public long PlayingStartTime
         {
-            get { return lastPollTicks; }
+            get { return playingStartTicks; }
         }
 
         public double PlayingStartX
         {
-            get { return pixelsPerUnit; }
+            get { return playingStartX; }
         }
 
         #endregion

@@ -504,7 +504,7 @@ namespace ZentaRio
 		}
 
 		/// <summary>
-		/// The marker is chosen by the current value of cursorUpdateCount. That value must stay the
+		/// The marker is chosen by the current value of primaryMarkerIndex. That value must stay the
 		/// same between attaching and detaching, or the detach reaches a different marker and the
 		/// first handler stays attached.
 		/// </summary>
@@ -512,11 +512,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			else if (!this.primaryMarkerMovedAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			this.primaryMarkerMovedAttached = enabled;
 		}
@@ -542,11 +542,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
 			else if (!this.primaryMarkerMouseClickAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
 			}
 			this.primaryMarkerMouseClickAttached = enabled;
 		}

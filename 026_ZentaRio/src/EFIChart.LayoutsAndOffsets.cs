@@ -177,14 +177,14 @@ namespace ZentaRio
                 }
             }
 
-            // Selecting the layout that is already active does nothing. lastStatusMessage holds
+            // Selecting the layout that is already active does nothing. currentLayoutLabel holds
             // the label of the current layout.
-            if (lastStatusMessage == _NewLayout)
+            if (currentLayoutLabel == _NewLayout)
             {
                 return;
             }
 
-            lastStatusMessage = _NewLayout;
+            currentLayoutLabel = _NewLayout;
             // Before switching, the previous slot is reset to an empty template that keeps its
             // label.
             if (selectedChannelIndex != -1)
@@ -515,8 +515,8 @@ namespace ZentaRio
         {
             if (_Side == ElneTix.CommonEnums.SIDE.FileA)
             {
-                // Shifting FileA also moves Tolerance by the same amount.
-                Tolerance += _OffsetAdded;
+                // Shifting FileA also moves mainTimeOffset by the same amount.
+                mainTimeOffset += _OffsetAdded;
             }
 
             BeginPrimaryChartUpdate();

@@ -34,7 +34,7 @@ namespace ZentaRio
         {
             int segmentIndex = 0;
             int requestedSegment = 1;
-            this.lastStatusMessage = "";
+            this.currentLayoutLabel = "";
             bool result = false;
             if (side == CommonEnums.SIDE.MAIN)
             {
@@ -292,13 +292,13 @@ namespace ZentaRio
                     // On a date axis, the main part's start date, converted to an axis value, is
                     // added to the offset. Both sides use the main part's date, so the compared
                     // log is plotted on the main log's calendar. Only the main side stores the
-                    // result in Tolerance.
+                    // result in mainTimeOffset.
                     if (SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("DateAxis", false).settingValue == true.ToString())
                     {
                         if (side == CommonEnums.SIDE.MAIN)
                         {
                             this.OffsetTimeFromSecondsToDate(ref timeOffset);
-                            this.Tolerance = timeOffset;
+                            this.mainTimeOffset = timeOffset;
                         }
                         else
                         {
@@ -414,9 +414,9 @@ namespace ZentaRio
                                             mainBand.Fill.GradientDirection = 1.0;
                                             mainBand.Fill.Color = band.Fill.Color;
                                             mainBand.Fill.GradientColor = band.Fill.GradientColor;
-                                            // A band is visible straight away only while isLoading
+                                            // A band is visible straight away only while showMarkerBands
                                             // is set. Otherwise it is added hidden.
-                                            mainBand.Visible = this.isLoading;
+                                            mainBand.Visible = this.showMarkerBands;
                                             Band newOverviewBand = new Band
                                             {
                                                 ValueBegin = band.ValueBegin,
@@ -429,7 +429,7 @@ namespace ZentaRio
                                             overviewBand.Fill.GradientDirection = 1.0;
                                             overviewBand.Fill.Color = band.Fill.Color;
                                             overviewBand.Fill.GradientColor = band.Fill.GradientColor;
-                                            overviewBand.Visible = this.isLoading;
+                                            overviewBand.Visible = this.showMarkerBands;
                                             this.overviewChart.ViewXY.Bands.Add(overviewBand);
                                             this.mainChart.ViewXY.Bands.Add(mainBand);
                                             markerActive = false;
@@ -467,7 +467,7 @@ namespace ZentaRio
                                     lastMainBand.Fill.GradientDirection = 1.0;
                                     lastMainBand.Fill.Color = band.Fill.Color;
                                     lastMainBand.Fill.GradientColor = band.Fill.GradientColor;
-                                    lastMainBand.Visible = this.isLoading;
+                                    lastMainBand.Visible = this.showMarkerBands;
                                     Band newLastOverviewBand = new Band
                                     {
                                         ValueBegin = band.ValueBegin,
@@ -480,7 +480,7 @@ namespace ZentaRio
                                     lastOverviewBand.Fill.GradientDirection = 1.0;
                                     lastOverviewBand.Fill.Color = band.Fill.Color;
                                     lastOverviewBand.Fill.GradientColor = band.Fill.GradientColor;
-                                    lastOverviewBand.Visible = this.isLoading;
+                                    lastOverviewBand.Visible = this.showMarkerBands;
                                     this.overviewChart.ViewXY.Bands.Add(lastOverviewBand);
                                     this.mainChart.ViewXY.Bands.Add(lastMainBand);
                                     markerActive = false;

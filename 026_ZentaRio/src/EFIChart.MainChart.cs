@@ -174,7 +174,7 @@ namespace ZentaRio
             primaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
             primaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
             // Snapping to points is turned on only once the control is initialized.
-            primaryCursor.SnapToPoints = isInitialized;
+            primaryCursor.SnapToPoints = snapToPoints;
 
             Cursor2 = new LineSeriesCursor(mainChart.ViewXY, mainChart.ViewXY.XAxes[0]);
             Cursor2.Visible = false;
@@ -186,7 +186,7 @@ namespace ZentaRio
             Cursor2.LineStyle.Color = GetSeriesColor(1);
             Cursor2.TrackPoint.Color1 = GetBackgroundInverseColor();
             Cursor2.TrackPoint.Color2 = GetBackgroundInverseColor();
-            Cursor2.SnapToPoints = isInitialized;
+            Cursor2.SnapToPoints = snapToPoints;
         }
 
         #endregion
@@ -248,7 +248,7 @@ namespace ZentaRio
 
         private void OnBeforeRendering(object sender, BeforeRenderingEventArgs e)
         {
-            hoveredIndex = 0;
+            maxVisibleYAxisCount = 0;
             for (int i = 0; i < SegmentCount; i++)
             {
                 int MaxArray = 0;
@@ -261,16 +261,16 @@ namespace ZentaRio
                             if (SeriesData.GetAxisVisible(currSeriesGuid))
                             {
                                 MaxArray = MaxArray + 1;
-                                if (hoveredIndex < MaxArray) { hoveredIndex = MaxArray; }
+                                if (maxVisibleYAxisCount < MaxArray) { maxVisibleYAxisCount = MaxArray; }
                             }
                     }
                 }
             }
 
-            // hoveredIndex ends up as the largest number of Y axes that are visible and shown in
+            // maxVisibleYAxisCount ends up as the largest number of Y axes that are visible and shown in
             // any one segment. Each axis is given 30 pixels of left margin, so 3 axes need 90
             // pixels.
-            legendAreaWidth = hoveredIndex * 30;
+            legendAreaWidth = maxVisibleYAxisCount * 30;
             // When the chart is narrower than the axis area plus 150 pixels, every Y axis is
             // hidden and the left margin shrinks to 30 pixels. isQuickPropertiesLoaded records
             // this, so the axes are shown again only after the chart grows.
@@ -308,7 +308,7 @@ namespace ZentaRio
                             mainChart.ViewXY.YAxes[YAxesIndex].Visible = true;
                     }
                 }
-                int maxVisibleRightYAxesFromRightCorrected = hoveredIndex;
+                int maxVisibleRightYAxesFromRightCorrected = maxVisibleYAxisCount;
                 // Keeps at least 30 pixels of left margin even when no axis is visible.
                 if (maxVisibleRightYAxesFromRightCorrected == 0) { maxVisibleRightYAxesFromRightCorrected = 1; }
                 if (mainChart.ViewXY.Margins.Left != maxVisibleRightYAxesFromRightCorrected * 30)

@@ -217,7 +217,7 @@ private void CreateLineSeriesCursors2()
 	this.secondaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.secondaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
 	// Snapping to data points is switched on only after initialization has completed.
-	this.secondaryCursor.SnapToPoints = isInitialized;
+	this.secondaryCursor.SnapToPoints = snapToPoints;
 	
 	//Structural group 2
 	FourthCursor = new LineSeriesCursor(overviewChart.ViewXY, overviewChart.ViewXY.XAxes[0]) {Visible = false}; //X Structural Cursor 1
@@ -226,7 +226,7 @@ private void CreateLineSeriesCursors2()
 	this.FourthCursor.LineStyle.Color = GetSeriesColor(1);
 	this.FourthCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.FourthCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
-	this.FourthCursor.SnapToPoints = isInitialized;
+	this.FourthCursor.SnapToPoints = snapToPoints;
 }
 
 private void AddHighlightBand()
@@ -265,7 +265,7 @@ private void AddEventMarkers()
 	marker0.Label.HorizontalAlign = AlignmentHorizontal.Center;
 	overviewChart.ViewXY.ChartEventMarkers.Add(marker0);
 	
-	this.cursorUpdateCount = 0;
+	this.primaryMarkerIndex = 0;
 	SetPrimaryMarkerMovedEnabled(true);
 	SetPrimaryMarkerMouseClickEnabled(true);
 	

@@ -30,10 +30,10 @@ namespace ZentaRio
 		{
 			set
 			{
-				// The value is also kept in isLoading, and then band visibility is applied from
+				// The value is also kept in showMarkerBands, and then band visibility is applied from
 				// it.
-				isLoading = value;
-				SetBandsVisible(isLoading);
+				showMarkerBands = value;
+				SetBandsVisible(showMarkerBands);
 			}
 		}
         /// <summary>
@@ -319,7 +319,7 @@ namespace ZentaRio
         {
             // The first call skips this removal because the flag is still false. Later calls
             // remove the handler before it is added again below, so it is never attached twice.
-            if (isPaused)
+            if (detailsSplitterHandlerAttached)
                 DetailsSplitter.ExpandedChanged -= ApplyDetailsSplitterLimits;
             int savedScreenOrientation;
             // A missing setting defaults to vertical. A value that fails to parse leaves 0.
@@ -349,7 +349,7 @@ namespace ZentaRio
             // therefore neither enforces the minimum size nor writes the setting back.
             DetailsSplitter.Expanded = ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonPropertiesSplitterIsExpanded", Boolean.FalseString).settingValue == Boolean.TrueString ? true : false;
             DetailsSplitter.ExpandedChanged += new ExpandChangeEventHandler(ApplyDetailsSplitterLimits);
-            isPaused = true;
+            detailsSplitterHandlerAttached = true;
         }
         void OnShowFirstCursor(object sender, EventArgs e)
         {

@@ -12,9 +12,9 @@ namespace ZentaRio {
         private void RestoreSplitterLayout() {
             channelPanel.Dock = DockStyle.Left;
             ChannelSplitter.Dock = DockStyle.Left;
-            // On any call after the first, the handler added at 52 is removed first so it is never
-            // attached twice. isPaused is set at 53.
-            if ((isPaused))
+            // On any call after the first, the handler added below is removed first so it is never
+            // attached twice. detailsSplitterHandlerAttached is set below.
+            if ((detailsSplitterHandlerAttached))
                 DetailsSplitter.ExpandedChanged -= new ExpandChangeEventHandler(ApplyDetailsSplitterLimits);
             int minimalProperHeight;
             if (!ChannelGridAndChartSplitAutoPosition)
@@ -59,7 +59,7 @@ namespace ZentaRio {
             DetailsSplitter.SplitPosition = minimalProperHeight;
 
             DetailsSplitter.ExpandedChanged += new ExpandChangeEventHandler(ApplyDetailsSplitterLimits);
-            isPaused = true;
+            detailsSplitterHandlerAttached = true;
 
             OrientationButton.Image = ZentaRio.Properties.Resources.downleft_18;
         }

@@ -368,16 +368,16 @@ namespace ZentaRio
 
 
         /// <summary>
-        /// The flag is stored in isInitialized and applied to all four cursors at once, so they
+        /// The flag is stored in snapToPoints and applied to all four cursors at once, so they
         /// always snap the same way.
         /// </summary>
         public void SnapToNearestDataPoint(bool value)
         {
-            isInitialized = value;
-            primaryCursor.SnapToPoints = isInitialized;
-            Cursor2.SnapToPoints = isInitialized;
-            secondaryCursor.SnapToPoints = isInitialized;
-            FourthCursor.SnapToPoints = isInitialized;
+            snapToPoints = value;
+            primaryCursor.SnapToPoints = snapToPoints;
+            Cursor2.SnapToPoints = snapToPoints;
+            secondaryCursor.SnapToPoints = snapToPoints;
+            FourthCursor.SnapToPoints = snapToPoints;
         }
 
         void OnSeriesMouseDownSelect(object sender, System.Windows.Forms.MouseEventArgs e)

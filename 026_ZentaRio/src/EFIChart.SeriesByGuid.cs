@@ -126,10 +126,10 @@ namespace ZentaRio
 
                 if (failed == false)
                 {
-                    // Points are filtered with Tolerance before they go into the new series. If
+                    // Points are filtered with mainTimeOffset before they go into the new series. If
                     // this fails, only the main chart is rolled back, because the overview series
                     // has not been created yet at this point.
-                    if (!SetFilteredSeriesPoints(GUIDs, YValues, XValues, Tolerance, SeriesData.GetSide(GUIDs)))
+                    if (!SetFilteredSeriesPoints(GUIDs, YValues, XValues, mainTimeOffset, SeriesData.GetSide(GUIDs)))
                     {
                         RemoveSeriesFromChart(mainChart, GUIDs);
 

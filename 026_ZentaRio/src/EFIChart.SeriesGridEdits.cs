@@ -628,7 +628,7 @@ namespace ZentaRio
         private void ResetPendingIndices()
         {
             legendAreaWidth = -1;
-            hoveredIndex = 0;
+            maxVisibleYAxisCount = 0;
         }
         /// <summary>
         /// Puts each divider back at the middle of the gap between its segment and the next after a

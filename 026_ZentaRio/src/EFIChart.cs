@@ -43,7 +43,7 @@ namespace ZentaRio
         public bool ShowXAxisGridLines;
         public bool ShowYAxesGridLines;
 
-        private bool isLoading;
+        private bool showMarkerBands;
 
 
         public string[] ChartName;
@@ -113,13 +113,13 @@ namespace ZentaRio
         private int ApplyColumnIndex;
         private int ApplyRowIndex;
 
-        private bool isPaused ;
+        private bool detailsSplitterHandlerAttached ;
         private int defaultPanelWidth;
         private int minPanelWidth;
         private List<object> dataSources;
         private float fontScale;
-        private double Tolerance;
-        private int cursorUpdateCount;
+        private double mainTimeOffset;
+        private int primaryMarkerIndex;
         private int bottomMarkerIndex;
         private int primaryChartUpdateDepth;
         private int secondaryChartUpdateDepth;
@@ -130,7 +130,7 @@ namespace ZentaRio
 
         private bool isDirty;
         private int legendAreaWidth;
-        private int hoveredIndex;
+        private int maxVisibleYAxisCount;
         private bool isQuickPropertiesLoaded;
         private int MaxNameLength;
         private int MaxUnitLength;
@@ -170,7 +170,7 @@ namespace ZentaRio
         private bool IsChangingCursor;
         private int defaultCursorCount;
         public int SegmentCount;
-        private bool isInitialized;
+        private bool snapToPoints;
         private LightningChartUltimate mainChart;
         private LightningChartUltimate overviewChart;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor primaryCursor;
@@ -181,11 +181,11 @@ namespace ZentaRio
         private VersionModule.MyVersion appVersion;
 
         private bool isPlaying;
-        private long lastPollTicks;
-        private double pixelsPerUnit;
+        private long playingStartTicks;
+        private double playingStartX;
         private bool applySavedChannelProperties;
-        private double zoomStepFactor;
-        private string lastStatusMessage;
+        private double rowHeightFactor;
+        private string currentLayoutLabel;
         private ProgressBar loadProgressBar;
         private bool beforeRenderingAttached;
         private bool sizeChangedAttached;
@@ -359,8 +359,8 @@ namespace ZentaRio
 
             // Each zoom step scales the visible range by 1.3, so two steps in the same direction
             // give a factor of about 1.69.
-            zoomStepFactor = 1.3;
-            lastStatusMessage = "";
+            rowHeightFactor = 1.3;
+            currentLayoutLabel = "";
 
             InitializeComponent();
 

@@ -232,8 +232,8 @@ namespace ZentaRio
                     e.Handled = true;
                 }
                 // height
-                int correctRowHeight = (int)(e.CellStyle.Font.Height * zoomStepFactor);
-                // Height is the font height times zoomStepFactor, with a floor of 19 times
+                int correctRowHeight = (int)(e.CellStyle.Font.Height * rowHeightFactor);
+                // Height is the font height times rowHeightFactor, with a floor of 19 times
                 // screenBasedMultiplier. For example, font height 15 and factor 1.2 give 18, which
                 // the floor raises to 19 at multiplier 1.
                 if (correctRowHeight < (int)(19 * ProjectLibrary.screenBasedMultiplier)) { correctRowHeight = (int)(19 * ProjectLibrary.screenBasedMultiplier); }
@@ -411,11 +411,11 @@ namespace ZentaRio
 
             OrientationButton.Image = Properties.Resources.upright_18;
 
-            // Pairs with the += at the end. isPaused is set true at the end of this method, so on
+            // Pairs with the += at the end. detailsSplitterHandlerAttached is set true at the end of this method, so on
             // later calls the handler is removed first and is never attached twice. On those calls
             // the Expanded and SplitPosition changes below are made while
             // ApplyDetailsSplitterLimits is detached.
-            if (isPaused)
+            if (detailsSplitterHandlerAttached)
             {
                 DetailsSplitter.ExpandedChanged -= ApplyDetailsSplitterLimits;
             }
@@ -479,7 +479,7 @@ namespace ZentaRio
             DetailsSplitter.SplitPosition = (int)((defaultPanelWidth / 11) * (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier));
             DetailsSplitter.ExpandedChanged += ApplyDetailsSplitterLimits;
 
-            isPaused = true;
+            detailsSplitterHandlerAttached = true;
         }
     }
 }
