@@ -593,24 +593,24 @@ namespace ZentaRio
 
         private void HighlightGridRow(int rowIndex)
         {
-            // Only one highlighted row is tracked, in CursorSlotIndex, so the previous one is
+            // Only one highlighted row is tracked, in highlightedRowIndex, so the previous one is
             // cleared first.
-            if (CursorSlotIndex >= 0)
+            if (highlightedRowIndex >= 0)
             {
-                ClearGridRowHighlight(CursorSlotIndex);
+                ClearGridRowHighlight(highlightedRowIndex);
             }
             seriesGrid.Rows[rowIndex].DefaultCellStyle.BackColor = Color.Orange;
-            CursorSlotIndex = rowIndex;
+            highlightedRowIndex = rowIndex;
             ShowSelectedRow(rowIndex);
         }
 
         private void ClearGridRowHighlight(int rowIndex)
         {
-            // An index past the row count leaves both the colour and CursorSlotIndex untouched.
+            // An index past the row count leaves both the colour and highlightedRowIndex untouched.
             if (rowIndex < seriesGrid.Rows.Count)
             {
                 seriesGrid.Rows[rowIndex].DefaultCellStyle.BackColor = Color.Empty;
-                CursorSlotIndex = -1;
+                highlightedRowIndex = -1;
             }
         }
 

@@ -270,13 +270,13 @@ namespace ZentaRio
             // maxVisibleYAxisCount ends up as the largest number of Y axes that are visible and shown in
             // any one segment. Each axis is given 30 pixels of left margin, so 3 axes need 90
             // pixels.
-            legendAreaWidth = maxVisibleYAxisCount * 30;
+            yAxesAreaWidth = maxVisibleYAxisCount * 30;
             // When the chart is narrower than the axis area plus 150 pixels, every Y axis is
-            // hidden and the left margin shrinks to 30 pixels. isQuickPropertiesLoaded records
+            // hidden and the left margin shrinks to 30 pixels. yAxesHidden records
             // this, so the axes are shown again only after the chart grows.
-            if ((e.Width < (legendAreaWidth + 150)))
+            if ((e.Width < (yAxesAreaWidth + 150)))
             {
-                isQuickPropertiesLoaded = true;
+                yAxesHidden = true;
                 for (int i = 0; i < SegmentCount; i++)
                 {
                     for (int j = 0; j < mainChart.ViewXY.GetYAxesInSegment(i).Count; j++)
@@ -294,9 +294,9 @@ namespace ZentaRio
                     mainChart.ViewXY.Margins = Margins;
                 return;
             }
-            if (isQuickPropertiesLoaded)
+            if (yAxesHidden)
             {
-                isQuickPropertiesLoaded = false;
+                yAxesHidden = false;
                 foreach (string guid in SeriesData.GetACopyOfPrivateDictionary().Keys)
                 {
                     if (SeriesData.GetSeriesVisible(guid))
@@ -340,7 +340,7 @@ namespace ZentaRio
 
         {
             CursorPixelX = e.X;
-            if (isCursorLocked)
+            if (isPanning)
             {
                 int[] PointersPositionLeft = new int[1];
                 PointersPositionLeft[0] = e.Location.X;
@@ -350,20 +350,20 @@ namespace ZentaRio
                 // axis units since the last event. Shifting both limits by it drags the data along
                 // with the pointer. Example: an anchor at 5.0 and the pointer now at 5.5 give
                 // offSet 0.5, so a range of 0..10 becomes -0.5..9.5.
-                double offSet = VortexPositionLeft[0] - cursorStepSize;
+                double offSet = VortexPositionLeft[0] - panAnchorValue;
                 mainChart.ViewXY.XAxes[0].Minimum = mainChart.ViewXY.XAxes[0].Minimum - offSet;
                 mainChart.ViewXY.XAxes[0].Maximum = mainChart.ViewXY.XAxes[0].Maximum - offSet; ;
                 mainChart.Refresh();
                 // Resets the anchor for the next event. After the shift the same pixel maps to the
                 // old anchor, so the anchor stays fixed to the data point that was grabbed.
-                cursorStepSize = VortexPositionLeft[0] - offSet;
+                panAnchorValue = VortexPositionLeft[0] - offSet;
             }
         }
         private void OnChartMouseUp(object sender, MouseEventArgs e)
         {
-            if (isCursorLocked)
+            if (isPanning)
             {
-                isCursorLocked = false;
+                isPanning = false;
                 // The pan result is recorded in the zoom history only when the button is released,
                 // not on every move, so one drag makes one history entry.
                 ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum); ;
@@ -376,14 +376,14 @@ namespace ZentaRio
             if (e.Button == System.Windows.Forms.MouseButtons.Right)
             {
                 // The right button is set to MouseButtonAction.None in InitializeChart, so this
-                // handler alone does the right-drag pan. cursorStepSize stores the axis value
+                // handler alone does the right-drag pan. panAnchorValue stores the axis value
                 // under the pointer as the pan anchor.
-                isCursorLocked = true;
+                isPanning = true;
                 int[] RightwardPosition = new int[1];
                 RightwardPosition[0] = e.Location.X;
                 double[] marginOfDetail;
                 mainChart.ViewXY.XAxes[0].CoordsToValues(RightwardPosition, out marginOfDetail, true);
-                cursorStepSize = marginOfDetail[0];
+                panAnchorValue = marginOfDetail[0];
 
             }
         }

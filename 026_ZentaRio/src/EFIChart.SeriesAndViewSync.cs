@@ -469,7 +469,7 @@ namespace ZentaRio
                 this.Duration[(int)side] = 0.0;
             }
             this.ActiveSeriesIndex = 0;
-            this.CursorSlotIndex = 0;
+            this.highlightedRowIndex = 0;
             // The walk goes backwards so RemoveAt does not skip entries. It stops at index 2, so
             // the first two cursors are never removed.
             for (int k = this.mainChart.ViewXY.LineSeriesCursors.Count - 1; k >= 2; k--)

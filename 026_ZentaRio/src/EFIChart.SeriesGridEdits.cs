@@ -627,7 +627,7 @@ namespace ZentaRio
         /// </summary>
         private void ResetPendingIndices()
         {
-            legendAreaWidth = -1;
+            yAxesAreaWidth = -1;
             maxVisibleYAxisCount = 0;
         }
         /// <summary>

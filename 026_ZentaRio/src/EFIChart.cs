@@ -129,9 +129,9 @@ namespace ZentaRio
         private int lastWorkerStartTick;
 
         private bool isDirty;
-        private int legendAreaWidth;
+        private int yAxesAreaWidth;
         private int maxVisibleYAxisCount;
-        private bool isQuickPropertiesLoaded;
+        private bool yAxesHidden;
         private int MaxNameLength;
         private int MaxUnitLength;
         private string channelHistoryFilePath;
@@ -144,14 +144,14 @@ namespace ZentaRio
         private bool Cursor1InRange;
         private bool Cursor2InRange;
         private bool IsRefreshing;
-        private bool isCursorLocked;
-        private double cursorStepSize;
+        private bool isPanning;
+        private double panAnchorValue;
         private int CursorPixelX;
         private bool ShowChannelTitles;
         private bool ShowAnnotation;
         private bool IsSyncing;
         private int[] SegmentOffsets;
-        private bool isResizing;
+        private bool channelSplitterHandlerAttached;
         private int ActiveSeriesIndex;
         private int activeSideIndex;
         private Form ownerForm;
@@ -177,7 +177,7 @@ namespace ZentaRio
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor secondaryCursor;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor Cursor2;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor FourthCursor;
-        private int CursorSlotIndex;
+        private int highlightedRowIndex;
         private VersionModule.MyVersion appVersion;
 
         private bool isPlaying;
@@ -327,7 +327,7 @@ namespace ZentaRio
 
             fontScale = 1f;
 
-            legendAreaWidth = -1;
+            yAxesAreaWidth = -1;
 
 
 

@@ -348,17 +348,17 @@ namespace ZentaRio
 		#endregion ACTIONBAR EXTERNAL CALLS
 
 		/// <summary>
-		/// Runs once only: isResizing is set after the splitter handler is attached, so later calls
+		/// Runs once only: channelSplitterHandlerAttached is set after the splitter handler is attached, so later calls
 		/// neither re-apply the layout nor attach the handler again.
 		/// </summary>
 		public void SetSplitter()
 		{
-			if (this.isResizing == false)
+			if (this.channelSplitterHandlerAttached == false)
 			{
 				this.Apply_CurrentFormLayout();
 				this.FitSplitterToGridColumns(this.ChannelGridAndChartSplitAutoPosition);
 				this.ChannelSplitter.SplitterMoved += this.OnChannelSplitterMoved;
-				this.isResizing = true;
+				this.channelSplitterHandlerAttached = true;
 			}
 		}
 
