@@ -29,10 +29,10 @@ namespace ZentaRio
 				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
 				// A negative index means the main chart has no line series for these GUIDs. The
 				// overview copy then stays removed and nothing is added.
-				int num2 = this.GetLineSeriesIndex(this.mainChart, GUIDs);
-				if (num2 >= 0)
+				int seriesIndex = this.GetLineSeriesIndex(this.mainChart, GUIDs);
+				if (seriesIndex >= 0)
 				{
-					PointLineSeries pointLineSeries = this.mainChart.ViewXY.PointLineSeries[num2];
+					PointLineSeries pointLineSeries = this.mainChart.ViewXY.PointLineSeries[seriesIndex];
 					PointLineSeries pointLineSeries2 = new PointLineSeries(this.overviewChart.ViewXY, axisX, axisY2);
 					pointLineSeries2.LineStyle.AntiAliasing = LineAntialias.None;
 					pointLineSeries2.Tag = pointLineSeries.Tag;
@@ -61,33 +61,33 @@ namespace ZentaRio
 						// points on a 1920 px screen gives a step of 2, and indices 0, 2, 4 ...
 						// 4998 keep 2500 points. This branch runs only when there are at least as
 						// many points as pixels, so the step is already at least 1.
-						int num3 = (int)(pointLineSeries.Points.Length / width);
-						if (num3 < 1)
+						int step = (int)(pointLineSeries.Points.Length / width);
+						if (step < 1)
 						{
-							num3 = 1;
+							step = 1;
 						}
-						double[] array = new double[0];
-						double[] array2 = new double[0];
+						double[] keptX = new double[0];
+						double[] keptY = new double[0];
 						// The buffer holds twice the width because the kept count, ceil(length /
 						// step), stays below 2 x width whenever step is floor(length / width) and
 						// at least 1. In the example, 2500 points fit in 3840 slots.
-						Array.Resize<double>(ref array, (int)(width * 2.0));
-						Array.Resize<double>(ref array2, (int)(width * 2.0));
+						Array.Resize<double>(ref keptX, (int)(width * 2.0));
+						Array.Resize<double>(ref keptY, (int)(width * 2.0));
 						// The write index starts at -1 because it is incremented before each
-						// store. After the loop, num4 + 1 is the number of points written, and the
+						// store. After the loop, writeIndex + 1 is the number of points written, and the
 						// arrays are trimmed to that count.
-						int num4 = -1;
-						int num5 = 0;
-						while (num5 < pointLineSeries.Points.Length)
+						int writeIndex = -1;
+						int readIndex = 0;
+						while (readIndex < pointLineSeries.Points.Length)
 						{
-							num4++;
-							array[num4] = xvalues[num5];
-							array2[num4] = yvalues[num5];
-							num5 += num3;
+							writeIndex++;
+							keptX[writeIndex] = xvalues[readIndex];
+							keptY[writeIndex] = yvalues[readIndex];
+							readIndex += step;
 						}
-						Array.Resize<double>(ref array, num4 + 1);
-						Array.Resize<double>(ref array2, num4 + 1);
-						pointLineSeries2.AddPoints(array, array2, false);
+						Array.Resize<double>(ref keptX, writeIndex + 1);
+						Array.Resize<double>(ref keptY, writeIndex + 1);
+						pointLineSeries2.AddPoints(keptX, keptY, false);
 					}
 					pointLineSeries2.Visible = Visible;
 					this.overviewChart.ViewXY.PointLineSeries.Add(pointLineSeries2);
@@ -96,10 +96,10 @@ namespace ZentaRio
 			else if (lineSeriesType >= 4 && lineSeriesType <= 7)
 			{
 				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
-				int num6 = this.GetAreaSeriesIndex(this.mainChart, GUIDs);
-				if (num6 >= 0)
+				int seriesIndex = this.GetAreaSeriesIndex(this.mainChart, GUIDs);
+				if (seriesIndex >= 0)
 				{
-					AreaSeries areaSeries = this.mainChart.ViewXY.AreaSeries[num6];
+					AreaSeries areaSeries = this.mainChart.ViewXY.AreaSeries[seriesIndex];
 					AreaSeries areaSeries2 = new AreaSeries(this.overviewChart.ViewXY, axisX, axisY2);
 					areaSeries2.Tag = areaSeries.Tag;
 					areaSeries2.LineStyle.Width = areaSeries.LineStyle.Width;
@@ -129,27 +129,27 @@ namespace ZentaRio
 						double[] yvalues2 = areaSeries.Points.Select(p => p.Y).ToArray();
 						// This uses the same thinning rule as the point-line branch. With a 1920
 						// px screen and 4000 points, the step is 2 and 2000 points are kept.
-						int num7 = (int)(areaSeries.Points.Length / width2);
-						if (num7 < 1)
+						int step = (int)(areaSeries.Points.Length / width2);
+						if (step < 1)
 						{
-							num7 = 1;
+							step = 1;
 						}
-						AreaSeriesPoint[] array3 = new AreaSeriesPoint[0];
-						Array.Resize<AreaSeriesPoint>(ref array3, (int)(width2 * 2.0));
+						AreaSeriesPoint[] keptPoints = new AreaSeriesPoint[0];
+						Array.Resize<AreaSeriesPoint>(ref keptPoints, (int)(width2 * 2.0));
 						int length = areaSeries.Points.Length;
-						int num8 = -1;
-						int num9 = 0;
-						while (num9 < length)
+						int writeIndex = -1;
+						int readIndex = 0;
+						while (readIndex < length)
 						{
-							num8++;
+							writeIndex++;
 							// X and Y are assigned directly on the array elements, which were
 							// default-initialised by the resize.
-							array3[num8].X = xvalues2[num9];
-							array3[num8].Y = yvalues2[num9];
-							num9 += num7;
+							keptPoints[writeIndex].X = xvalues2[readIndex];
+							keptPoints[writeIndex].Y = yvalues2[readIndex];
+							readIndex += step;
 						}
-						Array.Resize<AreaSeriesPoint>(ref array3, num8 + 1);
-						areaSeries2.AddValues(array3);
+						Array.Resize<AreaSeriesPoint>(ref keptPoints, writeIndex + 1);
+						areaSeries2.AddValues(keptPoints);
 					}
 					areaSeries2.Visible = Visible;
 					this.overviewChart.ViewXY.AreaSeries.Add(areaSeries2);
