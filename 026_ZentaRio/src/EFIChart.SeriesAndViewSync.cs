@@ -93,15 +93,15 @@ namespace ZentaRio
         }
 
         private bool AddSeries(string seriesGuid, double[] xValues, double[] yValues, double xOffset,
-            int channelIndex, CommonEnums.SIDE side, int yAxisPosition, string axisTitle, string text2,
-            string text3, string text4, string axisUnit, string text6, int intValue1,
-            int intValue2, double value1, double value2, double value3, double value4,
-            double value5, double value6, bool flag1, bool flag2, double axisMinimum,
-            double axisMaximum, double value9, double value10, bool flag3, double value11,
-            double value12, double frequency, int lineWidth, int intValue4, bool flag4,
-            bool flag5, bool flag6, Color seriesColor, string text7 = "", double value13 = 0,
-            int intValue5 = 0, double value14 = 0, int intValue6 = 0, double value15 = 0, int intValue7 = 0,
-            double value16 = 0, int intValue8 = 0, double value17 = 0, double value18 = 0)
+            int channelIndex, CommonEnums.SIDE side, int yAxisPosition, string axisTitle, string displayName,
+            string deviceName, string idSymbol, string axisUnit, string format, int efiId,
+            int size, double gain1, double offset1, double gain2, double offset2,
+            double gain3, double offset3, bool signed, bool isFloat, double axisMinimum,
+            double axisMaximum, double minimumValue, double maximumValue, bool variableSamplingRate, double averageSamplingRate,
+            double minimumSamplingRate, double frequency, int lineWidth, int lineType, bool managed,
+            bool seriesVisible, bool axisVisible, Color seriesColor, string formula = "", double currentValue1 = 0,
+            int currentValue1XIndex = 0, double currentValue2 = 0, int currentValue2XIndex = 0, double minimumBetweenCursors = 0, int minimumBetweenCursorsIndex = 0,
+            double maximumBetweenCursors = 0, int maximumBetweenCursorsIndex = 0, double averageBetweenCursors = 0, double differenceBetweenCursors = 0)
         {
             // MaxFrequency only ever grows here. Adding a slower series never lowers it.
             if (frequency > TimeAndFrequencyStaticClass.MaxFrequency)
@@ -110,66 +110,66 @@ namespace ZentaRio
             }
             try
             {
-                double num1 = 0.0;
-                double num2 = 0.0;
+                double firstX = 0.0;
+                double lastX = 0.0;
                 // With an empty xValues, both ends stay 0.0. Otherwise they are the first and last
                 // samples plus the offset: {2, 3, 9} with an offset of 10 gives 12 and 19. Only
                 // the first and last samples are read, so no order is checked.
                 if (xValues.Length > 0)
                 {
-                    num1 = xValues[0] + xOffset;
+                    firstX = xValues[0] + xOffset;
                 }
                 if (xValues.Length > 0)
                 {
-                    num2 = xValues[xValues.Length - 1] + xOffset;
+                    lastX = xValues[xValues.Length - 1] + xOffset;
                 }
                 SimpleSeriesDataClass seriesParams = new SimpleSeriesDataClass(channelIndex,
                                                                                side,
                                                                                yAxisPosition,
                                                                                axisTitle,
-                                                                               text2,
-                                                                               text3,
-                                                                               text4,
+                                                                               displayName,
+                                                                               deviceName,
+                                                                               idSymbol,
                                                                                axisUnit,
-                                                                               text6,
-                                                                               intValue1,
-                                                                               intValue2,
-                                                                               value1,
-                                                                               value2,
-                                                                               value3,
-                                                                               value4,
-                                                                               value5,
-                                                                               value6,
-                                                                               flag1,
-                                                                               flag2,
+                                                                               format,
+                                                                               efiId,
+                                                                               size,
+                                                                               gain1,
+                                                                               offset1,
+                                                                               gain2,
+                                                                               offset2,
+                                                                               gain3,
+                                                                               offset3,
+                                                                               signed,
+                                                                               isFloat,
                                                                                axisMinimum,
                                                                                axisMaximum,
-                                                                               value9,
-                                                                               value10,
-                                                                               flag3,
-                                                                               value11,
-                                                                               value12,
+                                                                               minimumValue,
+                                                                               maximumValue,
+                                                                               variableSamplingRate,
+                                                                               averageSamplingRate,
+                                                                               minimumSamplingRate,
                                                                                frequency,
-                                                                               num1,
-                                                                               num2,
+                                                                               firstX,
+                                                                               lastX,
                                                                                xValues.Length,
                                                                                lineWidth,
-                                                                               intValue4,
-                                                                               flag4,
-                                                                               flag5,
-                                                                               flag6,
+                                                                               lineType,
+                                                                               managed,
+                                                                               seriesVisible,
+                                                                               axisVisible,
                                                                                seriesColor,
-                                                                               text7,
-                                                                               value13,
-                                                                               intValue5,
-                                                                               value14,
-                                                                               intValue6,
-                                                                               value15,
-                                                                               intValue7,
-                                                                               value16,
-                                                                               intValue8,
-                                                                               value17,
-                                                                               value18);
+                                                                               formula,
+                                                                               currentValue1,
+                                                                               currentValue1XIndex,
+                                                                               currentValue2,
+                                                                               currentValue2XIndex,
+                                                                               minimumBetweenCursors,
+                                                                               minimumBetweenCursorsIndex,
+                                                                               maximumBetweenCursors,
+                                                                               maximumBetweenCursorsIndex,
+                                                                               averageBetweenCursors,
+                                                                               differenceBetweenCursors);
                 // Any exception from building the parameters or adding to the charts is reported
                 // with message 0x33 and turns into false.
                 return this.AddSeriesToCharts(side, seriesGuid, xValues, yValues, xOffset, seriesParams, axisTitle, axisUnit, axisMinimum, axisMaximum, seriesColor, lineWidth, yAxisPosition); 
@@ -222,8 +222,8 @@ namespace ZentaRio
             }
             try
             {
-                int num1 = Convert.ToInt32(this.SeriesData.GetLineType(seriesGuid));
-                this.CreateSeries(seriesGuid, axisOnPositionY, num1);
+                int lineType = Convert.ToInt32(this.SeriesData.GetLineType(seriesGuid));
+                this.CreateSeries(seriesGuid, axisOnPositionY, lineType);
             }
             catch (Exception)
             {
@@ -405,33 +405,33 @@ namespace ZentaRio
             bool flag;
             // The loop walks a copy of the dictionary because SeriesData.Remove is called inside
             // it.
-            foreach (string text1 in this.SeriesData.GetACopyOfPrivateDictionary().Keys)
+            foreach (string seriesGuid in this.SeriesData.GetACopyOfPrivateDictionary().Keys)
             {
                 // A series is cleared when it belongs to the side or matches GUID. This lets one
                 // series of the other side be cleared too.
-                if ((SeriesData.GetSide(text1) == side) || (text1 == GUID))
+                if ((SeriesData.GetSide(seriesGuid) == side) || (seriesGuid == GUID))
                 {
                     // The range handler is detached before the main axis is removed, so the
                     // removed axis no longer calls back into this control.
-                    int axisIndex = this.GetAssignedYAxisIndex(mainChart, text1);
+                    int axisIndex = this.GetAssignedYAxisIndex(mainChart, seriesGuid);
                     if (axisIndex >= 0)
                     {
                         ((AxisBase)this.mainChart.ViewXY.YAxes[axisIndex]).RangeChanged -= new AxisBase.RangeChangedEventHandler(this.OnYAxisRangeChanged);
                         this.mainChart.ViewXY.YAxes.RemoveAt(axisIndex);
                     }
-                    this.RemoveSeriesFromChart(mainChart, text1);
-                    int num2 = this.GetAssignedYAxisIndex(this.overviewChart, text1);
-                    if (num2 >= 0)
+                    this.RemoveSeriesFromChart(mainChart, seriesGuid);
+                    int overviewAxisIndex = this.GetAssignedYAxisIndex(this.overviewChart, seriesGuid);
+                    if (overviewAxisIndex >= 0)
                     {
-                        this.overviewChart.ViewXY.YAxes.RemoveAt(num2);
+                        this.overviewChart.ViewXY.YAxes.RemoveAt(overviewAxisIndex);
                     }
-                    this.RemoveSeriesFromChart(this.overviewChart, text1);
-                    int rowIndex = this.GetDataGridRowIndexFromGUID(text1);
+                    this.RemoveSeriesFromChart(this.overviewChart, seriesGuid);
+                    int rowIndex = this.GetDataGridRowIndexFromGUID(seriesGuid);
                     if (rowIndex > -1)
                     {
                         this.seriesGrid.Rows.RemoveAt(rowIndex);
                     }
-                    this.SeriesData.Remove(text1);
+                    this.SeriesData.Remove(seriesGuid);
                 }
             }
             // After each removal the scan starts again from index 0, because RemoveAt shifts the
@@ -693,9 +693,9 @@ namespace ZentaRio
         {
             if (value < this.mainChart.ViewXY.XAxes[0].Minimum)
             {
-                double num2 = value - this.mainChart.ViewXY.XAxes[0].Minimum;
-                this.mainChart.ViewXY.XAxes[0].Minimum += num2;
-                this.mainChart.ViewXY.XAxes[0].Maximum += num2;
+                double shift = value - this.mainChart.ViewXY.XAxes[0].Minimum;
+                this.mainChart.ViewXY.XAxes[0].Minimum += shift;
+                this.mainChart.ViewXY.XAxes[0].Maximum += shift;
                 // Only when the zoom history holds a single entry is the scrolled range recorded
                 // as a new zoom and the range change raised.
                 if (this.ZoomHandler.GetZoomCount() == 1)
@@ -707,9 +707,9 @@ namespace ZentaRio
             }
             if (value > this.mainChart.ViewXY.XAxes[0].Maximum)
             {
-                double num1 = value - this.mainChart.ViewXY.XAxes[0].Maximum;
-                this.mainChart.ViewXY.XAxes[0].Minimum += num1;
-                this.mainChart.ViewXY.XAxes[0].Maximum += num1;
+                double shift = value - this.mainChart.ViewXY.XAxes[0].Maximum;
+                this.mainChart.ViewXY.XAxes[0].Minimum += shift;
+                this.mainChart.ViewXY.XAxes[0].Maximum += shift;
                 if (this.ZoomHandler.GetZoomCount() == 1)
                 {
                     this.ZoomHandler.AddZoom(this.mainChart.ViewXY.XAxes[0].Minimum, this.mainChart.ViewXY.XAxes[0].Maximum); 
@@ -724,26 +724,26 @@ namespace ZentaRio
         {
             this.MaxNameLength = 0;
             this.MaxUnitLength = 0;
-            foreach (string text1 in SeriesData.GetACopyOfPrivateDictionary().Keys)
+            foreach (string seriesGuid in SeriesData.GetACopyOfPrivateDictionary().Keys)
             {
                 // Only visible series count toward the widest name and unit.
-                if (SeriesData.GetSeriesVisible(text1))
+                if (SeriesData.GetSeriesVisible(seriesGuid))
                 {
-                    string displayName = this.SeriesData.GetChannelDisplayName(text1);
+                    string displayName = this.SeriesData.GetChannelDisplayName(seriesGuid);
                     // An empty display name falls back to the factory name for the length.
                     if (displayName == "")
                     {
-                        displayName = this.SeriesData.GetChannelFactoryName(text1);
+                        displayName = this.SeriesData.GetChannelFactoryName(seriesGuid);
                     }
                     int length = displayName.Length;
                     if (length > this.MaxNameLength)
                     {
                         this.MaxNameLength = length;
                     }
-                    int num2 = this.SeriesData.GetUnit(text1).Length;
-                    if (num2 > this.MaxUnitLength)
+                    int unitLength = this.SeriesData.GetUnit(seriesGuid).Length;
+                    if (unitLength > this.MaxUnitLength)
                     {
-                        this.MaxUnitLength = num2;
+                        this.MaxUnitLength = unitLength;
                     }
                 }
             }
