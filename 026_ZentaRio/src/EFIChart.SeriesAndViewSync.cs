@@ -179,8 +179,7 @@ namespace ZentaRio
                 CommonModuleAC.SuperDebugPrint(ex1.Message);
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
-                bool result = false;
-                return result;
+                return false;
             }
         }
 
@@ -203,8 +202,7 @@ namespace ZentaRio
             {
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
@@ -217,8 +215,7 @@ namespace ZentaRio
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
@@ -232,8 +229,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             // When the points cannot be set, nothing is reported here. The series, its axis and
             // its data entry are still removed.
@@ -258,8 +254,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
@@ -275,8 +270,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             return true;
         }
