@@ -23,130 +23,130 @@ namespace lib_a2lgen_DN
         {
             // Every line in this method is built from the same indent string, and nested lines add
             // literal tabs to it, one tab for the keyword lines and two for the listed names.
-            string text = ChangeIndent(0);
+            string indent = ChangeIndent(0);
 
             // Group definition
             foreach (KeyValuePair<string, A2LGen.GroupEntry> item in this.calibrationGroups.Groups)
             {
-                A2LGen.GroupEntry item2 = item.Value;
+                A2LGen.GroupEntry groupEntry = item.Value;
                 // A group block is written only when at least one of the five collections lists
                 // this id, so ids that nothing references produce no block; the root group below
                 // must use the same test or it would name sub-groups that were never defined.
-                if (this.Groups.GroupIds.Contains(item2.Id) || this.calibrationCurves.GroupNames.Contains(item2.Id) || this.calibrationMaps.GroupNames.Contains(item2.Id) || this.sharedAxes.GroupIds.Contains(item2.Id) || this.Measurements.GroupIds.Contains(item2.Id))
+                if (this.Groups.GroupIds.Contains(groupEntry.Id) || this.calibrationCurves.GroupNames.Contains(groupEntry.Id) || this.calibrationMaps.GroupNames.Contains(groupEntry.Id) || this.sharedAxes.GroupIds.Contains(groupEntry.Id) || this.Measurements.GroupIds.Contains(groupEntry.Id))
                 {
-                    this.output.Append(text).Append("/begin GROUP ").Append(item2.Id).Append(" \"")
-                        .Append(item2.VariableName)
+                    this.output.Append(indent).Append("/begin GROUP ").Append(groupEntry.Id).Append(" \"")
+                        .Append(groupEntry.VariableName)
                         .Append("\"")
                         .Append(StaticClass.NewLine);
                     // REF_CHARACTERISTIC is always opened and closed, even when none of the five
                     // loops below write a name, because the group passed the membership test above
                     // only on the collections' GroupNames and not on the per-entry lists.
-                    this.output.Append(text).Append("\t").Append("/begin REF_CHARACTERISTIC")
+                    this.output.Append(indent).Append("\t").Append("/begin REF_CHARACTERISTIC")
                         .Append(StaticClass.NewLine);
                     // The five loops run in a fixed order: group entries, curves, maps, shared
                     // axes, then channels at address 1024. Names come out in the enumeration order
                     // of each dictionary, and nothing removes a name that occurs in more than one
                     // collection.
-                    foreach (KeyValuePair<string, A2LGen.AxisEntry> parameterBoolean in this.Groups.Values)
+                    foreach (KeyValuePair<string, A2LGen.AxisEntry> axisEntryPair in this.Groups.Values)
                     {
-                        A2LGen.AxisEntry value = parameterBoolean.Value;
-                        if (value.GroupNames.Contains(item2.Id))
+                        A2LGen.AxisEntry axisEntry = axisEntryPair.Value;
+                        if (axisEntry.GroupNames.Contains(groupEntry.Id))
                         {
-                            this.output.Append(text).Append("\t").Append("\t")
-                                .Append(value.ReferenceName)
+                            this.output.Append(indent).Append("\t").Append("\t")
+                                .Append(axisEntry.ReferenceName)
                                 .Append(StaticClass.NewLine);
                         }
                     }
 
-                    foreach (KeyValuePair<string, A2LGen.CurveRecord> parameterNumeric in this.calibrationCurves.Curves)
+                    foreach (KeyValuePair<string, A2LGen.CurveRecord> curvePair in this.calibrationCurves.Curves)
                     {
-                        A2LGen.CurveRecord value2 = parameterNumeric.Value;
-                        if (value2.GroupIds.Contains(item2.Id))
+                        A2LGen.CurveRecord curve = curvePair.Value;
+                        if (curve.GroupIds.Contains(groupEntry.Id))
                         {
-                            this.output.Append(text).Append("\t").Append("\t")
-                                .Append(value2.FactoryName)
+                            this.output.Append(indent).Append("\t").Append("\t")
+                                .Append(curve.FactoryName)
                                 .Append(StaticClass.NewLine);
                         }
                     }
 
-                    foreach (KeyValuePair<string, A2LGen.CalibrationMapRecord> parameterCurve in this.calibrationMaps.Maps)
+                    foreach (KeyValuePair<string, A2LGen.CalibrationMapRecord> mapPair in this.calibrationMaps.Maps)
                     {
-                        A2LGen.CalibrationMapRecord value3 = parameterCurve.Value;
+                        A2LGen.CalibrationMapRecord map = mapPair.Value;
                         // Maps hold their group membership in ReferencedNames, not in a GroupIds
                         // list as curves and axes do.
-                        if (value3.ReferencedNames.Contains(item2.Id))
+                        if (map.ReferencedNames.Contains(groupEntry.Id))
                         {
-                            this.output.Append(text).Append("\t").Append("\t")
-                                .Append(value3.Name)
+                            this.output.Append(indent).Append("\t").Append("\t")
+                                .Append(map.Name)
                                 .Append(StaticClass.NewLine);
                         }
                     }
 
-                    foreach (KeyValuePair<string, A2LGen.AxisRecord> parameterMap in this.sharedAxes.SharedAxes)
+                    foreach (KeyValuePair<string, A2LGen.AxisRecord> sharedAxisPair in this.sharedAxes.SharedAxes)
                     {
-                        A2LGen.AxisRecord value4 = parameterMap.Value;
-                        if (value4.GroupIds.Contains(item2.Id))
+                        A2LGen.AxisRecord sharedAxis = sharedAxisPair.Value;
+                        if (sharedAxis.GroupIds.Contains(groupEntry.Id))
                         {
-                            this.output.Append(text).Append("\t").Append("\t")
-                                .Append(value4.FactoryName)
+                            this.output.Append(indent).Append("\t").Append("\t")
+                                .Append(sharedAxis.FactoryName)
                                 .Append(StaticClass.NewLine);
                         }
                     }
 
-                    foreach (KeyValuePair<string, A2LGen.MapCurveRecord> parameterVal_blk in this.Measurements.Channels)
+                    foreach (KeyValuePair<string, A2LGen.MapCurveRecord> channelPair in this.Measurements.Channels)
                     {
-                        A2LGen.MapCurveRecord value5 = parameterVal_blk.Value;
+                        A2LGen.MapCurveRecord channel = channelPair.Value;
                         // Channels whose Address is exactly 1024 are listed under
                         // REF_CHARACTERISTIC together with the calibration entries; every other
                         // address goes to REF_MEASUREMENT further down, so each channel appears in
                         // exactly one of the two lists.
-                        if (value5.GroupIds.Contains(item2.Id) && value5.Address == 1024)
+                        if (channel.GroupIds.Contains(groupEntry.Id) && channel.Address == 1024)
                         {
-                            this.output.Append(text).Append("\t").Append("\t")
-                                .Append(value5.FactoryName)
+                            this.output.Append(indent).Append("\t").Append("\t")
+                                .Append(channel.FactoryName)
                                 .Append(StaticClass.NewLine);
                         }
                     }
 
-                    this.output.Append(text).Append("\t").Append("/end REF_CHARACTERISTIC")
+                    this.output.Append(indent).Append("\t").Append("/end REF_CHARACTERISTIC")
                         .Append(StaticClass.NewLine);
                     // This pre-scan exists so that REF_MEASUREMENT is emitted only when it has at
                     // least one entry; a group whose channels all sit at address 1024 gets no
                     // empty REF_MEASUREMENT block.
-                    bool flag = false;
-                    foreach (KeyValuePair<string, A2LGen.MapCurveRecord> parameterVal_blk2 in this.Measurements.Channels)
+                    bool hasMeasurements = false;
+                    foreach (KeyValuePair<string, A2LGen.MapCurveRecord> channelPair in this.Measurements.Channels)
                     {
-                        A2LGen.MapCurveRecord value6 = parameterVal_blk2.Value;
+                        A2LGen.MapCurveRecord channel = channelPair.Value;
                         // This test must stay identical to the one in the emitting loop below,
                         // otherwise the block could open and then stay empty, or entries could be
                         // dropped.
-                        if (value6.GroupIds.Contains(item2.Id) && value6.Address != 1024)
+                        if (channel.GroupIds.Contains(groupEntry.Id) && channel.Address != 1024)
                         {
-                            flag = true;
+                            hasMeasurements = true;
                             break;
                         }
                     }
                     
-                    if (flag)
+                    if (hasMeasurements)
                     {
-                        this.output.Append(text).Append("\t").Append("/begin REF_MEASUREMENT")
+                        this.output.Append(indent).Append("\t").Append("/begin REF_MEASUREMENT")
                             .Append(StaticClass.NewLine);
-                        foreach (KeyValuePair<string, A2LGen.MapCurveRecord> parameterVal_blk3 in this.Measurements.Channels)
+                        foreach (KeyValuePair<string, A2LGen.MapCurveRecord> channelPair in this.Measurements.Channels)
                         {
-                            A2LGen.MapCurveRecord value7 = parameterVal_blk3.Value;
-                            if (value7.GroupIds.Contains(item2.Id) && value7.Address != 1024)
+                            A2LGen.MapCurveRecord channel = channelPair.Value;
+                            if (channel.GroupIds.Contains(groupEntry.Id) && channel.Address != 1024)
                             {
-                                this.output.Append(text).Append("\t").Append("\t")
-                                    .Append(value7.FactoryName)
+                                this.output.Append(indent).Append("\t").Append("\t")
+                                    .Append(channel.FactoryName)
                                     .Append(StaticClass.NewLine);
                             }
                         }
 
-                        this.output.Append(text).Append("\t").Append("/end REF_MEASUREMENT")
+                        this.output.Append(indent).Append("\t").Append("/end REF_MEASUREMENT")
                             .Append(StaticClass.NewLine);
                     }
 
-                    this.output.Append(text).Append("/end GROUP")
+                    this.output.Append(indent).Append("/end GROUP")
                         .Append(StaticClass.NewLine);
                     // A blank line separates consecutive blocks in the output.
                     this.output.Append(StaticClass.NewLine);
@@ -154,28 +154,28 @@ namespace lib_a2lgen_DN
             }
 
             // Root Group Definition
-            this.output.Append(text).Append("/begin GROUP Calibration \"All the calibration parameters and table\"")
+            this.output.Append(indent).Append("/begin GROUP Calibration \"All the calibration parameters and table\"")
                 .Append(StaticClass.NewLine);
-            this.output.Append(text).Append("\t").Append("ROOT")
+            this.output.Append(indent).Append("\t").Append("ROOT")
                 .Append(StaticClass.NewLine);
-            this.output.Append(text).Append("\t").Append("/begin SUB_GROUP")
+            this.output.Append(indent).Append("\t").Append("/begin SUB_GROUP")
                 .Append(StaticClass.NewLine);
             foreach (KeyValuePair<string, A2LGen.GroupEntry> item in this.calibrationGroups.Groups)
             {
-                A2LGen.GroupEntry item3 = item.Value;
+                A2LGen.GroupEntry groupEntry = item.Value;
                 // This repeats the membership test used for the group blocks, so that every
                 // sub-group listed here has a matching GROUP block above.
-                if (this.Groups.GroupIds.Contains(item3.Id) || this.calibrationCurves.GroupNames.Contains(item3.Id) || this.calibrationMaps.GroupNames.Contains(item3.Id) || this.sharedAxes.GroupIds.Contains(item3.Id) || this.Measurements.GroupIds.Contains(item3.Id))
+                if (this.Groups.GroupIds.Contains(groupEntry.Id) || this.calibrationCurves.GroupNames.Contains(groupEntry.Id) || this.calibrationMaps.GroupNames.Contains(groupEntry.Id) || this.sharedAxes.GroupIds.Contains(groupEntry.Id) || this.Measurements.GroupIds.Contains(groupEntry.Id))
                 {
-                    this.output.Append(text).Append("\t").Append("\t")
-                        .Append(item3.Id)
+                    this.output.Append(indent).Append("\t").Append("\t")
+                        .Append(groupEntry.Id)
                         .Append(StaticClass.NewLine);
                 }
             }
 
-            this.output.Append(text).Append("\t").Append("/end SUB_GROUP")
+            this.output.Append(indent).Append("\t").Append("/end SUB_GROUP")
                 .Append(StaticClass.NewLine);
-            this.output.Append(text).Append("/end GROUP")
+            this.output.Append(indent).Append("/end GROUP")
                 .Append(StaticClass.NewLine);
             this.output.Append(StaticClass.NewLine);
         }
