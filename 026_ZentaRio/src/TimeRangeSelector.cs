@@ -306,11 +306,11 @@ namespace ZentaRio
         /// </summary>
         private void RicalcolaMemoriaOccorrente()
         {
-            double num = Screen.FromControl(this).WorkingArea.Width;
-            ulong num2 = 0uL;
+            double screenWidth = Screen.FromControl(this).WorkingArea.Width;
+            ulong doubleCount = 0uL;
             foreach (DataGridViewRow selectedRow in PreviewSeriesGrid.SelectedRows)
             {
-                ulong num3 = 0uL;
+                ulong inRangeCount = 0uL;
                 int index = (int)PreviewSeriesGrid.Rows[selectedRow.Index].Cells["Index"].Value;
                 double[] dArr = Array.Empty<double>();
                 if (Parte.CanaleTempi[index].GetValues(ref dArr))
@@ -319,18 +319,18 @@ namespace ZentaRio
                     {
                         if (dArr[i] >= CursorMin && dArr[i] <= CursorMax)
                         {
-                            num3++;
+                            inRangeCount++;
                         }
                     }
-                    ulong num5 = num3 * 2;
-                    num2 += num5;
-                    if (num3 < num)
+                    ulong sampleDoubles = inRangeCount * 2;
+                    doubleCount += sampleDoubles;
+                    if (inRangeCount < screenWidth)
                     {
-                        num2 += num5;
+                        doubleCount += sampleDoubles;
                     }
-                    else if (num5 > 0)
+                    else if (sampleDoubles > 0)
                     {
-                        num2 += (ulong)(num * 2.0);
+                        doubleCount += (ulong)(screenWidth * 2.0);
                     }
                 }
             }
@@ -339,10 +339,10 @@ namespace ZentaRio
             System.Globalization.NumberFormatInfo numberFormatInfo = new System.Globalization.CultureInfo("en-US", useUserOverride: false).NumberFormat;
             numberFormatInfo.NumberGroupSeparator = " ";
             numberFormatInfo.NumberDecimalDigits = 0;
-            memoryAllocationLabel.Text = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "MemoryAllocation", (num2 * 8).ToString("N", numberFormatInfo));
+            memoryAllocationLabel.Text = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "MemoryAllocation", (doubleCount * 8).ToString("N", numberFormatInfo));
             // This stores the same unscaled total. OK is enabled only while it is non-zero, which
             // means at least one selected sample must fall in the range.
-            MemoryAllocationMB = num2;
+            MemoryAllocationMB = doubleCount;
         }
 
         /// <summary>
@@ -363,8 +363,8 @@ namespace ZentaRio
             band.ValuesChanged += new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(Event_bandChanged);
             band.Tag = "";
             PreviewChart.ViewXY.Bands.Add(band);
-            int num = 14;
-            int num2 = 24;
+            int markerWidth = 14;
+            int markerHeight = 24;
             PreviewChart.ViewXY.ChartEventMarkers.Clear();
             Arction.WinForms.Charting.EventMarkers.ChartEventMarker chartEventMarker = new Arction.WinForms.Charting.EventMarkers.ChartEventMarker();
             chartEventMarker.VerticalPosition = Arction.WinForms.Charting.ChartEventMarkerVerticalPosition.Upper;
@@ -373,8 +373,8 @@ namespace ZentaRio
             chartEventMarker.Symbol.BitmapImageTintColor = System.Drawing.Color.FromArgb(255, 150, 255, 150);
             chartEventMarker.MouseHighlight = Arction.WinForms.Charting.MouseOverHighlight.Size;
             chartEventMarker.Symbol.Shape = Arction.WinForms.Charting.Shape.Bitmap;
-            chartEventMarker.Symbol.Width = (float)num;
-            chartEventMarker.Symbol.Height = (float)num2;
+            chartEventMarker.Symbol.Width = markerWidth;
+            chartEventMarker.Symbol.Height = markerHeight;
             chartEventMarker.Offset.X = 0;
             chartEventMarker.Label.Shadow.Style = Arction.WinForms.Charting.TextShadowStyle.DropShadow;
             chartEventMarker.Label.HorizontalAlign = Arction.WinForms.Charting.AlignmentHorizontal.Center;
@@ -390,8 +390,8 @@ namespace ZentaRio
             chartEventMarker2.MouseHighlight = Arction.WinForms.Charting.MouseOverHighlight.Size;
             chartEventMarker2.Symbol.Shape = Arction.WinForms.Charting.Shape.Bitmap;
             chartEventMarker2.Symbol.Angle = 180f;
-            chartEventMarker2.Symbol.Width = (float)num;
-            chartEventMarker2.Symbol.Height = (float)num2;
+            chartEventMarker2.Symbol.Width = markerWidth;
+            chartEventMarker2.Symbol.Height = markerHeight;
             chartEventMarker2.Offset.X = 0;
             chartEventMarker2.Label.Shadow.Style = Arction.WinForms.Charting.TextShadowStyle.DropShadow;
             chartEventMarker2.Label.HorizontalAlign = Arction.WinForms.Charting.AlignmentHorizontal.Center;
