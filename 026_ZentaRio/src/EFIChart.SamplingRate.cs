@@ -345,7 +345,6 @@ namespace ZentaRio {
         private bool ResampleChannels(int nValues, double duration, double currentSamplingRate, bool historicallyDefinedPossibleSamplingRate, ref double NewSamplingRate, ElneTix.MemoryBasedChannel YValues, 
             ref ElneTix.MemoryBasedChannel DecimatedYValues, System.Collections.Generic.Dictionary<string, ElneTix.MemoryBasedChannel> OldYValues, ref System.Collections.Generic.Dictionary<string, ElneTix.MemoryBasedChannel> NewYValues, 
             ref System.Collections.Generic.List<ElneTix.BandClass> originalMainChartBands, ref System.Collections.Generic.List<ElneTix.BandClass> originalFurtherChartBands) {
-            int num = nValues;
 
             // verifica correttezza parametri
             if (duration == 0) {
@@ -369,7 +368,7 @@ namespace ZentaRio {
             int II_S;
 
             // si determina il nuovo sample rate
-            if (num > 0) {
+            if (nValues > 0) {
                 NewSamplingRate = currentSamplingRate;
                 if (!historicallyDefinedPossibleSamplingRate) {
                     // The fixed rate table is joined from highest to lowest, separated by "; ",
@@ -423,18 +422,18 @@ namespace ZentaRio {
             }
 
             OldYValuesArray = new double[0, 0];
-            if (ProjectLibrary.ResizeArray<double>(ref OldYValuesArray, OldYValues.Count, num) == false) {
+            if (ProjectLibrary.ResizeArray<double>(ref OldYValuesArray, OldYValues.Count, nValues) == false) {
                 string[] theValuesTemp = null;
                 ElneTix.LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 51, theValuesTemp);
                 return false;
             }
             
-            // Each channel must hold at least num samples. Row iCanali follows the dictionary's
+            // Each channel must hold at least nValues samples. Row iCanali follows the dictionary's
             // enumeration order, which 511 relies on to write the rows back under the same keys.
             for (int iCanali = 0; iCanali < OldYValues.Count; iCanali++) {
                 double[] MTemp = new double[0];
                 OldYValues.ElementAt(iCanali).Value.GetValues(ref MTemp);
-                for (int i = 0; i < num; i++) {
+                for (int i = 0; i < nValues; i++) {
                     OldYValuesArray[iCanali, i] = MTemp[i];
                 }
             }

@@ -37,31 +37,31 @@ namespace ZentaRio
                 this.overviewChart.ViewXY.XAxes[0].AutoFormatLabels = true;
             }
             // The offset is the negated axis value of the main part's start date, so adding it
-            // moves that start to zero. If the start maps to 1000, num is -1000 and a sample at
+            // moves that start to zero. If the start maps to 1000, offset is -1000 and a sample at
             // 1005 lands at 5.
-            double num = -this.overviewChart.ViewXY.XAxes[0].DateTimeToAxisValue(this.mainLogPart.DataInizioParte);
+            double offset = -this.overviewChart.ViewXY.XAxes[0].DateTimeToAxisValue(this.mainLogPart.DataInizioParte);
             try
             {
                 // The back side is always shifted. The front side is shifted only when two charts
                 // are shown, and both use the same offset so the sides stay aligned in time.
-                this.OffsettaGrafico(num, CommonEnums.SIDE.BACK);
+                this.OffsettaGrafico(offset, CommonEnums.SIDE.BACK);
                 if (this.ChartCount == 2)
                 {
-                    this.OffsettaGrafico(num, CommonEnums.SIDE.FRONT);
+                    this.OffsettaGrafico(offset, CommonEnums.SIDE.FRONT);
                 }
             }
             catch (Exception ex1)
             {
                 CommonModuleAC.SuperDebugPrint(ex1.Message);
-                num = 0.0;
+                offset = 0.0;
             }
             // The full-view range is rebuilt from the shifted per-side limits before the cursors
             // move, so the cursors are placed against the new axis range.
             this.ResetFullView(this.ChartCount == 2);
             // Cursors keep their position relative to the data by moving with the same offset. A
-            // cursor at 1005 with num -1000 ends at 5.
-            this.primaryCursor.ValueAtXAxis += num;
-            this.Cursor2.ValueAtXAxis += num;
+            // cursor at 1005 with offset -1000 ends at 5.
+            this.primaryCursor.ValueAtXAxis += offset;
+            this.Cursor2.ValueAtXAxis += offset;
             // The secondary cursors take their values from the primary pair after the shift, so
             // they are copied rather than shifted a second time.
             this.secondaryCursor.ValueAtXAxis = this.primaryCursor.ValueAtXAxis;
@@ -396,7 +396,7 @@ namespace ZentaRio
 
         public void ClearSeriesGroup(CommonEnums.SIDE side, string GUID)
         {
-            bool flag;
+            bool bandRemoved;
             // The loop walks a copy of the dictionary because SeriesData.Remove is called inside
             // it.
             foreach (string seriesGuid in this.SeriesData.GetACopyOfPrivateDictionary().Keys)
@@ -432,30 +432,30 @@ namespace ZentaRio
             // later bands. The loop ends when a full pass removes nothing.
             do
             {
-                flag = false;
+                bandRemoved = false;
                 for (int i = 0; i < this.mainChart.ViewXY.Bands.Count; i++)
                 {
                     if (((CommonEnums.SIDE)((MouseObject)this.mainChart.ViewXY.Bands[i]).Tag) == side)
                     {
                         this.mainChart.ViewXY.Bands.RemoveAt(i);
-                        flag = true;
+                        bandRemoved = true;
                         break;
                     }
                 }
-            } while (flag);
+            } while (bandRemoved);
             do
             {
-                flag = false;
+                bandRemoved = false;
                 for (int j = 0; j < this.overviewChart.ViewXY.Bands.Count; j++)
                 {
                     if (((CommonEnums.SIDE)((MouseObject)this.overviewChart.ViewXY.Bands[j]).Tag) == side)
                     {
                         this.overviewChart.ViewXY.Bands.RemoveAt(j);
-                        flag = true;
+                        bandRemoved = true;
                         break;
                     }
                 }
-            } while (flag);
+            } while (bandRemoved);
             this.SeriesCount = this.SeriesData.Count();
             // Duration is indexed by the side's enum value, so only BACK and FRONT are reset.
             if ((side == CommonEnums.SIDE.BACK) || (side == CommonEnums.SIDE.FRONT))
