@@ -644,7 +644,7 @@ namespace ZentaRio
             title.Color = Color.White;
         }
 
-        private void OnSeriesGridCellClick2(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellMouseEnter(object sender, DataGridViewCellEventArgs e)
         {
             SelectSeriesRow(e.RowIndex);
         }

@@ -649,7 +649,7 @@ namespace ZentaRio
 
                     // Remove event handler from cell content click event of series data gridview
 
-                    this.seriesGrid.CellContentClick -= OnSeriesGridCellClick3;
+                    this.seriesGrid.CellContentClick -= OnSeriesGridCellContentClick;
 
                     // Remove event handler from cell value changed event of series data gridview
 
@@ -666,7 +666,7 @@ namespace ZentaRio
 
                     this.seriesGrid.ColumnDisplayIndexChanged -= OnColumnDisplayIndexChanged;
 
-                    this.seriesGrid.CellMouseEnter -= OnSeriesGridCellClick2;
+                    this.seriesGrid.CellMouseEnter -= OnSeriesGridCellMouseEnter;
 
                     this.seriesGrid.CellMouseLeave -= OnSeriesGridCellLeave;
 
@@ -692,7 +692,7 @@ namespace ZentaRio
 
                     // Add event handler to cell content click event of series data gridview
 
-                    this.seriesGrid.CellContentClick += OnSeriesGridCellClick3;
+                    this.seriesGrid.CellContentClick += OnSeriesGridCellContentClick;
 
                     // Add event handler to cell value changed event of series data gridview
 
@@ -708,7 +708,7 @@ namespace ZentaRio
 
                     this.seriesGrid.ColumnDisplayIndexChanged += OnColumnDisplayIndexChanged;
 
-                    this.seriesGrid.CellMouseEnter += OnSeriesGridCellClick2;
+                    this.seriesGrid.CellMouseEnter += OnSeriesGridCellMouseEnter;
 
                     this.seriesGrid.CellMouseLeave += OnSeriesGridCellLeave;
 

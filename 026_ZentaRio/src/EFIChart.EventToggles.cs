@@ -395,11 +395,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnOverviewPreviewKeyDown);
 			}
 			else if (!this.secondaryPreviewKeyDownAttached)
 			{
-				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnOverviewPreviewKeyDown);
 			}
 			this.secondaryPreviewKeyDownAttached = enabled;
 		}

@@ -152,7 +152,7 @@ private void InitializeOverviewChart()
 	overviewChart.ViewXY.AxisLayout.YAxisAutoPlacement = YAxisAutoPlacement.AllLeft;
 
 	//Create axis relative to this chart
-	ConfigureXAxis2();
+	ConfigureOverviewXAxis();
 	// The default Y axes are removed before the segment axes are created, so the overview holds
 	// only the axes built for it.
 	overviewChart.ViewXY.YAxes.Clear();
@@ -165,7 +165,7 @@ private void InitializeOverviewChart()
 	AddEventMarkers();
 
 	//CURSORS
-	CreateLineSeriesCursors2();
+	CreateOverviewCursors();
 
 	// Anti-aliasing is switched off on the overview.
 	overviewChart.RenderOptions.AntiAliasLevel = 0;
@@ -180,7 +180,7 @@ private void InitializeOverviewChart()
 	EndSecondaryChartUpdate();
 }
 
-private void ConfigureXAxis2()
+private void ConfigureOverviewXAxis()
 {
 	overviewChart.ViewXY.XAxes[0].ScrollMode = XAxisScrollMode.None;
 	overviewChart.ViewXY.XAxes[0].Title.Text = "";
@@ -201,7 +201,7 @@ private void ConfigureXAxis2()
 	}
 }
 
-private void CreateLineSeriesCursors2()
+private void CreateOverviewCursors()
 {
 	//Create cursors related to this chart and its axis
 	overviewChart.ViewXY.LineSeriesCursors.Clear();
@@ -302,7 +302,7 @@ private void ApplyDefaultSettings()
 		#endregion
 
 		#region //OVERVIEW
-		private void OnPreviewKeyDown2(object sender, PreviewKeyDownEventArgs e)
+		private void OnOverviewPreviewKeyDown(object sender, PreviewKeyDownEventArgs e)
 		{
 			double width = 0; double newCenter = 0;
 			switch(e.KeyCode)

@@ -329,7 +329,7 @@ namespace ZentaRio
             ElneTix.LanguageAndUIStaticClass.MostraStringaInApplicazioneTxtDiDefault(text);
             ownerForm.Enabled = true;
         }
-        private void OnSeriesGridCellClick3(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellContentClick(object sender, DataGridViewCellEventArgs e)
         {
             PickSeriesColor(e.RowIndex, e.ColumnIndex);
         }
