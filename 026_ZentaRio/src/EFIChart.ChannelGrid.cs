@@ -660,7 +660,7 @@ namespace ZentaRio
             }
         }
 
-        private void OnSeriesGridCellLeave(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellMouseLeave(object sender, DataGridViewCellEventArgs e)
         {
             DeselectSeriesRow(e.RowIndex);
         }

@@ -641,7 +641,7 @@ namespace ZentaRio
 
                     // Remove event handler from cell double click event of series data gridview
 
-                    this.seriesGrid.CellDoubleClick -= OnGridCellClick;
+                    this.seriesGrid.CellDoubleClick -= OnGridCellDoubleClick;
 
                     // Remove event handler from cell click event of series data gridview
 
@@ -668,7 +668,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseEnter -= OnSeriesGridCellMouseEnter;
 
-                    this.seriesGrid.CellMouseLeave -= OnSeriesGridCellLeave;
+                    this.seriesGrid.CellMouseLeave -= OnSeriesGridCellMouseLeave;
 
                     this.seriesGrid.DataError -= ChannelGrid_DataError;
 
@@ -684,7 +684,7 @@ namespace ZentaRio
                 {
                     // Add event handler to cell double click event of series data gridview
 
-                    this.seriesGrid.CellDoubleClick += OnGridCellClick;
+                    this.seriesGrid.CellDoubleClick += OnGridCellDoubleClick;
 
                     // Add event handler to cell click event of series data gridview
 
@@ -710,7 +710,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseEnter += OnSeriesGridCellMouseEnter;
 
-                    this.seriesGrid.CellMouseLeave += OnSeriesGridCellLeave;
+                    this.seriesGrid.CellMouseLeave += OnSeriesGridCellMouseLeave;
 
                     this.seriesGrid.DataError += ChannelGrid_DataError;
 

@@ -272,11 +272,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartClick);
+				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartMouseDoubleClick);
 			}
 			else if (!this.primaryMouseDoubleClickAttached)
 			{
-				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartClick);
+				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartMouseDoubleClick);
 			}
 			this.primaryMouseDoubleClickAttached = enabled;
 		}
@@ -327,11 +327,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnMainChartMouseUpFirst);
 			}
 			else if (!this.primaryCursor0MouseUpAttached)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnMainChartMouseUpFirst);
 			}
 			this.primaryCursor0MouseUpAttached = enabled;
 		}
@@ -369,11 +369,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnMainChartMouseUpSecond);
 			}
 			else if (!this.primaryCursor1MouseUpAttached)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnMainChartMouseUpSecond);
 			}
 			this.primaryCursor1MouseUpAttached = enabled;
 		}
@@ -382,11 +382,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDown);
+				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDoubleClick);
 			}
 			else if (!this.secondaryMouseDoubleClickAttached)
 			{
-				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDown);
+				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDoubleClick);
 			}
 			this.secondaryMouseDoubleClickAttached = enabled;
 		}
@@ -438,11 +438,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownFirst);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseClickFirst);
 			}
 			else if (!this.secondaryCursor0MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownFirst);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseClickFirst);
 			}
 			this.secondaryCursor0MouseClickAttached = enabled;
 		}
@@ -464,11 +464,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseClickSecond);
 			}
 			else if (!this.secondaryCursor1MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseClickSecond);
 			}
 			this.secondaryCursor1MouseClickAttached = enabled;
 		}
@@ -494,11 +494,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnMouseWheelCommitZoom);
+				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnBandClickCommitZoom);
 			}
 			else if (!this.secondaryBand0MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnMouseWheelCommitZoom);
+				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnBandClickCommitZoom);
 			}
 			this.secondaryBand0MouseClickAttached = enabled;
 		}
@@ -542,11 +542,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
 			else if (!this.primaryMarkerMouseClickAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick += new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
 			this.primaryMarkerMouseClickAttached = enabled;
 		}
@@ -555,11 +555,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
 			else if (!this.secondaryMarkerMouseClickAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
 			this.secondaryMarkerMouseClickAttached = enabled;
 		}

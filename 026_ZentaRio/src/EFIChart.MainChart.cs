@@ -588,7 +588,7 @@ namespace ZentaRio
         /// Mouse coordinates on chart area storing mouse pointer current position, for example X (that is referenced by:  e.X) and Y (e.Y).
         /// Else, information about the pressed mouse button, how many times the mouse is clicked, etc.
         /// </param>
-        private void OnChartClick(object sender, MouseEventArgs e)
+        private void OnChartMouseDoubleClick(object sender, MouseEventArgs e)
         {
             // Clicking does not move the cursor during playback.
             if (!PlayTask)

@@ -330,7 +330,7 @@ private void ApplyDefaultSettings()
 			}
 		}
 
-		private void OnOverviewMouseDown(object sender, MouseEventArgs e)
+		private void OnOverviewMouseDoubleClick(object sender, MouseEventArgs e)
 		{
 			//Centers the view on the clicked position
 			int[] coordinates = new int[]{e.Location.X};
@@ -396,13 +396,13 @@ private void ApplyDefaultSettings()
 		#endregion
 		#region //CHART 0	
 
-		private void OnMouseWheelCommitZoom(object sender, MouseEventArgs e)
+		private void OnBandClickCommitZoom(object sender, MouseEventArgs e)
 		{
 			this.ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum);
 			RaiseXRangeChanged();
 		}
 
-		private void OnMouseUpCommitZoom(object sender, MouseEventArgs e)
+		private void OnMarkerClickCommitZoom(object sender, MouseEventArgs e)
 		{
 			this.ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum);
 			RaiseXRangeChanged();

@@ -380,7 +380,7 @@ namespace ZentaRio
             FourthCursor.SnapToPoints = snapToPoints;
         }
 
-        void OnSeriesMouseDownSelect(object sender, System.Windows.Forms.MouseEventArgs e)
+        void OnSeriesMouseOverOn(object sender, System.Windows.Forms.MouseEventArgs e)
         {
             string MyGUIDString = GetGUIDFromObject(sender);
 
@@ -396,7 +396,7 @@ namespace ZentaRio
             }
         }
 
-        void OnSeriesMouseUpSelect(object sender, System.Windows.Forms.MouseEventArgs e)
+        void OnSeriesMouseOverOff(object sender, System.Windows.Forms.MouseEventArgs e)
         {
             string MyGUIDString = GetGUIDFromObject(sender);
 

@@ -615,7 +615,7 @@ namespace ZentaRio
             this.SetLastUsedCursorIndex(0);
         }
 
-        private void OnZoomChartMouseDownFirst(object sender, MouseEventArgs e)
+        private void OnMainChartMouseUpFirst(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(0);
         }
@@ -642,7 +642,7 @@ namespace ZentaRio
             this.SetLastUsedCursorIndex(1);
         }
 
-        private void OnZoomChartMouseDownSecond(object sender, MouseEventArgs e)
+        private void OnMainChartMouseUpSecond(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(1);
         }
@@ -653,7 +653,7 @@ namespace ZentaRio
             this.PullCursorsFromSecondary(0);
         }
 
-        private void OnSecondaryMouseDownFirst(object sender, MouseEventArgs e)
+        private void OnSecondaryMouseClickFirst(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(0);
         }
@@ -664,7 +664,7 @@ namespace ZentaRio
             this.PullCursorsFromSecondary(1);
         }
 
-        private void OnSecondaryMouseDownSecond(object sender, MouseEventArgs e)
+        private void OnSecondaryMouseClickSecond(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(1);
         }

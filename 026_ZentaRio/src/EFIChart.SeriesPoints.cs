@@ -531,8 +531,8 @@ namespace ZentaRio
                             ((BorderedFilledTitle)((PointLineSeriesBase)pointLineSeries).Title).Fill.Color = ChartTools.CalcGradient(Color.FromArgb(200, Color.White), Color.FromArgb(200, ((PointLineSeriesBase)pointLineSeries).LineStyle.Color), 50.0);
                             ((BorderedFilledTitle)((PointLineSeriesBase)pointLineSeries).Title).Fill.GradientColor = ChartTools.CalcGradient(Color.FromArgb(200, Color.Black), Color.FromArgb(200, ((PointLineSeriesBase)pointLineSeries).LineStyle.Color), 50.0);
                             ((SeriesBaseXY)pointLineSeries).Visible = visible;
-                            ((MouseItemBase)pointLineSeries).MouseOverOn += OnSeriesMouseDownSelect;
-                            ((MouseItemBase)pointLineSeries).MouseOverOff += OnSeriesMouseUpSelect;
+                            ((MouseItemBase)pointLineSeries).MouseOverOn += OnSeriesMouseOverOn;
+                            ((MouseItemBase)pointLineSeries).MouseOverOff += OnSeriesMouseOverOff;
                         }
                         break;
                     }
@@ -559,8 +559,8 @@ namespace ZentaRio
                         ((BorderedFilledTitle)((PointLineSeriesBase)areaSeries).Title).Fill.Color = ChartTools.CalcGradient(Color.FromArgb(200, Color.White), Color.FromArgb(200, ((PointLineSeriesBase)areaSeries).LineStyle.Color), 50.0);
                         ((BorderedFilledTitle)((PointLineSeriesBase)areaSeries).Title).Fill.GradientColor = ChartTools.CalcGradient(Color.FromArgb(200, Color.Black), Color.FromArgb(200, ((PointLineSeriesBase)areaSeries).LineStyle.Color), 50.0);
                         ((SeriesBaseXY)areaSeries).Visible = visible;
-                        ((MouseItemBase)areaSeries).MouseOverOn += OnSeriesMouseDownSelect;
-                        ((MouseItemBase)areaSeries).MouseOverOff += OnSeriesMouseUpSelect;
+                        ((MouseItemBase)areaSeries).MouseOverOn += OnSeriesMouseOverOn;
+                        ((MouseItemBase)areaSeries).MouseOverOff += OnSeriesMouseOverOff;
                     }
                     break;
             }

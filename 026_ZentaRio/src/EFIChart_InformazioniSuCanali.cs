@@ -150,9 +150,9 @@ namespace ZentaRio
 			this.FitSplitterToGridColumns(this.ChannelGridAndChartSplitAutoPosition);
 		}
 
-		private void OnGridCellClick(object param0, DataGridViewCellEventArgs param1)
+		private void OnGridCellDoubleClick(object sender, DataGridViewCellEventArgs e)
 		{
-			this.HandleGridCellAction(param1.RowIndex, param1.ColumnIndex);
+			this.HandleGridCellAction(e.RowIndex, e.ColumnIndex);
 		}
 	}
 }
