@@ -16,7 +16,7 @@ namespace ZentaRio
 		/// Applies the tri-state visibility box to every selected, visible grid row. Indeterminate
 		/// means the selection is mixed and the user has not chosen a value, so nothing is changed.
 		/// </summary>
-		private void OnChannelVisibilityChanged(object param0, EventArgs param1)
+		private void OnChannelVisibilityChanged(object sender, EventArgs e)
 		{
 			if (this.channelProperties.ChannelVisibility == CheckState.Indeterminate)
 				return;
@@ -100,7 +100,7 @@ namespace ZentaRio
 		/// Same two-pass pattern as channel visibility, applied to the axis column. Indeterminate
 		/// leaves the mixed selection untouched.
 		/// </summary>
-		private void OnAxisVisibilityChanged(object param0, EventArgs param1)
+		private void OnAxisVisibilityChanged(object sender, EventArgs e)
 		{
 			if (this.channelProperties.AxisVisibility == CheckState.Indeterminate)
 				return;
@@ -158,7 +158,7 @@ namespace ZentaRio
 		/// A cleared field writes nothing and only reloads the panel from the selection. Otherwise
 		/// the text is parsed with ValVirgole and applied to every selected row.
 		/// </summary>
-		private void OnMinimumChanged(object param0, EventArgs param1)
+		private void OnMinimumChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.MinimumIsCleared() == false)
@@ -172,7 +172,7 @@ namespace ZentaRio
 			}
 		}
 
-		private void OnMaximumChanged(object param0, EventArgs param1)
+		private void OnMaximumChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.MaximumIsCleared() == false)
@@ -190,7 +190,7 @@ namespace ZentaRio
 		/// Blank or whitespace-only text is treated as cleared, so the selected rows keep their
 		/// current format.
 		/// </summary>
-		private void OnFormatChanged(object param0, EventArgs param1)
+		private void OnFormatChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.Format.Trim() != "")
@@ -207,7 +207,7 @@ namespace ZentaRio
 		/// The segment is shown one-based in the grid. Only 1 to 5 is applied; -1 (no common value)
 		/// or anything out of range just reloads the panel.
 		/// </summary>
-		private void SegmentComboBox_SelectedValueChanged(object param0, EventArgs param1)
+		private void SegmentComboBox_SelectedValueChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.SegmentValue == -1)
@@ -228,7 +228,7 @@ namespace ZentaRio
 		/// Thickness follows the same rule as segment: 1 to 5 is applied, and every other value
 		/// reverts the panel to the grid's values.
 		/// </summary>
-		private void OnLineThicknessChanged(object param0, EventArgs param1)
+		private void OnLineThicknessChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.LineThicknessValue == -1)
@@ -245,7 +245,7 @@ namespace ZentaRio
 			}
 		}
 
-		private void OnLineTypeChanged(object param0, EventArgs param1)
+		private void OnLineTypeChanged(object sender, EventArgs e)
 		{
 			var SelectedRowsINDEXES = this.GetSelectedRowIndices().ToList();
 			if (this.channelProperties.LineTypeText.Trim() != "")
@@ -472,7 +472,7 @@ namespace ZentaRio
 			this.mainChart.SaveToStream(stream, Width, Height);
 		}
 
-		private void OnGridVisibleChanged(object param0, EventArgs param1)
+		private void OnGridVisibleChanged(object sender, EventArgs e)
 		{
 			this.AutoResizeGridColumns();
 		}

@@ -281,7 +281,7 @@ namespace ZentaRio
 		/// stopped after 500 ms unless PlayTask is set. An idle worker (status 0) is restarted
 		/// after 250 ms, provided nothing is dirty.
 		/// </summary>
-		private void OnWorkerTimerTick(object param0, EventArgs param1)
+		private void OnWorkerTimerTick(object sender, EventArgs e)
 		{
 			if (this.Cursor1InRange && !this.IsRefreshing)
 			{

@@ -15,7 +15,7 @@ namespace ZentaRio
 	{
 		#region HEADING CLICK DA GESTIRE PER TUTTE LE COLONNE
 
-		private void OnGridSortChanged(object param0, EventArgs param1)
+		private void OnGridSortChanged(object sender, EventArgs e)
 		{
 			this.SaveGridSortSettings();
 		}
