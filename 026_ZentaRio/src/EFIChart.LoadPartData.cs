@@ -243,15 +243,15 @@ namespace ZentaRio
                                 break;
                             }
                             int length = Parte_in.CanaleTempi[k].GetArrayLength();
-                            double[] pValueReference = new double[0];
-                            if (!Parte_in.CanaleTempi[k].GetValues(ref pValueReference))
+                            double[] timeValues = new double[0];
+                            if (!Parte_in.CanaleTempi[k].GetValues(ref timeValues))
                             {
                                 string[] textbox_helpMessages = null;
                                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 51, textbox_helpMessages);
                                 break;
                             }
-                            double[] pValueReference2 = new double[0];
-                            if (!Parte_in.CoordinatePuntiCanale[k].GetValues(ref pValueReference2))
+                            double[] pointValues = new double[0];
+                            if (!Parte_in.CoordinatePuntiCanale[k].GetValues(ref pointValues))
                             {
                                 string[] textbox_helpMessages = null;
                                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 51, textbox_helpMessages);
@@ -261,14 +261,14 @@ namespace ZentaRio
                             int l = 0;
                             while (l <= lastPointIndex)
                             {
-                                if (!this.channelVisibility[(int)side] || ((pValueReference[l] >= this.cursorXValues[(int)side]) && (pValueReference[l] <= this.cursorYValues[(int)side])))
+                                if (!this.channelVisibility[(int)side] || ((timeValues[l] >= this.cursorXValues[(int)side]) && (timeValues[l] <= this.cursorYValues[(int)side])))
                                 {
                                     // Sample flags are stored as doubles. Conversions.ToInteger
                                     // rounds them, so any value that rounds to 1 counts as marker
                                     // on.
-                                    if (Conversions.ToInteger(pValueReference2[l]) == 1)
+                                    if (Conversions.ToInteger(pointValues[l]) == 1)
                                     {
-                                        markerStart = pValueReference[l];
+                                        markerStart = timeValues[l];
                                         markerActive = true;
                                         break;
                                     }
@@ -324,8 +324,8 @@ namespace ZentaRio
                         // GUID.
                         if (Conversions.ToBoolean(Parte_in.Channels.Rows[m]["Managed"]))
                         {
-                            double[] pValueReference = new double[0];
-                            if (!Parte_in.CanaleTempi[m].GetValues(ref pValueReference))
+                            double[] timeValues = new double[0];
+                            if (!Parte_in.CanaleTempi[m].GetValues(ref timeValues))
                             {
                                 string[] textbox_helpMessages = null;
                                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(this.ownerForm, MsgBoxStyle.OkOnly, 51, textbox_helpMessages);
@@ -334,14 +334,14 @@ namespace ZentaRio
                                 // method still goes on to report success.
                                 break;
                             }
-                            double[] pValueReference2 = new double[0];
-                            if (!Parte_in.CoordinatePuntiCanale[m].GetValues(ref pValueReference2))
+                            double[] pointValues = new double[0];
+                            if (!Parte_in.CoordinatePuntiCanale[m].GetValues(ref pointValues))
                             {
                                 string[] textbox_helpMessages = null;
                                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(this.ownerForm, MsgBoxStyle.OkOnly, 51, textbox_helpMessages);
                                 break;
                             }
-                            int pointCount = pValueReference.Length;
+                            int pointCount = timeValues.Length;
                             // The marker channel is not drawn as a series. Each run of on samples
                             // becomes a shaded band.
                             if (Operators.CompareString(Conversions.ToString(Parte_in.Channels.Rows[m]["Name"]), "MARKER@EFI", false) == 0)
@@ -358,9 +358,9 @@ namespace ZentaRio
                                 int n = 0;
                                 while (n <= lastMarkerPointIndex)
                                 {
-                                    if (!this.channelVisibility[(int)side] || ((pValueReference[n] >= this.cursorXValues[(int)side]) && (pValueReference[n] <= this.cursorYValues[(int)side])))
+                                    if (!this.channelVisibility[(int)side] || ((timeValues[n] >= this.cursorXValues[(int)side]) && (timeValues[n] <= this.cursorYValues[(int)side])))
                                     {
-                                        if (MathModule.DoubleToInt32(pValueReference2[n]) == 1)
+                                        if (MathModule.DoubleToInt32(pointValues[n]) == 1)
                                         {
                                             // A band opens at the first on sample of a run and
                                             // closes at the next in-window sample that is off.
@@ -389,13 +389,13 @@ namespace ZentaRio
                                                 // The band edge is shifted by timeOffset, the same
                                                 // shift applied to the series, so the band lines up
                                                 // with the shifted data.
-                                                band.ValueBegin = pValueReference[n] + timeOffset;
+                                                band.ValueBegin = timeValues[n] + timeOffset;
                                                 markerActive = true;
                                             }
                                         }
                                         else if (markerActive)
                                         {
-                                            band.ValueEnd = pValueReference[n] + timeOffset;
+                                            band.ValueEnd = timeValues[n] + timeOffset;
                                             band.Tag = side;
                                             // The working band is never added to a chart. It only
                                             // serves as a template for two new copies, one for
@@ -448,10 +448,10 @@ namespace ZentaRio
                                     }
                                     else
                                     {
-                                        // pValueReference is read at Length - 1, so this branch
+                                        // timeValues is read at Length - 1, so this branch
                                         // relies on at least one sample, which holds because
                                         // markerActive can only be set inside the loop.
-                                        band.ValueEnd = pValueReference[pValueReference.Length - 1] + timeOffset;
+                                        band.ValueEnd = timeValues[timeValues.Length - 1] + timeOffset;
                                     }
                                     band.Tag = side;
                                     band.Visible = false;
@@ -555,9 +555,9 @@ namespace ZentaRio
                                 double maximumSR = Convert.ToDouble(Parte_in.Channels.Rows[m]["MaximumSamplingRate"]);
                                 int linePenWidth = Convert.ToInt32(Parte_in.Channels.Rows[m]["LinePenWidth"]);
                                 int lineType = Convert.ToInt32(Parte_in.Channels.Rows[m]["LineType"]);
-                                bool verbose = Convert.ToBoolean(Parte_in.Channels.Rows[m]["Managed"]);
-                                bool Init = false;
-                                bool visibile = false;
+                                bool managed = Convert.ToBoolean(Parte_in.Channels.Rows[m]["Managed"]);
+                                bool seriesVisible = false;
+                                bool axisVisible = false;
                                 Color lineColor = colorFromIndex;
                                 string formulaText = Convert.ToString(Parte_in.Channels.Rows[m]["Formula"]);
                                 double pXoffsetTraslation = 0.0;
@@ -570,7 +570,7 @@ namespace ZentaRio
                                 int pCalcPointSpareIndex = 0;
                                 // If AddSeries fails, the remaining channels are not loaded, but
                                 // the method still goes on to finish and return true.
-                                if (!this.AddSeries(channelGuid, pValueReference, pValueReference2, pValue, channelIndex, seriesSide, seriesSegment, nameText, displayNameText, deviceNameText, extraDeviceNameText, unitText, formatText, iDFromEFI, dataBlockSize, gain1, offset1, gain2, offset2, gain3, offset3, plSignedInBitfield, isFloat, minimum, maximum, minimumValue, maximumValue, varying_SR, h_AVG_SR, minimumSR, maximumSR, linePenWidth, lineType, verbose, Init, visibile, lineColor, formulaText, pXoffsetTraslation, pCalcPointStartIndex, pCalcPointStartXValue, pCalcPointEndIndex, pCalcPointEndXValue, pCalcPointDeltaIndex, pCalcPointDeltaXValue, pCalcPointSpareIndex, 0.0, 0.0))
+                                if (!this.AddSeries(channelGuid, timeValues, pointValues, pValue, channelIndex, seriesSide, seriesSegment, nameText, displayNameText, deviceNameText, extraDeviceNameText, unitText, formatText, iDFromEFI, dataBlockSize, gain1, offset1, gain2, offset2, gain3, offset3, plSignedInBitfield, isFloat, minimum, maximum, minimumValue, maximumValue, varying_SR, h_AVG_SR, minimumSR, maximumSR, linePenWidth, lineType, managed, seriesVisible, axisVisible, lineColor, formulaText, pXoffsetTraslation, pCalcPointStartIndex, pCalcPointStartXValue, pCalcPointEndIndex, pCalcPointEndXValue, pCalcPointDeltaIndex, pCalcPointDeltaXValue, pCalcPointSpareIndex, 0.0, 0.0))
                                 {
                                     break;
                                 }
