@@ -10,32 +10,32 @@ namespace lib_a2lgen_DN
         /// "&lt;FactoryName&gt;.CONV" is declared here and referenced again inside the MEASUREMENT,
         /// so both must use the same name.
         /// </summary>
-        private void WriteMeasurement(MapCurveRecord o)
+        private void WriteMeasurement(MapCurveRecord record)
         {
             // Records inside the address range are written only as a group. No COMPU_METHOD or
             // MEASUREMENT is produced for them.
-            if (IsInAddressRange(o.SingleValueByteSize, o.ByteSize))
+            if (IsInAddressRange(record.SingleValueByteSize, record.ByteSize))
             {
-                WriteAsGroup(o);
+                WriteAsGroup(record);
                 return;
             }
             var sOffset = ChangeIndent(0);
             double offset, factor, ratio, shift;
             var start = output.Length;
             output.Append(sOffset).Append("/begin COMPU_METHOD ");
-            output.Append(o.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
+            output.Append(record.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(record.Unit).Append("\"").Append(StaticClass.LineEnding);
             var format = "";
             // A Format3 that names a known table gives a verbal conversion, which always has a
             // fixed "%3.0" format and the 1:1 scaling.
-            if (tableNames.Contains(o.Format3))
+            if (tableNames.Contains(record.Format3))
             {
                 format = "\"%3.0\"";
                 output.Append(sOffset).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"")
                     .Append(" ").Append("\"").Append("\"").Append(StaticClass.LineEnding);
-                output.Append(sOffset).Append("\t").Append("COMPU_TAB_REF ").Append(o.Format3)
+                output.Append(sOffset).Append("\t").Append("COMPU_TAB_REF ").Append(record.Format3)
                     .Append(StaticClass.LineEnding);
-                var key = new ScalingEntry {Id = o.Format3};
+                var key = new ScalingEntry {Id = record.Format3};
                 // The scaling entry for a table name is taken from the list without a presence
                 // check.
                 scalingList.ScalingsById.TryGetValue(key.Id, out var value);
@@ -56,21 +56,21 @@ namespace lib_a2lgen_DN
             }
             else
             {
-                format = Format(o.FormatString);
+                format = Format(record.FormatString);
                 output.Append(sOffset).Append("\t").Append("RAT_FUNC ").Append(format).Append(StaticClass.LineEnding);
-                output.Append(sOffset).Append("\t").Append("\"").Append(o.VariableName).Append("\"")
+                output.Append(sOffset).Append("\t").Append("\"").Append(record.VariableName).Append("\"")
                     .Append(StaticClass.LineEnding);
                 output.Append(sOffset).Append("\t").Append("COEFFS").Append(StaticClass.LineEnding);
                 output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
-                if (!string.IsNullOrEmpty(o.Format3))
+                if (!string.IsNullOrEmpty(record.Format3))
                 {
-                    var key = new ScalingEntry {Id = o.Format3};
+                    var key = new ScalingEntry {Id = record.Format3};
                     // An unknown scaling id counts as one error and stops this record. The lines
                     // already appended to output for it are removed.
                     if (!scalingList.ScalingsById.ContainsKey(key.Id))
                     {
-                        warnings.Append("Var_ScalingID >").Append(o.Format3)
-                            .Append("< not found!!! Variable name : ").Append(o.FactoryName).Append(StaticClass.LineEnding);
+                        warnings.Append("Var_ScalingID >").Append(record.Format3)
+                            .Append("< not found!!! Variable name : ").Append(record.FactoryName).Append(StaticClass.LineEnding);
                         errorCount++;
                         output.Length = start;
                         return;
@@ -85,10 +85,10 @@ namespace lib_a2lgen_DN
                 {
                     // With no scaling id, the record's own Min/Max values act as the coefficients.
                     // PrepareMeasurement sets these to the identity first.
-                    offset = o.MaxValue;
-                    factor = o.MaxEditValue;
-                    ratio = o.MinValue;
-                    shift = o.MinEditValue;
+                    offset = record.MaxValue;
+                    factor = record.MaxEditValue;
+                    ratio = record.MinValue;
+                    shift = record.MinEditValue;
                 }
                 // Coefficients are written in the order 0, -factor, offset, 0, shift, -ratio. For
                 // the identity scaling this gives 0, -1, 0, 0, 0, -1.
@@ -100,62 +100,62 @@ namespace lib_a2lgen_DN
             }
             output.Append(sOffset).Append("/end COMPU_METHOD").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("/begin MEASUREMENT ");
-            output.Append(o.FactoryName).Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append(GetDataTypeName((int)o.ByteSize, o.IsSigned, o.IsEquiSpaced)).Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append(o.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
+            output.Append(record.FactoryName).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(record.Unit).Append("\"").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append(GetDataTypeName((int)record.ByteSize, record.IsSigned, record.IsEquiSpaced)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append(record.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
             // The lower limit comes first and the upper limit second (true, then false). Both come
             // from the element byte size and signedness under the same scaling.
             output.Append(sOffset).Append("\t")
                 .Append(FormatDouble(
-                    StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, true, ratio, offset, shift, factor),
+                    StaticClass.CalculateLimit((int)record.ByteSize, record.IsSigned, true, ratio, offset, shift, factor),
                     'f')).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t")
                 .Append(FormatDouble(
-                    StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, false, ratio, offset, shift,
+                    StaticClass.CalculateLimit((int)record.ByteSize, record.IsSigned, false, ratio, offset, shift,
                         factor), 'f')).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("FORMAT ").Append(format).Append(StaticClass.LineEnding);
             // The address is written as uppercase hex without padding, so 4660 becomes 0x1234.
             output.Append(sOffset).Append("\t").Append("ECU_ADDRESS 0x")
-                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(record.SingleValueByteSize.ToString("X"))
                 .Append(StaticClass.LineEnding);
             // The description becomes a display identifier only when it matches the graph filter.
             // Otherwise the line is left out.
-            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(record.Description).Success)
             {
-                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
+                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(record.Description)
                     .Append(StaticClass.LineEnding);
             }
             output.Append(sOffset).Append("\t").Append("READ_WRITE").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/begin IF_DATA ASAP1B_CCP").Append(StaticClass.LineEnding);
             // The blob takes the same hex address, followed by the size in bytes.
-            output.Append(sOffset).Append("\t").Append("\t").Append("KP_BLOB 0x0 0x").Append(o.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(o.ByteSize))
+            output.Append(sOffset).Append("\t").Append("\t").Append("KP_BLOB 0x0 0x").Append(record.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(record.ByteSize))
                 .Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/begin IF_DATA CANAPE_EXT").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("100").Append(StaticClass.LineEnding);
-            var text = o.FactoryName;
+            var text = record.FactoryName;
             // Bracketed indices are rewritten for the link-map name, so "x[3]" becomes "x._3_".
             text = text.Replace("[", "._");
             text = text.Replace("]", "_");
             output.Append(sOffset).Append("\t").Append("\t").Append("LINK_MAP ").Append(text).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x")
-                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(record.SingleValueByteSize.ToString("X"))
                 .Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("1").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)o.ByteSize, o.IsSigned)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)record.ByteSize, record.IsSigned)).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             // The display range uses BreakPoint2. PrepareMeasurement fills it from the computed
             // limits when it is left at 0/0.
             output.Append(sOffset).Append("\t").Append("\t").Append("DISPLAY 0 ")
-                .Append(FormatDouble(o.BreakPoint2Min, 'f'))
+                .Append(FormatDouble(record.BreakPoint2Min, 'f'))
                 .Append(" ")
-                .Append(FormatDouble(o.BreakPoint2Max, 'f')).Append(StaticClass.LineEnding);
+                .Append(FormatDouble(record.BreakPoint2Max, 'f')).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("/end MEASUREMENT").Append(StaticClass.LineEnding);
         }
@@ -164,17 +164,17 @@ namespace lib_a2lgen_DN
         /// Writes the record as an ASCII string characteristic with a fixed 0..255 range. NUMBER
         /// holds the byte size, which gives the string length.
         /// </summary>
-        private void WriteCharacteristic(MapCurveRecord o)
+        private void WriteCharacteristic(MapCurveRecord record)
         {
             var sOffset = ChangeIndent(0);
             // Address-range membership here only decides between READ_WRITE and READ_ONLY. It does
             // not redirect the record to a group as WriteMeasurement does.
-            var isWritable = IsInAddressRange(o.SingleValueByteSize, o.ByteSize);
+            var isWritable = IsInAddressRange(record.SingleValueByteSize, record.ByteSize);
             output.Append(sOffset).Append("/begin CHARACTERISTIC ");
-            output.Append(o.FactoryName).Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
+            output.Append(record.FactoryName).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(record.Unit).Append("\"").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("ASCII").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("0x").Append(o.SingleValueByteSize.ToString("X")).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0x").Append(record.SingleValueByteSize.ToString("X")).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("ValueStringRecordLayout").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("ASCII_COMPU_METHOD").Append(StaticClass.LineEnding);
@@ -183,7 +183,7 @@ namespace lib_a2lgen_DN
             output.Append(sOffset).Append("\t").Append("EXTENDED_LIMITS").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("255").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("NUMBER ").Append(FormatPlain(o.ByteSize))
+            output.Append(sOffset).Append("\t").Append("NUMBER ").Append(FormatPlain(record.ByteSize))
                 .Append(StaticClass.LineEnding);
             // Both branches use the same refresh setting and differ only in the access keyword.
             if (isWritable)
@@ -196,31 +196,31 @@ namespace lib_a2lgen_DN
                 output.Append(sOffset).Append("\t").Append("MAX_REFRESH 6 1").Append(StaticClass.LineEnding);
                 output.Append(sOffset).Append("\t").Append("READ_ONLY").Append(StaticClass.LineEnding);
             }
-            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(record.Description).Success)
             {
-                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
+                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(record.Description)
                     .Append(StaticClass.LineEnding);
             }
             output.Append(sOffset).Append("\t").Append("/begin IF_DATA ASAP1B_CCP").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\t").Append("DP_BLOB 0x0 0x").Append(o.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(o.ByteSize))
+            output.Append(sOffset).Append("\t").Append("\t").Append("DP_BLOB 0x0 0x").Append(record.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(record.ByteSize))
                 .Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("/begin IF_DATA CANAPE_EXT").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("100").Append(StaticClass.LineEnding);
-            var text = o.FactoryName;
+            var text = record.FactoryName;
             text = text.Replace("[", "._");
             text = text.Replace("]", "_");
             // The same bracket rewrite as in WriteMeasurement, so link-map names stay consistent
             // across sections.
             output.Append(sOffset).Append("\t").Append("\t").Append("LINK_MAP ").Append(text).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x")
-                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(record.SingleValueByteSize.ToString("X"))
                 .Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("1").Append(StaticClass.LineEnding);
-            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)o.ByteSize, o.IsSigned)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)record.ByteSize, record.IsSigned)).Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\t")
                 .Append("DISPLAY 0 0 255").Append(StaticClass.LineEnding);
@@ -233,15 +233,15 @@ namespace lib_a2lgen_DN
         /// missing scaling id adds a warning, counts one error and writes nothing. A scaling that
         /// is not 1:1 is reported and counted, but the record is still written with that scaling.
         /// </summary>
-        private void PrepareMeasurement(MapCurveRecord o)
+        private void PrepareMeasurement(MapCurveRecord record)
         {
-            if (!string.IsNullOrEmpty(o.Format3))
+            if (!string.IsNullOrEmpty(record.Format3))
             {
-                var key = new ScalingEntry {Id = o.Format3};
+                var key = new ScalingEntry {Id = record.Format3};
                 if (!scalingList.ScalingsById.ContainsKey(key.Id))
                 {
-                    warnings.Append("Var_ScalingID >").Append(o.Format3).Append("< not found!!! Variable name : ")
-                        .Append(o.FactoryName)
+                    warnings.Append("Var_ScalingID >").Append(record.Format3).Append("< not found!!! Variable name : ")
+                        .Append(record.FactoryName)
                         .Append(StaticClass.LineEnding);
                     errorCount++;
                     return;
@@ -253,58 +253,58 @@ namespace lib_a2lgen_DN
                 if ((value.Max != 0.0 || value.MaxEdit != 1.0 || value.Min != 1.0 ||
                      value.MinEdit != 0.0))
                 {
-                    warnings.Append("Wrong calibration scaling Var_ScalingID >").Append(o.Format3)
+                    warnings.Append("Wrong calibration scaling Var_ScalingID >").Append(record.Format3)
                         .Append("< for variable name : ")
-                        .Append(o.FactoryName).Append(", should be 1:1").Append(StaticClass.LineEnding);
+                        .Append(record.FactoryName).Append(", should be 1:1").Append(StaticClass.LineEnding);
                     errorCount++;
                 }
 
-                o.MinValue = value.Min;
-                o.MaxValue = value.Max;
-                o.MinEditValue = value.MinEdit;
-                o.MaxEditValue = value.MaxEdit;
+                record.MinValue = value.Min;
+                record.MaxValue = value.Max;
+                record.MinEditValue = value.MinEdit;
+                record.MaxEditValue = value.MaxEdit;
             }
             else
             {
                 // Without a scaling id the record gets the identity scaling, the same values that
                 // the check above expects.
-                o.MinValue = 1;
-                o.MaxValue = 0;
-                o.MinEditValue = 0;
-                o.MaxEditValue = 1;
+                record.MinValue = 1;
+                record.MaxValue = 0;
+                record.MinEditValue = 0;
+                record.MaxEditValue = 1;
             }
 
             // The limits must be computed after the scaling fields are set, because they depend on
             // them.
-            o.BreakPoint1Min = StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, true, o.MinValue, o.MaxValue, o.MinEditValue, o.MaxEditValue);
-            o.BreakPoint1Max = StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, false, o.MinValue, o.MaxValue, o.MinEditValue, o.MaxEditValue);
+            record.BreakPoint1Min = StaticClass.CalculateLimit((int)record.ByteSize, record.IsSigned, true, record.MinValue, record.MaxValue, record.MinEditValue, record.MaxEditValue);
+            record.BreakPoint1Max = StaticClass.CalculateLimit((int)record.ByteSize, record.IsSigned, false, record.MinValue, record.MaxValue, record.MinEditValue, record.MaxEditValue);
             // Only a 0/0 pair counts as unset. Any other pair, even one with a single zero, is
             // kept as given.
-            if (o.BreakPoint2Min == 0.0 && o.BreakPoint2Max == 0.0)
+            if (record.BreakPoint2Min == 0.0 && record.BreakPoint2Max == 0.0)
             {
-                o.BreakPoint2Min = o.BreakPoint1Min;
-                o.BreakPoint2Max = o.BreakPoint1Max;
+                record.BreakPoint2Min = record.BreakPoint1Min;
+                record.BreakPoint2Max = record.BreakPoint1Max;
             }
 
             // The number of zeros grows with byte size. Sizes other than 1, 2, 4 and 8 keep their
             // existing FormatString.
-            switch (o.ByteSize)
+            switch (record.ByteSize)
             {
                 case 1:
-                    o.FormatString = "00.";
+                    record.FormatString = "00.";
                     break;
                 case 2:
-                    o.FormatString = "0000.";
+                    record.FormatString = "0000.";
                     break;
                 case 4:
-                    o.FormatString = "000000000.";
+                    record.FormatString = "000000000.";
                     break;
                 case 8:
-                    o.FormatString = "0000000000000000000.";
+                    record.FormatString = "0000000000000000000.";
                     break;
             }
 
-            WriteMeasurement(o);
+            WriteMeasurement(record);
         }
 
         /// <summary>
@@ -368,27 +368,27 @@ namespace lib_a2lgen_DN
         /// Copies the record field by field into an AxisEntry so it can be written through the
         /// group writer. Address goes into Timeout and ByteSize into Access.
         /// </summary>
-        private void WriteAsGroup(MapCurveRecord o)
+        private void WriteAsGroup(MapCurveRecord record)
         {
             var entry = new AxisEntry
             {
-                Access = o.ByteSize,
-                Priority = o.SingleValueByteSize,
-                Timeout = o.Address,
-                IsEnabled = o.IsSigned,
-                IsRequired = o.IsEquiSpaced,
-                IsDefault = o.IsExportable,
-                Minimum = o.BreakPoint1Min,
-                Maximum = o.BreakPoint1Max,
-                Increment = o.BreakPoint2Min,
-                Tolerance = o.BreakPoint2Max,
-                ReferenceName = o.FactoryName,
-                Label = o.VariableName,
-                Symbol = o.Description,
-                Note = o.Unit,
-                Prefix = o.FormatString,
-                Suffix = o.Format3,
-                Version = o.ReferenceChannel
+                Access = record.ByteSize,
+                Priority = record.SingleValueByteSize,
+                Timeout = record.Address,
+                IsEnabled = record.IsSigned,
+                IsRequired = record.IsEquiSpaced,
+                IsDefault = record.IsExportable,
+                Minimum = record.BreakPoint1Min,
+                Maximum = record.BreakPoint1Max,
+                Increment = record.BreakPoint2Min,
+                Tolerance = record.BreakPoint2Max,
+                ReferenceName = record.FactoryName,
+                Label = record.VariableName,
+                Symbol = record.Description,
+                Note = record.Unit,
+                Prefix = record.FormatString,
+                Suffix = record.Format3,
+                Version = record.ReferenceChannel
             };
             WriteCharacteristic(entry, true);
         }
