@@ -14,7 +14,7 @@ namespace lib_a2lgen_DN
         /// name. Each missing scaling or axis and each bad monotonicity value adds a line to
         /// warnings and increments errorCount.
         /// </summary>
-        private void WriteCharacteristic2(CalibrationMapRecord p)
+        private void WriteCharacteristic2(CalibrationMapRecord map)
         {
             String s1 = "";
             String Comment;
@@ -24,14 +24,14 @@ namespace lib_a2lgen_DN
             output.Append(INDENT)
                 .Append("/begin COMPU_METHOD ");
 
-            output.Append(p.Name)
+            output.Append(map.Name)
                 .Append(".val.CONV \"Conversione valori\"")
                 .Append(StaticClass.ErrorLineEnd);
 
             ScalingEntry conv = new ScalingEntry();
             AxisRecord axis;
 
-            if (tableNames.Contains(p.RecordLayout))
+            if (tableNames.Contains(map.RecordLayout))
             {
                 Comment = "\"%3.0\"";
                 output.Append(INDENT).Append("\t")
@@ -41,30 +41,30 @@ namespace lib_a2lgen_DN
                     .Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
-                    .Append("COMPU_TAB_REF ").Append(p.RecordLayout)
+                    .Append("COMPU_TAB_REF ").Append(map.RecordLayout)
                     .Append(StaticClass.ErrorLineEnd);
 
                 // A layout listed in tableNames gets a verbal table conversion that points to the
                 // table with the same name, and Comment becomes the quoted "%3.0". The same
                 // Comment string is later reused as the characteristic's FORMAT.
-                conv.Id = p.RecordLayout;
-                scalingList.ScalingsById.TryGetValue(conv.Id, out ScalingEntry c);
-                c.Min = 1.0;
-                c.Max = 0.0;
-                c.MinEdit = 0.0;
-                c.MaxEdit = 1.0;
+                conv.Id = map.RecordLayout;
+                scalingList.ScalingsById.TryGetValue(conv.Id, out ScalingEntry scaling);
+                scaling.Min = 1.0;
+                scaling.Max = 0.0;
+                scaling.MinEdit = 0.0;
+                scaling.MaxEdit = 1.0;
             }
             else
             {
                 // Comment holds the formatted conversion here and is written again after FORMAT
                 // further down, so both lines always carry the same text.
-                Comment = Format(p.Conversion);
+                Comment = Format(map.Conversion);
                 output.Append(INDENT).Append("\t")
                   .Append("RAT_FUNC ")
                   .Append(Comment).Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
-                    .Append("\"").Append(p.LongIdentifier).Append("\"")
+                    .Append("\"").Append(map.LongIdentifier).Append("\"")
                     .Append(StaticClass.ErrorLineEnd);
                     
                 output.Append(INDENT).Append("\t")
@@ -75,11 +75,11 @@ namespace lib_a2lgen_DN
                     .Append("0")
                     .Append(StaticClass.ErrorLineEnd);
 
-                conv.Id = p.RecordLayout;
+                conv.Id = map.RecordLayout;
 
                 if (!scalingList.ScalingsById.ContainsKey(conv.Id))
                 {
-                    warnings.Append("Var_ScalingID >").Append(p.RecordLayout).Append("< not found!!! Variable name : ").Append(p.Name).Append(StaticClass.ErrorLineEnd);
+                    warnings.Append("Var_ScalingID >").Append(map.RecordLayout).Append("< not found!!! Variable name : ").Append(map.Name).Append(StaticClass.ErrorLineEnd);
                     errorCount++;
 
                     // The lines already written for this record are removed, and nothing more is
@@ -88,18 +88,18 @@ namespace lib_a2lgen_DN
                     return;
                 }
 
-                ScalingEntry cs = scalingList.ScalingsById[conv.Id];
+                ScalingEntry scaling = scalingList.ScalingsById[conv.Id];
 
                 // The coefficient lines follow COEFFS and a leading 0 in this order: -MaxEdit,
                 // Max, 0, MinEdit, -Min. For MaxEdit=10, Max=2, MinEdit=0 and Min=1 they carry
                 // -10, 2, 0, 0 and -1, formatted by FormatDouble. Swapping any two lines changes
                 // the conversion that tools read.
                 output.Append(INDENT).Append("\t")
-                   .Append(FormatDouble(-1.0 * cs.MaxEdit, 'f'))
+                   .Append(FormatDouble(-1.0 * scaling.MaxEdit, 'f'))
                    .Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
-                   .Append(FormatDouble(cs.Max, 'f'))
+                   .Append(FormatDouble(scaling.Max, 'f'))
                    .Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
@@ -107,11 +107,11 @@ namespace lib_a2lgen_DN
                   .Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
-                  .Append(FormatDouble(cs.MinEdit, 'f'))
+                  .Append(FormatDouble(scaling.MinEdit, 'f'))
                   .Append(StaticClass.ErrorLineEnd);
 
                 output.Append(INDENT).Append("\t")
-                 .Append(FormatDouble(-1.0 * cs.Min, 'f'))
+                 .Append(FormatDouble(-1.0 * scaling.Min, 'f'))
                  .Append(StaticClass.ErrorLineEnd);
             }
 
@@ -122,32 +122,32 @@ namespace lib_a2lgen_DN
             output.Append(INDENT)
                 .Append("/begin CHARACTERISTIC ");
 
-            output.Append(p.Name)
+            output.Append(map.Name)
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-                .Append("\"").Append(p.Format2).Append("\"")
+                .Append("\"").Append(map.Format2).Append("\"")
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
                 .Append("MAP")
                 .Append(StaticClass.ErrorLineEnd);
 
-            // p.Length is written in hex without padding, for example 0x40 for 64. The same value
+            // map.Length is written in hex without padding, for example 0x40 for 64. The same value
             // appears again in DP_BLOB and in the CANAPE_EXT block, and all three must agree.
             output.Append(INDENT).Append("\t")
-                .Append("0x").Append(p.Length.ToString("X"))
+                .Append("0x").Append(map.Length.ToString("X"))
                 .Append(StaticClass.ErrorLineEnd);
 
             // Only Flags 63 and 65 select a record layout. Any other value leaves s1 empty, which
             // produces a blank layout line. ReadOnly picks the signed variant.
-            if (p.Flags == 63u)
+            if (map.Flags == 63u)
             {
-                s1 = p.IsReadOnly ? "Map_SignedByte_Com_Ax" : "Map_Byte_Com_Ax";
+                s1 = map.IsReadOnly ? "Map_SignedByte_Com_Ax" : "Map_Byte_Com_Ax";
             }
-            else if (p.Flags == 65u)
+            else if (map.Flags == 65u)
             {
-                s1 = p.IsReadOnly ? "Map_SignedWord_Com_Ax" : "Map_Word_Com_Ax";
+                s1 = map.IsReadOnly ? "Map_SignedWord_Com_Ax" : "Map_Word_Com_Ax";
             }
 
             output.Append(INDENT).Append("\t")
@@ -159,16 +159,16 @@ namespace lib_a2lgen_DN
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-                .Append(p.Name)
+                .Append(map.Name)
                 .Append(".val.CONV")
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-                .Append(FormatDouble(p.Resolution, 'f'))
+                .Append(FormatDouble(map.Resolution, 'f'))
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-                .Append(FormatDouble(p.Factor, 'f'))
+                .Append(FormatDouble(map.Factor, 'f'))
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
@@ -176,11 +176,11 @@ namespace lib_a2lgen_DN
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-                .Append(FormatDouble(p.LowerLimit, 'f'))
+                .Append(FormatDouble(map.LowerLimit, 'f'))
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
-               .Append(FormatDouble(p.UpperLimit, 'f'))
+               .Append(FormatDouble(map.UpperLimit, 'f'))
                .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
@@ -189,22 +189,22 @@ namespace lib_a2lgen_DN
 
             // DISPLAY_IDENTIFIER is written only when Unit matches REGEX_IDENTIFIER, ignoring
             // case. Otherwise the line is left out.
-            if (Regex.Match(p.Unit, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(map.Unit, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(INDENT).Append("\t")
-                .Append("DISPLAY_IDENTIFIER ").Append(p.Unit)
+                .Append("DISPLAY_IDENTIFIER ").Append(map.Unit)
                 .Append(StaticClass.ErrorLineEnd);
             }
             
-            // loc is reused for both axes. It holds XAxisName for the first lookup and p.Tag for
+            // loc is reused for both axes. It holds XAxisName for the first lookup and map.Tag for
             // the second, and each lookup must succeed before its AXIS_DESCR block is opened.
             AxisRecord loc = new AxisRecord();
 
-            loc.FactoryName = p.XAxisName;
+            loc.FactoryName = map.XAxisName;
 
             if (!sharedAxes.SharedAxes.ContainsKey(loc.FactoryName))
             {
-                warnings.Append("Shared Axis >").Append(p.XAxisName).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
+                warnings.Append("Shared Axis >").Append(map.XAxisName).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
                 errorCount++;
 
                 // The record written so far is removed, so neither axis nor the IF_DATA blocks
@@ -294,11 +294,11 @@ namespace lib_a2lgen_DN
                .Append("/end AXIS_DESCR")
                .Append(StaticClass.ErrorLineEnd);
 
-            // The second axis is looked up by p.Tag rather than by a separate Y-axis name.
-            loc.FactoryName = p.Tag;
+            // The second axis is looked up by map.Tag rather than by a separate Y-axis name.
+            loc.FactoryName = map.Tag;
             if (!sharedAxes.SharedAxes.ContainsKey(loc.FactoryName))
             {
-                warnings.Append("Shared Axis >").Append(p.Tag).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
+                warnings.Append("Shared Axis >").Append(map.Tag).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
                 errorCount++;
 
                 // The record written so far, the first AXIS_DESCR included, is removed.
@@ -387,7 +387,7 @@ namespace lib_a2lgen_DN
               .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
-                .Append("DP_BLOB 0x0 0x").Append(p.Length.ToString("X")).Append(" ").Append(FormatPlain(p.Address))
+                .Append("DP_BLOB 0x0 0x").Append(map.Length.ToString("X")).Append(" ").Append(FormatPlain(map.Address))
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
@@ -404,7 +404,7 @@ namespace lib_a2lgen_DN
 
             // Brackets are rewritten for the link name, so "map[3]" becomes "map._3_". Only '['
             // and ']' are changed.
-            String SUsedIdent = p.Name;
+            String SUsedIdent = map.Name;
 
             SUsedIdent = SUsedIdent.Replace("[", "._");
             SUsedIdent = SUsedIdent.Replace("]", "_");
@@ -414,7 +414,7 @@ namespace lib_a2lgen_DN
                 .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
-             .Append("0x").Append(p.Length.ToString("X"))
+             .Append("0x").Append(map.Length.ToString("X"))
              .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
@@ -435,7 +435,7 @@ namespace lib_a2lgen_DN
 
             // The address is cast to Int32 before HexCode, together with the ReadOnly flag.
             output.Append(INDENT).Append("\t").Append("\t")
-              .Append(HexCode((Int32)p.Address, p.IsReadOnly))
+              .Append(HexCode((Int32)map.Address, map.IsReadOnly))
               .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
@@ -446,8 +446,8 @@ namespace lib_a2lgen_DN
             // which keeps the DISPLAY entry consistent with them.
             output.Append(INDENT).Append("\t").Append("\t")
              .Append("DISPLAY 0 ")
-             .Append(FormatDouble(p.Resolution, 'f')).Append(" ")
-             .Append(FormatDouble(p.Factor, 'f'))
+             .Append(FormatDouble(map.Resolution, 'f')).Append(" ")
+             .Append(FormatDouble(map.Factor, 'f'))
              .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t")
@@ -468,8 +468,8 @@ namespace lib_a2lgen_DN
         {
             foreach (KeyValuePair<string, AxisRecord> item in sharedAxes.SharedAxes)
             {
-                AxisRecord ap = item.Value;
-                WriteAxisPts(ap);
+                AxisRecord axis = item.Value;
+                WriteAxisPts(axis);
                 output.Append(StaticClass.ErrorLineEnd);
             }
 
