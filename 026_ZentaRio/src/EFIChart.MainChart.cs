@@ -342,21 +342,21 @@ namespace ZentaRio
             CursorPixelX = e.X;
             if (isPanning)
             {
-                int[] PointersPositionLeft = new int[1];
-                PointersPositionLeft[0] = e.Location.X;
-                double[] VortexPositionLeft;
-                mainChart.ViewXY.XAxes[0].CoordsToValues(PointersPositionLeft, out VortexPositionLeft, true);
+                int[] pointerCoords = new int[1];
+                pointerCoords[0] = e.Location.X;
+                double[] pointerValues;
+                mainChart.ViewXY.XAxes[0].CoordsToValues(pointerCoords, out pointerValues, true);
                 // Panning while the right button is held: offSet is how far the pointer moved in
                 // axis units since the last event. Shifting both limits by it drags the data along
                 // with the pointer. Example: an anchor at 5.0 and the pointer now at 5.5 give
                 // offSet 0.5, so a range of 0..10 becomes -0.5..9.5.
-                double offSet = VortexPositionLeft[0] - panAnchorValue;
+                double offSet = pointerValues[0] - panAnchorValue;
                 mainChart.ViewXY.XAxes[0].Minimum = mainChart.ViewXY.XAxes[0].Minimum - offSet;
                 mainChart.ViewXY.XAxes[0].Maximum = mainChart.ViewXY.XAxes[0].Maximum - offSet; ;
                 mainChart.Refresh();
                 // Resets the anchor for the next event. After the shift the same pixel maps to the
                 // old anchor, so the anchor stays fixed to the data point that was grabbed.
-                panAnchorValue = VortexPositionLeft[0] - offSet;
+                panAnchorValue = pointerValues[0] - offSet;
             }
         }
         private void OnChartMouseUp(object sender, MouseEventArgs e)
@@ -379,11 +379,11 @@ namespace ZentaRio
                 // handler alone does the right-drag pan. panAnchorValue stores the axis value
                 // under the pointer as the pan anchor.
                 isPanning = true;
-                int[] RightwardPosition = new int[1];
-                RightwardPosition[0] = e.Location.X;
-                double[] marginOfDetail;
-                mainChart.ViewXY.XAxes[0].CoordsToValues(RightwardPosition, out marginOfDetail, true);
-                panAnchorValue = marginOfDetail[0];
+                int[] pointerCoords = new int[1];
+                pointerCoords[0] = e.Location.X;
+                double[] pointerValues;
+                mainChart.ViewXY.XAxes[0].CoordsToValues(pointerCoords, out pointerValues, true);
+                panAnchorValue = pointerValues[0];
 
             }
         }
@@ -605,13 +605,13 @@ namespace ZentaRio
         /// <param name="clickPositionOnX">click position on x axis on chart</param>
         private void SetCursorFromScreenX(int clickPositionOnX)
         {
-            int[] PointersPositionOnX = new int[1];
-            PointersPositionOnX[0] = clickPositionOnX;
-            double[] VortexPositionOnX;
-            mainChart.ViewXY.XAxes[0].CoordsToValues(PointersPositionOnX, out VortexPositionOnX, true);
+            int[] clickCoords = new int[1];
+            clickCoords[0] = clickPositionOnX;
+            double[] clickValues;
+            mainChart.ViewXY.XAxes[0].CoordsToValues(clickCoords, out clickValues, true);
             // The clicked pixel becomes an axis value, and the selected cursor is snapped to the
             // nearest real sample with no boundary check.
-            AdjustCursorPositionOnActuallyUsedX(lastUsedCursorIndex, VortexPositionOnX[0], false);
+            AdjustCursorPositionOnActuallyUsedX(lastUsedCursorIndex, clickValues[0], false);
         }
 
         /// <summary>
