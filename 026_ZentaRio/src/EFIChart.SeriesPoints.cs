@@ -172,18 +172,18 @@ namespace ZentaRio
                     int lineIndex = GetLineSeriesIndex(mainChart, guid);
                     if (lineIndex >= 0)
                     {
-                        double[] array = GetXValuesFromGUID(mainChart, guid);
-                        for (int i = 0; i < array.Length; i++)
+                        double[] mainXValues = GetXValuesFromGUID(mainChart, guid);
+                        for (int i = 0; i < mainXValues.Length; i++)
                         {
-                            mainChart.ViewXY.PointLineSeries[lineIndex].SetXValue(i, array[i] + offset);
+                            mainChart.ViewXY.PointLineSeries[lineIndex].SetXValue(i, mainXValues[i] + offset);
                         }
                     }
                     lineIndex = GetLineSeriesIndex(overviewChart, guid);
                     if (lineIndex < 0) { break; }
-                    double[] array2 = GetXValuesFromGUID(overviewChart, guid);
-                    for (int j = 0; j < array2.Length; j++)
+                    double[] overviewXValues = GetXValuesFromGUID(overviewChart, guid);
+                    for (int j = 0; j < overviewXValues.Length; j++)
                     {
-                        overviewChart.ViewXY.PointLineSeries[lineIndex].SetXValue(j, array2[j] + offset);
+                        overviewChart.ViewXY.PointLineSeries[lineIndex].SetXValue(j, overviewXValues[j] + offset);
                     }
                     break;
                 case 4:

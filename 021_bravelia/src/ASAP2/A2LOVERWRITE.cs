@@ -145,16 +145,16 @@ namespace bravelia.ASAP2
                     case "LIMITS":
                         // Limits are sorted with Min and Max, so "LIMITS 10 -5" gives lower -5 and
                         // upper 10.
-                        double num1 = parameterList[index++].parse2DoubleVal(false);
-                        double num2 = parameterList[index++].parse2DoubleVal(false);
-                        this.LowerLimit = Math.Min(num1, num2);
-                        this.UpperLimit = Math.Max(num1, num2);
+                        double firstLimit = parameterList[index++].parse2DoubleVal(false);
+                        double secondLimit = parameterList[index++].parse2DoubleVal(false);
+                        this.LowerLimit = Math.Min(firstLimit, secondLimit);
+                        this.UpperLimit = Math.Max(firstLimit, secondLimit);
                         continue;
                     case "EX_LIMITS":
-                        double num3 = parameterList[index++].parse2DoubleVal(false);
-                        double num4 = parameterList[index++].parse2DoubleVal(false);
-                        this.LowerLimitEx = Math.Min(num3, num4);
-                        this.UpperLimitEx = Math.Max(num3, num4);
+                        double firstExLimit = parameterList[index++].parse2DoubleVal(false);
+                        double secondExLimit = parameterList[index++].parse2DoubleVal(false);
+                        this.LowerLimitEx = Math.Min(firstExLimit, secondExLimit);
+                        this.UpperLimitEx = Math.Max(firstExLimit, secondExLimit);
                         continue;
                     default:
                         continue;
