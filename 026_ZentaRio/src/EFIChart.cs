@@ -43,7 +43,7 @@ namespace ZentaRio
         public bool ShowXAxisGridLines;
         public bool ShowYAxesGridLines;
 
-        private bool isLoading;
+        private bool showMarkerBands;
 
 
         public string[] ChartName;
@@ -111,15 +111,15 @@ namespace ZentaRio
 
         private string channelFileId;
         private int ApplyColumnIndex;
-        private int auxiliaryIndex;
+        private int ApplyRowIndex;
 
-        private bool isPaused ;
+        private bool detailsSplitterHandlerAttached ;
         private int defaultPanelWidth;
         private int minPanelWidth;
         private List<object> dataSources;
         private float fontScale;
-        private double Tolerance;
-        private int cursorUpdateCount;
+        private double mainTimeOffset;
+        private int primaryMarkerIndex;
         private int bottomMarkerIndex;
         private int primaryChartUpdateDepth;
         private int secondaryChartUpdateDepth;
@@ -129,9 +129,9 @@ namespace ZentaRio
         private int lastWorkerStartTick;
 
         private bool isDirty;
-        private int legendAreaWidth;
-        private int hoveredIndex;
-        private bool isQuickPropertiesLoaded;
+        private int yAxesAreaWidth;
+        private int maxVisibleYAxisCount;
+        private bool yAxesHidden;
         private int MaxNameLength;
         private int MaxUnitLength;
         private string channelHistoryFilePath;
@@ -144,14 +144,14 @@ namespace ZentaRio
         private bool Cursor1InRange;
         private bool Cursor2InRange;
         private bool IsRefreshing;
-        private bool isCursorLocked;
-        private double cursorStepSize;
+        private bool isPanning;
+        private double panAnchorValue;
         private int CursorPixelX;
         private bool ShowChannelTitles;
         private bool ShowAnnotation;
         private bool IsSyncing;
         private int[] SegmentOffsets;
-        private bool isResizing;
+        private bool channelSplitterHandlerAttached;
         private int ActiveSeriesIndex;
         private int activeSideIndex;
         private Form ownerForm;
@@ -170,51 +170,51 @@ namespace ZentaRio
         private bool IsChangingCursor;
         private int defaultCursorCount;
         public int SegmentCount;
-        private bool isInitialized;
+        private bool snapToPoints;
         private LightningChartUltimate mainChart;
         private LightningChartUltimate overviewChart;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor primaryCursor;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor secondaryCursor;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor Cursor2;
         private Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor FourthCursor;
-        private int CursorSlotIndex;
+        private int highlightedRowIndex;
         private VersionModule.MyVersion appVersion;
 
         private bool isPlaying;
-        private long lastPollTicks;
-        private double pixelsPerUnit;
+        private long playingStartTicks;
+        private double playingStartX;
         private bool applySavedChannelProperties;
-        private double zoomStepFactor;
-        private string lastStatusMessage;
+        private double rowHeightFactor;
+        private string currentLayoutLabel;
         private ProgressBar loadProgressBar;
         private bool beforeRenderingAttached;
-        private bool isAutoScaled;
-        private bool isMoveInProgress;
-        private bool isScrollLocked;
-        private bool isRedrawPending;
-        private bool isSelectionChanged;
-        private bool isChannelsCompacted;
-        private bool isDetailsCompacted;
-        private bool isGridFocused;
-        private bool isTooltipVisible;
-        private bool isEventLineVisible;
-        private bool isAnnotationVisible;
-        private bool isPanelCollapsed;
-        private bool isNavigationEnabled;
-        private bool isZoomResetNeeded;
-        private bool isLegendVisible;
-        private bool isAxisLabelsVisible;
-        private bool isTitleVisible;
-        private bool isToolbarEnabled;
-        private bool isSaveEnabled;
-        private bool isExportEnabled;
-        private bool isPrintEnabled;
-        private bool isUndoEnabled;
-        private bool isHighlightEnabled;
-        private bool isGridVisible;
-        private bool isChartRefreshing;
-        private bool isSplitterMoving;
-        private bool isChannelSelected;
+        private bool sizeChangedAttached;
+        private bool zoomedAttached;
+        private bool xAxisRangeChangedAttached;
+        private bool primaryMouseDownAttached;
+        private bool primaryMouseUpAttached;
+        private bool primaryMouseMoveAttached;
+        private bool primaryMouseWheelAttached;
+        private bool primaryMouseDoubleClickAttached;
+        private bool primaryPreviewKeyDownAttached;
+        private bool primaryCursor0PositionAttached;
+        private bool primaryCursor0MouseDownAttached;
+        private bool primaryCursor0MouseUpAttached;
+        private bool primaryCursor1PositionAttached;
+        private bool primaryCursor1MouseDownAttached;
+        private bool primaryCursor1MouseUpAttached;
+        private bool secondaryMouseDoubleClickAttached;
+        private bool secondaryPreviewKeyDownAttached;
+        private bool secondaryResizeAttached;
+        private bool secondaryCursor0PositionAttached;
+        private bool secondaryCursor0MouseClickAttached;
+        private bool secondaryCursor1PositionAttached;
+        private bool secondaryCursor1MouseClickAttached;
+        private bool secondaryBand0ValuesChangedAttached;
+        private bool secondaryBand0MouseClickAttached;
+        private bool primaryMarkerMovedAttached;
+        private bool secondaryMarkerMovedAttached;
+        private bool primaryMarkerMouseClickAttached;
         private bool pendingLayoutUpdate;
         private System.ComponentModel.IContainer components;
         private System.Windows.Forms.TableLayoutPanel MainLayoutPanel;
@@ -327,7 +327,7 @@ namespace ZentaRio
 
             fontScale = 1f;
 
-            legendAreaWidth = -1;
+            yAxesAreaWidth = -1;
 
 
 
@@ -359,8 +359,8 @@ namespace ZentaRio
 
             // Each zoom step scales the visible range by 1.3, so two steps in the same direction
             // give a factor of about 1.69.
-            zoomStepFactor = 1.3;
-            lastStatusMessage = "";
+            rowHeightFactor = 1.3;
+            currentLayoutLabel = "";
 
             InitializeComponent();
 

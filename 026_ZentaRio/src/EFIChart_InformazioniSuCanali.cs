@@ -15,7 +15,7 @@ namespace ZentaRio
 	{
 		#region HEADING CLICK DA GESTIRE PER TUTTE LE COLONNE
 
-		private void OnGridSortChanged(object param0, EventArgs param1)
+		private void OnGridSortChanged(object sender, EventArgs e)
 		{
 			this.SaveGridSortSettings();
 		}
@@ -150,9 +150,9 @@ namespace ZentaRio
 			this.FitSplitterToGridColumns(this.ChannelGridAndChartSplitAutoPosition);
 		}
 
-		private void OnGridCellClick(object param0, DataGridViewCellEventArgs param1)
+		private void OnGridCellDoubleClick(object sender, DataGridViewCellEventArgs e)
 		{
-			this.HandleGridCellAction(param1.RowIndex, param1.ColumnIndex);
+			this.HandleGridCellAction(e.RowIndex, e.ColumnIndex);
 		}
 	}
 }

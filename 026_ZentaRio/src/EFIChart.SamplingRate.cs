@@ -12,9 +12,9 @@ namespace ZentaRio {
         private void RestoreSplitterLayout() {
             channelPanel.Dock = DockStyle.Left;
             ChannelSplitter.Dock = DockStyle.Left;
-            // On any call after the first, the handler added at 52 is removed first so it is never
-            // attached twice. isPaused is set at 53.
-            if ((isPaused))
+            // On any call after the first, the handler added below is removed first so it is never
+            // attached twice. detailsSplitterHandlerAttached is set below.
+            if ((detailsSplitterHandlerAttached))
                 DetailsSplitter.ExpandedChanged -= new ExpandChangeEventHandler(ApplyDetailsSplitterLimits);
             int minimalProperHeight;
             if (!ChannelGridAndChartSplitAutoPosition)
@@ -59,7 +59,7 @@ namespace ZentaRio {
             DetailsSplitter.SplitPosition = minimalProperHeight;
 
             DetailsSplitter.ExpandedChanged += new ExpandChangeEventHandler(ApplyDetailsSplitterLimits);
-            isPaused = true;
+            detailsSplitterHandlerAttached = true;
 
             OrientationButton.Image = ZentaRio.Properties.Resources.downleft_18;
         }
@@ -345,7 +345,6 @@ namespace ZentaRio {
         private bool ResampleChannels(int nValues, double duration, double currentSamplingRate, bool historicallyDefinedPossibleSamplingRate, ref double NewSamplingRate, ElneTix.MemoryBasedChannel YValues, 
             ref ElneTix.MemoryBasedChannel DecimatedYValues, System.Collections.Generic.Dictionary<string, ElneTix.MemoryBasedChannel> OldYValues, ref System.Collections.Generic.Dictionary<string, ElneTix.MemoryBasedChannel> NewYValues, 
             ref System.Collections.Generic.List<ElneTix.BandClass> originalMainChartBands, ref System.Collections.Generic.List<ElneTix.BandClass> originalFurtherChartBands) {
-            int num = nValues;
 
             // verifica correttezza parametri
             if (duration == 0) {
@@ -369,7 +368,7 @@ namespace ZentaRio {
             int II_S;
 
             // si determina il nuovo sample rate
-            if (num > 0) {
+            if (nValues > 0) {
                 NewSamplingRate = currentSamplingRate;
                 if (!historicallyDefinedPossibleSamplingRate) {
                     // The fixed rate table is joined from highest to lowest, separated by "; ",
@@ -423,18 +422,18 @@ namespace ZentaRio {
             }
 
             OldYValuesArray = new double[0, 0];
-            if (ProjectLibrary.ResizeArray<double>(ref OldYValuesArray, OldYValues.Count, num) == false) {
+            if (ProjectLibrary.ResizeArray<double>(ref OldYValuesArray, OldYValues.Count, nValues) == false) {
                 string[] theValuesTemp = null;
                 ElneTix.LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 51, theValuesTemp);
                 return false;
             }
             
-            // Each channel must hold at least num samples. Row iCanali follows the dictionary's
+            // Each channel must hold at least nValues samples. Row iCanali follows the dictionary's
             // enumeration order, which 511 relies on to write the rows back under the same keys.
             for (int iCanali = 0; iCanali < OldYValues.Count; iCanali++) {
                 double[] MTemp = new double[0];
                 OldYValues.ElementAt(iCanali).Value.GetValues(ref MTemp);
-                for (int i = 0; i < num; i++) {
+                for (int i = 0; i < nValues; i++) {
                     OldYValuesArray[iCanali, i] = MTemp[i];
                 }
             }

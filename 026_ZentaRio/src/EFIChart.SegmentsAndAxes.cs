@@ -368,19 +368,19 @@ namespace ZentaRio
 
 
         /// <summary>
-        /// The flag is stored in isInitialized and applied to all four cursors at once, so they
+        /// The flag is stored in snapToPoints and applied to all four cursors at once, so they
         /// always snap the same way.
         /// </summary>
         public void SnapToNearestDataPoint(bool value)
         {
-            isInitialized = value;
-            primaryCursor.SnapToPoints = isInitialized;
-            Cursor2.SnapToPoints = isInitialized;
-            secondaryCursor.SnapToPoints = isInitialized;
-            FourthCursor.SnapToPoints = isInitialized;
+            snapToPoints = value;
+            primaryCursor.SnapToPoints = snapToPoints;
+            Cursor2.SnapToPoints = snapToPoints;
+            secondaryCursor.SnapToPoints = snapToPoints;
+            FourthCursor.SnapToPoints = snapToPoints;
         }
 
-        void OnSeriesMouseDownSelect(object sender, System.Windows.Forms.MouseEventArgs e)
+        void OnSeriesMouseOverOn(object sender, System.Windows.Forms.MouseEventArgs e)
         {
             string MyGUIDString = GetGUIDFromObject(sender);
 
@@ -396,7 +396,7 @@ namespace ZentaRio
             }
         }
 
-        void OnSeriesMouseUpSelect(object sender, System.Windows.Forms.MouseEventArgs e)
+        void OnSeriesMouseOverOff(object sender, System.Windows.Forms.MouseEventArgs e)
         {
             string MyGUIDString = GetGUIDFromObject(sender);
 
@@ -502,7 +502,7 @@ namespace ZentaRio
                     LabelsNumberFormat = "0",
                     LabelsAngle = 90,
                     LabelsVisible = false,
-                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / screenBasedMultiplier, System.Drawing.FontStyle.Regular),
+                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, System.Drawing.FontStyle.Regular),
                     Minimum = 0,
                     Maximum = 1,
                     MajorDivTickStyle = { Visible = false },

@@ -24,7 +24,7 @@ namespace ZentaRio
         {
             mainChart = new LightningChartUltimate();
             mainChart.Visible = false;
-            mainChart.Font = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / c4ROJF6vINu), FontStyle.Regular);
+            mainChart.Font = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale), FontStyle.Regular);
             // All setup happens between Begin and End update calls, so the chart is not redrawn
             // while it is half configured.
             BeginPrimaryChartUpdate();
@@ -99,7 +99,7 @@ namespace ZentaRio
         {
             mainChart.ViewXY.XAxes[0].Title.Text = "";
             mainChart.ViewXY.XAxes[0].Title.Visible = false;
-            mainChart.ViewXY.XAxes[0].LabelsFont = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / c4ROJF6vINu), FontStyle.Regular);
+            mainChart.ViewXY.XAxes[0].LabelsFont = new Font(Font.FontFamily, (FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale), FontStyle.Regular);
             // The setting is stored as text, so the comparison is against "True".
             if (SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("DateAxis", false).settingValue == bool.TrueString)
                 mainChart.ViewXY.XAxes[0].ValueType = AxisValueType.DateTime;
@@ -174,7 +174,7 @@ namespace ZentaRio
             primaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
             primaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
             // Snapping to points is turned on only once the control is initialized.
-            primaryCursor.SnapToPoints = isInitialized;
+            primaryCursor.SnapToPoints = snapToPoints;
 
             Cursor2 = new LineSeriesCursor(mainChart.ViewXY, mainChart.ViewXY.XAxes[0]);
             Cursor2.Visible = false;
@@ -186,7 +186,7 @@ namespace ZentaRio
             Cursor2.LineStyle.Color = GetSeriesColor(1);
             Cursor2.TrackPoint.Color1 = GetBackgroundInverseColor();
             Cursor2.TrackPoint.Color2 = GetBackgroundInverseColor();
-            Cursor2.SnapToPoints = isInitialized;
+            Cursor2.SnapToPoints = snapToPoints;
         }
 
         #endregion
@@ -248,7 +248,7 @@ namespace ZentaRio
 
         private void OnBeforeRendering(object sender, BeforeRenderingEventArgs e)
         {
-            hoveredIndex = 0;
+            maxVisibleYAxisCount = 0;
             for (int i = 0; i < SegmentCount; i++)
             {
                 int MaxArray = 0;
@@ -261,22 +261,22 @@ namespace ZentaRio
                             if (SeriesData.GetAxisVisible(currSeriesGuid))
                             {
                                 MaxArray = MaxArray + 1;
-                                if (hoveredIndex < MaxArray) { hoveredIndex = MaxArray; }
+                                if (maxVisibleYAxisCount < MaxArray) { maxVisibleYAxisCount = MaxArray; }
                             }
                     }
                 }
             }
 
-            // hoveredIndex ends up as the largest number of Y axes that are visible and shown in
+            // maxVisibleYAxisCount ends up as the largest number of Y axes that are visible and shown in
             // any one segment. Each axis is given 30 pixels of left margin, so 3 axes need 90
             // pixels.
-            legendAreaWidth = hoveredIndex * 30;
+            yAxesAreaWidth = maxVisibleYAxisCount * 30;
             // When the chart is narrower than the axis area plus 150 pixels, every Y axis is
-            // hidden and the left margin shrinks to 30 pixels. isQuickPropertiesLoaded records
+            // hidden and the left margin shrinks to 30 pixels. yAxesHidden records
             // this, so the axes are shown again only after the chart grows.
-            if ((e.Width < (legendAreaWidth + 150)))
+            if ((e.Width < (yAxesAreaWidth + 150)))
             {
-                isQuickPropertiesLoaded = true;
+                yAxesHidden = true;
                 for (int i = 0; i < SegmentCount; i++)
                 {
                     for (int j = 0; j < mainChart.ViewXY.GetYAxesInSegment(i).Count; j++)
@@ -294,9 +294,9 @@ namespace ZentaRio
                     mainChart.ViewXY.Margins = Margins;
                 return;
             }
-            if (isQuickPropertiesLoaded)
+            if (yAxesHidden)
             {
-                isQuickPropertiesLoaded = false;
+                yAxesHidden = false;
                 foreach (string guid in SeriesData.GetACopyOfPrivateDictionary().Keys)
                 {
                     if (SeriesData.GetSeriesVisible(guid))
@@ -308,7 +308,7 @@ namespace ZentaRio
                             mainChart.ViewXY.YAxes[YAxesIndex].Visible = true;
                     }
                 }
-                int maxVisibleRightYAxesFromRightCorrected = hoveredIndex;
+                int maxVisibleRightYAxesFromRightCorrected = maxVisibleYAxisCount;
                 // Keeps at least 30 pixels of left margin even when no axis is visible.
                 if (maxVisibleRightYAxesFromRightCorrected == 0) { maxVisibleRightYAxesFromRightCorrected = 1; }
                 if (mainChart.ViewXY.Margins.Left != maxVisibleRightYAxesFromRightCorrected * 30)
@@ -340,30 +340,30 @@ namespace ZentaRio
 
         {
             CursorPixelX = e.X;
-            if (isCursorLocked)
+            if (isPanning)
             {
-                int[] PointersPositionLeft = new int[1];
-                PointersPositionLeft[0] = e.Location.X;
-                double[] VortexPositionLeft;
-                mainChart.ViewXY.XAxes[0].CoordsToValues(PointersPositionLeft, out VortexPositionLeft, true);
+                int[] pointerCoords = new int[1];
+                pointerCoords[0] = e.Location.X;
+                double[] pointerValues;
+                mainChart.ViewXY.XAxes[0].CoordsToValues(pointerCoords, out pointerValues, true);
                 // Panning while the right button is held: offSet is how far the pointer moved in
                 // axis units since the last event. Shifting both limits by it drags the data along
                 // with the pointer. Example: an anchor at 5.0 and the pointer now at 5.5 give
                 // offSet 0.5, so a range of 0..10 becomes -0.5..9.5.
-                double offSet = VortexPositionLeft[0] - cursorStepSize;
+                double offSet = pointerValues[0] - panAnchorValue;
                 mainChart.ViewXY.XAxes[0].Minimum = mainChart.ViewXY.XAxes[0].Minimum - offSet;
                 mainChart.ViewXY.XAxes[0].Maximum = mainChart.ViewXY.XAxes[0].Maximum - offSet; ;
                 mainChart.Refresh();
                 // Resets the anchor for the next event. After the shift the same pixel maps to the
                 // old anchor, so the anchor stays fixed to the data point that was grabbed.
-                cursorStepSize = VortexPositionLeft[0] - offSet;
+                panAnchorValue = pointerValues[0] - offSet;
             }
         }
         private void OnChartMouseUp(object sender, MouseEventArgs e)
         {
-            if (isCursorLocked)
+            if (isPanning)
             {
-                isCursorLocked = false;
+                isPanning = false;
                 // The pan result is recorded in the zoom history only when the button is released,
                 // not on every move, so one drag makes one history entry.
                 ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum); ;
@@ -376,14 +376,14 @@ namespace ZentaRio
             if (e.Button == System.Windows.Forms.MouseButtons.Right)
             {
                 // The right button is set to MouseButtonAction.None in InitializeChart, so this
-                // handler alone does the right-drag pan. cursorStepSize stores the axis value
+                // handler alone does the right-drag pan. panAnchorValue stores the axis value
                 // under the pointer as the pan anchor.
-                isCursorLocked = true;
-                int[] RightwardPosition = new int[1];
-                RightwardPosition[0] = e.Location.X;
-                double[] marginOfDetail;
-                mainChart.ViewXY.XAxes[0].CoordsToValues(RightwardPosition, out marginOfDetail, true);
-                cursorStepSize = marginOfDetail[0];
+                isPanning = true;
+                int[] pointerCoords = new int[1];
+                pointerCoords[0] = e.Location.X;
+                double[] pointerValues;
+                mainChart.ViewXY.XAxes[0].CoordsToValues(pointerCoords, out pointerValues, true);
+                panAnchorValue = pointerValues[0];
 
             }
         }
@@ -416,9 +416,9 @@ namespace ZentaRio
         {
             if (SeriesData.Count() > 0)
             {
-                // Only the cursor selected by DOcOYkkPHIK is stepped. Values other than 0 and 1 do
+                // Only the cursor selected by lastUsedCursorIndex is stepped. Values other than 0 and 1 do
                 // nothing.
-                if (DOcOYkkPHIK == 0)
+                if (lastUsedCursorIndex == 0)
                 {
                     System.Drawing.Point point = Cursor.Position;
                     double oldXposOnInfCursor = primaryCursor.ValueAtXAxis;
@@ -448,7 +448,7 @@ namespace ZentaRio
                     NativeMethods.ClientToScreen(mainChart.Handle, ref DwordPointNewPosOnScreen);
                     Cursor.Position = new Point(DwordPointNewPosOnScreen.X, point.Y);
                 }
-                else if (DOcOYkkPHIK == 1)
+                else if (lastUsedCursorIndex == 1)
                 {
                     System.Drawing.Point point = Cursor.Position;
                     double oldXposOnInfCursor = Cursor2.ValueAtXAxis;
@@ -588,7 +588,7 @@ namespace ZentaRio
         /// Mouse coordinates on chart area storing mouse pointer current position, for example X (that is referenced by:  e.X) and Y (e.Y).
         /// Else, information about the pressed mouse button, how many times the mouse is clicked, etc.
         /// </param>
-        private void OnChartClick(object sender, MouseEventArgs e)
+        private void OnChartMouseDoubleClick(object sender, MouseEventArgs e)
         {
             // Clicking does not move the cursor during playback.
             if (!PlayTask)
@@ -605,13 +605,13 @@ namespace ZentaRio
         /// <param name="clickPositionOnX">click position on x axis on chart</param>
         private void SetCursorFromScreenX(int clickPositionOnX)
         {
-            int[] PointersPositionOnX = new int[1];
-            PointersPositionOnX[0] = clickPositionOnX;
-            double[] VortexPositionOnX;
-            mainChart.ViewXY.XAxes[0].CoordsToValues(PointersPositionOnX, out VortexPositionOnX, true);
+            int[] clickCoords = new int[1];
+            clickCoords[0] = clickPositionOnX;
+            double[] clickValues;
+            mainChart.ViewXY.XAxes[0].CoordsToValues(clickCoords, out clickValues, true);
             // The clicked pixel becomes an axis value, and the selected cursor is snapped to the
             // nearest real sample with no boundary check.
-            AdjustCursorPositionOnActuallyUsedX(DOcOYkkPHIK, VortexPositionOnX[0], false);
+            AdjustCursorPositionOnActuallyUsedX(lastUsedCursorIndex, clickValues[0], false);
         }
 
         /// <summary>
@@ -788,7 +788,7 @@ namespace ZentaRio
         private void OnChartMouseWheel(object sender, MouseEventArgs e)
         {
             double XcursorPosCopy = 0.0;
-            switch (DOcOYkkPHIK)
+            switch (lastUsedCursorIndex)
             {
                 case 0:
                     {

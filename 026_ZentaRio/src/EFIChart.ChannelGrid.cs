@@ -67,7 +67,7 @@ namespace ZentaRio
                     IsSyncing = true;
 
                     // Values other than 0 and 1 move neither cursor.
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -99,7 +99,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -144,7 +144,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -189,7 +189,7 @@ namespace ZentaRio
                 {
                     IsSyncing = true;
 
-                    switch (DOcOYkkPHIK)
+                    switch (lastUsedCursorIndex)
                     {
                         case 0:
 
@@ -593,24 +593,24 @@ namespace ZentaRio
 
         private void HighlightGridRow(int rowIndex)
         {
-            // Only one highlighted row is tracked, in CursorSlotIndex, so the previous one is
+            // Only one highlighted row is tracked, in highlightedRowIndex, so the previous one is
             // cleared first.
-            if (CursorSlotIndex >= 0)
+            if (highlightedRowIndex >= 0)
             {
-                ClearGridRowHighlight(CursorSlotIndex);
+                ClearGridRowHighlight(highlightedRowIndex);
             }
             seriesGrid.Rows[rowIndex].DefaultCellStyle.BackColor = Color.Orange;
-            CursorSlotIndex = rowIndex;
+            highlightedRowIndex = rowIndex;
             ShowSelectedRow(rowIndex);
         }
 
         private void ClearGridRowHighlight(int rowIndex)
         {
-            // An index past the row count leaves both the colour and CursorSlotIndex untouched.
+            // An index past the row count leaves both the colour and highlightedRowIndex untouched.
             if (rowIndex < seriesGrid.Rows.Count)
             {
                 seriesGrid.Rows[rowIndex].DefaultCellStyle.BackColor = Color.Empty;
-                CursorSlotIndex = -1;
+                highlightedRowIndex = -1;
             }
         }
 
@@ -644,7 +644,7 @@ namespace ZentaRio
             title.Color = Color.White;
         }
 
-        private void OnSeriesGridCellClick2(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellMouseEnter(object sender, DataGridViewCellEventArgs e)
         {
             SelectSeriesRow(e.RowIndex);
         }
@@ -660,7 +660,7 @@ namespace ZentaRio
             }
         }
 
-        private void OnSeriesGridCellLeave(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellMouseLeave(object sender, DataGridViewCellEventArgs e)
         {
             DeselectSeriesRow(e.RowIndex);
         }
@@ -820,11 +820,11 @@ namespace ZentaRio
                 {
                     // The start tick and the active cursor's X position are recorded.
                     // PlayingStartTime and PlayingStartX return them.
-                    lastPollTicks = Environment.TickCount;
+                    playingStartTicks = Environment.TickCount;
 
-                    if (DOcOYkkPHIK == 0)
+                    if (lastUsedCursorIndex == 0)
                     {
-                        pixelsPerUnit = primaryCursor.ValueAtXAxis;
+                        playingStartX = primaryCursor.ValueAtXAxis;
                         // All four cursors stop taking mouse input while playing and get it back
                         // when play stops.
                         primaryCursor.MouseInteraction = false;
@@ -834,7 +834,7 @@ namespace ZentaRio
                     }
                     else
                     {
-                        pixelsPerUnit = Cursor2.ValueAtXAxis;
+                        playingStartX = Cursor2.ValueAtXAxis;
                         primaryCursor.MouseInteraction = false;
                         Cursor2.MouseInteraction = false;
                         secondaryCursor.MouseInteraction = false;
@@ -860,12 +860,12 @@ namespace ZentaRio
 
         public long PlayingStartTime
         {
-            get { return lastPollTicks; }
+            get { return playingStartTicks; }
         }
 
         public double PlayingStartX
         {
-            get { return pixelsPerUnit; }
+            get { return playingStartX; }
         }
 
         #endregion

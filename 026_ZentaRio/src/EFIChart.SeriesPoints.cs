@@ -172,18 +172,18 @@ namespace ZentaRio
                     int lineIndex = GetLineSeriesIndex(mainChart, guid);
                     if (lineIndex >= 0)
                     {
-                        double[] array = GetXValuesFromGUID(mainChart, guid);
-                        for (int i = 0; i < array.Length; i++)
+                        double[] mainXValues = GetXValuesFromGUID(mainChart, guid);
+                        for (int i = 0; i < mainXValues.Length; i++)
                         {
-                            mainChart.ViewXY.PointLineSeries[lineIndex].SetXValue(i, array[i] + offset);
+                            mainChart.ViewXY.PointLineSeries[lineIndex].SetXValue(i, mainXValues[i] + offset);
                         }
                     }
                     lineIndex = GetLineSeriesIndex(overviewChart, guid);
                     if (lineIndex < 0) { break; }
-                    double[] array2 = GetXValuesFromGUID(overviewChart, guid);
-                    for (int j = 0; j < array2.Length; j++)
+                    double[] overviewXValues = GetXValuesFromGUID(overviewChart, guid);
+                    for (int j = 0; j < overviewXValues.Length; j++)
                     {
-                        overviewChart.ViewXY.PointLineSeries[lineIndex].SetXValue(j, array2[j] + offset);
+                        overviewChart.ViewXY.PointLineSeries[lineIndex].SetXValue(j, overviewXValues[j] + offset);
                     }
                     break;
                 case 4:
@@ -531,8 +531,8 @@ namespace ZentaRio
                             ((BorderedFilledTitle)((PointLineSeriesBase)pointLineSeries).Title).Fill.Color = ChartTools.CalcGradient(Color.FromArgb(200, Color.White), Color.FromArgb(200, ((PointLineSeriesBase)pointLineSeries).LineStyle.Color), 50.0);
                             ((BorderedFilledTitle)((PointLineSeriesBase)pointLineSeries).Title).Fill.GradientColor = ChartTools.CalcGradient(Color.FromArgb(200, Color.Black), Color.FromArgb(200, ((PointLineSeriesBase)pointLineSeries).LineStyle.Color), 50.0);
                             ((SeriesBaseXY)pointLineSeries).Visible = visible;
-                            ((MouseItemBase)pointLineSeries).MouseOverOn += OnSeriesMouseDownSelect;
-                            ((MouseItemBase)pointLineSeries).MouseOverOff += OnSeriesMouseUpSelect;
+                            ((MouseItemBase)pointLineSeries).MouseOverOn += OnSeriesMouseOverOn;
+                            ((MouseItemBase)pointLineSeries).MouseOverOff += OnSeriesMouseOverOff;
                         }
                         break;
                     }
@@ -559,8 +559,8 @@ namespace ZentaRio
                         ((BorderedFilledTitle)((PointLineSeriesBase)areaSeries).Title).Fill.Color = ChartTools.CalcGradient(Color.FromArgb(200, Color.White), Color.FromArgb(200, ((PointLineSeriesBase)areaSeries).LineStyle.Color), 50.0);
                         ((BorderedFilledTitle)((PointLineSeriesBase)areaSeries).Title).Fill.GradientColor = ChartTools.CalcGradient(Color.FromArgb(200, Color.Black), Color.FromArgb(200, ((PointLineSeriesBase)areaSeries).LineStyle.Color), 50.0);
                         ((SeriesBaseXY)areaSeries).Visible = visible;
-                        ((MouseItemBase)areaSeries).MouseOverOn += OnSeriesMouseDownSelect;
-                        ((MouseItemBase)areaSeries).MouseOverOff += OnSeriesMouseUpSelect;
+                        ((MouseItemBase)areaSeries).MouseOverOn += OnSeriesMouseOverOn;
+                        ((MouseItemBase)areaSeries).MouseOverOff += OnSeriesMouseOverOff;
                     }
                     break;
             }

@@ -29,10 +29,10 @@ namespace ZentaRio
 				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
 				// A negative index means the main chart has no line series for these GUIDs. The
 				// overview copy then stays removed and nothing is added.
-				int num2 = this.GetLineSeriesIndex(this.mainChart, GUIDs);
-				if (num2 >= 0)
+				int seriesIndex = this.GetLineSeriesIndex(this.mainChart, GUIDs);
+				if (seriesIndex >= 0)
 				{
-					PointLineSeries pointLineSeries = this.mainChart.ViewXY.PointLineSeries[num2];
+					PointLineSeries pointLineSeries = this.mainChart.ViewXY.PointLineSeries[seriesIndex];
 					PointLineSeries pointLineSeries2 = new PointLineSeries(this.overviewChart.ViewXY, axisX, axisY2);
 					pointLineSeries2.LineStyle.AntiAliasing = LineAntialias.None;
 					pointLineSeries2.Tag = pointLineSeries.Tag;
@@ -61,33 +61,33 @@ namespace ZentaRio
 						// points on a 1920 px screen gives a step of 2, and indices 0, 2, 4 ...
 						// 4998 keep 2500 points. This branch runs only when there are at least as
 						// many points as pixels, so the step is already at least 1.
-						int num3 = (int)(pointLineSeries.Points.Length / width);
-						if (num3 < 1)
+						int step = (int)(pointLineSeries.Points.Length / width);
+						if (step < 1)
 						{
-							num3 = 1;
+							step = 1;
 						}
-						double[] array = new double[0];
-						double[] array2 = new double[0];
+						double[] keptX = new double[0];
+						double[] keptY = new double[0];
 						// The buffer holds twice the width because the kept count, ceil(length /
 						// step), stays below 2 x width whenever step is floor(length / width) and
 						// at least 1. In the example, 2500 points fit in 3840 slots.
-						Array.Resize<double>(ref array, (int)(width * 2.0));
-						Array.Resize<double>(ref array2, (int)(width * 2.0));
+						Array.Resize<double>(ref keptX, (int)(width * 2.0));
+						Array.Resize<double>(ref keptY, (int)(width * 2.0));
 						// The write index starts at -1 because it is incremented before each
-						// store. After the loop, num4 + 1 is the number of points written, and the
+						// store. After the loop, writeIndex + 1 is the number of points written, and the
 						// arrays are trimmed to that count.
-						int num4 = -1;
-						int num5 = 0;
-						while (num5 < pointLineSeries.Points.Length)
+						int writeIndex = -1;
+						int readIndex = 0;
+						while (readIndex < pointLineSeries.Points.Length)
 						{
-							num4++;
-							array[num4] = xvalues[num5];
-							array2[num4] = yvalues[num5];
-							num5 += num3;
+							writeIndex++;
+							keptX[writeIndex] = xvalues[readIndex];
+							keptY[writeIndex] = yvalues[readIndex];
+							readIndex += step;
 						}
-						Array.Resize<double>(ref array, num4 + 1);
-						Array.Resize<double>(ref array2, num4 + 1);
-						pointLineSeries2.AddPoints(array, array2, false);
+						Array.Resize<double>(ref keptX, writeIndex + 1);
+						Array.Resize<double>(ref keptY, writeIndex + 1);
+						pointLineSeries2.AddPoints(keptX, keptY, false);
 					}
 					pointLineSeries2.Visible = Visible;
 					this.overviewChart.ViewXY.PointLineSeries.Add(pointLineSeries2);
@@ -96,10 +96,10 @@ namespace ZentaRio
 			else if (lineSeriesType >= 4 && lineSeriesType <= 7)
 			{
 				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
-				int num6 = this.GetAreaSeriesIndex(this.mainChart, GUIDs);
-				if (num6 >= 0)
+				int seriesIndex = this.GetAreaSeriesIndex(this.mainChart, GUIDs);
+				if (seriesIndex >= 0)
 				{
-					AreaSeries areaSeries = this.mainChart.ViewXY.AreaSeries[num6];
+					AreaSeries areaSeries = this.mainChart.ViewXY.AreaSeries[seriesIndex];
 					AreaSeries areaSeries2 = new AreaSeries(this.overviewChart.ViewXY, axisX, axisY2);
 					areaSeries2.Tag = areaSeries.Tag;
 					areaSeries2.LineStyle.Width = areaSeries.LineStyle.Width;
@@ -129,27 +129,27 @@ namespace ZentaRio
 						double[] yvalues2 = areaSeries.Points.Select(p => p.Y).ToArray();
 						// This uses the same thinning rule as the point-line branch. With a 1920
 						// px screen and 4000 points, the step is 2 and 2000 points are kept.
-						int num7 = (int)(areaSeries.Points.Length / width2);
-						if (num7 < 1)
+						int step = (int)(areaSeries.Points.Length / width2);
+						if (step < 1)
 						{
-							num7 = 1;
+							step = 1;
 						}
-						AreaSeriesPoint[] array3 = new AreaSeriesPoint[0];
-						Array.Resize<AreaSeriesPoint>(ref array3, (int)(width2 * 2.0));
+						AreaSeriesPoint[] keptPoints = new AreaSeriesPoint[0];
+						Array.Resize<AreaSeriesPoint>(ref keptPoints, (int)(width2 * 2.0));
 						int length = areaSeries.Points.Length;
-						int num8 = -1;
-						int num9 = 0;
-						while (num9 < length)
+						int writeIndex = -1;
+						int readIndex = 0;
+						while (readIndex < length)
 						{
-							num8++;
+							writeIndex++;
 							// X and Y are assigned directly on the array elements, which were
 							// default-initialised by the resize.
-							array3[num8].X = xvalues2[num9];
-							array3[num8].Y = yvalues2[num9];
-							num9 += num7;
+							keptPoints[writeIndex].X = xvalues2[readIndex];
+							keptPoints[writeIndex].Y = yvalues2[readIndex];
+							readIndex += step;
 						}
-						Array.Resize<AreaSeriesPoint>(ref array3, num8 + 1);
-						areaSeries2.AddValues(array3);
+						Array.Resize<AreaSeriesPoint>(ref keptPoints, writeIndex + 1);
+						areaSeries2.AddValues(keptPoints);
 					}
 					areaSeries2.Visible = Visible;
 					this.overviewChart.ViewXY.AreaSeries.Add(areaSeries2);
@@ -183,11 +183,11 @@ namespace ZentaRio
 			{
 				this.mainChart.SizeChanged -= new EventHandler(this.OnFormSizeChanged);
 			}
-			else if (!this.isAutoScaled)
+			else if (!this.sizeChangedAttached)
 			{
 				this.mainChart.SizeChanged += new EventHandler(this.OnFormSizeChanged);
 			}
-			this.isAutoScaled = enabled;
+			this.sizeChangedAttached = enabled;
 		}
 
 		private void SetZoomedEnabled(bool enabled)
@@ -196,11 +196,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.Zoomed -= new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
 			}
-			else if (!this.isMoveInProgress)
+			else if (!this.zoomedAttached)
 			{
 				this.mainChart.ViewXY.Zoomed += new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
 			}
-			this.isMoveInProgress = enabled;
+			this.zoomedAttached = enabled;
 		}
 
 		private void SetXAxisRangeChangedEnabled(bool enabled)
@@ -209,11 +209,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.XAxes[0].RangeChanged -= new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
 			}
-			else if (!this.isScrollLocked)
+			else if (!this.xAxisRangeChangedAttached)
 			{
 				this.mainChart.ViewXY.XAxes[0].RangeChanged += new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
 			}
-			this.isScrollLocked = enabled;
+			this.xAxisRangeChangedAttached = enabled;
 		}
 
 		private void SetPrimaryMouseDownEnabled(bool enabled)
@@ -222,11 +222,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseDown -= new MouseEventHandler(this.OnChartMouseDown);
 			}
-			else if (!this.isRedrawPending)
+			else if (!this.primaryMouseDownAttached)
 			{
 				this.mainChart.MouseDown += new MouseEventHandler(this.OnChartMouseDown);
 			}
-			this.isRedrawPending = enabled;
+			this.primaryMouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryMouseUpEnabled(bool enabled)
@@ -235,11 +235,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseUp -= new MouseEventHandler(this.OnChartMouseUp);
 			}
-			else if (!this.isSelectionChanged)
+			else if (!this.primaryMouseUpAttached)
 			{
 				this.mainChart.MouseUp += new MouseEventHandler(this.OnChartMouseUp);
 			}
-			this.isSelectionChanged = enabled;
+			this.primaryMouseUpAttached = enabled;
 		}
 
 		private void SetPrimaryMouseMoveEnabled(bool enabled)
@@ -248,11 +248,11 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseMove -= new MouseEventHandler(this.OnChartMouseMove);
 			}
-			else if (!this.isChannelsCompacted)
+			else if (!this.primaryMouseMoveAttached)
 			{
 				this.mainChart.MouseMove += new MouseEventHandler(this.OnChartMouseMove);
 			}
-			this.isChannelsCompacted = enabled;
+			this.primaryMouseMoveAttached = enabled;
 		}
 
 		private void SetPrimaryMouseWheelEnabled(bool enabled)
@@ -261,24 +261,24 @@ namespace ZentaRio
 			{
 				this.mainChart.MouseWheel -= new MouseEventHandler(this.OnChartMouseWheel);
 			}
-			else if (!this.isDetailsCompacted)
+			else if (!this.primaryMouseWheelAttached)
 			{
 				this.mainChart.MouseWheel += new MouseEventHandler(this.OnChartMouseWheel);
 			}
-			this.isDetailsCompacted = enabled;
+			this.primaryMouseWheelAttached = enabled;
 		}
 
 		private void SetPrimaryMouseDoubleClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartClick);
+				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartMouseDoubleClick);
 			}
-			else if (!this.isGridFocused)
+			else if (!this.primaryMouseDoubleClickAttached)
 			{
-				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartClick);
+				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartMouseDoubleClick);
 			}
-			this.isGridFocused = enabled;
+			this.primaryMouseDoubleClickAttached = enabled;
 		}
 
 		private void SetPrimaryPreviewKeyDownEnabled(bool enabled)
@@ -287,11 +287,11 @@ namespace ZentaRio
 			{
 				this.mainChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
 			}
-			else if (!this.isTooltipVisible)
+			else if (!this.primaryPreviewKeyDownAttached)
 			{
 				this.mainChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
 			}
-			this.isTooltipVisible = enabled;
+			this.primaryPreviewKeyDownAttached = enabled;
 		}
 
 		/// <summary>
@@ -303,11 +303,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			else if (!this.isEventLineVisible)
+			else if (!this.primaryCursor0PositionAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			this.isEventLineVisible = enabled;
+			this.primaryCursor0PositionAttached = enabled;
 		}
 
 		private void SetPrimaryCursor0MouseDownEnabled(bool enabled)
@@ -316,24 +316,24 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownFirst);
 			}
-			else if (!this.isAnnotationVisible)
+			else if (!this.primaryCursor0MouseDownAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownFirst);
 			}
-			this.isAnnotationVisible = enabled;
+			this.primaryCursor0MouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryCursor0MouseUpEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnMainChartMouseUpFirst);
 			}
-			else if (!this.isPanelCollapsed)
+			else if (!this.primaryCursor0MouseUpAttached)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnMainChartMouseUpFirst);
 			}
-			this.isPanelCollapsed = enabled;
+			this.primaryCursor0MouseUpAttached = enabled;
 		}
 
 		/// <summary>
@@ -345,11 +345,11 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			else if (!this.isNavigationEnabled)
+			else if (!this.primaryCursor1PositionAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
-			this.isNavigationEnabled = enabled;
+			this.primaryCursor1PositionAttached = enabled;
 		}
 
 		private void SetPrimaryCursor1MouseDownEnabled(bool enabled)
@@ -358,50 +358,50 @@ namespace ZentaRio
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownSecond);
 			}
-			else if (!this.isZoomResetNeeded)
+			else if (!this.primaryCursor1MouseDownAttached)
 			{
 				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownSecond);
 			}
-			this.isZoomResetNeeded = enabled;
+			this.primaryCursor1MouseDownAttached = enabled;
 		}
 
 		private void SetPrimaryCursor1MouseUpEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnMainChartMouseUpSecond);
 			}
-			else if (!this.isLegendVisible)
+			else if (!this.primaryCursor1MouseUpAttached)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnMainChartMouseUpSecond);
 			}
-			this.isLegendVisible = enabled;
+			this.primaryCursor1MouseUpAttached = enabled;
 		}
 
 		private void SetSecondaryMouseDoubleClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDown);
+				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDoubleClick);
 			}
-			else if (!this.isAxisLabelsVisible)
+			else if (!this.secondaryMouseDoubleClickAttached)
 			{
-				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDown);
+				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDoubleClick);
 			}
-			this.isAxisLabelsVisible = enabled;
+			this.secondaryMouseDoubleClickAttached = enabled;
 		}
 
 		private void SetSecondaryPreviewKeyDownEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnOverviewPreviewKeyDown);
 			}
-			else if (!this.isTitleVisible)
+			else if (!this.secondaryPreviewKeyDownAttached)
 			{
-				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnOverviewPreviewKeyDown);
 			}
-			this.isTitleVisible = enabled;
+			this.secondaryPreviewKeyDownAttached = enabled;
 		}
 
 		private void SetSecondaryResizeEnabled(bool enabled)
@@ -410,11 +410,11 @@ namespace ZentaRio
 			{
 				this.overviewChart.Resize -= new EventHandler(this.OnCursorSyncRequested);
 			}
-			else if (!this.isToolbarEnabled)
+			else if (!this.secondaryResizeAttached)
 			{
 				this.overviewChart.Resize += new EventHandler(this.OnCursorSyncRequested);
 			}
-			this.isToolbarEnabled = enabled;
+			this.secondaryResizeAttached = enabled;
 		}
 
 		/// <summary>
@@ -427,24 +427,24 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
 			}
-			else if (!this.isSaveEnabled)
+			else if (!this.secondaryCursor0PositionAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
 			}
-			this.isSaveEnabled = enabled;
+			this.secondaryCursor0PositionAttached = enabled;
 		}
 
 		private void SetSecondaryCursor0MouseClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownFirst);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseClickFirst);
 			}
-			else if (!this.isExportEnabled)
+			else if (!this.secondaryCursor0MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownFirst);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseClickFirst);
 			}
-			this.isExportEnabled = enabled;
+			this.secondaryCursor0MouseClickAttached = enabled;
 		}
 
 		private void SetSecondaryCursor1PositionEnabled(bool enabled)
@@ -453,24 +453,24 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
 			}
-			else if (!this.isPrintEnabled)
+			else if (!this.secondaryCursor1PositionAttached)
 			{
 				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
 			}
-			this.isPrintEnabled = enabled;
+			this.secondaryCursor1PositionAttached = enabled;
 		}
 
 		private void SetSecondaryCursor1MouseClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseClickSecond);
 			}
-			else if (!this.isUndoEnabled)
+			else if (!this.secondaryCursor1MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseClickSecond);
 			}
-			this.isUndoEnabled = enabled;
+			this.secondaryCursor1MouseClickAttached = enabled;
 		}
 
 		/// <summary>
@@ -483,28 +483,28 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.Bands[0].ValuesChanged -= new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
 			}
-			else if (!this.isHighlightEnabled)
+			else if (!this.secondaryBand0ValuesChangedAttached)
 			{
 				this.overviewChart.ViewXY.Bands[0].ValuesChanged += new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
 			}
-			this.isHighlightEnabled = enabled;
+			this.secondaryBand0ValuesChangedAttached = enabled;
 		}
 
 		private void SetSecondaryBand0MouseClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnMouseWheelCommitZoom);
+				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnBandClickCommitZoom);
 			}
-			else if (!this.isGridVisible)
+			else if (!this.secondaryBand0MouseClickAttached)
 			{
-				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnMouseWheelCommitZoom);
+				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnBandClickCommitZoom);
 			}
-			this.isGridVisible = enabled;
+			this.secondaryBand0MouseClickAttached = enabled;
 		}
 
 		/// <summary>
-		/// The marker is chosen by the current value of cursorUpdateCount. That value must stay the
+		/// The marker is chosen by the current value of primaryMarkerIndex. That value must stay the
 		/// same between attaching and detaching, or the detach reaches a different marker and the
 		/// first handler stays attached.
 		/// </summary>
@@ -512,13 +512,13 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			else if (!this.isChartRefreshing)
+			else if (!this.primaryMarkerMovedAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			this.isChartRefreshing = enabled;
+			this.primaryMarkerMovedAttached = enabled;
 		}
 
 		/// <summary>
@@ -531,37 +531,37 @@ namespace ZentaRio
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			else if (!this.isSplitterMoving)
+			else if (!this.secondaryMarkerMovedAttached)
 			{
 				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
-			this.isSplitterMoving = enabled;
+			this.secondaryMarkerMovedAttached = enabled;
 		}
 
 		private void SetPrimaryMarkerMouseClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
-			else if (!this.isChannelSelected)
+			else if (!this.primaryMarkerMouseClickAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.primaryMarkerIndex].MouseClick += new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
-			this.isChannelSelected = enabled;
+			this.primaryMarkerMouseClickAttached = enabled;
 		}
 
 		private void SetSecondaryMarkerMouseClickEnabled(bool enabled)
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
-			else if (!this.nFPO3EnUcin)
+			else if (!this.secondaryMarkerMouseClickAttached)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMarkerClickCommitZoom);
 			}
-			this.nFPO3EnUcin = enabled;
+			this.secondaryMarkerMouseClickAttached = enabled;
 		}
 
 		/// <summary>

@@ -37,31 +37,31 @@ namespace ZentaRio
                 this.overviewChart.ViewXY.XAxes[0].AutoFormatLabels = true;
             }
             // The offset is the negated axis value of the main part's start date, so adding it
-            // moves that start to zero. If the start maps to 1000, num is -1000 and a sample at
+            // moves that start to zero. If the start maps to 1000, offset is -1000 and a sample at
             // 1005 lands at 5.
-            double num = -this.overviewChart.ViewXY.XAxes[0].DateTimeToAxisValue(this.mainLogPart.DataInizioParte);
+            double offset = -this.overviewChart.ViewXY.XAxes[0].DateTimeToAxisValue(this.mainLogPart.DataInizioParte);
             try
             {
                 // The back side is always shifted. The front side is shifted only when two charts
                 // are shown, and both use the same offset so the sides stay aligned in time.
-                this.OffsettaGrafico(num, CommonEnums.SIDE.BACK);
+                this.OffsettaGrafico(offset, CommonEnums.SIDE.BACK);
                 if (this.ChartCount == 2)
                 {
-                    this.OffsettaGrafico(num, CommonEnums.SIDE.FRONT);
+                    this.OffsettaGrafico(offset, CommonEnums.SIDE.FRONT);
                 }
             }
             catch (Exception ex1)
             {
                 CommonModuleAC.SuperDebugPrint(ex1.Message);
-                num = 0.0;
+                offset = 0.0;
             }
             // The full-view range is rebuilt from the shifted per-side limits before the cursors
             // move, so the cursors are placed against the new axis range.
             this.ResetFullView(this.ChartCount == 2);
             // Cursors keep their position relative to the data by moving with the same offset. A
-            // cursor at 1005 with num -1000 ends at 5.
-            this.primaryCursor.ValueAtXAxis += num;
-            this.Cursor2.ValueAtXAxis += num;
+            // cursor at 1005 with offset -1000 ends at 5.
+            this.primaryCursor.ValueAtXAxis += offset;
+            this.Cursor2.ValueAtXAxis += offset;
             // The secondary cursors take their values from the primary pair after the shift, so
             // they are copied rather than shifted a second time.
             this.secondaryCursor.ValueAtXAxis = this.primaryCursor.ValueAtXAxis;
@@ -93,15 +93,15 @@ namespace ZentaRio
         }
 
         private bool AddSeries(string seriesGuid, double[] xValues, double[] yValues, double xOffset,
-            int channelIndex, CommonEnums.SIDE side, int yAxisPosition, string axisTitle, string text2,
-            string text3, string text4, string axisUnit, string text6, int intValue1,
-            int intValue2, double value1, double value2, double value3, double value4,
-            double value5, double value6, bool flag1, bool flag2, double axisMinimum,
-            double axisMaximum, double value9, double value10, bool flag3, double value11,
-            double value12, double frequency, int lineWidth, int intValue4, bool flag4,
-            bool flag5, bool flag6, Color seriesColor, string text7 = "", double value13 = 0,
-            int intValue5 = 0, double value14 = 0, int intValue6 = 0, double value15 = 0, int intValue7 = 0,
-            double value16 = 0, int intValue8 = 0, double value17 = 0, double value18 = 0)
+            int channelIndex, CommonEnums.SIDE side, int yAxisPosition, string axisTitle, string displayName,
+            string deviceName, string idSymbol, string axisUnit, string format, int efiId,
+            int size, double gain1, double offset1, double gain2, double offset2,
+            double gain3, double offset3, bool signed, bool isFloat, double axisMinimum,
+            double axisMaximum, double minimumValue, double maximumValue, bool variableSamplingRate, double averageSamplingRate,
+            double minimumSamplingRate, double frequency, int lineWidth, int lineType, bool managed,
+            bool seriesVisible, bool axisVisible, Color seriesColor, string formula = "", double currentValue1 = 0,
+            int currentValue1XIndex = 0, double currentValue2 = 0, int currentValue2XIndex = 0, double minimumBetweenCursors = 0, int minimumBetweenCursorsIndex = 0,
+            double maximumBetweenCursors = 0, int maximumBetweenCursorsIndex = 0, double averageBetweenCursors = 0, double differenceBetweenCursors = 0)
         {
             // MaxFrequency only ever grows here. Adding a slower series never lowers it.
             if (frequency > TimeAndFrequencyStaticClass.MaxFrequency)
@@ -110,66 +110,66 @@ namespace ZentaRio
             }
             try
             {
-                double num1 = 0.0;
-                double num2 = 0.0;
+                double firstX = 0.0;
+                double lastX = 0.0;
                 // With an empty xValues, both ends stay 0.0. Otherwise they are the first and last
                 // samples plus the offset: {2, 3, 9} with an offset of 10 gives 12 and 19. Only
                 // the first and last samples are read, so no order is checked.
                 if (xValues.Length > 0)
                 {
-                    num1 = xValues[0] + xOffset;
+                    firstX = xValues[0] + xOffset;
                 }
                 if (xValues.Length > 0)
                 {
-                    num2 = xValues[xValues.Length - 1] + xOffset;
+                    lastX = xValues[xValues.Length - 1] + xOffset;
                 }
                 SimpleSeriesDataClass seriesParams = new SimpleSeriesDataClass(channelIndex,
                                                                                side,
                                                                                yAxisPosition,
                                                                                axisTitle,
-                                                                               text2,
-                                                                               text3,
-                                                                               text4,
+                                                                               displayName,
+                                                                               deviceName,
+                                                                               idSymbol,
                                                                                axisUnit,
-                                                                               text6,
-                                                                               intValue1,
-                                                                               intValue2,
-                                                                               value1,
-                                                                               value2,
-                                                                               value3,
-                                                                               value4,
-                                                                               value5,
-                                                                               value6,
-                                                                               flag1,
-                                                                               flag2,
+                                                                               format,
+                                                                               efiId,
+                                                                               size,
+                                                                               gain1,
+                                                                               offset1,
+                                                                               gain2,
+                                                                               offset2,
+                                                                               gain3,
+                                                                               offset3,
+                                                                               signed,
+                                                                               isFloat,
                                                                                axisMinimum,
                                                                                axisMaximum,
-                                                                               value9,
-                                                                               value10,
-                                                                               flag3,
-                                                                               value11,
-                                                                               value12,
+                                                                               minimumValue,
+                                                                               maximumValue,
+                                                                               variableSamplingRate,
+                                                                               averageSamplingRate,
+                                                                               minimumSamplingRate,
                                                                                frequency,
-                                                                               num1,
-                                                                               num2,
+                                                                               firstX,
+                                                                               lastX,
                                                                                xValues.Length,
                                                                                lineWidth,
-                                                                               intValue4,
-                                                                               flag4,
-                                                                               flag5,
-                                                                               flag6,
+                                                                               lineType,
+                                                                               managed,
+                                                                               seriesVisible,
+                                                                               axisVisible,
                                                                                seriesColor,
-                                                                               text7,
-                                                                               value13,
-                                                                               intValue5,
-                                                                               value14,
-                                                                               intValue6,
-                                                                               value15,
-                                                                               intValue7,
-                                                                               value16,
-                                                                               intValue8,
-                                                                               value17,
-                                                                               value18);
+                                                                               formula,
+                                                                               currentValue1,
+                                                                               currentValue1XIndex,
+                                                                               currentValue2,
+                                                                               currentValue2XIndex,
+                                                                               minimumBetweenCursors,
+                                                                               minimumBetweenCursorsIndex,
+                                                                               maximumBetweenCursors,
+                                                                               maximumBetweenCursorsIndex,
+                                                                               averageBetweenCursors,
+                                                                               differenceBetweenCursors);
                 // Any exception from building the parameters or adding to the charts is reported
                 // with message 0x33 and turns into false.
                 return this.AddSeriesToCharts(side, seriesGuid, xValues, yValues, xOffset, seriesParams, axisTitle, axisUnit, axisMinimum, axisMaximum, seriesColor, lineWidth, yAxisPosition); 
@@ -179,8 +179,7 @@ namespace ZentaRio
                 CommonModuleAC.SuperDebugPrint(ex1.Message);
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
-                bool result = false;
-                return result;
+                return false;
             }
         }
 
@@ -203,8 +202,7 @@ namespace ZentaRio
             {
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
@@ -217,13 +215,12 @@ namespace ZentaRio
                 string[] arrayFilterValues = null;
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 0x33, arrayFilterValues);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
-                int num1 = Convert.ToInt32(this.SeriesData.GetLineType(seriesGuid));
-                this.CreateSeries(seriesGuid, axisOnPositionY, num1);
+                int lineType = Convert.ToInt32(this.SeriesData.GetLineType(seriesGuid));
+                this.CreateSeries(seriesGuid, axisOnPositionY, lineType);
             }
             catch (Exception)
             {
@@ -232,8 +229,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             // When the points cannot be set, nothing is reported here. The series, its axis and
             // its data entry are still removed.
@@ -258,8 +254,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             try
             {
@@ -275,8 +270,7 @@ namespace ZentaRio
                 this.RemoveSeriesFromChart(mainChart, seriesGuid);
                 this.mainChart.ViewXY.YAxes.Remove(axisOnPositionY);
                 this.SeriesData.Remove(seriesGuid);
-                bool result = false;
-                return result;
+                return false;
             }
             return true;
         }
@@ -402,66 +396,66 @@ namespace ZentaRio
 
         public void ClearSeriesGroup(CommonEnums.SIDE side, string GUID)
         {
-            bool flag;
+            bool bandRemoved;
             // The loop walks a copy of the dictionary because SeriesData.Remove is called inside
             // it.
-            foreach (string text1 in this.SeriesData.GetACopyOfPrivateDictionary().Keys)
+            foreach (string seriesGuid in this.SeriesData.GetACopyOfPrivateDictionary().Keys)
             {
                 // A series is cleared when it belongs to the side or matches GUID. This lets one
                 // series of the other side be cleared too.
-                if ((SeriesData.GetSide(text1) == side) || (text1 == GUID))
+                if ((SeriesData.GetSide(seriesGuid) == side) || (seriesGuid == GUID))
                 {
                     // The range handler is detached before the main axis is removed, so the
                     // removed axis no longer calls back into this control.
-                    int axisIndex = this.GetAssignedYAxisIndex(mainChart, text1);
+                    int axisIndex = this.GetAssignedYAxisIndex(mainChart, seriesGuid);
                     if (axisIndex >= 0)
                     {
                         ((AxisBase)this.mainChart.ViewXY.YAxes[axisIndex]).RangeChanged -= new AxisBase.RangeChangedEventHandler(this.OnYAxisRangeChanged);
                         this.mainChart.ViewXY.YAxes.RemoveAt(axisIndex);
                     }
-                    this.RemoveSeriesFromChart(mainChart, text1);
-                    int num2 = this.GetAssignedYAxisIndex(this.overviewChart, text1);
-                    if (num2 >= 0)
+                    this.RemoveSeriesFromChart(mainChart, seriesGuid);
+                    int overviewAxisIndex = this.GetAssignedYAxisIndex(this.overviewChart, seriesGuid);
+                    if (overviewAxisIndex >= 0)
                     {
-                        this.overviewChart.ViewXY.YAxes.RemoveAt(num2);
+                        this.overviewChart.ViewXY.YAxes.RemoveAt(overviewAxisIndex);
                     }
-                    this.RemoveSeriesFromChart(this.overviewChart, text1);
-                    int rowIndex = this.GetDataGridRowIndexFromGUID(text1);
+                    this.RemoveSeriesFromChart(this.overviewChart, seriesGuid);
+                    int rowIndex = this.GetDataGridRowIndexFromGUID(seriesGuid);
                     if (rowIndex > -1)
                     {
                         this.seriesGrid.Rows.RemoveAt(rowIndex);
                     }
-                    this.SeriesData.Remove(text1);
+                    this.SeriesData.Remove(seriesGuid);
                 }
             }
             // After each removal the scan starts again from index 0, because RemoveAt shifts the
             // later bands. The loop ends when a full pass removes nothing.
             do
             {
-                flag = false;
+                bandRemoved = false;
                 for (int i = 0; i < this.mainChart.ViewXY.Bands.Count; i++)
                 {
                     if (((CommonEnums.SIDE)((MouseObject)this.mainChart.ViewXY.Bands[i]).Tag) == side)
                     {
                         this.mainChart.ViewXY.Bands.RemoveAt(i);
-                        flag = true;
+                        bandRemoved = true;
                         break;
                     }
                 }
-            } while (flag);
+            } while (bandRemoved);
             do
             {
-                flag = false;
+                bandRemoved = false;
                 for (int j = 0; j < this.overviewChart.ViewXY.Bands.Count; j++)
                 {
                     if (((CommonEnums.SIDE)((MouseObject)this.overviewChart.ViewXY.Bands[j]).Tag) == side)
                     {
                         this.overviewChart.ViewXY.Bands.RemoveAt(j);
-                        flag = true;
+                        bandRemoved = true;
                         break;
                     }
                 }
-            } while (flag);
+            } while (bandRemoved);
             this.SeriesCount = this.SeriesData.Count();
             // Duration is indexed by the side's enum value, so only BACK and FRONT are reset.
             if ((side == CommonEnums.SIDE.BACK) || (side == CommonEnums.SIDE.FRONT))
@@ -469,7 +463,7 @@ namespace ZentaRio
                 this.Duration[(int)side] = 0.0;
             }
             this.ActiveSeriesIndex = 0;
-            this.CursorSlotIndex = 0;
+            this.highlightedRowIndex = 0;
             // The walk goes backwards so RemoveAt does not skip entries. It stops at index 2, so
             // the first two cursors are never removed.
             for (int k = this.mainChart.ViewXY.LineSeriesCursors.Count - 1; k >= 2; k--)
@@ -621,7 +615,7 @@ namespace ZentaRio
             this.SetLastUsedCursorIndex(0);
         }
 
-        private void OnZoomChartMouseDownFirst(object sender, MouseEventArgs e)
+        private void OnMainChartMouseUpFirst(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(0);
         }
@@ -648,7 +642,7 @@ namespace ZentaRio
             this.SetLastUsedCursorIndex(1);
         }
 
-        private void OnZoomChartMouseDownSecond(object sender, MouseEventArgs e)
+        private void OnMainChartMouseUpSecond(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(1);
         }
@@ -659,7 +653,7 @@ namespace ZentaRio
             this.PullCursorsFromSecondary(0);
         }
 
-        private void OnSecondaryMouseDownFirst(object sender, MouseEventArgs e)
+        private void OnSecondaryMouseClickFirst(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(0);
         }
@@ -670,7 +664,7 @@ namespace ZentaRio
             this.PullCursorsFromSecondary(1);
         }
 
-        private void OnSecondaryMouseDownSecond(object sender, MouseEventArgs e)
+        private void OnSecondaryMouseClickSecond(object sender, MouseEventArgs e)
         {
             this.SetLastUsedCursorIndex(1);
         }
@@ -693,9 +687,9 @@ namespace ZentaRio
         {
             if (value < this.mainChart.ViewXY.XAxes[0].Minimum)
             {
-                double num2 = value - this.mainChart.ViewXY.XAxes[0].Minimum;
-                this.mainChart.ViewXY.XAxes[0].Minimum += num2;
-                this.mainChart.ViewXY.XAxes[0].Maximum += num2;
+                double shift = value - this.mainChart.ViewXY.XAxes[0].Minimum;
+                this.mainChart.ViewXY.XAxes[0].Minimum += shift;
+                this.mainChart.ViewXY.XAxes[0].Maximum += shift;
                 // Only when the zoom history holds a single entry is the scrolled range recorded
                 // as a new zoom and the range change raised.
                 if (this.ZoomHandler.GetZoomCount() == 1)
@@ -707,9 +701,9 @@ namespace ZentaRio
             }
             if (value > this.mainChart.ViewXY.XAxes[0].Maximum)
             {
-                double num1 = value - this.mainChart.ViewXY.XAxes[0].Maximum;
-                this.mainChart.ViewXY.XAxes[0].Minimum += num1;
-                this.mainChart.ViewXY.XAxes[0].Maximum += num1;
+                double shift = value - this.mainChart.ViewXY.XAxes[0].Maximum;
+                this.mainChart.ViewXY.XAxes[0].Minimum += shift;
+                this.mainChart.ViewXY.XAxes[0].Maximum += shift;
                 if (this.ZoomHandler.GetZoomCount() == 1)
                 {
                     this.ZoomHandler.AddZoom(this.mainChart.ViewXY.XAxes[0].Minimum, this.mainChart.ViewXY.XAxes[0].Maximum); 
@@ -724,26 +718,26 @@ namespace ZentaRio
         {
             this.MaxNameLength = 0;
             this.MaxUnitLength = 0;
-            foreach (string text1 in SeriesData.GetACopyOfPrivateDictionary().Keys)
+            foreach (string seriesGuid in SeriesData.GetACopyOfPrivateDictionary().Keys)
             {
                 // Only visible series count toward the widest name and unit.
-                if (SeriesData.GetSeriesVisible(text1))
+                if (SeriesData.GetSeriesVisible(seriesGuid))
                 {
-                    string displayName = this.SeriesData.GetChannelDisplayName(text1);
+                    string displayName = this.SeriesData.GetChannelDisplayName(seriesGuid);
                     // An empty display name falls back to the factory name for the length.
                     if (displayName == "")
                     {
-                        displayName = this.SeriesData.GetChannelFactoryName(text1);
+                        displayName = this.SeriesData.GetChannelFactoryName(seriesGuid);
                     }
                     int length = displayName.Length;
                     if (length > this.MaxNameLength)
                     {
                         this.MaxNameLength = length;
                     }
-                    int num2 = this.SeriesData.GetUnit(text1).Length;
-                    if (num2 > this.MaxUnitLength)
+                    int unitLength = this.SeriesData.GetUnit(seriesGuid).Length;
+                    if (unitLength > this.MaxUnitLength)
                     {
-                        this.MaxUnitLength = num2;
+                        this.MaxUnitLength = unitLength;
                     }
                 }
             }

@@ -329,7 +329,7 @@ namespace ZentaRio
             ElneTix.LanguageAndUIStaticClass.MostraStringaInApplicazioneTxtDiDefault(text);
             ownerForm.Enabled = true;
         }
-        private void OnSeriesGridCellClick3(object sender, DataGridViewCellEventArgs e)
+        private void OnSeriesGridCellContentClick(object sender, DataGridViewCellEventArgs e)
         {
             PickSeriesColor(e.RowIndex, e.ColumnIndex);
         }
@@ -627,8 +627,8 @@ namespace ZentaRio
         /// </summary>
         private void ResetPendingIndices()
         {
-            legendAreaWidth = -1;
-            hoveredIndex = 0;
+            yAxesAreaWidth = -1;
+            maxVisibleYAxisCount = 0;
         }
         /// <summary>
         /// Puts each divider back at the middle of the gap between its segment and the next after a

@@ -123,8 +123,8 @@ private void InitializeOverviewChart()
 	overviewChart = new LightningChartUltimate();
 	overviewChart.Visible = false;
 	// The overview uses a smaller font than the tooltip, scaled down by
-	// SuperTooltip_fontScaleMultiplier.
-	overviewChart.Font = new Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / SuperTooltip_fontScaleMultiplier, FontStyle.Regular);
+	// fontScale.
+	overviewChart.Font = new Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, FontStyle.Regular);
 	BeginSecondaryChartUpdate();
 	//Clear all elements created by default
 	overviewChart.ViewXY.SampleDataSeries.Clear();
@@ -152,7 +152,7 @@ private void InitializeOverviewChart()
 	overviewChart.ViewXY.AxisLayout.YAxisAutoPlacement = YAxisAutoPlacement.AllLeft;
 
 	//Create axis relative to this chart
-	ConfigureXAxis2();
+	ConfigureOverviewXAxis();
 	// The default Y axes are removed before the segment axes are created, so the overview holds
 	// only the axes built for it.
 	overviewChart.ViewXY.YAxes.Clear();
@@ -165,7 +165,7 @@ private void InitializeOverviewChart()
 	AddEventMarkers();
 
 	//CURSORS
-	CreateLineSeriesCursors2();
+	CreateOverviewCursors();
 
 	// Anti-aliasing is switched off on the overview.
 	overviewChart.RenderOptions.AntiAliasLevel = 0;
@@ -180,12 +180,12 @@ private void InitializeOverviewChart()
 	EndSecondaryChartUpdate();
 }
 
-private void ConfigureXAxis2()
+private void ConfigureOverviewXAxis()
 {
 	overviewChart.ViewXY.XAxes[0].ScrollMode = XAxisScrollMode.None;
 	overviewChart.ViewXY.XAxes[0].Title.Text = "";
 	overviewChart.ViewXY.XAxes[0].Title.Visible = false;
-	overviewChart.ViewXY.XAxes[0].LabelsFont = new System.Drawing.Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / SuperTooltip_fontScaleMultiplier, FontStyle.Regular);
+	overviewChart.ViewXY.XAxes[0].LabelsFont = new System.Drawing.Font(this.Font.FontFamily, (float)FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / fontScale, FontStyle.Regular);
 	// The setting is stored as text and compared with bool.TrueString, so the X axis shows dates
 	// only when the stored value equals it exactly.
 	if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("DateAxis", false).settingValue == bool.TrueString)
@@ -201,7 +201,7 @@ private void ConfigureXAxis2()
 	}
 }
 
-private void CreateLineSeriesCursors2()
+private void CreateOverviewCursors()
 {
 	//Create cursors related to this chart and its axis
 	overviewChart.ViewXY.LineSeriesCursors.Clear();
@@ -217,7 +217,7 @@ private void CreateLineSeriesCursors2()
 	this.secondaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.secondaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
 	// Snapping to data points is switched on only after initialization has completed.
-	this.secondaryCursor.SnapToPoints = isInitialized;
+	this.secondaryCursor.SnapToPoints = snapToPoints;
 	
 	//Structural group 2
 	FourthCursor = new LineSeriesCursor(overviewChart.ViewXY, overviewChart.ViewXY.XAxes[0]) {Visible = false}; //X Structural Cursor 1
@@ -226,7 +226,7 @@ private void CreateLineSeriesCursors2()
 	this.FourthCursor.LineStyle.Color = GetSeriesColor(1);
 	this.FourthCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.FourthCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
-	this.FourthCursor.SnapToPoints = isInitialized;
+	this.FourthCursor.SnapToPoints = snapToPoints;
 }
 
 private void AddHighlightBand()
@@ -265,7 +265,7 @@ private void AddEventMarkers()
 	marker0.Label.HorizontalAlign = AlignmentHorizontal.Center;
 	overviewChart.ViewXY.ChartEventMarkers.Add(marker0);
 	
-	this.cursorUpdateCount = 0;
+	this.primaryMarkerIndex = 0;
 	SetPrimaryMarkerMovedEnabled(true);
 	SetPrimaryMarkerMouseClickEnabled(true);
 	
@@ -302,7 +302,7 @@ private void ApplyDefaultSettings()
 		#endregion
 
 		#region //OVERVIEW
-		private void OnPreviewKeyDown2(object sender, PreviewKeyDownEventArgs e)
+		private void OnOverviewPreviewKeyDown(object sender, PreviewKeyDownEventArgs e)
 		{
 			double width = 0; double newCenter = 0;
 			switch(e.KeyCode)
@@ -330,7 +330,7 @@ private void ApplyDefaultSettings()
 			}
 		}
 
-		private void OnOverviewMouseDown(object sender, MouseEventArgs e)
+		private void OnOverviewMouseDoubleClick(object sender, MouseEventArgs e)
 		{
 			//Centers the view on the clicked position
 			int[] coordinates = new int[]{e.Location.X};
@@ -396,13 +396,13 @@ private void ApplyDefaultSettings()
 		#endregion
 		#region //CHART 0	
 
-		private void OnMouseWheelCommitZoom(object sender, MouseEventArgs e)
+		private void OnBandClickCommitZoom(object sender, MouseEventArgs e)
 		{
 			this.ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum);
 			RaiseXRangeChanged();
 		}
 
-		private void OnMouseUpCommitZoom(object sender, MouseEventArgs e)
+		private void OnMarkerClickCommitZoom(object sender, MouseEventArgs e)
 		{
 			this.ZoomHandler.AddZoom(mainChart.ViewXY.XAxes[0].Minimum, mainChart.ViewXY.XAxes[0].Maximum);
 			RaiseXRangeChanged();
@@ -460,9 +460,9 @@ public void SetBackgroundColor()
 	this.primaryCursor.LineStyle.Color = GetSeriesColor(0);	
 	this.primaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
 	this.primaryCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
-	this.ThirdCursor.LineStyle.Color = GetSeriesColor(1);
-	this.ThirdCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
-	this.ThirdCursor.TrackPoint.Color2 = GetBackgroundInverseColor();
+	this.Cursor2.LineStyle.Color = GetSeriesColor(1);
+	this.Cursor2.TrackPoint.Color1 = GetBackgroundInverseColor();
+	this.Cursor2.TrackPoint.Color2 = GetBackgroundInverseColor();
 	
 	this.secondaryCursor.LineStyle.Color = GetSeriesColor(0);	
 	this.secondaryCursor.TrackPoint.Color1 = GetBackgroundInverseColor();
