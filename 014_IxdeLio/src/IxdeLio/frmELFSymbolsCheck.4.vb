@@ -86,7 +86,7 @@ Partial Public Class FrmELFSymbolsCheck
         ReDim HL601R6LOyM(0)
 
         'Imposto le colonne da vedere
-        CommonForms.u7m9xa00ThIPqItsxYvl.nkr06t1a8X4(Me)
+        CommonForms.FormHelpers.ImpostaStile(Me)
 
         OldObjectName = Me.Name
 
@@ -331,7 +331,7 @@ Partial Public Class FrmELFSymbolsCheck
             End If
         End If
 
-        CommonForms.u7m9xa00ThIPqItsxYvl.hSN06bhGPyh(CurrentTableGrid)
+        CommonForms.FormHelpers.ImpostaRigaInModifica(CurrentTableGrid)
 
         ' Aggiorna nel database i cambiamenti che si sono verificati
         ' 20100412
@@ -376,7 +376,7 @@ Partial Public Class FrmELFSymbolsCheck
         ' The error bar and buttons are refreshed after the rows have been recoloured.
         ModificaInterfacciaInBaseAPresenzaErrori(kk)
 
-        CommonForms.u7m9xa00ThIPqItsxYvl.XQ306RhXt9d(CurrentTableGrid)
+        CommonForms.FormHelpers.ReimpostaRigaInModifica(CurrentTableGrid)
     End Sub
 
 #End Region

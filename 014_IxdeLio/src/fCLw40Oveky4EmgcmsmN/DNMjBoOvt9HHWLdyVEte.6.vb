@@ -50,23 +50,23 @@ Partial Friend Class frmDeviceEditor
             Dim MyOnlyCheckSumMessage As Boolean = True
 
             ' The options above are passed as fixed values for reloading the newly named file.
-            u7m9xa00ThIPqItsxYvl.kXi00o4NgEx(NewFileName, CheckSumEnabled, ElfEcuComp, SelectedEcuComp, SelectedInsideFiles, MyOnlyCheckSumMessage)
+            FormHelpers.ReloadElf(NewFileName, CheckSumEnabled, ElfEcuComp, SelectedEcuComp, SelectedInsideFiles, MyOnlyCheckSumMessage)
         End If
 
-        u7m9xa00ThIPqItsxYvl.AvY06hwi2l8()
-        u7m9xa00ThIPqItsxYvl.Bif069229tI()
-        u7m9xa00ThIPqItsxYvl.Qtk06K1eMpV()
-        u7m9xa00ThIPqItsxYvl.zfB06N7DLIe()
-        u7m9xa00ThIPqItsxYvl.IIJ06Sw22DP()
+        FormHelpers.RefreshKernelForm()
+        FormHelpers.ShowElfData()
+        FormHelpers.RefreshCanIds()
+        FormHelpers.RefreshDescriptors()
+        FormHelpers.RefreshChannels()
 
 
         ' After the special functions, each calibration table is passed again together with its
         ' matching list.
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCurvesControl(), DeviceDataSet.Tables("CalibrationCurves"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationMapsControl(), DeviceDataSet.Tables("CalibrationMaps"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCuboidsControl(), DeviceDataSet.Tables("CalibrationCuboids"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationSharedAxesControl(), DeviceDataSet.Tables("CalibrationSharedAxes"))
-        u7m9xa00ThIPqItsxYvl.qEA0QXFTqKd()
+        FormHelpers.BindArrayPanel(GetCalibrationCurvesControl(), DeviceDataSet.Tables("CalibrationCurves"))
+        FormHelpers.BindArrayPanel(GetCalibrationMapsControl(), DeviceDataSet.Tables("CalibrationMaps"))
+        FormHelpers.BindArrayPanel(GetCalibrationCuboidsControl(), DeviceDataSet.Tables("CalibrationCuboids"))
+        FormHelpers.BindArrayPanel(GetCalibrationSharedAxesControl(), DeviceDataSet.Tables("CalibrationSharedAxes"))
+        FormHelpers.RefreshPages()
     End Sub
 
     Private Sub KernelCombo_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles KernelCombo.SelectedIndexChanged

@@ -34,7 +34,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub Carica_Dati_finali()
         GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
         For Each pannello As IxdeLio.ArrayContainerControl In {GetCalibrationSharedAxesControl(), GetCalibrationCurvesControl(), GetCalibrationMapsControl(), GetCalibrationCuboidsControl()}
-            u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
+            FormHelpers.BindArrayPanel(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
             pannello.Visible = True
         Next
         GestionePaginaDatalogger()
