@@ -197,7 +197,7 @@ Partial Module CommonModule
     ''' <summary>Records of another device added to table nomeTabella: the ELF variables picked from the editor's ELF (FrmELFSymbolsCheck, its changes panel on).</summary>
     Public Sub ScegliVariabiliElf(ByVal nomeTabella As String, ByVal proprietario As IWin32Window)
         FrmELFSymbolsCheck.CurrentTable = DeviceDataSet.Tables(nomeTabella)
-        DbWorkingData.i1QITa0qpm6hgLV7AUhX.xtR0qdVVQHK = True
+        DbWorkingData.ElfSymbolsCheckState.ModIsActive = True
         Using elenco As New FrmELFSymbolsCheck
             elenco.ShowDialog(proprietario)
         End Using

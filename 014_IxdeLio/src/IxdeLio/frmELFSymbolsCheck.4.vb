@@ -104,7 +104,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' Gestisce l'aspetto della form in base alla presenza o meno di modifiche
         ' 20090126
-        If DbWorkingData.i1QITa0qpm6hgLV7AUhX.xtR0qdVVQHK Then
+        If DbWorkingData.ElfSymbolsCheckState.ModIsActive Then
             PanelModifiche.Visible = True
             ' QualeMessaggio is filled through ByRef with the first error's zero-based row. When
             ' the panel is hidden it keeps the Integer default 0.
@@ -116,7 +116,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' Seleziona la riga su cui cliccare
         If CurrentTableGrid.Rows.Count > 0 Then
-            If DbWorkingData.i1QITa0qpm6hgLV7AUhX.tHZ0qFaTG64 Then
+            If DbWorkingData.ElfSymbolsCheckState.AlignLast Then
                 ' Se parto da DoubleClick sul name devo far vedere il record dell'altra copia nella tabella
                 CurrentTableGrid.CurrentCell = CurrentTableGrid.Rows(CurrentTableGrid.Rows.Count - 1).Cells(CurrentTableGrid.FirstDisplayedScrollingColumnIndex)
             Else
