@@ -21,7 +21,7 @@ Partial Friend Class frmDeviceEditor
     ''' Records whether the handlers below are attached, so repeated calls of SetCanIdEventHandlers
     ''' never subscribe a handler twice or remove one that is not there.
     ''' </summary>
-    Private H2qOtsEqJfQ As Boolean
+    Private CanIdEventHandlersAttached As Boolean
 
     ''' <summary>
     ''' Attaches or detaches the input handlers of the four identifier boxes, so edits are only
@@ -32,7 +32,7 @@ Partial Friend Class frmDeviceEditor
         If (attach = True) Then
             ' Without this guard a second attach would make each handler run twice per event, and
             ' a single detach would leave one copy attached.
-            If (Me.H2qOtsEqJfQ = False) Then
+            If (Me.CanIdEventHandlersAttached = False) Then
                 AddHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.CanIDBaseToEcu_App_TextChanged
                 AddHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.CanIDBaseToEcu_App_LostFocus
                 AddHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.CanIDBaseToEcu_App_KeyDown
@@ -52,12 +52,12 @@ Partial Friend Class frmDeviceEditor
                 AddHandler CanIDBaseToPC_Kernel.TextChanged, AddressOf Me.CanIDBaseToPC_Kernel_TextChanged
                 AddHandler CanIDBaseToPC_Kernel.LostFocus, AddressOf Me.CanIDBaseToPC_Kernel_Leave
                 AddHandler CanIDBaseToPC_Kernel.KeyDown, AddressOf Me.CanIDBaseToPC_Kernel_KeyDown
-                Me.H2qOtsEqJfQ = True
+                Me.CanIdEventHandlersAttached = True
             End If
         Else
             ' This list must mirror the attach list exactly; a handler missing here would stay
             ' attached after the flag is cleared.
-            If (Me.H2qOtsEqJfQ = True) Then
+            If (Me.CanIdEventHandlersAttached = True) Then
                 RemoveHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.CanIDBaseToEcu_App_TextChanged
                 RemoveHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.CanIDBaseToEcu_App_LostFocus
                 RemoveHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.CanIDBaseToEcu_App_KeyDown
@@ -78,7 +78,7 @@ Partial Friend Class frmDeviceEditor
 
                 ' Cleared only after all removals, matching the attach branch, which sets the flag
                 ' only after all additions.
-                Me.H2qOtsEqJfQ = False
+                Me.CanIdEventHandlersAttached = False
             End If
 
         End If

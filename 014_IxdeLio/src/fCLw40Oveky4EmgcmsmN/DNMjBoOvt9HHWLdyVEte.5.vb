@@ -14,7 +14,7 @@ Partial Friend Class frmDeviceEditor
     ''' The extended prefix of the application's ECU id, which ValidateCanIDApp now keeps in App_CAN_Id_Base_Old
     ''' (Formattazione compares it with the PC id's).
     ''' </summary>
-    Private OwOOtgxiH42 As Integer
+    Private AppEcuIdExtension As Integer
 
 #Region "Protocol Type handlers"
     Private Sub ProtocolTypeBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.TextChanged

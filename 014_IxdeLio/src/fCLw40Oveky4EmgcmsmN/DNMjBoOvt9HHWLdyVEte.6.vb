@@ -167,7 +167,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub LineApp_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.SelectedIndexChanged
-        KblOwPXr4Zo()
+        ApplyAppLine()
         AggiornaColoreDebugUtilityLine()
         ' The ID_EFI layout is shown only when the application line is index 0, which is CAN.
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
@@ -177,25 +177,25 @@ Partial Friend Class frmDeviceEditor
     ''' Text changes repeat the same updates as a selection change.
     ''' </summary>
     Private Sub LineApp_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.TextChanged
-        KblOwPXr4Zo()
+        ApplyAppLine()
         AggiornaColoreDebugUtilityLine()
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
 
     Private Sub LineKer_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.SelectedIndexChanged
-        RyHOwXPXFoq()
+        ApplyKernelLine()
         AggiornaColoreDebugUtilityLine()
     End Sub
 
     Private Sub LineKer_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.TextChanged
-        RyHOwXPXFoq()
+        ApplyKernelLine()
         AggiornaColoreDebugUtilityLine()
     End Sub
 
     ''' <summary>
     ''' This does nothing when the flag is false or no line is selected.
     ''' </summary>
-    Public Sub KblOwPXr4Zo()
+    Public Sub ApplyAppLine()
         If Not StartupModule.ApplicationReady Then Exit Sub
         If LineApp.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
@@ -269,14 +269,14 @@ Partial Friend Class frmDeviceEditor
         ValidateCanIDApp(True)
         TextChanged_App(True)
         Formattazione()
-        InvOwB6Nh3c()
+        RefreshBitRateLists()
 
     End Sub
     ''' <summary>
     ''' This does the same as the application line handler, but writes the kernel line to
     ''' Line_Kernel.
     ''' </summary>
-    Public Sub RyHOwXPXFoq()
+    Public Sub ApplyKernelLine()
         If Not StartupModule.ApplicationReady Then Exit Sub
         If LineKer.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
@@ -339,14 +339,14 @@ Partial Friend Class frmDeviceEditor
                 MakeSaveButtonsAvailable(False)
             End If
         End If
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
         ControlloEstremi_Kernel(True)
         Formattazione()
-        btrOwbAmfCo()
-        InvOwB6Nh3c()
+        UpdateKernelCombo()
+        RefreshBitRateLists()
 
     End Sub
-    Public Sub cGAOwyf7nVF()
+    Public Sub ApplyAppFrameFormat()
 
         If Not StartupModule.ApplicationReady Then Exit Sub
         Dim ExtendedID As Boolean = False

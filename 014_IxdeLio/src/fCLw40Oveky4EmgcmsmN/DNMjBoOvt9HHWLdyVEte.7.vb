@@ -3,17 +3,17 @@ Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Holds the extension value from the last extended-ID check in k4BOwRbchvv and keeps it
+    ''' Holds the extension value from the last extended-ID check in ValidateCanIDKernel and keeps it
     ''' between calls.
     ''' </summary>
-    Private EiMOtTj2YsP As Integer
+    Private KernelIdExtension As Integer
 
     ''' <summary>
     ''' Applies the kernel frame-format choice. When it differs from the stored flag, the method
-    ''' stores the new flag, converts both kernel ID boxes to the new format and passes them to
-    ''' fdK0GbvMitZ. It then refreshes the address box and re-runs the checks.
+    ''' stores the new flag, converts both kernel ID boxes to the new format and writes them to
+    ''' CanbaseECTIDEFI. It then refreshes the address box and re-runs the checks.
     ''' </summary>
-    Public Sub CjpOw7kfb09()
+    Public Sub ApplyKernelFrameFormat()
         If StartupModule.ApplicationReady = False Then
             Exit Sub
         End If
@@ -69,20 +69,20 @@ Partial Friend Class frmDeviceEditor
             ' Trim removes the leading space that Str puts before positive numbers.
             CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI)) & " (0x" & Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI) & ")"
 
-            k4BOwRbchvv(True)
+            ValidateCanIDKernel(True)
             ControlloEstremi_Kernel(True)
             Formattazione()
-            k4BOwRbchvv(True)
+            ValidateCanIDKernel(True)
             ControlloEstremi_Kernel(True)
             Formattazione()
-            InvOwB6Nh3c()
+            RefreshBitRateLists()
             SetChangedflag(True)
             FixedInternalNameModified = True
             DataModification &= vbCrLf & "CAN_Id"
             MakeSaveButtonsAvailable(False)
         End If
     End Sub
-    Public Sub btrOwbAmfCo()
+    Public Sub UpdateKernelCombo()
         Dim kerLine As String
 
         kerLine = SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
@@ -103,7 +103,7 @@ Partial Friend Class frmDeviceEditor
     ''' Refreshes the bit-rate lists and tooltips for the application and kernel lines. Indexes 0
     ''' and 2 get the CAN rate list, and index 1 gets the fixed K-line rates.
     ''' </summary>
-    Public Sub InvOwB6Nh3c()
+    Public Sub RefreshBitRateLists()
 
         If LineApp.SelectedIndex = 0 Then
             Dim LISTP As New List(Of String)
@@ -112,7 +112,7 @@ Partial Friend Class frmDeviceEditor
             If Not SharedVars.MyRemotable32AgentInterfaceObj Is Nothing Then
                 LISTP = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList()
             Else
-                ' These fallback rates are used only when cGW0UrTomEW is Nothing.
+                ' These fallback rates are used only when SharedVars.MyRemotable32AgentInterfaceObj is Nothing.
                 LISTP.Add("125")
                 LISTP.Add("250")
                 LISTP.Add("500")
@@ -244,9 +244,9 @@ Partial Friend Class frmDeviceEditor
     ''' <summary>
     ''' Checks the kernel transmit ID box for the current kernel line. A red background means the ID
     ''' is invalid or equal to the receive ID, and white means it is valid. Blue text means the
-    ''' value changed from the stored one. Pass e as False to skip the trailing UH6OjCI2Gv7 call.
+    ''' value changed from the stored one. Pass e as False to skip the trailing Formattazione call.
     ''' </summary>
-    Public Sub k4BOwRbchvv(Optional ByVal e As Boolean = True)
+    Public Sub ValidateCanIDKernel(Optional ByVal e As Boolean = True)
         Dim CanIDBaseToEcu_Kernel_BaseId_Int As Integer
         ' On lines other than CAN, ETHERNET and K-LINE, both colours stay as they were.
         Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
@@ -283,10 +283,10 @@ Partial Friend Class frmDeviceEditor
                             ' width decides which range check applies below.
                             CanIDBaseToEcu_Kernel_IdxByteOthers = 11
                             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
-                                CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, EiMOtTj2YsP)
+                                CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, KernelIdExtension)
                                 ' An extended CAN identifier is an 11-bit base plus an 18-bit
                                 ' extension, and 262143 (0x3FFFF) is the largest 18-bit value.
-                                IsVal = EiMOtTj2YsP <= 262143
+                                IsVal = KernelIdExtension <= 262143
                                 CanIDBaseToEcu_Kernel_IdxByteOthers = 29
                             Else
                                 ' A standard ID is checked as a whole, with no extension part.

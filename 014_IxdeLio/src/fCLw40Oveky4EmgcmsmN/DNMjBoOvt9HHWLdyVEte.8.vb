@@ -162,11 +162,11 @@ Namespace fCLw40Oveky4EmgcmsmN
 
 #Region "GRAFICA"
         Private Sub CANFRAMEFORMATLIST_APP_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_APP.SelectedIndexChanged
-            cGAOwyf7nVF()
+            ApplyAppFrameFormat()
         End Sub
 
         Private Sub CANFRAMEFORMATLIST_KER_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_KER.SelectedIndexChanged
-            CjpOw7kfb09()
+            ApplyKernelFrameFormat()
         End Sub
 
         Private Sub ASAP2ToolStripMenuItem_Click(ByVal e As Object, ByVal m As EventArgs) Handles ASAP2ToolStripMenuItem.Click

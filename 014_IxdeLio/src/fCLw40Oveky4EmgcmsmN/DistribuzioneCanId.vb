@@ -177,11 +177,11 @@ Partial Friend Class frmDeviceEditor
         CanIDBaseToEcu_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2).Trim()
 
         ControlloEstremi_Kernel(True)
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
         Formattazione()
 
         ControlloEstremi_Kernel(True)
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
         Formattazione()
@@ -325,11 +325,11 @@ Partial Friend Class frmDeviceEditor
         CanIDBaseToPC_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4).Trim()
 
         ControlloEstremi_Kernel(True)
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
         Formattazione()
 
         ControlloEstremi_Kernel(True)
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
         Formattazione()
