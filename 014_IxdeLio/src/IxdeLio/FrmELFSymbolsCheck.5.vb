@@ -6,19 +6,8 @@ Namespace IxdeLio
 Partial Public Class FrmELFSymbolsCheck
     Inherits Form
 
-    ' The structured and the complete list (ListaStrutturatainVB6, ListaComplessainVB6 of the constructor's piece).
-    Private ReadOnly Property Vvy01Ped2lH As ListaVariabiliElfe
-        Get
-            Return ListaStrutturatainVB6
-        End Get
-    End Property
-    Private ReadOnly Property KXK01XJAARA As ListaVariabiliElfe
-        Get
-            Return ListaComplessainVB6
-        End Get
-    End Property
-    Private YpB017VBQ2s As Integer
-    Private HL601R6LOyM As Integer()
+    Private CurrentRecordIndex As Integer
+    Private ErrorRecordIndexes As Integer()
 
     Public Sub AggiornaDatabase(Optional ByVal justcheck As Boolean = False)
 
@@ -347,8 +336,8 @@ Partial Public Class FrmELFSymbolsCheck
         Else
             IndiceDtb -= CurrentTableGrid.Rows.Count
         End If
-        YpB017VBQ2s = IndiceDtb
-        factoryname = Trim(CType(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("FactoryName").Value, String))
+        CurrentRecordIndex = IndiceDtb
+        factoryname = Trim(CType(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("FactoryName").Value, String))
         Return NomeErrato(factoryname)
     End Function
 
@@ -406,10 +395,10 @@ Partial Public Class FrmELFSymbolsCheck
         If CurrentTableGrid.Enabled = False Then Exit Sub
         If CurrentTableGrid.Rows.Count = 0 Then Exit Sub
 
-        YpB017VBQ2s = CurrentTableGrid.CurrentRow.Index
+        CurrentRecordIndex = CurrentTableGrid.CurrentRow.Index
         ' An index past the last row falls back to row 0 and moves the grid's current cell there.
-        If YpB017VBQ2s >= CurrentTableGrid.Rows.Count Then
-            YpB017VBQ2s = 0
+        If CurrentRecordIndex >= CurrentTableGrid.Rows.Count Then
+            CurrentRecordIndex = 0
             CurrentTableGrid.CurrentCell = CurrentTableGrid.Rows(0).Cells(CurrentTableGrid.FirstDisplayedScrollingColumnIndex)
         End If
         AggiornaIndicatori()
@@ -420,7 +409,7 @@ Partial Public Class FrmELFSymbolsCheck
         frmELFSymbolsCheck_UseMaxSize.Visible = False
 
         If CurrentTableGrid.Columns.Contains("IsArray") Then
-            If CBool(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("IsArray").Value) Then
+            If CBool(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("IsArray").Value) Then
                 globale.IsArray = True
             End If
         End If
@@ -433,7 +422,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         'x gestione arraygrande
         If CurrentTableGrid.Columns.Contains("UseMaxSize") Then
-            globale.UseMaxSize = CBool(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("UseMaxSize").Value)
+            globale.UseMaxSize = CBool(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("UseMaxSize").Value)
         End If
         frmELFSymbolsCheck_UseMaxSize.Checked = globale.UseMaxSize
         VerificaAbilitazioneArrayPortionScrollBar()
@@ -441,10 +430,10 @@ Partial Public Class FrmELFSymbolsCheck
         If CurrentTableGrid.Columns.Contains("ELFVarType") Then
             ' Sign char 1 means unsigned and 2 means signed. Without either column, the record is
             ' taken as unsigned.
-            globale.ELFVarSignChar = CType(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("ELFVarType").Value, Byte)
+            globale.ELFVarSignChar = CType(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("ELFVarType").Value, Byte)
         Else
             If CurrentTableGrid.Columns.Contains("Signed") Then
-                If CBool(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("Signed").Value) Then
+                If CBool(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("Signed").Value) Then
                     globale.ELFVarSignChar = 2
                 Else
                     globale.ELFVarSignChar = 1
@@ -454,7 +443,7 @@ Partial Public Class FrmELFSymbolsCheck
             End If
         End If
 
-        globale.ELFVarAddress = CStr(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("Address").Value)
+        globale.ELFVarAddress = CStr(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("Address").Value)
 
         Dim changeevents = NewName.Enabled
         ' NewName is disabled while its text is loaded from the record, then restored to its
@@ -462,7 +451,7 @@ Partial Public Class FrmELFSymbolsCheck
         NewName.Enabled = False
         If KeepTheSameSearchString Then
         Else
-            NewName.Text = CStr(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("FactoryName").Value)
+            NewName.Text = CStr(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("FactoryName").Value)
         End If
         NewName.Enabled = changeevents
 
@@ -472,25 +461,25 @@ Partial Public Class FrmELFSymbolsCheck
 
         If CurrentTableGrid.Columns.Contains("NByte") Then
 
-            Dim NByte As Integer = CInt(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("NByte").Value)
+            Dim NByte As Integer = CInt(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("NByte").Value)
             Dim NByteSingleValue As Integer
             Dim TotalArrayElements As Integer
 
             If CurrentTableGrid.Columns.Contains("NByteSingleValue") Then
-                NByteSingleValue = CInt(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("NByteSingleValue").Value)
+                NByteSingleValue = CInt(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("NByteSingleValue").Value)
                 ' CInt rounds to the nearest even number, so 10 bytes of 4-byte elements give 2
                 ' elements. An element size of 0 leaves the count at 0.
                 If NByteSingleValue > 0 Then TotalArrayElements = CInt(NByte / NByteSingleValue)
                 ' A single match in the symbol list overrides the element size. The structured
                 ' list takes the element count from its column instead of dividing.
                 If ListsTabControl.SelectedTab.Name = "Strutturata" Then
-                    If Vvy01Ped2lH.ListaElfa.Rows.Count = 1 Then
-                        NByteSingleValue = CInt(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("NByte").Value)
-                        TotalArrayElements = CInt(Vvy01Ped2lH.ListaElfa.Rows(0).Cells(Structured_Colonna_VAR_ArrayElementsCount).Value)
+                    If ListaStrutturatainVB6.ListaElfa.Rows.Count = 1 Then
+                        NByteSingleValue = CInt(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells("NByte").Value)
+                        TotalArrayElements = CInt(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells(Structured_Colonna_VAR_ArrayElementsCount).Value)
                     End If
                 Else
-                    If KXK01XJAARA.ListaElfa.Rows.Count = 1 Then
-                        NByteSingleValue = CInt(KXK01XJAARA.ListaElfa.Rows(0).Cells("NByte").Value)
+                    If ListaComplessainVB6.ListaElfa.Rows.Count = 1 Then
+                        NByteSingleValue = CInt(ListaComplessainVB6.ListaElfa.Rows(0).Cells("NByte").Value)
                         If NByteSingleValue > 0 Then TotalArrayElements = CInt(NByte / NByteSingleValue)
                     End If
                 End If
@@ -508,13 +497,13 @@ Partial Public Class FrmELFSymbolsCheck
                         TotalArrayElements = CInt(NByte / NByteSingleValue)
                     End If
                     If ListsTabControl.SelectedTab.Name = "Strutturata" Then
-                        If Vvy01Ped2lH.ListaElfa.Rows.Count = 1 Then
-                            NByteSingleValue = CInt(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("NByte").Value)
-                            TotalArrayElements = CInt(Vvy01Ped2lH.ListaElfa.Rows(0).Cells(Structured_Colonna_VAR_ArrayElementsCount).Value)
+                        If ListaStrutturatainVB6.ListaElfa.Rows.Count = 1 Then
+                            NByteSingleValue = CInt(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells("NByte").Value)
+                            TotalArrayElements = CInt(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells(Structured_Colonna_VAR_ArrayElementsCount).Value)
                         End If
                     Else
-                        If KXK01XJAARA.ListaElfa.Rows.Count = 1 Then
-                            NByteSingleValue = CInt(KXK01XJAARA.ListaElfa.Rows(0).Cells("NByte").Value)
+                        If ListaComplessainVB6.ListaElfa.Rows.Count = 1 Then
+                            NByteSingleValue = CInt(ListaComplessainVB6.ListaElfa.Rows(0).Cells("NByte").Value)
                             If NByteSingleValue > 0 Then TotalArrayElements = CInt(NByte / NByteSingleValue)
                         End If
                     End If
@@ -546,10 +535,10 @@ Partial Public Class FrmELFSymbolsCheck
         ' Slot 0 of the error index array is not used, so UBound equals the error count: an array
         ' with UBound 3 holds three record indexes in slots 1 to 3. If the current record is not
         ' in the list, the label stays "-".
-        LabelErroriTot.Text = CStr(UBound(HL601R6LOyM))
+        LabelErroriTot.Text = CStr(UBound(ErrorRecordIndexes))
 
-        For ok = 1 To UBound(HL601R6LOyM)
-            If HL601R6LOyM(ok) = YpB017VBQ2s Then
+        For ok = 1 To UBound(ErrorRecordIndexes)
+            If ErrorRecordIndexes(ok) = CurrentRecordIndex Then
                 BarErrori.Value = ok
                 LabelErroreCorrente.Text = CStr(BarErrori.Value)
                 LabelErroriTot.Text = CStr(BarErrori.Maximum)

@@ -58,7 +58,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     ''' <summary>The navigator on the grid's current row.</summary>
     Private Sub AggiornaIndicatori()
-        If MyObjectsNavigator.BindingSource IsNot Nothing AndAlso YpB017VBQ2s < MyObjectsNavigator.BindingSource.Count Then MyObjectsNavigator.BindingSource.Position = YpB017VBQ2s
+        If MyObjectsNavigator.BindingSource IsNot Nothing AndAlso CurrentRecordIndex < MyObjectsNavigator.BindingSource.Count Then MyObjectsNavigator.BindingSource.Position = CurrentRecordIndex
     End Sub
 
     ''' <summary>The type chosen in the list written into the current element.</summary>

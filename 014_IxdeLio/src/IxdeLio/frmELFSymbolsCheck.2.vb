@@ -51,22 +51,22 @@ Partial Public Class FrmELFSymbolsCheck
 
     Public Sub AggiornaListaVariabiliBruta_RegExp(ByVal Chiave As String, ByVal NomeDiversoDaDatabase As Boolean)
 
-        KXK01XJAARA.ResultsCount.Text = "0"
+        ListaComplessainVB6.ResultsCount.Text = "0"
         ' Val returns 0 for empty or non-numeric text, so anything below 1 falls back to 100 and
         ' the box is rewritten to show it.
-        Dim MaxCount As Long = Val(KXK01XJAARA.MaxResultCount.Text)
+        Dim MaxCount As Long = Val(ListaComplessainVB6.MaxResultCount.Text)
         If Not MaxCount >= 1 Then
             MaxCount = 100
-            KXK01XJAARA.MaxResultCount.Text = "100"
+            ListaComplessainVB6.MaxResultCount.Text = "100"
         End If
 
         ' An empty key hides the grid and leaves the count at 0 without building a list.
         If Chiave = "" Then
-            KXK01XJAARA.ListaElfa.Visible = False
+            ListaComplessainVB6.ListaElfa.Visible = False
             Exit Sub
 
         Else
-            KXK01XJAARA.ListaElfa.Visible = True
+            ListaComplessainVB6.ListaElfa.Visible = True
         End If
 
         ' The search text is turned into a pattern for the VB Like operator (* and ? wildcards), which
@@ -148,7 +148,7 @@ Partial Public Class FrmELFSymbolsCheck
         ' Above 100 rows the grid is hidden and a wait cursor is shown while binding. The lines
         ' after binding undo this on the same row count, so the two always pair up.
         If DS_ListaBruta.Tables("ListaBruta").Rows.Count > 100 Then
-            KXK01XJAARA.ListaElfa.Visible = False
+            ListaComplessainVB6.ListaElfa.Visible = False
             Me.Cursor = Cursors.WaitCursor
         End If
 
@@ -180,29 +180,29 @@ Partial Public Class FrmELFSymbolsCheck
         Next
 
         Dim L2 As New List(Of String)
-        CollegaTabellaAGriglia_conOrdinamento(DS_ListaBruta.Tables("ListaBruta"), KXK01XJAARA.ListaElfa, L2)
+        CollegaTabellaAGriglia_conOrdinamento(DS_ListaBruta.Tables("ListaBruta"), ListaComplessainVB6.ListaElfa, L2)
 
         ' ELFVarType stays in the table but is not shown in the grid.
-        KXK01XJAARA.ListaElfa.Columns("ELFVarType").Visible = False
+        ListaComplessainVB6.ListaElfa.Columns("ELFVarType").Visible = False
 
         If SelectedData >= 0 Then
-            KXK01XJAARA.ListaElfa.CurrentCell =
-                KXK01XJAARA.ListaElfa.Rows(SelectedData).Cells("FactoryName")
+            ListaComplessainVB6.ListaElfa.CurrentCell =
+                ListaComplessainVB6.ListaElfa.Rows(SelectedData).Cells("FactoryName")
 
         Else
             ' Without an exact match, the row after the last used one becomes current. With
             ' nothing used, LastUSEDData is -1, so row 0 is chosen. If the last row is used, the
             ' selection is left alone.
-            If LastUSEDData + 1 < KXK01XJAARA.ListaElfa.Rows.Count Then
-                KXK01XJAARA.ListaElfa.CurrentCell =
-                    KXK01XJAARA.ListaElfa.Rows(LastUSEDData + 1).Cells("FactoryName")
+            If LastUSEDData + 1 < ListaComplessainVB6.ListaElfa.Rows.Count Then
+                ListaComplessainVB6.ListaElfa.CurrentCell =
+                    ListaComplessainVB6.ListaElfa.Rows(LastUSEDData + 1).Cells("FactoryName")
 
             End If
         End If
 
         If DS_ListaBruta.Tables("ListaBruta").Rows.Count > 100 Then
             Me.Cursor = Cursors.Default
-            KXK01XJAARA.ListaElfa.Visible = True
+            ListaComplessainVB6.ListaElfa.Visible = True
         End If
 
         ' Green marks that the key names an existing symbol exactly, and only then is the size
@@ -215,7 +215,7 @@ Partial Public Class FrmELFSymbolsCheck
         End If
 
         ' The count shown is the number of grid rows, so it never exceeds MaxResultCount.
-        KXK01XJAARA.ResultsCount.Text = Trim(Str(KXK01XJAARA.ListaElfa.Rows.Count))
+        ListaComplessainVB6.ResultsCount.Text = Trim(Str(ListaComplessainVB6.ListaElfa.Rows.Count))
         VerificaAbilitazioneComandoAggiorna()
 
     End Sub

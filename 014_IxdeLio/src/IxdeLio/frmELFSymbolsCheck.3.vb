@@ -13,25 +13,25 @@ Partial Public Class FrmELFSymbolsCheck
     ''' colours the typed name green on an exact match, red otherwise.
     ''' </summary>
     Public Sub AggiornaListaVariabiliBruta_Prefisso(ByVal Prefisso As String, ByVal NomeDiversoDaDatabase As Boolean)
-        KXK01XJAARA.ResultsCount.Text = "0"
+        ListaComplessainVB6.ResultsCount.Text = "0"
 
 
         Dim maxnumeroelementi As Long
         ' Val gives 0 for non-numeric text, so anything below 1 falls back to 100, which is also
         ' written back to the field.
-        maxnumeroelementi = Val(KXK01XJAARA.MaxResultCount.Text)
+        maxnumeroelementi = Val(ListaComplessainVB6.MaxResultCount.Text)
         If maxnumeroelementi < 1 Then
             maxnumeroelementi = 100
-            KXK01XJAARA.MaxResultCount.Text = "100"
+            ListaComplessainVB6.MaxResultCount.Text = "100"
         End If
         Dim blnVariabileTrovata As Boolean
         Dim lngBytesizeVariable As Integer
         Dim intCurrentIndex As Int32
         ' An empty prefix only hides the list; nothing is searched.
         If Prefisso = "" Then
-            KXK01XJAARA.ListaElfa.Visible = False
+            ListaComplessainVB6.ListaElfa.Visible = False
         Else
-            KXK01XJAARA.ListaElfa.Visible = True
+            ListaComplessainVB6.ListaElfa.Visible = True
 
             blnVariabileTrovata = False
             Dim tmpds As New DataSet
@@ -102,7 +102,7 @@ Partial Public Class FrmELFSymbolsCheck
             ' Large results are bound with the grid hidden and a wait cursor. The matching block
             ' after binding restores both, using the same threshold.
             If tmpds.Tables("ListaBruta").Rows.Count > 100 Then
-                KXK01XJAARA.ListaElfa.Visible = False
+                ListaComplessainVB6.ListaElfa.Visible = False
                 Me.Cursor = Cursors.WaitCursor
             End If
 
@@ -137,22 +137,22 @@ Partial Public Class FrmELFSymbolsCheck
             Next
             Dim FullTable As New List(Of String)
 
-            CollegaTabellaAGriglia_conOrdinamento(tmpds.Tables("ListaBruta"), KXK01XJAARA.ListaElfa, FullTable)
-            KXK01XJAARA.ListaElfa.Columns("ELFVarType").Visible = False
+            CollegaTabellaAGriglia_conOrdinamento(tmpds.Tables("ListaBruta"), ListaComplessainVB6.ListaElfa, FullTable)
+            ListaComplessainVB6.ListaElfa.Columns("ELFVarType").Visible = False
 
             If RigaDaAttivare >= 0 Then
-                KXK01XJAARA.ListaElfa.CurrentCell = KXK01XJAARA.ListaElfa.Rows(RigaDaAttivare).Cells("FactoryName")
+                ListaComplessainVB6.ListaElfa.CurrentCell = ListaComplessainVB6.ListaElfa.Rows(RigaDaAttivare).Cells("FactoryName")
             Else
                 ' Selects the row after the last used one. When none is used, UltimaRigaUsata is
                 ' -1 and row 0 is selected if present.
-                If UltimaRigaUsata + 1 < KXK01XJAARA.ListaElfa.Rows.Count Then
-                    KXK01XJAARA.ListaElfa.CurrentCell = KXK01XJAARA.ListaElfa.Rows(UltimaRigaUsata + 1).Cells("FactoryName")
+                If UltimaRigaUsata + 1 < ListaComplessainVB6.ListaElfa.Rows.Count Then
+                    ListaComplessainVB6.ListaElfa.CurrentCell = ListaComplessainVB6.ListaElfa.Rows(UltimaRigaUsata + 1).Cells("FactoryName")
                 End If
             End If
 
             If tmpds.Tables("ListaBruta").Rows.Count > 100 Then
                 Me.Cursor = Cursors.Default
-                KXK01XJAARA.ListaElfa.Visible = True
+                ListaComplessainVB6.ListaElfa.Visible = True
             End If
 
 
@@ -165,7 +165,7 @@ Partial Public Class FrmELFSymbolsCheck
             Else
                 NewName.BackColor = Color.Red
             End If
-            KXK01XJAARA.ResultsCount.Text = Trim(Str(KXK01XJAARA.ListaElfa.Rows.Count))
+            ListaComplessainVB6.ResultsCount.Text = Trim(Str(ListaComplessainVB6.ListaElfa.Rows.Count))
 
             VerificaAbilitazioneComandoAggiorna()
         End If
@@ -193,17 +193,17 @@ Partial Public Class FrmELFSymbolsCheck
         ' An empty prefix resets the name colour and hides the list without searching.
         If Prefisso = "" Then
             NewName.BackColor = SystemColors.Control
-            Vvy01Ped2lH.ListaElfa.Visible = False
+            ListaStrutturatainVB6.ListaElfa.Visible = False
         Else
-            Vvy01Ped2lH.ListaElfa.Visible = True
-            Vvy01Ped2lH.ResultsCount.Text = "0"
+            ListaStrutturatainVB6.ListaElfa.Visible = True
+            ListaStrutturatainVB6.ResultsCount.Text = "0"
 
 
             Dim maxnumeroelementi As Long
-            maxnumeroelementi = Val(Vvy01Ped2lH.MaxResultCount.Text)
+            maxnumeroelementi = Val(ListaStrutturatainVB6.MaxResultCount.Text)
             If maxnumeroelementi < 1 Then
                 maxnumeroelementi = 100
-                Vvy01Ped2lH.MaxResultCount.Text = "100"
+                ListaStrutturatainVB6.MaxResultCount.Text = "100"
             End If
 
             Dim tmpds As New DataSet
@@ -337,7 +337,7 @@ Partial Public Class FrmELFSymbolsCheck
                 tmpds.Tables.Add(listacompleta)
             End Using
             If tmpds.Tables("ListaCompleta").Rows.Count > 100 Then
-                Vvy01Ped2lH.ListaElfa.Visible = False
+                ListaStrutturatainVB6.ListaElfa.Visible = False
                 Me.Cursor = Cursors.WaitCursor
             End If
 
@@ -469,13 +469,13 @@ Partial Public Class FrmELFSymbolsCheck
             Dim RigaDaAttivareDaOffset As Integer = -1
 
             ' Preselects the list row whose address, minus the calibration type's base address,
-            ' equals the OffsetByte of grid row YpB017VBQ2s. For example, base 0x4000 and row
+            ' equals the OffsetByte of grid row CurrentRecordIndex. For example, base 0x4000 and row
             ' address 0x4010 give offset 16. This needs exactly one CalibrationTypes row with that
             ' ID.
             If CurrentTable.Columns.Contains("OffsetByte") Then
-                If CurrentTableGrid.Rows.Count > YpB017VBQ2s Then
+                If CurrentTableGrid.Rows.Count > CurrentRecordIndex Then
                     Dim Rigaoggi As Integer
-                    Rigaoggi = CInt(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("OffsetByte").Value)
+                    Rigaoggi = CInt(CurrentTableGrid.Rows(CurrentRecordIndex).Cells("OffsetByte").Value)
 
                     Dim TrovatoElementoD() As DataRow = DeviceDataSet.Tables("CalibrationTypes").Select("ID = '" & SelectedTable & "'")
                     If TrovatoElementoD.Length = 1 Then
@@ -518,33 +518,33 @@ Partial Public Class FrmELFSymbolsCheck
 
             Dim FullTable As New List(Of String)
 
-            CollegaTabellaAGriglia_conOrdinamento(tmpds.Tables("ListaCompleta"), Vvy01Ped2lH.ListaElfa, FullTable)
-            Vvy01Ped2lH.ListaElfa.Columns("ELFVarType").Visible = False
+            CollegaTabellaAGriglia_conOrdinamento(tmpds.Tables("ListaCompleta"), ListaStrutturatainVB6.ListaElfa, FullTable)
+            ListaStrutturatainVB6.ListaElfa.Columns("ELFVarType").Visible = False
 
             ' Priority order: the exact-match row, then the offset row, then the row after the
             ' last used one, else the first row.
             If RigaDaAttivare >= 0 Then
-                Vvy01Ped2lH.ListaElfa.CurrentCell = Vvy01Ped2lH.ListaElfa.Rows(RigaDaAttivare).Cells("FactoryName")
+                ListaStrutturatainVB6.ListaElfa.CurrentCell = ListaStrutturatainVB6.ListaElfa.Rows(RigaDaAttivare).Cells("FactoryName")
             ElseIf RigaDaAttivareDaOffset > 0 Then
-                Vvy01Ped2lH.ListaElfa.CurrentCell = Vvy01Ped2lH.ListaElfa.Rows(RigaDaAttivareDaOffset).Cells("FactoryName")
+                ListaStrutturatainVB6.ListaElfa.CurrentCell = ListaStrutturatainVB6.ListaElfa.Rows(RigaDaAttivareDaOffset).Cells("FactoryName")
             Else
                 If UltimaRigaUsata >= 0 Then
-                    If UltimaRigaUsata + 1 < Vvy01Ped2lH.ListaElfa.Rows.Count Then
-                        Vvy01Ped2lH.ListaElfa.CurrentCell = Vvy01Ped2lH.ListaElfa.Rows(UltimaRigaUsata + 1).Cells("FactoryName")
+                    If UltimaRigaUsata + 1 < ListaStrutturatainVB6.ListaElfa.Rows.Count Then
+                        ListaStrutturatainVB6.ListaElfa.CurrentCell = ListaStrutturatainVB6.ListaElfa.Rows(UltimaRigaUsata + 1).Cells("FactoryName")
                     End If
                 Else
-                    If Vvy01Ped2lH.ListaElfa.Rows.Count > 0 Then
-                        Vvy01Ped2lH.ListaElfa.CurrentCell = Vvy01Ped2lH.ListaElfa.Rows(0).Cells("FactoryName")
+                    If ListaStrutturatainVB6.ListaElfa.Rows.Count > 0 Then
+                        ListaStrutturatainVB6.ListaElfa.CurrentCell = ListaStrutturatainVB6.ListaElfa.Rows(0).Cells("FactoryName")
                     End If
                 End If
 
             End If
             If tmpds.Tables("ListaCompleta").Rows.Count > 100 Then
                 Me.Cursor = Cursors.Default
-                Vvy01Ped2lH.ListaElfa.Visible = True
+                ListaStrutturatainVB6.ListaElfa.Visible = True
             End If
 
-            Vvy01Ped2lH.ResultsCount.Text = Trim(Str(Vvy01Ped2lH.ListaElfa.Rows.Count))
+            ListaStrutturatainVB6.ResultsCount.Text = Trim(Str(ListaStrutturatainVB6.ListaElfa.Rows.Count))
 
             VerificaAbilitazioneComandoAggiorna()
 

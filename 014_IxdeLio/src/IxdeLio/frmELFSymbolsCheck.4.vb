@@ -10,9 +10,9 @@ Partial Public Class FrmELFSymbolsCheck
     Inherits System.Windows.Forms.Form
 
 #Region "Variabili di istanza"
-    Private L6n01E0vtQK As Boolean
-    Private mSk01THFSy0 As Boolean
-    Private Lh801yAvZgW As Boolean
+    Private NameChanged As Boolean
+    Private IsLoading As Boolean
+    Private IsArrayTable As Boolean
     Private Pev01b5CtIb() As Byte
     Private Aug01BFeKqv() As Byte
 
@@ -77,13 +77,13 @@ Partial Public Class FrmELFSymbolsCheck
         Dim OldObjectName As String
 
         ' 20130801
-        mSk01THFSy0 = True
+        IsLoading = True
 
         ' Setta il testo degli oggetti proprietà in base alla lingua del form
         Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, Me.Name, True)
 
         ' This is a one-element array (index 0), not an empty one.
-        ReDim HL601R6LOyM(0)
+        ReDim ErrorRecordIndexes(0)
 
         'Imposto le colonne da vedere
         CommonForms.FormHelpers.ImpostaStile(Me)
@@ -94,9 +94,9 @@ Partial Public Class FrmELFSymbolsCheck
         Select Case CurrentTable.TableName
             Case "CalibrationSharedAxes", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids"
                 ' Only the shared-axis, curve, map and cuboid tables set this flag.
-                Lh801yAvZgW = True
+                IsArrayTable = True
             Case Else
-                Lh801yAvZgW = False
+                IsArrayTable = False
         End Select
 
         ' setta i nomi delle variabili e le modifiche EP
@@ -143,8 +143,8 @@ Partial Public Class FrmELFSymbolsCheck
         Me.ListsTabControl.TabPages.Clear()
 
         ' Both lists raise ConfermaMaxresult to the same handler.
-        AddHandler Vvy01Ped2lH.ConfermaMaxresult, AddressOf ConfermaMaxresult
-        AddHandler KXK01XJAARA.ConfermaMaxresult, AddressOf ConfermaMaxresult
+        AddHandler ListaStrutturatainVB6.ConfermaMaxresult, AddressOf ConfermaMaxresult
+        AddHandler ListaComplessainVB6.ConfermaMaxresult, AddressOf ConfermaMaxresult
         ' Prefix mode shows both tabs. Pattern mode shows only "Completa", which is then
         ' TabPages(0).
         If SearchModePrefix.Checked Then
@@ -152,20 +152,20 @@ Partial Public Class FrmELFSymbolsCheck
             ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
             ' Carica la lista nella prima form
-            ListsTabControl.TabPages(0).Controls.Add(Me.Vvy01Ped2lH)
-            Vvy01Ped2lH.Dock = DockStyle.Fill
+            ListsTabControl.TabPages(0).Controls.Add(Me.ListaStrutturatainVB6)
+            ListaStrutturatainVB6.Dock = DockStyle.Fill
 
             ' Carica la lista nella seconda form
-            ListsTabControl.TabPages(1).Controls.Add(Me.KXK01XJAARA)
-            KXK01XJAARA.Dock = DockStyle.Fill
+            ListsTabControl.TabPages(1).Controls.Add(Me.ListaComplessainVB6)
+            ListaComplessainVB6.Dock = DockStyle.Fill
 
             ' toolTip
             ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         Else
             ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
-            ListsTabControl.TabPages(0).Controls.Add(Me.KXK01XJAARA)
-            KXK01XJAARA.Dock = DockStyle.Fill
+            ListsTabControl.TabPages(0).Controls.Add(Me.ListaComplessainVB6)
+            ListaComplessainVB6.Dock = DockStyle.Fill
 
             ' toolTip
             ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
@@ -184,7 +184,7 @@ Partial Public Class FrmELFSymbolsCheck
         CurrentTableGrid.Enabled = True
 
         ' 20130801
-        mSk01THFSy0 = False
+        IsLoading = False
     End Sub
 
     Public Sub ModificaInterfacciaInBaseAPresenzaErrori(ByRef PrimoErroreBase0 As Integer)
@@ -254,7 +254,7 @@ Partial Public Class FrmELFSymbolsCheck
             If globale.UseMaxSize Then
                 ArrayPortionScrollbar.Value = ArrayPortionScrollbar.Maximum
                 ' Str puts a leading space before a positive number and Trim$ removes it. The
-                ' label shows EjX0GNVF5Ad times the scrollbar value, so 4 and 10 show "40".
+                ' label shows globale.ELFVarSize times the scrollbar value, so 4 and 10 show "40".
                 SizeLab.Text = Trim$(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value))
                 SistemaAspettoArrayPortionScrollBarESize()
             End If
@@ -293,7 +293,7 @@ Partial Public Class FrmELFSymbolsCheck
         Try
             If Not MyObjectsNavigator.BindingSource.Current Is Nothing Then
                 Tipo = DirectCast(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
-                L6n01E0vtQK = Me.NewName.Text <> CType(Tipo("FactoryName"), String)
+                NameChanged = Me.NewName.Text <> CType(Tipo("FactoryName"), String)
                 ' This is True for a trimmed name such as "tab[3]". CorreggiSizeArray reads this
                 ' flag.
                 globale.IsArray = NewName.Text.Trim.EndsWith("]")
@@ -313,16 +313,16 @@ Partial Public Class FrmELFSymbolsCheck
         ' The tab names are the keys passed to TabPages.Add at load. A symbol is written only when
         ' the list on the selected tab holds exactly one row; otherwise nothing changes.
         If ListsTabControl.SelectedTab.Name = "Strutturata" Then
-            If Me.Vvy01Ped2lH.ListaElfa.Rows.Count = 1 Then
-                globale.ELFVarSignChar = CByte(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                globale.ELFVarAddress = CStr(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("Address").Value)
+            If Me.ListaStrutturatainVB6.ListaElfa.Rows.Count = 1 Then
+                globale.ELFVarSignChar = CByte(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(ListaStrutturatainVB6.ListaElfa.Rows(0).Cells("Address").Value)
             Else
                 Exit Sub
             End If
         Else
-            If Me.KXK01XJAARA.ListaElfa.Rows.Count = 1 Then
-                globale.ELFVarSignChar = CByte(KXK01XJAARA.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                globale.ELFVarAddress = CStr(KXK01XJAARA.ListaElfa.Rows(0).Cells("Address").Value)
+            If Me.ListaComplessainVB6.ListaElfa.Rows.Count = 1 Then
+                globale.ELFVarSignChar = CByte(ListaComplessainVB6.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(ListaComplessainVB6.ListaElfa.Rows(0).Cells("Address").Value)
                 ' Riporta l'array portion al valore minimo, da qui in avanti va resettato in NewNameTextChanged
                 globale.UseMaxSize = False
                 SizeLab.Text = Trim$(Str(globale.ELFVarSize))
