@@ -174,7 +174,7 @@ Partial Public Class ArrayContainerControl
         ' Type has no guard, so a DBNull here throws.
         Dim intCurrArrayType As Integer = CInt(CType(MyNavigator.BindingSource.Current, DataRowView).Row("Type"))
 
-        Dim intArrayTheoreticalSize As Integer = P0h00ReNm52(intMyNOfRowSteps, intMyNOfRowBreakPoints, intMyNOfColStep, intCurrArrayNByte, intCurrArrayNByteSingleValue, bEquiSpaced, intCurrArrayType)
+        Dim intArrayTheoreticalSize As Integer = TheoreticalArraySize(intMyNOfRowSteps, intMyNOfRowBreakPoints, intMyNOfColStep, intCurrArrayNByte, intCurrArrayNByteSingleValue, bEquiSpaced, intCurrArrayType)
         ' Str puts a leading space before non-negative numbers: Str(48) gives " 48", and Trim
         ' leaves "48".
         ArrayBar.ChangeItem(11,, Trim(Str(intArrayTheoreticalSize)),,,,,)

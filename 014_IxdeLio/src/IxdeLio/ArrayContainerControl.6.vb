@@ -7,7 +7,7 @@ Namespace IxdeLio
 Partial Class ArrayContainerControl
     Inherits System.Windows.Forms.UserControl
 
-    Private IcoOh8KrV8K As ImageList
+    Private StatusIcons As ImageList
 
     Public TypeNameList As New List(Of String)
     Public TypeIDList As New List(Of Integer)
@@ -24,11 +24,11 @@ Partial Class ArrayContainerControl
 
         ' The order of Add sets the index: 0 ExclamationMark, 1 Wrong, 2 Good. Reordering changes
         ' which icon an index shows.
-        IcoOh8KrV8K = New ImageList()
-        IcoOh8KrV8K.Images.Clear()
-        IcoOh8KrV8K.Images.Add(My.Resources.ExclamationMark)        '0
-        IcoOh8KrV8K.Images.Add(My.Resources.Wrong)                  '1
-        IcoOh8KrV8K.Images.Add(My.Resources.Good)                   '2
+        StatusIcons = New ImageList()
+        StatusIcons.Images.Clear()
+        StatusIcons.Images.Add(My.Resources.ExclamationMark)        '0
+        StatusIcons.Images.Add(My.Resources.Wrong)                  '1
+        StatusIcons.Images.Add(My.Resources.Good)                   '2
 
         InizializzaDgv(Me)                                            'Inizializza il datagrid delle variabili e imposta i default per le colonne
 

@@ -41,7 +41,7 @@ Partial Public Class ArrayContainerControl
     ''' equispaced or of a type that keeps none (the shared axes' 60, 61 and the 62–75 kinds), each value
     ''' nByteSingleValue bytes.
     ''' </summary>
-    Private Function P0h00ReNm52(ByVal passiRiga As Integer, ByVal righe As Integer, ByVal passoColonna As Integer, ByVal nByte As Integer, ByVal nByteSingleValue As Integer, ByVal equiSpaced As Boolean, ByVal tipo As Integer) As Integer
+    Private Function TheoreticalArraySize(ByVal passiRiga As Integer, ByVal righe As Integer, ByVal passoColonna As Integer, ByVal nByte As Integer, ByVal nByteSingleValue As Integer, ByVal equiSpaced As Boolean, ByVal tipo As Integer) As Integer
         Dim valori As Integer = passiRiga * Math.Max(righe, 1)
         If Not equiSpaced AndAlso Array.IndexOf(New Integer() {60, 61, 62, 63, 64, 65, 67, 68, 72, 73, 74, 75}, tipo) < 0 Then valori += passiRiga + righe
         Return valori * nByteSingleValue
