@@ -31,13 +31,13 @@ Module AppSettings
     End Enum
 
     ''' <summary>Set once the export window's name checks are built: their grids' edits are checked only then.</summary>
-    Public unk4eMyFUe As Boolean
+    Public NameChecksReady As Boolean
     ''' <summary>The name checks look only at the objects marked for the export (Exportable; Open for an HTML page of the open ones only).</summary>
-    Public uMv4qxd9Q9 As Boolean
+    Public CheckMarkedOnly As Boolean
     ''' <summary>The HTML page shows only the objects marked Open.</summary>
-    Public Neh4KnMkfI As Boolean
+    Public HtmlOpenOnly As Boolean
     ''' <summary>The export window shows the calibrations' validation beside the channels'.</summary>
-    Public ejT4go5Vb7 As Boolean
+    Public ShowCalibrationsValidation As Boolean
 
 End Module
 

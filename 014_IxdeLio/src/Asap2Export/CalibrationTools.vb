@@ -3,13 +3,13 @@ Namespace DeviceApi
 Module CalibrationTools
 
     ''' <summary>A names grid of the export window takes the editor's grid rows (tall enough for their text) and its table's name.</summary>
-    Public Sub vQ8rdZlkln(ByVal tableName As String, ByVal grid As DataGridView)
+    Public Sub PrepareNamesGrid(ByVal tableName As String, ByVal grid As DataGridView)
         grid.Name = tableName
         grid.RowTemplate.Height = IxdeLio.AltezzaRigaDgv
     End Sub
 
     ''' <summary>Only the scalings that a table left in the set names (its *_ScalingID columns) stay.</summary>
-    Public Sub GKUgWx7exT(ByVal device As DataSet)
+    Public Sub KeepUsedScalings(ByVal device As DataSet)
         If Not device.Tables.Contains("CalibrationScalings") Then Exit Sub
         Dim used As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each table As DataTable In device.Tables
@@ -27,7 +27,7 @@ Module CalibrationTools
     End Sub
 
     ''' <summary>True when an object of the set belongs to group groupId (its GroupID, one group a row by then).</summary>
-    Public Function y9WgX6WCZI(ByVal device As DataSet, ByVal groupId As String) As Boolean
+    Public Function GroupIsUsed(ByVal device As DataSet, ByVal groupId As String) As Boolean
         For Each table As DataTable In device.Tables
             If table.TableName = "Groups" OrElse Not table.Columns.Contains("GroupID") Then Continue For
             For Each row As DataRow In table.Select()

@@ -66,7 +66,7 @@ Public Class CheckNameFormat
         SymbolNames.DataSource = New DataView(Tabella, filter, "", DataViewRowState.CurrentRows)
     End Sub
 
-    ''' <summary>Checks every checked name of the rows shown (only those marked for the export while AppSettings.uMv4qxd9Q9).</summary>
+    ''' <summary>Checks every checked name of the rows shown (only those marked for the export while AppSettings.CheckMarkedOnly).</summary>
     Public Sub GridErrorChecker()
         errors.Clear()
         Dim flagColumn As String = ""
@@ -78,7 +78,7 @@ Public Class CheckNameFormat
             If legal.CheckType = Checktypeenum.none OrElse Not Tabella.Columns.Contains(legal.Name) Then Continue For
             Dim seen As New Dictionary(Of String, DataRowView)(StringComparer.OrdinalIgnoreCase)
             For Each row As DataRowView In View
-                If AppSettings.uMv4qxd9Q9 AndAlso flagColumn <> "" AndAlso Not (TypeOf row(flagColumn) Is Boolean AndAlso CBool(row(flagColumn))) Then Continue For
+                If AppSettings.CheckMarkedOnly AndAlso flagColumn <> "" AndAlso Not (TypeOf row(flagColumn) Is Boolean AndAlso CBool(row(flagColumn))) Then Continue For
                 If master <> "" AndAlso master <> legal.Name AndAlso Convert.ToString(row(master)) <> "" Then Continue For
                 Dim name As String = Convert.ToString(row(legal.Name))
                 If name = "" Then
@@ -133,7 +133,7 @@ Public Class CheckNameFormat
     End Sub
 
     Private Sub CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
-        If InFaseDiCaricamento OrElse Not AppSettings.unk4eMyFUe Then Exit Sub
+        If InFaseDiCaricamento OrElse Not AppSettings.NameChecksReady Then Exit Sub
         GridErrorChecker()
         ShowCheckResult()
         RaiseEvent NotificainUILaSituazioneDelleValidazioni()

@@ -63,7 +63,7 @@ Partial Friend Class ExportForm
 
         ' This flag is False while the form is being built and set True at the end of load.
         ' RebuildCheckers and tab changes set it False around their work.
-        AppSettings.unk4eMyFUe = False
+        AppSettings.NameChecksReady = False
     End Sub
 
     '' risposta alla modifica della selezione della lingua --------------------------------------------
@@ -347,9 +347,9 @@ Partial Friend Class ExportForm
                 Me.A2_optionsLayout.Dock = DockStyle.Fill
                 Me.A2_optionsLayout.Visible = True
 
-                ' uMv4qxd9Q9 is always True in A2L mode. In HTML mode it mirrors Neh4KnMkfI, the
+                ' CheckMarkedOnly is always True in A2L mode. In HTML mode it mirrors HtmlOpenOnly, the
                 ' same rule as in HtmlOpenOnlyChanged.
-                AppSettings.uMv4qxd9Q9 = True
+                AppSettings.CheckMarkedOnly = True
 
             Case AppSettings.ExportMode.Exporthtml
                 Me.Icon = My.Resources.htmlico
@@ -365,9 +365,9 @@ Partial Friend Class ExportForm
                 Me.A2_optionsLayout.Visible = False
                 Me.html_optionsLayout.Dock = DockStyle.Fill
                 Me.html_optionsLayout.Visible = True
-                Me.CHECK_HTML_OPEN_ONLY.Checked = AppSettings.Neh4KnMkfI
+                Me.CHECK_HTML_OPEN_ONLY.Checked = AppSettings.HtmlOpenOnly
 
-                AppSettings.uMv4qxd9Q9 = AppSettings.Neh4KnMkfI
+                AppSettings.CheckMarkedOnly = AppSettings.HtmlOpenOnly
 
         End Select
         ' Filling the combos and setting the check boxes raise their change handlers. While
@@ -462,13 +462,13 @@ Partial Friend Class ExportForm
         validationPassed = frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfIsFullyValidated Or (Not frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfOriented)
         ' The second row is the first row's height times 0 or 1. With 24 the group is 24 + 24 + 20
         ' = 68 high, or 24 + 0 + 20 = 44 with the row hidden.
-        ValidationLayout.RowStyles(1).Height = ValidationLayout.RowStyles(0).Height * MathModule.BoolToInt01(AppSettings.ejT4go5Vb7)
+        ValidationLayout.RowStyles(1).Height = ValidationLayout.RowStyles(0).Height * MathModule.BoolToInt01(AppSettings.ShowCalibrationsValidation)
         validationGB.Height = CInt(ValidationLayout.RowStyles(0).Height + ValidationLayout.RowStyles(1).Height + 20)
 
         '' verifica Format dei data-grid
         RebuildCheckers()
 
-        AppSettings.unk4eMyFUe = True
+        AppSettings.NameChecksReady = True
         loadCompleted = True
         ' The form stays disabled until StartupTimer sees at least 1000 ms elapsed with the form
         ' visible.
@@ -646,9 +646,9 @@ Partial Friend Class ExportForm
     End Sub
     Private Sub TabIndexChange(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TABS_namesformat.SelectedIndexChanged
         ' The flag is False while a tab's checker is switched in, as in RebuildCheckers.
-        AppSettings.unk4eMyFUe = False
+        AppSettings.NameChecksReady = False
         TabPageChange(CType(sender, TabControl).SelectedIndex)
-        AppSettings.unk4eMyFUe = True
+        AppSettings.NameChecksReady = True
     End Sub
     Private Sub TabPageChange(ByVal X As Integer)
         Select Case X
@@ -725,7 +725,7 @@ Partial Friend Class ExportForm
             ' Only Channels is processed before descriptors are removed. The calibration tables
             ' are processed after the removal loop, on the remaining rows.
             If Cws.Tables.Contains("Channels") Then
-                uSF8xQciVR(Cws, "Channels", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "Channels", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             Dim controllo As Boolean = False
             ' AcceptChanges at the end of a pass takes the deleted CalibrationTypes row out of
@@ -761,7 +761,7 @@ Partial Friend Class ExportForm
                             For Each righe As System.Data.DataRow In Cws.Tables("CalibrationMaps").Select("CalibrationTypeID = '" & DESCRITTORE & "'")
                                 righe.Delete()
                             Next
-                            uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
+                            ApplyAsap3Names(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
                         End If
                         If Cws.Tables.Contains("CalibrationCuboids") Then
                             For Each righe2 As System.Data.DataRow In Cws.Tables("CalibrationCuboids").Select("CalibrationTypeID = '" & DESCRITTORE & "'")
@@ -786,25 +786,25 @@ Partial Friend Class ExportForm
                 Next
             Loop Until Not controllo
             If Cws.Tables.Contains("CalibrationLimits") Then
-                uSF8xQciVR(Cws, "CalibrationLimits", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationLimits", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationValues") Then
-                uSF8xQciVR(Cws, "CalibrationValues", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationValues", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationCurves") Then
-                uSF8xQciVR(Cws, "CalibrationCurves", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationCurves", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationMaps") Then
-                uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationCuboids") Then
-                uSF8xQciVR(Cws, "CalibrationCuboids", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationCuboids", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationSharedAxes") Then
-                uSF8xQciVR(Cws, "CalibrationSharedAxes", languageIndex, useAsap3DisplayId, useAsap3Name)
+                ApplyAsap3Names(Cws, "CalibrationSharedAxes", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
 
-            DeviceApi.CalibrationTools.GKUgWx7exT(Cws)
+            DeviceApi.CalibrationTools.KeepUsedScalings(Cws)
             ' Tables are walked from the last index down because RemoveAt drops the current table;
             ' going backwards keeps the indices of tables not yet visited unchanged.
             For tableIndex As Integer = Cws.Tables.Count - 1 To 0 Step -1
@@ -894,7 +894,7 @@ Partial Friend Class ExportForm
                         If Cws.Tables(tableIndex).Rows.Count > 0 Then
                             ' With this setting on, rows whose Open column is False are deleted.
                             ' Tables without an Open column keep every row.
-                            If AppSettings.Neh4KnMkfI Then
+                            If AppSettings.HtmlOpenOnly Then
                                 If Cws.Tables(tableIndex).Columns.Contains("Open") Then
                                     For Each SROW As System.Data.DataRow In Cws.Tables(tableIndex).Rows
                                         ' Reading Item on a row marked Deleted throws
@@ -1029,7 +1029,7 @@ Partial Friend Class ExportForm
             'devo eseguire un ordinamento sulla tabella gruppi per cui creo la coopia di backup....
             Dim DataTableappodupl As DataTable
             ' Groups must exist at this point. It is rebuilt from a copy, keeping only rows for
-            ' which y9WgX6WCZI returns True, in the order returned by Select on the copy.
+            ' which GroupIsUsed returns True, in the order returned by Select on the copy.
             DataTableappodupl = Cws.Tables("Groups").Copy
             DataSetUtilitiesModule.CopyTables(Cws.Tables("Groups"), DataTableappodupl, "")
             ' Rows.Clear keeps the columns, so the copied values below are written under the same
@@ -1037,7 +1037,7 @@ Partial Friend Class ExportForm
             Cws.Tables("Groups").Rows.Clear()
             For Each riga As DataRow In DataTableappodupl.Select
                 Dim appoID As String = CStr(riga("ID"))
-                If DeviceApi.CalibrationTools.y9WgX6WCZI(Cws, appoID) Then
+                If DeviceApi.CalibrationTools.GroupIsUsed(Cws, appoID) Then
                     Dim appoNewrow As DataRow = Cws.Tables("Groups").Rows.Add()
                     For Each column As DataColumn In Cws.Tables("Groups").Columns
                         appoNewrow.Item(column.ColumnName) = riga(column.ColumnName)
@@ -1091,7 +1091,7 @@ Partial Friend Class ExportForm
         End Try
         ' The value stored is the inverse of the open-only flag: "0" when it is set, "1"
         ' otherwise. It is stored whether or not the transform succeeded.
-        If AppSettings.Neh4KnMkfI Then
+        If AppSettings.HtmlOpenOnly Then
             SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "ExportAllVariables", 0.ToString, False, False)
         Else
             SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "ExportAllVariables", 1.ToString, False, False)
@@ -1132,7 +1132,7 @@ Partial Friend Class ExportForm
         ' Skipped while loading so the checkers are built once, after all options are read.
         If isLoading Then Exit Sub
         Try
-            AppSettings.unk4eMyFUe = False
+            AppSettings.NameChecksReady = False
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             ' Channels selector --------------------------------------------------------------------------------------------------------------------------------------
@@ -1201,7 +1201,7 @@ Partial Friend Class ExportForm
             ' descriptor and the ELFVarType condition.
             channelsChecker.CaricaDati("")
             'nelle funzioni di filtro della tabella
-            DeviceApi.CalibrationTools.vQ8rdZlkln("Channels", channelsChecker.SymbolNames)
+            DeviceApi.CalibrationTools.PrepareNamesGrid("Channels", channelsChecker.SymbolNames)
             NF_Page1.Controls.Clear()
             NF_Page1.Controls.Add(channelsChecker)
             CheckFormat(channelsChecker)
@@ -1279,7 +1279,7 @@ Partial Friend Class ExportForm
 
                 valuesChecker.CaricaDati(valuesfilter & "(ELFVarType <> 3)")
                 'nelle funzioni di filtro della tabella
-                DeviceApi.CalibrationTools.vQ8rdZlkln("Values", valuesChecker.SymbolNames)
+                DeviceApi.CalibrationTools.PrepareNamesGrid("Values", valuesChecker.SymbolNames)
                 NF_Page2.Controls.Clear()
                 NF_Page2.Controls.Add(valuesChecker)
                 CheckFormat(valuesChecker)
@@ -1345,7 +1345,7 @@ Partial Friend Class ExportForm
 
                 sharedAxesChecker.CaricaDati(valuesfilter & "(ELFVarType <> 3)")
                 'nelle funzioni di filtro della tabella
-                DeviceApi.CalibrationTools.vQ8rdZlkln("SharedAxes", sharedAxesChecker.SymbolNames)
+                DeviceApi.CalibrationTools.PrepareNamesGrid("SharedAxes", sharedAxesChecker.SymbolNames)
                 NF_Page6.Controls.Clear()
                 NF_Page6.Controls.Add(sharedAxesChecker)
                 CheckFormat(sharedAxesChecker)
@@ -1416,7 +1416,7 @@ Partial Friend Class ExportForm
 
                 curvesChecker.CaricaDati(valuesfilter & "(ELFVarType <> 3)")
                 'nelle funzioni di filtro della tabella
-                DeviceApi.CalibrationTools.vQ8rdZlkln("Curves", curvesChecker.SymbolNames)
+                DeviceApi.CalibrationTools.PrepareNamesGrid("Curves", curvesChecker.SymbolNames)
                 NF_Page3.Controls.Clear()
                 NF_Page3.Controls.Add(curvesChecker)
                 CheckFormat(curvesChecker)
@@ -1483,7 +1483,7 @@ Partial Friend Class ExportForm
 
                 mapsChecker.CaricaDati(valuesfilter & "(ELFVarType <> 3)")
                 'nelle funzioni di filtro della tabella
-                DeviceApi.CalibrationTools.vQ8rdZlkln("Maps", mapsChecker.SymbolNames)
+                DeviceApi.CalibrationTools.PrepareNamesGrid("Maps", mapsChecker.SymbolNames)
                 NF_Page4.Controls.Clear()
                 NF_Page4.Controls.Add(mapsChecker)
                 CheckFormat(mapsChecker)
@@ -1550,7 +1550,7 @@ Partial Friend Class ExportForm
 
                 cuboidsChecker.CaricaDati(valuesfilter & "(ELFVarType <> 3)")
                 'nelle funzioni di filtro della tabella
-                DeviceApi.CalibrationTools.vQ8rdZlkln("Cuboids", cuboidsChecker.SymbolNames)
+                DeviceApi.CalibrationTools.PrepareNamesGrid("Cuboids", cuboidsChecker.SymbolNames)
                 NF_Page5.Controls.Clear()
                 NF_Page5.Controls.Add(cuboidsChecker)
                 CheckFormat(cuboidsChecker)
@@ -1566,7 +1566,7 @@ Partial Friend Class ExportForm
             RefreshValidationStatus()
             TABS_namesformat.Visible = True
             System.Windows.Forms.Cursor.Current = Cursors.Default
-            AppSettings.unk4eMyFUe = True
+            AppSettings.NameChecksReady = True
         Catch ex As Exception
 
         End Try
@@ -1611,12 +1611,12 @@ Partial Friend Class ExportForm
     Private Sub HtmlOpenOnlyChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHECK_HTML_OPEN_ONLY.CheckedChanged
         ' It follows the same mode rule as load. The rebuild refreshes the grids for the new
         ' setting.
-        AppSettings.Neh4KnMkfI = CHECK_HTML_OPEN_ONLY.Checked
+        AppSettings.HtmlOpenOnly = CHECK_HTML_OPEN_ONLY.Checked
         Select Case activeMode
             Case AppSettings.ExportMode.Exporthtml
-                AppSettings.uMv4qxd9Q9 = AppSettings.Neh4KnMkfI
+                AppSettings.CheckMarkedOnly = AppSettings.HtmlOpenOnly
             Case AppSettings.ExportMode.Export
-                AppSettings.uMv4qxd9Q9 = True
+                AppSettings.CheckMarkedOnly = True
         End Select
         RebuildCheckers()
     End Sub
