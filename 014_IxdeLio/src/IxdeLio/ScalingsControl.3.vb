@@ -109,7 +109,7 @@ Partial Public Class ScalingsControl
         End If
     End Sub
 
-    Private Sub coc0JXsZlgQ(
+    Private Sub ScalingRelatedObjectsList_KeyDown(
 sender As Object, e As KeyEventArgs
 ) Handles ScalingRelatedObjectsList.KeyDown
 
@@ -121,7 +121,7 @@ sender As Object, e As KeyEventArgs
         End If
 
     End Sub
-    Private Sub LBI0JyLwC4J(sender As Object, e As EventArgs) Handles Scalings_Navigator_EliminaInutilizzati.Click
+    Private Sub Scalings_Navigator_EliminaInutilizzati_Click(sender As Object, e As EventArgs) Handles Scalings_Navigator_EliminaInutilizzati.Click
         ' The main window is disabled and the wait cursor is shown for the whole removal, then
         ' both are restored.
         frmDeviceEditor.Enabled = False
@@ -251,7 +251,7 @@ sender As Object, e As KeyEventArgs
     End Sub
 
 
-    Private Sub ynL0J761rFT(sender As Object, e As EventArgs) Handles Button_Edit_Scaling.Click
+    Private Sub Button_Edit_Scaling_Click(sender As Object, e As EventArgs) Handles Button_Edit_Scaling.Click
         Dim X As New FrmScalingEdit
         If GetScalingsControl().ScalingsNavigator.BindingSource.List.Count = 0 Then
             Exit Sub
