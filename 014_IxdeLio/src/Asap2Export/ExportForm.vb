@@ -3,7 +3,6 @@ Imports CalneZa
 Imports IxdeLio
 Imports IxdeLio.CheckNameFormat
 Imports Startup.StartupModule
-Imports ilgpsmdMmV1gCx2nyF
 
 Namespace Asap2Export
 Partial Friend Class ExportForm

@@ -1,14 +1,4 @@
-Imports IxdeLio.tk6XkLSLlZ5iMaJtUqa.l1ZO6aiVggEJ9rwboRb
-Imports IxdeLio.wRIFTp0IwkHmr7fZVdm5
-Imports IxdeLio.WDWbAlu6VM9OxzjqabG
-Imports GallaNor.XyELO831acw9bKUvJx5q6
-Imports GallaNor.fzrAfL0ouGRr3Rd3N
-Imports GallaNor.s7OxmV3oKgbV2KRX8WcM
-Imports GallaNor.pjyLh9ArbADy8EbPB5K
 Imports CalneZa.StringModule
-Imports IxdeLio.ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D
-Imports IxdeLio.q1gJyK00PWjgb7o8FjR0
-Imports IxdeLio.TZ6R1l0qAmihYoLpwww2
 
 Namespace IxdeLio
 

@@ -7,13 +7,6 @@ Imports CalneZa.StringModule
 Imports CalneZa.TimeModule
 Imports CalneZa.BriraLix
 Imports DorroLio.ZenbeDor
-Imports TZ6R1l0qAmihYoLpwww2
-Imports wRIFTp0IwkHmr7fZVdm5
-Imports q1gJyK00PWjgb7o8FjR0
-Imports ih5asD0mM7B70KxbL2Fj
-Imports WdJodB0oPVxdb6cuq1QA
-Imports SmQ6bD0OcP8bPXSyK44W
-Imports dBvjLF0q4XkIe2doe28D
 
 
 Namespace fCLw40Oveky4EmgcmsmN

@@ -1,11 +1,4 @@
 Imports CalneZa
-Imports TZ6R1l0qAmihYoLpwww2
-Imports wRIFTp0IwkHmr7fZVdm5
-Imports dBvjLF0q4XkIe2doe28D
-Imports q1gJyK00PWjgb7o8FjR0
-Imports WdJodB0oPVxdb6cuq1QA
-Imports SmQ6bD0OcP8bPXSyK44W
-Imports ih5asD0mM7B70KxbL2Fj
 Namespace fCLw40Oveky4EmgcmsmN
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form

@@ -10,14 +10,6 @@ Imports RemoteDeviceManagementStartStop
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
 Imports IxdeLio
-Imports wRIFTp0IwkHmr7fZVdm5
-Imports q1gJyK00PWjgb7o8FjR0
-Imports ih5asD0mM7B70KxbL2Fj
-Imports TZ6R1l0qAmihYoLpwww2
-Imports WdJodB0oPVxdb6cuq1QA
-Imports SmQ6bD0OcP8bPXSyK44W
-Imports dBvjLF0q4XkIe2doe28D
-Imports L5jVJBOMJeeYU6glxS1D
 
 Namespace fCLw40Oveky4EmgcmsmN
 Partial Friend Class frmDeviceEditor
