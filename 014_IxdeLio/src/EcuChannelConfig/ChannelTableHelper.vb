@@ -17,42 +17,42 @@ Module ChannelTableHelper
         DeviceControl.DeviceCommands.StartCommunication()
         Try
 
-        ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).StaticTableStartAddress.Initialize()
+        ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).StaticTableStartAddress.Initialize()
 
         CurAddress = New CalneZa.AddressS
-        CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.wAbCqZHbIx, ProjectSession.AppDataContainer.sR2LgCdHgi, False)
+        CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.OnLineMode, ProjectSession.AppDataContainer.DeviceName, False)
         If Not CurAddress.IsOK() Then
-            abyiUSQMbqu39lb9tj.IdGenerator.tL68pbkutR(MessageCaptions.ExportMessages.mfGLOlB3o5, MessageCaptions.ExportMessages.p1lLpD5nbr, Constants.ExportOptions.lB34hilJn2, MsgBoxStyle.OkOnly, 999, New String() {ProjectSession.AppDataContainer.sR2LgCdHgi})
+            abyiUSQMbqu39lb9tj.IdGenerator.tL68pbkutR(MessageCaptions.ExportMessages.mfGLOlB3o5, MessageCaptions.ExportMessages.p1lLpD5nbr, Constants.ExportOptions.lB34hilJn2, MsgBoxStyle.OkOnly, 999, New String() {ProjectSession.AppDataContainer.DeviceName})
         Else
             HasLoggerColumn = ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("LoggerNBytes")
             CanaleDeviSegnato = False
             For i = 0 To ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows.Count - 1
                 Dim CurRow As DataRow = ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows(i)
-                StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.sR2LgCdHgi)
+                StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.DeviceName)
                 StandardAddressObj.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTableAddress
                 ' The row position i is used as the static table index. Row order in Channels must
                 ' therefore match the unit's static table, or each row receives the sizes of
                 ' another entry.
                 StandardAddressObj.VarAddressAndSize.VarSource.StaticTableIndex = i
-                ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.wAbCqZHbIx, StandardAddressObj)
+                ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.OnLineMode, StandardAddressObj)
 
-                If StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).IsOK() Then
-                    If Not CInt(CurRow("NByte")) = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx) Then
+                If StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).IsOK() Then
+                    If Not CInt(CurRow("NByte")) = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode) Then
                         'Exageration for planning a future possible protocol change.
                         CanaleDeviSegnato = True
-                        CurRow("NByte") = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+                        CurRow("NByte") = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
                     End If
                     ' A designed size of 1, 2, 4 or 8 bytes is one scalar, so it becomes the
                     ' single value size. Any other size is read as a byte array of single bytes.
                     ' Example: size 4 gives 4, size 6 gives 1.
-                    Select Case StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+                    Select Case StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
                         Case 1, 2, 4, 8
                             Dim GotNBsv As Integer
 
                             ' The whole Type value is compared here, not only its conversion byte.
                             ' Only a Type of exactly 1024 has NByteSingleValue forced to 1.
                             If Not CInt(CurRow("Type")) = 1024 Then
-                                GotNBsv = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+                                GotNBsv = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
                             Else
                                 GotNBsv = 1
                             End If
@@ -79,7 +79,7 @@ Module ChannelTableHelper
                 ' This runs for every row, even when the address could not be resolved. Its
                 ' Changed argument is not passed. A Min/Max correction alone therefore does not
                 ' set CanaleDeviSegnato and does not lead to the AcceptChanges below.
-                UpdateChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented, CurRow, ProjectSession.AppDataContainer.ISDLBDARvQ)
+                UpdateChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).ElfOriented, CurRow, ProjectSession.AppDataContainer.ISDLBDARvQ)
             Next
 
             If CanaleDeviSegnato Then
@@ -109,17 +109,17 @@ Module ChannelTableHelper
 
         DeviceControl.DeviceCommands.StartCommunication()
 
-        ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).StaticTableStartAddress.Initialize()
+        ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).StaticTableStartAddress.Initialize()
 
         CurAddress = New CalneZa.AddressS
-        CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.wAbCqZHbIx, ProjectSession.AppDataContainer.sR2LgCdHgi, False)
+        CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.OnLineMode, ProjectSession.AppDataContainer.DeviceName, False)
         If CurAddress.IsOK() Then
-            StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.sR2LgCdHgi)
+            StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.DeviceName)
             StandardAddressObj.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTableAddress
             StandardAddressObj.VarAddressAndSize.VarSource.StaticTableIndex = ChannelTableIndex
-            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.wAbCqZHbIx, StandardAddressObj)
-            If StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).IsOK() Then
-                GotSize = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.OnLineMode, StandardAddressObj)
+            If StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).IsOK() Then
+                GotSize = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
             End If
 
         End If
@@ -146,7 +146,7 @@ Module ChannelTableHelper
 
         DeviceControl.DeviceCommands.StartCommunication()
 
-        StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.sR2LgCdHgi)
+        StandardAddressObj.DbMisBasePuro_set(ProjectSession.AppDataContainer.DeviceName)
         ' Float takes precedence when both options are checked. The values 3, 2 and 1 are the ELF
         ' variable types used elsewhere in this module.
         If ApplicationHost.CalibrationSession.rduQClBtri().float.Checked Then
@@ -167,70 +167,70 @@ Module ChannelTableHelper
         End If
         StandardAddressObj.VarAddressAndSize.VarSource.StaticTableIndex = CInt(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiStIndex.Text)
 
-        If ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented Then
+        If ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).ElfOriented Then
             ' In ELF-oriented projects the address comes from the form. An empty address clears
             ' the source so the value shows as "#". Otherwise the hex text is parsed, and Val
             ' turns non-numeric size text into 0.
             If Trim(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiAddress.Text) = "" Then
                 StandardAddressObj.VarAddressAndSize.VarSource.initialize()
             Else
-                StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).SetAddress(CalneZa.StringModule.ValEsa(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiAddress.Text))
-                StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx) = CInt(Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByte.Text))
-                StandardAddressObj.VarAddressAndSize.VarSource.CustomSize(ApplicationHost.CalibrationSession.wAbCqZHbIx) = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+                StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).SetAddress(CalneZa.StringModule.ValEsa(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiAddress.Text))
+                StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode) = CInt(Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByte.Text))
+                StandardAddressObj.VarAddressAndSize.VarSource.CustomSize(ApplicationHost.CalibrationSession.OnLineMode) = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
             End If
 
             CurAddress = New CalneZa.AddressS
-            CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.wAbCqZHbIx, ProjectSession.AppDataContainer.sR2LgCdHgi, False)
+            CurAddress = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(ApplicationHost.CalibrationSession.OnLineMode, ProjectSession.AppDataContainer.DeviceName, False)
             ' If the static table start address cannot be read, the source is cleared, so the
             ' display falls to the "#" branch below.
             If Not CurAddress.IsOK() Then
                 StandardAddressObj.VarAddressAndSize.VarSource.initialize()
             End If
         Else
-            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).StaticTableStartAddress.Initialize()
+            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).StaticTableStartAddress.Initialize()
 
-            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.wAbCqZHbIx, StandardAddressObj)
+            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(ApplicationHost.CalibrationSession.OnLineMode, StandardAddressObj)
         End If
 
         ' "#" in all three fields marks an address that could not be resolved. In that case
         ' nothing is read from the unit.
-        If Not StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).IsOK() Then
+        If Not StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).IsOK() Then
             ApplicationHost.CalibrationSession.rduQClBtri().Indirizzo.Text = "#"
             ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = "#"
             ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByteECU.Text = "#"
         Else
-            ApplicationHost.CalibrationSession.rduQClBtri().Indirizzo.Text = "0x" & CalneZa.StringModule.FixedSizeHex(StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).ReadOnlyAddressValue())
-            ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByteECU.Text = CStr(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx))
+            ApplicationHost.CalibrationSession.rduQClBtri().Indirizzo.Text = "0x" & CalneZa.StringModule.FixedSizeHex(StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).ReadOnlyAddressValue())
+            ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByteECU.Text = CStr(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode))
 
             ' ReDim to -1 gives an empty array, which SCO_ReadDataCAN fills.
             ReDim BytesSentFromECU(-1)
 
-            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_ReadDataCAN(ApplicationHost.CalibrationSession.wAbCqZHbIx, ProjectSession.AppDataContainer.sR2LgCdHgi, StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.wAbCqZHbIx).ReadOnlyAddressValue(), StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), BytesSentFromECU_LastIndex, ValoreSingoloFiscoECU_Num, BytesSentFromECU)
+            ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.SCO_ReadDataCAN(ApplicationHost.CalibrationSession.OnLineMode, ProjectSession.AppDataContainer.DeviceName, StandardAddressObj.VarAddressAndSize.VarSource.FullAddressProperty(ApplicationHost.CalibrationSession.OnLineMode).ReadOnlyAddressValue(), StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), BytesSentFromECU_LastIndex, ValoreSingoloFiscoECU_Num, BytesSentFromECU)
 
             ' The Tag holds the conversion type. Multiplied by 256 it matches the values in the
             ' Type column: Tag 5 gives 1280.
             Select Case CInt(ApplicationHost.CalibrationSession.rduQClBtri().SelConvType.SelectedNode.Tag) * 256
                 Case 1280
-                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).LSBMSB, BytesSentFromECU)
+                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).LSBMSB, BytesSentFromECU)
                     ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = "0x" & ValoreSingoloStringa
                 Case 512
-                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), False, BytesSentFromECU)
+                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), False, BytesSentFromECU)
                     ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = "0x" & ValoreSingoloStringa
                 Case 768
-                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), False, BytesSentFromECU)
+                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), False, BytesSentFromECU)
                     ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = CalneZa.StringModule.BIN_FROM_HEX(ValoreSingoloStringa)
                 Case 1024
-                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), False, BytesSentFromECU)
-                    ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = CalneZa.StringModule.STRING_FROM_HEX(ValoreSingoloStringa, StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx))
+                    ValoreSingoloStringa = CalneZa.StringModule.FromOneBasedByteArrayToHexString(StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), False, BytesSentFromECU)
+                    ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = CalneZa.StringModule.STRING_FROM_HEX(ValoreSingoloStringa, StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode))
                 Case Else
                     If StandardAddressObj.DtbELFVarType = 3 Then
                         Dim flTempo As Double
 
-                        Select Case StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
+                        Select Case StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode)
                             ' Only 4- and 8-byte values are read as floating point. Any other size
                             ' shows the scaled value of 0.
                             Case 4, 8
-                                flTempo = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.GeneralReadFloatDataFromBuffer(BytesSentFromECU, StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).LSBMSB, ValoreSingoloNumericoIngByInput)
+                                flTempo = ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.GeneralReadFloatDataFromBuffer(BytesSentFromECU, StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).LSBMSB, ValoreSingoloNumericoIngByInput)
                             Case Else
                                 flTempo = 0
                         End Select
@@ -240,7 +240,7 @@ Module ChannelTableHelper
                     Else
                         ' The last argument is True only for Tag 1, the same signed conversion
                         ' type that UpdateChannelMinMax uses.
-                        NewIngValue = CalneZa.EvneZa.Bintoing_X(ValoreSingoloFiscoECU_Num, Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiG1.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiO1.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiG2.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiO2.Text), StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx), CInt(ApplicationHost.CalibrationSession.rduQClBtri().SelConvType.SelectedNode.Tag) * 256 = 256)
+                        NewIngValue = CalneZa.EvneZa.Bintoing_X(ValoreSingoloFiscoECU_Num, Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiG1.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiO1.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiG2.Text), Val(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiO2.Text), StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.OnLineMode), CInt(ApplicationHost.CalibrationSession.rduQClBtri().SelConvType.SelectedNode.Tag) * 256 = 256)
                         ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = CalneZa.StringModule.VB6_Formatxx(NewIngValue, ApplicationHost.CalibrationSession.rduQClBtri().CanDatiFormato.Text)
                     End If
             End Select
@@ -696,7 +696,7 @@ Module ChannelTableHelper
             NewRow("Unit") = Unit
             If Table.Columns.Contains("ASAPName") Then NewRow("ASAPName") = ASAPName
             NewRow("Open") = IsOpen
-            UpdateVirtualChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented, NewRow, NewRow.Table.DataSet)
+            UpdateVirtualChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).ElfOriented, NewRow, NewRow.Table.DataSet)
         ElseIf Table.TableName = "Channels" Then
             NextTabAdr = 0
             ' The next TabAdr is the highest TabAdr in the table plus 1, null values skipped.
@@ -744,7 +744,7 @@ Module ChannelTableHelper
             If Table.Columns.Contains("IsArray") Then NewRow("IsArray") = IsArray
             If Table.Columns.Contains("UseMaxSize") Then NewRow("UseMaxSize") = UseMaxSize
             If Table.Columns.Contains("TabAdr") Then NewRow("TabAdr") = CStr(NextTabAdr)
-            UpdateChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented, NewRow, NewRow.Table.DataSet)
+            UpdateChannelMinMax(ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.DeviceName).ElfOriented, NewRow, NewRow.Table.DataSet)
         Else
             NewRow("FactoryName") = Name
             NewRow("CalibrationTypeID") = Constants.ExportOptions.mET4qhmY9q
@@ -884,8 +884,8 @@ Module ChannelTableHelper
                     If DefaultFormat <> CStr(CurRow(Prefix & "Format")) Then
                         CurRow(Prefix & "Format") = DefaultFormat
                         Changed = True
-                        ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                        ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
+                        ChangeTracker.CalibrationSession.IsChanged = True
+                        ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
                     End If
                 End If
             End If
@@ -923,8 +923,8 @@ Module ChannelTableHelper
                 If DefaultFormat <> CStr(CurRow(Prefix & "Format")) Then
                     CurRow(Prefix & "Format") = DefaultFormat
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
                 End If
             End If
         End If
@@ -958,8 +958,8 @@ Module ChannelTableHelper
                 If DefaultFormat <> CStr(CurRow(Prefix & "Format")) Then
                     CurRow(Prefix & "Format") = DefaultFormat
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " " & Prefix & "Format"
                 End If
             End If
         End If
@@ -989,8 +989,8 @@ Module ChannelTableHelper
                             If FixedFormat <> CStr(CurRow("Format")) Then
                                 CurRow("Format") = FixedFormat
                                 Changed = True
-                                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Format"
+                                ChangeTracker.CalibrationSession.IsChanged = True
+                                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Format"
                             End If
                         ' Numeric conversion types keep a format the user entered. Only a null or
                         ' empty format, or ForceDefault, brings back the default.
@@ -1007,8 +1007,8 @@ Module ChannelTableHelper
                                 If DefaultFormat <> CStr(CurRow("Format")) Then
                                     CurRow("Format") = DefaultFormat
                                     Changed = True
-                                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Format"
+                                    ChangeTracker.CalibrationSession.IsChanged = True
+                                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Format"
                                 End If
                             End If
                     End Select
@@ -1052,8 +1052,8 @@ Module ChannelTableHelper
                 If Not CBool(CurRow("Signed")) = IsSigned Then
                     CurRow("Signed") = IsSigned
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Signed"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Signed"
                 End If
             End If
         End If
@@ -1146,14 +1146,14 @@ Module ChannelTableHelper
                 If Not CDbl(CurRow("Min")) = MinValue Then
                     CurRow("Min") = MinValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Min"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Min"
                 End If
                 If Not CDbl(CurRow("Max")) = MaxValue Then
                     CurRow("Max") = MaxValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Max"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Max"
                 End If
             Else
                 MinValue = 0
@@ -1161,14 +1161,14 @@ Module ChannelTableHelper
                 If Not CDbl(CurRow("Min")) = MinValue Then
                     CurRow("Min") = MinValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Min"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Min"
                 End If
                 If Not CDbl(CurRow("Max")) = MaxValue Then
                     CurRow("Max") = MaxValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Max"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Max"
                 End If
             End If
         End If
@@ -1179,21 +1179,21 @@ Module ChannelTableHelper
         If IsDBNull(CurRow("MinGraph")) Then
             CurRow("MinGraph") = MinValue
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
         Else
             If ElfOriented Then
                 If CDbl(CurRow("MinGraph")) < MinValue Then
                     CurRow("MinGraph") = MinValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
                 End If
                 If CDbl(CurRow("MinGraph")) > MaxValue Then
                     CurRow("MinGraph") = MaxValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
                 End If
             End If
         End If
@@ -1201,21 +1201,21 @@ Module ChannelTableHelper
         If IsDBNull(CurRow("MaxGraph")) Then
             CurRow("MaxGraph") = MaxValue
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
         Else
             If ElfOriented Then
                 If CDbl(CurRow("MaxGraph")) < MinValue Then
                     CurRow("MaxGraph") = MinValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
                 End If
                 If CDbl(CurRow("MaxGraph")) > MaxValue Then
                     CurRow("MaxGraph") = MaxValue
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
                 End If
             End If
         End If
@@ -1228,14 +1228,14 @@ Module ChannelTableHelper
             If ElfOriented Then
                 CurRow("MaxGraph") = MaxValue
                 CurRow("MinGraph") = MinValue
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
             Else
                 CurRow("MaxGraph") = CurRow("MinGraph")
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
             End If
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
+            ChangeTracker.CalibrationSession.IsChanged = True
         End If
 
         ' Only in ELF-oriented projects, a collapsed graph range is widened back to Min..Max. When
@@ -1244,11 +1244,11 @@ Module ChannelTableHelper
         If ElfOriented Then
             If CDbl(CurRow("MaxGraph")) = CDbl(CurRow("MinGraph")) And Not MinValue = MaxValue Then
                 CurRow("MaxGraph") = MaxValue
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MaxGraph"
                 CurRow("MinGraph") = MinValue
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  MinGraph"
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
+                ChangeTracker.CalibrationSession.IsChanged = True
             End If
         End If
     End Sub
@@ -1280,8 +1280,8 @@ Module ChannelTableHelper
                 MaxTabAdr += 1
                 ChannelRow("TabAdr") = MaxTabAdr
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & "Channels TabAdr null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & "Channels TabAdr null"
             End If
             ValidateChannelRow(ElfOriented, ChannelRow, Changed)
         Next
@@ -1311,8 +1311,8 @@ Module ChannelTableHelper
 
     ''' <summary>
     ''' Normalises one Channels row. It fills nulls with defaults, repairs Type, derives byte
-    ''' counts, applies the default format and recomputes the range. Each correction sets G0EZNNtIdO
-    ''' and appends a line to CqiZvuPk31. The one schema change, CorrectionType, uses GLwZkGoD5K and
+    ''' counts, applies the default format and recomputes the range. Each correction sets IsChanged
+    ''' and appends a line to ChangeLog. The one schema change, CorrectionType, uses GLwZkGoD5K and
     ''' dFRZmBkCaH as UpgradeChannelsSchema does.
     ''' </summary>
     Public Sub ValidateChannelRow(ByVal ElfOriented As Boolean, ByRef CurRow As DataRow, ByRef Changed As Boolean)
@@ -1322,26 +1322,26 @@ Module ChannelTableHelper
         If IsDBNull(CurRow("NByteSingleValue")) Then
             CurRow("NByteSingleValue") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue null"
         End If
         If IsDBNull(CurRow("Type")) Then
             CurRow("Type") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Type null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Type null"
         End If
         If IsDBNull(CurRow("NByte")) Then
             CurRow("NByte") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByte null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " NByte null"
         End If
         If IsDBNull(CurRow("LoggerNBytes")) Then
             CurRow("LoggerNBytes") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " LoggerNBytes null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " LoggerNBytes null"
         End If
 
         Dim TypeValue As Integer = CInt(CurRow("Type"))
@@ -1357,8 +1357,8 @@ Module ChannelTableHelper
             TypeValue = TypeValue Or ConvType * 256
             CurRow("Type") = TypeValue
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Type"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  Type"
         End If
 
         Dim NoAddress As Boolean
@@ -1385,8 +1385,8 @@ Module ChannelTableHelper
                 End If
                 CurRow("NByteSingleValue") = NewNBSV
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue"
             Else
                 NByteCount = CInt(CurRow("NByte"))
                 NewNBSV = CInt(CurRow("NByteSingleValue"))
@@ -1403,8 +1403,8 @@ Module ChannelTableHelper
                 If Not CInt(CurRow("NByteSingleValue")) = NewNBSV Then
                     CurRow("NByteSingleValue") = NewNBSV
                     Changed = True
-                    ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                    ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue"
+                    ChangeTracker.CalibrationSession.IsChanged = True
+                    ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & "  NByteSingleValue"
                 End If
             End If
         End If
@@ -1423,8 +1423,8 @@ Module ChannelTableHelper
             If IsDBNull(CurRow("CorrectionType")) Then
                 CurRow("CorrectionType") = 0
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " CorrectionType null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " CorrectionType null"
             End If
         End If
 
@@ -1435,28 +1435,28 @@ Module ChannelTableHelper
             If IsDBNull(CurRow("DescL" & Trim(Str(Lang)))) Then
                 CurRow("DescL" & Trim(Str(Lang))) = "--"
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " DescL" & Trim(Str(Lang)) & " null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " DescL" & Trim(Str(Lang)) & " null"
             End If
             If IsDBNull(CurRow("VarNameL" & Trim(Str(Lang)))) Then
                 CurRow("VarNameL" & Trim(Str(Lang))) = "--"
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " VarNameL" & Trim(Str(Lang)) & " null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " VarNameL" & Trim(Str(Lang)) & " null"
             End If
         Next
 
         If IsDBNull(CurRow("FactoryName")) Then
             CurRow("FactoryName") = "--"
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " FactoryName null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " FactoryName null"
         End If
         If IsDBNull(CurRow("Default")) Then
             CurRow("Default") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Default null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Default null"
         End If
 
         ApplyChannelDefaultFormat(ElfOriented, CurRow, Changed, False)
@@ -1464,8 +1464,8 @@ Module ChannelTableHelper
         If IsDBNull(CurRow("Unit")) Then
             CurRow("Unit") = ""
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Unit null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Unit null"
         End If
 
         NoAddress = False
@@ -1478,34 +1478,34 @@ Module ChannelTableHelper
             If CalneZa.StringModule.Int32NonNull(CurRow, "NByteSingleValue") <> 0 Then
                 CurRow("NByteSingleValue") = 0
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByteSingleValue reset"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " NByteSingleValue reset"
             End If
             If CalneZa.StringModule.Int32NonNull(CurRow, "NByte") <> 0 Then
                 CurRow("NByte") = 0
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByte reset"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " NByte reset"
             End If
         End If
 
         If IsDBNull(CurRow("Address")) Then
             CurRow("Address") = ""
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Address null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Address null"
         End If
         If IsDBNull(CurRow("LoggerMaxPer")) Then
             CurRow("LoggerMaxPer") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " LoggerMaxPer null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " LoggerMaxPer null"
         End If
         If IsDBNull(CurRow("Logger")) Then
             CurRow("Logger") = False
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Logger null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Logger null"
         End If
 
         ' This call comes after the NByte and NByteSingleValue null fixes, because
@@ -1516,8 +1516,8 @@ Module ChannelTableHelper
             If IsDBNull(CurRow("ASAPName")) Then
                 CurRow("ASAPName") = ""
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " ASAPName null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " ASAPName null"
             End If
         End If
 
@@ -1531,8 +1531,8 @@ Module ChannelTableHelper
                     If UsesMaxSize Then
                         CurRow("UseMaxSize") = False
                         Changed = True
-                        ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                        ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " UseMaxSize must be false for decimal channels"
+                        ChangeTracker.CalibrationSession.IsChanged = True
+                        ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " UseMaxSize must be false for decimal channels"
                     End If
                 End If
         End Select
@@ -1547,28 +1547,28 @@ Module ChannelTableHelper
             If IsDBNull(CurRow("DescL" & Trim(Str(Lang)))) Then
                 CurRow("DescL" & Trim(Str(Lang))) = "--"
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " DescL" & Trim(Str(Lang)) & " null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " DescL" & Trim(Str(Lang)) & " null"
             End If
             If IsDBNull(CurRow("VarNameL" & Trim(Str(Lang)))) Then
                 CurRow("VarNameL" & Trim(Str(Lang))) = "--"
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " VarNameL" & Trim(Str(Lang)) & " null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " VarNameL" & Trim(Str(Lang)) & " null"
             End If
         Next
 
         If IsDBNull(CurRow("ID")) Then
             CurRow("ID") = Guid.NewGuid().ToString()
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " ID null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " ID null"
         End If
         If IsDBNull(CurRow("Formula")) Then
             CurRow("Formula") = ""
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Formula null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Formula null"
         End If
 
         ApplyVirtualChannelFormat(ElfOriented, CurRow, Changed, False)
@@ -1576,8 +1576,8 @@ Module ChannelTableHelper
         If IsDBNull(CurRow("Unit")) Then
             CurRow("Unit") = ""
             Changed = True
-            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " Unit null"
+            ChangeTracker.CalibrationSession.IsChanged = True
+            ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " Unit null"
         End If
 
         UpdateVirtualChannelMinMax(ElfOriented, CurRow, ProjectSession.AppDataContainer.ISDLBDARvQ, Changed)
@@ -1586,8 +1586,8 @@ Module ChannelTableHelper
             If IsDBNull(CurRow("ASAPName")) Then
                 CurRow("ASAPName") = ""
                 Changed = True
-                ChangeTracker.CalibrationSession.G0EZNNtIdO = True
-                ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " ASAPName null"
+                ChangeTracker.CalibrationSession.IsChanged = True
+                ChangeTracker.CalibrationSession.ChangeLog &= vbCrLf & CurRow.Table.TableName & " ASAPName null"
             End If
         End If
     End Sub
