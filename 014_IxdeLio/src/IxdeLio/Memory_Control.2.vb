@@ -260,9 +260,7 @@ Partial Public Class Memory_Control
 
                 MaxDownloadBuffer.Text = MemoryMapDataRow("MaxDownloadBuffer")
 
-                'task 122
                 Comparison.Checked = CBool(MemoryMapDataRow("Comparison"))
-                'task 122
 
                 OutputMode.Text = MemoryMapDataRow("OutputMode")
 
