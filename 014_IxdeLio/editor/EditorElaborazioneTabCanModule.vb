@@ -7,7 +7,7 @@ Module EditorElaborazioneTabCanModule
 
     ''' <summary>The window's title with the device's name and ELF.</summary>
     Public Sub DrawTabHead()
-        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
+        DeviceEditor.frmDeviceEditor.SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
     End Sub
 
     Public Sub DrawVirtualCheckListView()

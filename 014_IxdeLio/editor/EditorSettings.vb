@@ -54,7 +54,7 @@ Module EditorControl
 
     ''' <summary>After a bit-rate change the device's save state follows it (the generation is the device's next save).</summary>
     Public Sub UpdateGenerationStartStop()
-        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.MakeSaveButtonsAvailable(False)
+        DeviceEditor.frmDeviceEditor.MakeSaveButtonsAvailable(False)
     End Sub
 
     Public Sub setConnected(ByVal value As Boolean)

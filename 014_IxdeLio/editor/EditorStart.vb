@@ -54,7 +54,7 @@ Module EditorStart
             DeviceDataSet = device.DeviceDataSet
             DeviceFileName = device.DeviceFileName
             Application.EnableVisualStyles()
-            Application.Run(fCLw40Oveky4EmgcmsmN.frmDeviceEditor)
+            Application.Run(DeviceEditor.frmDeviceEditor)
         End Using
         Return EditorExitCode
     End Function

@@ -6,7 +6,7 @@ Imports CalneZa.EvneZa
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule.TypedPrivateEncodings
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

@@ -19,7 +19,7 @@ Imports MapKernel
 Imports CommentTables
 Imports FSPManagement
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits Form
 

@@ -12,7 +12,7 @@ Imports DevComponents.DotNetBar.SuperGrid
 Imports ECTCheckSumProvider
 Imports lib_a2lgen_DN
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

@@ -20,7 +20,7 @@ Imports DorroLio
 Imports GallaNor.LUTModule
 Imports GallaNor.MapModule
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

@@ -9,7 +9,7 @@ Imports CalneZa.BriraLix
 Imports DorroLio.ZenbeDor
 
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

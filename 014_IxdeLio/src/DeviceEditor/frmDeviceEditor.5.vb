@@ -1,5 +1,5 @@
 Imports CalneZa
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

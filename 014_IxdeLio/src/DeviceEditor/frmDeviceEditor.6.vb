@@ -11,7 +11,7 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
 Imports IxdeLio
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

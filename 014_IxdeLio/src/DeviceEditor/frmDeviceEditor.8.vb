@@ -3,7 +3,7 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
 Imports ECTSCLibrary2.Data
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
     Partial Friend Class frmDeviceEditor
         Inherits System.Windows.Forms.Form
 

@@ -1,7 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' The device's communication settings as the suite reads them (DeviceMapClass, through
 ''' DeviceProperties.Get_Properties_ByDeviceName on the device's data set, kept under DeviceKey), and its

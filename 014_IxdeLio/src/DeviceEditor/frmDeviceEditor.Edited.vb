@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' The Save and Validate buttons, offered while the device has changes to save: the data set's own
 ''' or those CommonModule's changed flag holds (fixes made while loading, edits the panels report).

@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' The steps of the window's load (Form1_Load) and of its ELF-oriented rebuild that nothing else holds.
 ''' The window's designer has the general page, the CAN-id list and the panels' pages; the panels fill

@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' Save: the device's data set written back into its file (device extern_shared_IndiceDevice of the
 ''' list) through the device list, after which the editor ends with ReloadList so the list reads it

@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' Collapsed translations: the device's texts are kept in two languages (columns …L0 and …L1 of its
 ''' tables, e.g. VarNameL0 / VarNameL1, DescL0 / DescL1); with translations collapsed the texts of one

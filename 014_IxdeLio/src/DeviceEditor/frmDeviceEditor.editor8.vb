@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
 
     ''' <summary>The calibration values panel drawn again after its objects changed.</summary>

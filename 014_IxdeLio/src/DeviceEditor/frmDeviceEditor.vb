@@ -8,7 +8,7 @@ Imports DevComponents.DotNetBar
 Imports lib_a2lgen_DN.ModuloA2l
 
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

@@ -28,7 +28,7 @@ Partial Module ArrayGlobals
 
     Public ReadOnly Property CalibrationsItem As TabPage
         Get
-            Return fCLw40Oveky4EmgcmsmN.frmDeviceEditor.TabPageCalibrations
+            Return DeviceEditor.frmDeviceEditor.TabPageCalibrations
         End Get
     End Property
 

@@ -1,4 +1,4 @@
-Imports fCLw40Oveky4EmgcmsmN.frmDeviceEditor
+Imports DeviceEditor.frmDeviceEditor
 Imports DorroLio.TemplateDatabase
 Imports GallaNor.Utilities
 Imports IxdeLio.WaitForms

@@ -16,7 +16,7 @@ Partial Module CommonModule
     ''' <summary>Marks the device as changed (or saved, False).</summary>
     Public Sub SetChangedflag(ByVal modificato As Boolean)
         DeviceChanged = modificato
-        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.MakeSaveButtonsAvailable(False)
+        DeviceEditor.frmDeviceEditor.MakeSaveButtonsAvailable(False)
     End Sub
 
     Public Function HasPendingModifications() As Boolean
@@ -86,7 +86,7 @@ Partial Module CommonModule
     ''' <summary>The panels show the expert fields while the window's expert mode is on.</summary>
     Public ReadOnly Property ModalitaAvanzata As Boolean
         Get
-            Return fCLw40Oveky4EmgcmsmN.frmDeviceEditor.ExpertModeActive
+            Return DeviceEditor.frmDeviceEditor.ExpertModeActive
         End Get
     End Property
 

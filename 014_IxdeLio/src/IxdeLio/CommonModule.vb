@@ -6,7 +6,7 @@ Partial Module CommonModule
 
     Public ReadOnly Property OwnerWindow As IWin32Window
         Get
-            Return fCLw40Oveky4EmgcmsmN.frmDeviceEditor
+            Return DeviceEditor.frmDeviceEditor
         End Get
     End Property
 

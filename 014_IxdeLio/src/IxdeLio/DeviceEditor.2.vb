@@ -13,7 +13,7 @@ Imports CalneZa.VersionModule
 
 
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 

@@ -1,6 +1,6 @@
 Imports CalneZa.MessageModule
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
  Inherits Form
 

@@ -107,7 +107,7 @@ Partial Class VirtualChannelsControl
 End Class
 End Namespace
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
