@@ -6,7 +6,7 @@ Partial Friend Class frmDeviceEditor
     ''' Holds the extension value from the last extended-ID check in ValidateCanIDKernel and keeps it
     ''' between calls.
     ''' </summary>
-    Private KernelIdExtension As Integer
+    Private KernelEcuIdExtension As Integer
 
     ''' <summary>
     ''' Applies the kernel frame-format choice. When it differs from the stored flag, the method
@@ -283,10 +283,10 @@ Partial Friend Class frmDeviceEditor
                             ' width decides which range check applies below.
                             CanIDBaseToEcu_Kernel_IdxByteOthers = 11
                             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
-                                CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, KernelIdExtension)
+                                CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, KernelEcuIdExtension)
                                 ' An extended CAN identifier is an 11-bit base plus an 18-bit
                                 ' extension, and 262143 (0x3FFFF) is the largest 18-bit value.
-                                IsVal = KernelIdExtension <= 262143
+                                IsVal = KernelEcuIdExtension <= 262143
                                 CanIDBaseToEcu_Kernel_IdxByteOthers = 29
                             Else
                                 ' A standard ID is checked as a whole, with no extension part.

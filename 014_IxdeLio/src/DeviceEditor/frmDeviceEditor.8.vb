@@ -10,7 +10,7 @@ Namespace DeviceEditor
         ''' <summary>
         ''' This holds the third output of EstrapolaDatiDaIdEstesoSingolo between calls.
         ''' </summary>
-        Private hHYOtPalgag As Integer
+        Private KernelPcIdExtension As Integer
 
         ''' <summary>Card field contents management</summary>
         Public Sub ControlloEstremi_Kernel(Optional ByVal e As Boolean = True)
@@ -32,10 +32,10 @@ Namespace DeviceEditor
 
                             Dim j As Boolean = True
                             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
-                                Call EstrapolaDatiDaIdEstesoSingolo(z, m, hHYOtPalgag)
+                                Call EstrapolaDatiDaIdEstesoSingolo(z, m, KernelPcIdExtension)
                                 ' In extended mode, the third value returned must be at most
                                 ' 262143 (2^18 - 1). Otherwise the field is marked invalid.
-                                j = hHYOtPalgag <= 262143
+                                j = KernelPcIdExtension <= 262143
                             Else
                                 m = z
                             End If
