@@ -305,7 +305,7 @@ Module ChannelTableHelper
     ''' <summary>
     ''' Brings the Channels table up to the current layout. It adds or removes per-language columns,
     ''' adds columns introduced by later project versions, and normalises column default values.
-    ''' Schema changes set GLwZkGoD5K and append a line to dFRZmBkCaH. Everything is committed once
+    ''' Schema changes set SchemaChanged and append a line to SchemaChangeLog. Everything is committed once
     ''' at the end.
     ''' </summary>
     Public Sub UpgradeChannelsSchema()
@@ -317,7 +317,7 @@ Module ChannelTableHelper
         Dim CheckVersion As CalneZa.VersionModule.MyVersion
         Dim PrevFieldName As String
 
-        For Lang = 0 To ApplicationHost.CalibrationSession.tApC4lfHnD
+        For Lang = 0 To ApplicationHost.CalibrationSession.LastLanguageIndex
             ' Str returns a leading space for non-negative numbers, so Trim is needed: Str(2) is "
             ' 2" and the name becomes "VarNameL2".
             FieldName = "VarNameL" & Trim(Str(Lang))
@@ -334,8 +334,8 @@ Module ChannelTableHelper
                     Next
                 End If
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field " & FieldName
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field " & FieldName
             End If
 
             FieldName = "DescL" & Trim(Str(Lang))
@@ -349,13 +349,13 @@ Module ChannelTableHelper
                     Next
                 End If
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field " & FieldName
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field " & FieldName
             End If
         Next
 
-        ' Language columns above tApC4lfHnD, up to index 10, are dropped together with their text.
-        For Lang = ApplicationHost.CalibrationSession.tApC4lfHnD + 1 To 10
+        ' Language columns above LastLanguageIndex, up to index 10, are dropped together with their text.
+        For Lang = ApplicationHost.CalibrationSession.LastLanguageIndex + 1 To 10
             FieldName = "VarNameL" & Trim(Str(Lang))
             If ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains(FieldName) Then
                 Found = False
@@ -368,8 +368,8 @@ Module ChannelTableHelper
                 If Found Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.RemoveAt(ColIndex - 1)
                     UpgradeDone = True
-                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels remove field " & FieldName
+                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels remove field " & FieldName
                 End If
             End If
 
@@ -385,8 +385,8 @@ Module ChannelTableHelper
                 If Found Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.RemoveAt(ColIndex - 1)
                     UpgradeDone = True
-                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels remove field " & FieldName
+                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels remove field " & FieldName
                 End If
             End If
         Next
@@ -397,22 +397,22 @@ Module ChannelTableHelper
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Oscilloscope") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Oscilloscope", 1, False))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Oscilloscope"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Oscilloscope"
             Else
                 If IsDBNull(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue) OrElse CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue) Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue = False
                     UpgradeDone = True
-                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels field default value Oscilloscope"
+                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels field default value Oscilloscope"
                 End If
             End If
         Else
             If ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Oscilloscope") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Remove("Oscilloscope")
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels remove field Oscilloscope"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels remove field Oscilloscope"
             End If
         End If
 
@@ -424,63 +424,63 @@ Module ChannelTableHelper
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Exportable") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Exportable", 1, True))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Exportable"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Exportable"
             Else
                 If IsDBNull(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue) OrElse Not CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue) Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue = True
                     UpgradeDone = True
-                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels field default value Exportable"
+                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels field default value Exportable"
                 End If
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("LoggerMaxPer") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("LoggerMaxPer", 7, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field LoggerMaxPer"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field LoggerMaxPer"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("LoggerNBytes") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("LoggerNBytes", 3, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field LoggerNBytes"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field LoggerNBytes"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Logger") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Logger", 1, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Logger"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Logger"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Signed") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Signed", 1, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Signed"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Signed"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("NByteSingleValue") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("NByteSingleValue", 3, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field NByteSingleValue"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field NByteSingleValue"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Channel_ScalingID") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Channel_ScalingID", 10, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Channel_ScalingID"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Channel_ScalingID"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Min") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Min", 7, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Min"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Min"
             End If
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Max") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Max", 7, Nothing))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Max"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Max"
             End If
 
             ' This loop runs after the columns above were added, so they are normalised too.
@@ -495,69 +495,69 @@ Module ChannelTableHelper
                                 If IsDBNull(CurColumn.DefaultValue) Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 ElseIf CStr(CurColumn.DefaultValue) <> "" Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 End If
                             Case "Format"
                                 If IsDBNull(CurColumn.DefaultValue) Then
                                     CurColumn.DefaultValue = "0.###"
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 ElseIf CStr(CurColumn.DefaultValue) <> "0.###" Then
                                     CurColumn.DefaultValue = "0.###"
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 End If
                             Case "Unit"
                                 If IsDBNull(CurColumn.DefaultValue) Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 ElseIf CStr(CurColumn.DefaultValue) <> "" Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 End If
                             Case Else
                                 If IsDBNull(CurColumn.DefaultValue) Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 ElseIf CStr(CurColumn.DefaultValue) <> "" Then
                                     CurColumn.DefaultValue = ""
                                     UpgradeDone = True
-                                    ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                                    ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                                    ChangeTracker.CalibrationSession.SchemaChanged = True
+                                    ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                                 End If
                         End Select
                     Case "System.Boolean"
                         If IsDBNull(CurColumn.DefaultValue) Then
                             CurColumn.DefaultValue = False
                             UpgradeDone = True
-                            ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                            ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                            ChangeTracker.CalibrationSession.SchemaChanged = True
+                            ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                         End If
                     Case Else
                         If IsDBNull(CurColumn.DefaultValue) Then
                             CurColumn.DefaultValue = 0
                             UpgradeDone = True
-                            ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                            ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                            ChangeTracker.CalibrationSession.SchemaChanged = True
+                            ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                         ElseIf Not CDbl(CurColumn.DefaultValue) = 0 Then
                             CurColumn.DefaultValue = 0
                             UpgradeDone = True
-                            ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                            ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
+                            ChangeTracker.CalibrationSession.SchemaChanged = True
+                            ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels changed default value for field " & CurColumn.ColumnName
                         End If
                 End Select
             Next
@@ -571,8 +571,8 @@ Module ChannelTableHelper
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("IsArray") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("IsArray", 1, True))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field IsArray"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field IsArray"
                 ' IsArray is backfilled from the name: "Gain[3]" gives True. FactoryName must be
                 ' non-null, because CStr of DBNull throws.
                 For Each CurRow As DataRow In ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows
@@ -585,8 +585,8 @@ Module ChannelTableHelper
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("UseMaxSize") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("UseMaxSize", 1, True))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field UseMaxSize"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field UseMaxSize"
                 For Each CurRow As DataRow In ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows
                     If CBool(CurRow("IsArray")) Then
                         Select Case ((CInt(CurRow("Type")) \ 256) And 255) * 256
@@ -610,8 +610,8 @@ Module ChannelTableHelper
             If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("Open") Then
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Open", 1, False))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Open"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field Open"
             End If
         End If
 
@@ -625,8 +625,8 @@ Module ChannelTableHelper
                 ' value ApplyDefaultFormats treats as "no ELF type".
                 ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("ELFVarType", 2, CType(0, CalneZa.CommonModuleAC.ELFVarTypeS)))
                 UpgradeDone = True
-                ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-                ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field ELFVarType"
+                ChangeTracker.CalibrationSession.SchemaChanged = True
+                ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field ELFVarType"
             End If
         End If
 
@@ -1312,8 +1312,8 @@ Module ChannelTableHelper
     ''' <summary>
     ''' Normalises one Channels row. It fills nulls with defaults, repairs Type, derives byte
     ''' counts, applies the default format and recomputes the range. Each correction sets IsChanged
-    ''' and appends a line to ChangeLog. The one schema change, CorrectionType, uses GLwZkGoD5K and
-    ''' dFRZmBkCaH as UpgradeChannelsSchema does.
+    ''' and appends a line to ChangeLog. The one schema change, CorrectionType, uses SchemaChanged and
+    ''' SchemaChangeLog as UpgradeChannelsSchema does.
     ''' </summary>
     Public Sub ValidateChannelRow(ByVal ElfOriented As Boolean, ByRef CurRow As DataRow, ByRef Changed As Boolean)
         ' These null fixes come first because the CInt calls below throw on DBNull. A
@@ -1417,8 +1417,8 @@ Module ChannelTableHelper
             ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("CorrectionType", 4, Nothing))
             CurRow("CorrectionType") = 0
             Changed = True
-            ChangeTracker.CalibrationSession.GLwZkGoD5K = True
-            ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field CorrectionType"
+            ChangeTracker.CalibrationSession.SchemaChanged = True
+            ChangeTracker.CalibrationSession.SchemaChangeLog &= vbCrLf & "Channels add field CorrectionType"
         Else
             If IsDBNull(CurRow("CorrectionType")) Then
                 CurRow("CorrectionType") = 0
@@ -1428,10 +1428,10 @@ Module ChannelTableHelper
             End If
         End If
 
-        ' This needs DescL0..DescLn and VarNameL0..VarNameLn for n = tApC4lfHnD, the columns that
+        ' This needs DescL0..DescLn and VarNameL0..VarNameLn for n = LastLanguageIndex, the columns that
         ' UpgradeChannelsSchema creates. The DataRow indexer throws ArgumentException for a
         ' missing column.
-        For Lang As Integer = 0 To ApplicationHost.CalibrationSession.tApC4lfHnD
+        For Lang As Integer = 0 To ApplicationHost.CalibrationSession.LastLanguageIndex
             If IsDBNull(CurRow("DescL" & Trim(Str(Lang)))) Then
                 CurRow("DescL" & Trim(Str(Lang))) = "--"
                 Changed = True
@@ -1543,7 +1543,7 @@ Module ChannelTableHelper
     ''' a new GUID, so IDs stay unique without a lookup.
     ''' </summary>
     Public Sub ValidateVirtualChannelRow(ByVal ElfOriented As Boolean, ByRef CurRow As DataRow, ByRef Changed As Boolean)
-        For Lang As Integer = 0 To ApplicationHost.CalibrationSession.tApC4lfHnD
+        For Lang As Integer = 0 To ApplicationHost.CalibrationSession.LastLanguageIndex
             If IsDBNull(CurRow("DescL" & Trim(Str(Lang)))) Then
                 CurRow("DescL" & Trim(Str(Lang))) = "--"
                 Changed = True
