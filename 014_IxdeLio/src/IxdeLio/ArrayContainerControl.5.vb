@@ -1,14 +1,4 @@
-Imports IxdeLio.tk6XkLSLlZ5iMaJtUqa.l1ZO6aiVggEJ9rwboRb
-Imports IxdeLio.wRIFTp0IwkHmr7fZVdm5
-Imports IxdeLio.WDWbAlu6VM9OxzjqabG
-Imports GallaNor.XyELO831acw9bKUvJx5q6
-Imports GallaNor.fzrAfL0ouGRr3Rd3N
-Imports GallaNor.s7OxmV3oKgbV2KRX8WcM
-Imports GallaNor.pjyLh9ArbADy8EbPB5K
 Imports CalneZa.StringModule
-Imports IxdeLio.ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D
-Imports IxdeLio.q1gJyK00PWjgb7o8FjR0
-Imports IxdeLio.TZ6R1l0qAmihYoLpwww2
 
 Namespace IxdeLio
 
@@ -174,7 +164,7 @@ Partial Public Class ArrayContainerControl
         ' Type has no guard, so a DBNull here throws.
         Dim intCurrArrayType As Integer = CInt(CType(MyNavigator.BindingSource.Current, DataRowView).Row("Type"))
 
-        Dim intArrayTheoreticalSize As Integer = P0h00ReNm52(intMyNOfRowSteps, intMyNOfRowBreakPoints, intMyNOfColStep, intCurrArrayNByte, intCurrArrayNByteSingleValue, bEquiSpaced, intCurrArrayType)
+        Dim intArrayTheoreticalSize As Integer = TheoreticalArraySize(intMyNOfRowSteps, intMyNOfRowBreakPoints, intMyNOfColStep, intCurrArrayNByte, intCurrArrayNByteSingleValue, bEquiSpaced, intCurrArrayType)
         ' Str puts a leading space before non-negative numbers: Str(48) gives " 48", and Trim
         ' leaves "48".
         ArrayBar.ChangeItem(11,, Trim(Str(intArrayTheoreticalSize)),,,,,)

@@ -16,7 +16,7 @@ Partial Module CommonModule
     ''' <summary>Marks the device as changed (or saved, False).</summary>
     Public Sub SetChangedflag(ByVal modificato As Boolean)
         DeviceChanged = modificato
-        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.MakeSaveButtonsAvailable(False)
+        DeviceEditor.frmDeviceEditor.MakeSaveButtonsAvailable(False)
     End Sub
 
     Public Function HasPendingModifications() As Boolean
@@ -86,7 +86,7 @@ Partial Module CommonModule
     ''' <summary>The panels show the expert fields while the window's expert mode is on.</summary>
     Public ReadOnly Property ModalitaAvanzata As Boolean
         Get
-            Return fCLw40Oveky4EmgcmsmN.frmDeviceEditor.ExpertModeActive
+            Return DeviceEditor.frmDeviceEditor.ExpertModeActive
         End Get
     End Property
 
@@ -197,7 +197,7 @@ Partial Module CommonModule
     ''' <summary>Records of another device added to table nomeTabella: the ELF variables picked from the editor's ELF (FrmELFSymbolsCheck, its changes panel on).</summary>
     Public Sub ScegliVariabiliElf(ByVal nomeTabella As String, ByVal proprietario As IWin32Window)
         FrmELFSymbolsCheck.CurrentTable = DeviceDataSet.Tables(nomeTabella)
-        DbWorkingData.i1QITa0qpm6hgLV7AUhX.xtR0qdVVQHK = True
+        DbWorkingData.ElfSymbolsCheckState.ModIsActive = True
         Using elenco As New FrmELFSymbolsCheck
             elenco.ShowDialog(proprietario)
         End Using

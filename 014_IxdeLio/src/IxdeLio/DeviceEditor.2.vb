@@ -13,7 +13,7 @@ Imports CalneZa.VersionModule
 
 
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
@@ -115,8 +115,8 @@ Partial Friend Class frmDeviceEditor
                     UpdateTranslationGroup()
                     SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
                     LoadCanSettings(ac)
-                    KblOwPXr4Zo()
-                    RyHOwXPXFoq()
+                    ApplyAppLine()
+                    ApplyKernelLine()
                     AddressRangeCheck()
                     RefreshValidation()
                     RefreshTabs()
@@ -187,8 +187,8 @@ Partial Friend Class frmDeviceEditor
 
             SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
             LoadCanSettings(ag)
-            KblOwPXr4Zo()
-            RyHOwXPXFoq()
+            ApplyAppLine()
+            ApplyKernelLine()
             AddressRangeCheck()
             RefreshValidation()
             RefreshTabs()

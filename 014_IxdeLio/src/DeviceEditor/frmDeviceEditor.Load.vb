@@ -1,4 +1,4 @@
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 ''' <summary>
 ''' The steps of the window's load (Form1_Load) and of its ELF-oriented rebuild that nothing else holds.
 ''' The window's designer has the general page, the CAN-id list and the panels' pages; the panels fill
@@ -34,7 +34,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub Carica_Dati_finali()
         GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
         For Each pannello As IxdeLio.ArrayContainerControl In {GetCalibrationSharedAxesControl(), GetCalibrationCurvesControl(), GetCalibrationMapsControl(), GetCalibrationCuboidsControl()}
-            u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
+            FormHelpers.BindArrayPanel(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
             pannello.Visible = True
         Next
         GestionePaginaDatalogger()

@@ -1,12 +1,5 @@
 Imports CalneZa
-Imports TZ6R1l0qAmihYoLpwww2
-Imports wRIFTp0IwkHmr7fZVdm5
-Imports dBvjLF0q4XkIe2doe28D
-Imports q1gJyK00PWjgb7o8FjR0
-Imports WdJodB0oPVxdb6cuq1QA
-Imports SmQ6bD0OcP8bPXSyK44W
-Imports ih5asD0mM7B70KxbL2Fj
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
@@ -14,7 +7,7 @@ Partial Friend Class frmDeviceEditor
     ''' The extended prefix of the application's ECU id, which ValidateCanIDApp now keeps in App_CAN_Id_Base_Old
     ''' (Formattazione compares it with the PC id's).
     ''' </summary>
-    Private OwOOtgxiH42 As Integer
+    Private AppEcuIdExtension As Integer
 
 #Region "Protocol Type handlers"
     Private Sub ProtocolTypeBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.TextChanged

@@ -10,16 +10,8 @@ Imports RemoteDeviceManagementStartStop
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
 Imports IxdeLio
-Imports wRIFTp0IwkHmr7fZVdm5
-Imports q1gJyK00PWjgb7o8FjR0
-Imports ih5asD0mM7B70KxbL2Fj
-Imports TZ6R1l0qAmihYoLpwww2
-Imports WdJodB0oPVxdb6cuq1QA
-Imports SmQ6bD0OcP8bPXSyK44W
-Imports dBvjLF0q4XkIe2doe28D
-Imports L5jVJBOMJeeYU6glxS1D
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
 Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
@@ -50,23 +42,23 @@ Partial Friend Class frmDeviceEditor
             Dim MyOnlyCheckSumMessage As Boolean = True
 
             ' The options above are passed as fixed values for reloading the newly named file.
-            u7m9xa00ThIPqItsxYvl.kXi00o4NgEx(NewFileName, CheckSumEnabled, ElfEcuComp, SelectedEcuComp, SelectedInsideFiles, MyOnlyCheckSumMessage)
+            FormHelpers.ReloadElf(NewFileName, CheckSumEnabled, ElfEcuComp, SelectedEcuComp, SelectedInsideFiles, MyOnlyCheckSumMessage)
         End If
 
-        u7m9xa00ThIPqItsxYvl.AvY06hwi2l8()
-        u7m9xa00ThIPqItsxYvl.Bif069229tI()
-        u7m9xa00ThIPqItsxYvl.Qtk06K1eMpV()
-        u7m9xa00ThIPqItsxYvl.zfB06N7DLIe()
-        u7m9xa00ThIPqItsxYvl.IIJ06Sw22DP()
+        FormHelpers.RefreshKernelForm()
+        FormHelpers.ShowElfData()
+        FormHelpers.RefreshCanIds()
+        FormHelpers.RefreshDescriptors()
+        FormHelpers.RefreshChannels()
 
 
         ' After the special functions, each calibration table is passed again together with its
         ' matching list.
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCurvesControl(), DeviceDataSet.Tables("CalibrationCurves"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationMapsControl(), DeviceDataSet.Tables("CalibrationMaps"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCuboidsControl(), DeviceDataSet.Tables("CalibrationCuboids"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationSharedAxesControl(), DeviceDataSet.Tables("CalibrationSharedAxes"))
-        u7m9xa00ThIPqItsxYvl.qEA0QXFTqKd()
+        FormHelpers.BindArrayPanel(GetCalibrationCurvesControl(), DeviceDataSet.Tables("CalibrationCurves"))
+        FormHelpers.BindArrayPanel(GetCalibrationMapsControl(), DeviceDataSet.Tables("CalibrationMaps"))
+        FormHelpers.BindArrayPanel(GetCalibrationCuboidsControl(), DeviceDataSet.Tables("CalibrationCuboids"))
+        FormHelpers.BindArrayPanel(GetCalibrationSharedAxesControl(), DeviceDataSet.Tables("CalibrationSharedAxes"))
+        FormHelpers.RefreshPages()
     End Sub
 
     Private Sub KernelCombo_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles KernelCombo.SelectedIndexChanged
@@ -167,7 +159,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub LineApp_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.SelectedIndexChanged
-        KblOwPXr4Zo()
+        ApplyAppLine()
         AggiornaColoreDebugUtilityLine()
         ' The ID_EFI layout is shown only when the application line is index 0, which is CAN.
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
@@ -177,25 +169,25 @@ Partial Friend Class frmDeviceEditor
     ''' Text changes repeat the same updates as a selection change.
     ''' </summary>
     Private Sub LineApp_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.TextChanged
-        KblOwPXr4Zo()
+        ApplyAppLine()
         AggiornaColoreDebugUtilityLine()
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
 
     Private Sub LineKer_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.SelectedIndexChanged
-        RyHOwXPXFoq()
+        ApplyKernelLine()
         AggiornaColoreDebugUtilityLine()
     End Sub
 
     Private Sub LineKer_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.TextChanged
-        RyHOwXPXFoq()
+        ApplyKernelLine()
         AggiornaColoreDebugUtilityLine()
     End Sub
 
     ''' <summary>
     ''' This does nothing when the flag is false or no line is selected.
     ''' </summary>
-    Public Sub KblOwPXr4Zo()
+    Public Sub ApplyAppLine()
         If Not StartupModule.ApplicationReady Then Exit Sub
         If LineApp.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
@@ -269,14 +261,14 @@ Partial Friend Class frmDeviceEditor
         ValidateCanIDApp(True)
         TextChanged_App(True)
         Formattazione()
-        InvOwB6Nh3c()
+        RefreshBitRateLists()
 
     End Sub
     ''' <summary>
     ''' This does the same as the application line handler, but writes the kernel line to
     ''' Line_Kernel.
     ''' </summary>
-    Public Sub RyHOwXPXFoq()
+    Public Sub ApplyKernelLine()
         If Not StartupModule.ApplicationReady Then Exit Sub
         If LineKer.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
@@ -339,14 +331,14 @@ Partial Friend Class frmDeviceEditor
                 MakeSaveButtonsAvailable(False)
             End If
         End If
-        k4BOwRbchvv(True)
+        ValidateCanIDKernel(True)
         ControlloEstremi_Kernel(True)
         Formattazione()
-        btrOwbAmfCo()
-        InvOwB6Nh3c()
+        UpdateKernelCombo()
+        RefreshBitRateLists()
 
     End Sub
-    Public Sub cGAOwyf7nVF()
+    Public Sub ApplyAppFrameFormat()
 
         If Not StartupModule.ApplicationReady Then Exit Sub
         Dim ExtendedID As Boolean = False

@@ -3,14 +3,14 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
 Imports ECTSCLibrary2.Data
 
-Namespace fCLw40Oveky4EmgcmsmN
+Namespace DeviceEditor
     Partial Friend Class frmDeviceEditor
         Inherits System.Windows.Forms.Form
 
         ''' <summary>
         ''' This holds the third output of EstrapolaDatiDaIdEstesoSingolo between calls.
         ''' </summary>
-        Private hHYOtPalgag As Integer
+        Private KernelPcIdExtension As Integer
 
         ''' <summary>Card field contents management</summary>
         Public Sub ControlloEstremi_Kernel(Optional ByVal e As Boolean = True)
@@ -32,10 +32,10 @@ Namespace fCLw40Oveky4EmgcmsmN
 
                             Dim j As Boolean = True
                             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
-                                Call EstrapolaDatiDaIdEstesoSingolo(z, m, hHYOtPalgag)
+                                Call EstrapolaDatiDaIdEstesoSingolo(z, m, KernelPcIdExtension)
                                 ' In extended mode, the third value returned must be at most
                                 ' 262143 (2^18 - 1). Otherwise the field is marked invalid.
-                                j = hHYOtPalgag <= 262143
+                                j = KernelPcIdExtension <= 262143
                             Else
                                 m = z
                             End If
@@ -162,11 +162,11 @@ Namespace fCLw40Oveky4EmgcmsmN
 
 #Region "GRAFICA"
         Private Sub CANFRAMEFORMATLIST_APP_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_APP.SelectedIndexChanged
-            cGAOwyf7nVF()
+            ApplyAppFrameFormat()
         End Sub
 
         Private Sub CANFRAMEFORMATLIST_KER_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_KER.SelectedIndexChanged
-            CjpOw7kfb09()
+            ApplyKernelFrameFormat()
         End Sub
 
         Private Sub ASAP2ToolStripMenuItem_Click(ByVal e As Object, ByVal m As EventArgs) Handles ASAP2ToolStripMenuItem.Click
