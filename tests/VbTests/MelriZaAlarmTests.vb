@@ -1,5 +1,5 @@
 Imports Xunit
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: the tool bar's alarm window (frmAlarm) while the polling runs.
 Public Class MelriZaAlarmTests

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: a page's calibration-array control on a map shows the map
 ' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart; a cell changed

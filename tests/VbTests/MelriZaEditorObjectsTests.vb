@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display editor's objects: each kind added from the page's popup through the
 ' channel picker (frmDeviceChannel), the page saved and opened again with the objects' settings.

@@ -1,5 +1,5 @@
 Imports Xunit
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: the general log started and stopped from the keys (F10, F3).
 Public Class MelriZaLogKeysTests

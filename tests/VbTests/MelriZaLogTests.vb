@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' The log settings window (frmLog) that a log's start opens, answered as the user answers it.
 Friend Module MelriZaLogSettingsWindow

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: on line, the polling reads a page's channels from the ECU
 ' (the ECU stand-in's memory image) and the page's measure shows the value read.

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 Imports App.KnobControl
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports Xunit
 
 ' 027 MelriZa, the display program: its runtime jobs (the knob box, the logs).

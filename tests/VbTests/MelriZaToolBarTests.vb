@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports App.KnobControl
 Imports MainWindow
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: the main window's tool bar and keys (the communication line,
 ' the knobs F4, Ctrl+Tab between pages) and the options form, its settings read at the next start.

@@ -12,7 +12,7 @@ Imports ECTSCLibrary2
 Imports ECTColorPicker
 Imports ECT3StateControl
 Imports DevComponents.DotNetBar.Layout
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports VEAXKUri1SumupvQThgK
 Imports App.KnobControl
 Imports App.DeviceStatus

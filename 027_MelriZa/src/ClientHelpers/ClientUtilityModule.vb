@@ -1,7 +1,7 @@
 Imports System.IO
 Imports DevComponents.DotNetBar
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace ClientHelpers
     Friend Module ClientUtilityModule

@@ -2,7 +2,7 @@ Imports TalvaLor
 Imports GallaNor
 Imports CalneZa
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports AppContext
 
 Namespace VEAXKUri1SumupvQThgK

@@ -6,7 +6,7 @@ Imports System.IO
 Imports CalneZa
 Imports DorroLio
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ClientHelpers
 Imports App.DeviceStatus
 Imports MainWindow

@@ -13,7 +13,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports DeviceVersionLoader
 Imports PotentiometerCalibration
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports CalibrationMessaging
 Imports CalibrationData
 Imports ClientHelpers

@@ -10,7 +10,7 @@ Imports Nevron.Chart
 Imports Nevron.Presentation
 Imports Nevron.System
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

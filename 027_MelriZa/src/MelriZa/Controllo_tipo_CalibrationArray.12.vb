@@ -8,7 +8,7 @@ Imports System.Math
 Imports CalneZa
 Imports BelneVex
 Imports DorroLio
-Imports W7kHE9rWcbWLx9JQ3mTM.GlobalVar
+Imports MelriZaCommon.GlobalVar
 Imports App.DeviceStatus
 
 Namespace MelriZa

@@ -2,7 +2,7 @@ Imports TALVALOR
 Imports GallaNor
 Imports CalneZa
 Imports System.Threading
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

@@ -12,7 +12,7 @@ Imports ECTSCLibrary
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls
 Imports RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStop
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

@@ -44,7 +44,7 @@ Imports ECTSCLibrary2.AsseX
 Imports ECTWinFormDisplayLibrary
 Imports Nevron.Chart.WinForm
 
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports MenuChecks
 
 #End Region

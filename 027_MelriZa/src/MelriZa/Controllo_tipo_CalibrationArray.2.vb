@@ -2,7 +2,7 @@ Imports TalvaLor
 Imports GallaNor
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

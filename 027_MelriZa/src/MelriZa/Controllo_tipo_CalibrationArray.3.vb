@@ -18,7 +18,7 @@ Imports ECT3StateControl.Classes
 Imports App.DeviceStatus
 Imports DialogService
 Imports MenuChecks
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

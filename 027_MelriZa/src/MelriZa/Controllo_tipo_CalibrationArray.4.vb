@@ -5,7 +5,7 @@ Imports TalvaLor.ECTBaseInterface
 Imports GallaNor
 Imports CalneZa
 Imports TalvaLor
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports AppContext
 Imports MenuChecks
 Imports DialogService

@@ -7,7 +7,7 @@ Imports System.Drawing.Drawing2D
 Imports Nevron.Chart
 Imports Nevron.Chart.WinForm
 
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray

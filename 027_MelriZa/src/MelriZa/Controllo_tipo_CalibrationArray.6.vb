@@ -4,7 +4,7 @@ Imports DorroLio
 Imports CalneZa
 Imports GallaNor.GridModule
 Imports GallaNor.SharedModule
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports MenuChecks
 Imports ApplicationRuntime
 Imports App.DeviceStatus

@@ -9,7 +9,7 @@ Imports TalvaLor.ECTAcConstDefs
 Imports Nevron.Chart
 Imports Nevron.GraphicsCore
 Imports Nevron.System
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 

@@ -24,7 +24,7 @@ Imports Nevron.GraphicsCore
 Imports Nevron.Chart.WinForm
 Imports ECT3StateControl
 Imports ECTSCLibrary
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ColorPalette.ColorSchemes
 
 Namespace MelriZa

@@ -1,5 +1,5 @@
 Imports CalneZa.FontModule
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 ''' <summary>

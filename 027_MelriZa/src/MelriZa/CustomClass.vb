@@ -467,7 +467,7 @@ Namespace MelriZa
 
                 ' The entries are read each time the list is requested. An empty collection gives
                 ' an empty drop-down and nothing to choose.
-                For Each el As String In W7kHE9rWcbWLx9JQ3mTM.MelriZaCommonModule.RecentFiles
+                For Each el As String In MelriZaCommon.MelriZaCommonModule.RecentFiles
                     lst.Add(el)
                 Next
                 Return New StandardValuesCollection(lst)
@@ -503,7 +503,7 @@ Namespace MelriZa
 
                 ' The entries are read each time the list is requested. An empty collection gives
                 ' an empty drop-down.
-                For Each el As String In W7kHE9rWcbWLx9JQ3mTM.MelriZaCommonModule.ExcludedNames
+                For Each el As String In MelriZaCommon.MelriZaCommonModule.ExcludedNames
                     lst.Add(el)
                 Next
                 Return New StandardValuesCollection(lst)

@@ -19,7 +19,7 @@ Imports DorroLio.ClsCalibrateDBFile
 Imports MelriZa
 Imports MenuHelpers
 Imports qIvtJsrW8v5l3pMirm7C
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 
 Namespace MelriZa

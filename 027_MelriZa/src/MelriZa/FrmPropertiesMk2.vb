@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports TalvaLor
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports qIvtJsrW8v5l3pMirm7C
 Imports App.DeviceStatus
 Imports PotentiometerCalibration

@@ -6,7 +6,7 @@ Imports CalneZa.CommonModuleAC
 Imports TalvaLor
 Imports CalneZa
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports StripChartRefresh
 Imports gLW5RSrSGkRMrniuSOLR
 Imports qIvtJsrW8v5l3pMirm7C

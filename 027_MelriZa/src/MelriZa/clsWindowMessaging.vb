@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports DisplayInterop
 
 Namespace MelriZa

@@ -1,6 +1,6 @@
 Imports CalneZa
 Imports AppContext
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 ''' <summary>

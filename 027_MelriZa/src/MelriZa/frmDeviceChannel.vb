@@ -1,6 +1,6 @@
 Imports TalvaLor
 Imports System.Windows.Forms
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class frmDeviceChannel

@@ -5,7 +5,7 @@ Imports CalneZa.FormAndControlModule
 Imports CalneZa.EvneZa
 Imports CalneZa.BriraLix
 Imports DevComponents.DotNetBar
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class frmLog

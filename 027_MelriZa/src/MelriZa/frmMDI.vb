@@ -8,7 +8,7 @@ Imports DisplayWorkspace
 Imports App.DeviceStatus
 Imports DeviceVersionLoader
 Imports EngineKeyboard
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports CalibrationMessaging
 Imports CalibrationData
 Imports ApplicationState

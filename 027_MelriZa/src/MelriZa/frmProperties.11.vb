@@ -14,7 +14,7 @@ Imports DevComponents.DotNetBar.SuperGrid
 Imports GallaNor.ObjectCopier
 Imports NetComm.Driver.AxCommDrv
 Imports NetComm.Driver
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class frmProperties

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports CalneZa.ECTConst
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class frmProperties

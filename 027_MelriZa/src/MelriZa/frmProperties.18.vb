@@ -6,7 +6,7 @@ Imports DevComponents.DotNetBar.Controls
 Imports App.DeviceStatus
 Imports AppContext
 Imports qIvtJsrW8v5l3pMirm7C
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class frmProperties

@@ -14,7 +14,7 @@ Imports RemoteDeviceManagementStartStop
 Imports BRISATIXColorPicker
 Imports App.DeviceStatus
 Imports App.KnobControl
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 #End Region
 
 

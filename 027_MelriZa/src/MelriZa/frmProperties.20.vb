@@ -12,7 +12,7 @@ Imports System.Drawing
 Imports ECT
 Imports App.DeviceStatus
 Imports Calibration
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ClientHelpers
 Imports qIvtJsrW8v5l3pMirm7C
 Imports AppAccessors

@@ -5,7 +5,7 @@ Imports DorroLio
 Imports CalneZa
 Imports EvneZa = CalneZa.EvneZa
 Imports ECTSCLibrary
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 
 Namespace MelriZa

@@ -8,7 +8,7 @@ Imports ECTBaseControls
 Imports DevComponents.DotNetBar
 Imports ECTBaseWinFormsLibrary
 Imports ECTBaseDisplayClass
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports PotentiometerCalibration
 Imports VEAXKUri1SumupvQThgK

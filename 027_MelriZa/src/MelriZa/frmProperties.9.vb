@@ -10,7 +10,7 @@ Imports CalneZa.FormAndControlModule
 Imports TalvaLor.CtrlWinClass
 Imports System.Array
 Imports ECTSCLibrary
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports TalvaLor.ECTGrids
 Imports TalvaLor.ECTGrids.DBDataGridView
 Imports RemDevManager_SS

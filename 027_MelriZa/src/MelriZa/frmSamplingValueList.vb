@@ -1,5 +1,5 @@
 Imports AppContext
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 ''' <summary>

@@ -10,7 +10,7 @@ Imports CalneZa.FontModule
 Imports CalneZa.FormAndControlModule
 Imports CalneZa.EvneZa
 Imports CalneZa.CommonModuleAC
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports StripChartRefresh
 

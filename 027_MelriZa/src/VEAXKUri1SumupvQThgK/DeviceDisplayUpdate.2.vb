@@ -6,7 +6,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports PotentiometerCalibration
 Imports ApplicationRuntime
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports AppContext.AppContext
 
 Namespace VEAXKUri1SumupvQThgK

@@ -1,6 +1,6 @@
 Imports TalvaLor.MiscEnum
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.KnobControl
 Imports App.DeviceStatus
 Imports AccessControl

@@ -11,7 +11,7 @@ Imports System.IO
 Imports CalneZa.ECTConst.DeviceCoordsUtilities
 Imports TalvaLor
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports AppContext
 

@@ -13,7 +13,7 @@ Imports CalneZa.StringModule
 Imports GallaNor.ExceptionModule
 Imports GallaNor.WinClassAC.ListAC_ECT
 Imports TalvaLor.ECTDeviceClass
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController

@@ -8,7 +8,7 @@ Imports CalneZa.FormAndControlModule
 Imports CalneZa.MathModule
 Imports PotentiometerCalibration
 Imports qIvtJsrW8v5l3pMirm7C
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports CalneZa.MessageModule
 
 Namespace VEAXKUri1SumupvQThgK

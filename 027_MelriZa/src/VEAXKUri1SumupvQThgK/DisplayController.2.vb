@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports gLW5RSrSGkRMrniuSOLR
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports System.Math
 Imports TalvaLor
 Imports MelriZa

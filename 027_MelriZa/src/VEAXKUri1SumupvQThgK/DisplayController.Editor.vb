@@ -1,7 +1,7 @@
 Imports TalvaLor
 Imports App.DeviceStatus
 Imports App.KnobControl
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 ''' <summary>

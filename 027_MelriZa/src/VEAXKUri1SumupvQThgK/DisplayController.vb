@@ -2,7 +2,7 @@ Imports TalvaLor
 Imports CalneZa
 Imports MelriZa.DisplayFormStateClass
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController

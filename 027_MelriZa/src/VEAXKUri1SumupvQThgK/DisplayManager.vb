@@ -7,7 +7,7 @@ Imports AccessControl
 Imports PotentiometerCalibration
 Imports MainWindow
 Imports DialogService
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController

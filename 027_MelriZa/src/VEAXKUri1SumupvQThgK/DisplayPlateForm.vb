@@ -7,7 +7,7 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.EvneZa
 Imports CalneZa.MathModule
 Imports CalneZa.StringModule
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
     Partial Friend Class DisplayController

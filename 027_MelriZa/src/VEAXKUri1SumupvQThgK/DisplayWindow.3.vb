@@ -10,7 +10,7 @@ Imports CalibrationMessaging
 Imports ClientHelpers
 Imports gLW5RSrSGkRMrniuSOLR
 Imports iuFauErhMHZQtTOM0FKF
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController

@@ -14,7 +14,7 @@ Imports DevComponents.DotNetBar.SuperGrid
 Imports Nevron
 Imports Nevron.Presentation
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController

@@ -1,7 +1,7 @@
 Imports App.DeviceStatus
 Imports App.KnobControl
 Imports PotentiometerCalibration
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports TalvaLor
 Imports CalneZa.CommonModuleAC
 Imports MelriZa

@@ -5,7 +5,7 @@ Imports CalneZa.MathModule
 Imports CalneZa.FormAndControlModule
 Imports CalneZa.TimeModule
 Imports TalvaLor
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ApplicationState
 Imports ApplicationRuntime
 Imports App.DeviceStatus

@@ -4,7 +4,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports PotentiometerCalibration
 Imports ApplicationRuntime
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports FormHandling
 
 Namespace VEAXKUri1SumupvQThgK

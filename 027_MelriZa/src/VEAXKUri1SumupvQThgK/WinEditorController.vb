@@ -1,7 +1,7 @@
 Imports TalvaLor
 Imports CalneZa
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports App.KnobControl
 

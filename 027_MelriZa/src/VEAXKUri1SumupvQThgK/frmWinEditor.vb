@@ -4,7 +4,7 @@ Imports CalneZa
 Imports App.DeviceStatus
 Imports App.KnobControl
 Imports MenuHelpers
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports gLW5RSrSGkRMrniuSOLR
 Imports ApplicationRuntime
 Imports qIvtJsrW8v5l3pMirm7C

@@ -3,7 +3,7 @@ Imports TalvaLor
 Imports CalneZa
 Imports EvneZa = CalneZa.EvneZa
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports MainWindow
 Imports ApplicationRuntime
 Imports DialogService

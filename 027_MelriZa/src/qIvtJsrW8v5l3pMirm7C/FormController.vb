@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports TalvaLor
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace qIvtJsrW8v5l3pMirm7C
 Friend Module FormController

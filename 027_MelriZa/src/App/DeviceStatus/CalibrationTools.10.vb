@@ -1,5 +1,5 @@
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports CalneZa.CommonModuleAC
 
 Namespace App.DeviceStatus

@@ -5,7 +5,7 @@ Imports CalneZa
 Imports DevComponents.DotNetBar
 Imports System.Drawing.Imaging
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools

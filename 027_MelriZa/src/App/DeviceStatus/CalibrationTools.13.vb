@@ -1,5 +1,5 @@
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Namespace App.DeviceStatus
 Partial Friend Module CalibrationTools
     Public list_nomi_Canale As New List(Of String)

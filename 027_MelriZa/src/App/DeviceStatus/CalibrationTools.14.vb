@@ -3,7 +3,7 @@ Imports TalvaLor
 Imports CalneZa
 Imports EvneZa = CalneZa.EvneZa
 Imports DorroLio
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools

@@ -9,7 +9,7 @@ Imports System.IO
 Imports System.Xml
 Imports System.Text
 Imports ECTSCLibrary
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ClientHelpers
 Imports PotentiometerCalibration
 Imports App.KnobControl

@@ -8,7 +8,7 @@ Imports CalneZa
 Imports CalneZa.EvneZa
 Imports System.IO
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports gLW5RSrSGkRMrniuSOLR
 Imports ClientHelpers
 Imports CalneZa.MessageModule

@@ -6,7 +6,7 @@ Imports MelriZa
 Imports CalneZa
 Imports MainWindow
 Imports VEAXKUri1SumupvQThgK
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools

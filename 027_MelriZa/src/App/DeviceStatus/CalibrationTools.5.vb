@@ -6,7 +6,7 @@ Imports System.IO
 Imports RemoteDeviceManagementInterface
 Imports RemoteDeviceManagementStartStop
 Imports ECTColorPicker.ColorPicker
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports gLW5RSrSGkRMrniuSOLR
 Imports Calibration
 Imports DeviceVersionLoader

@@ -2,7 +2,7 @@ Imports CalneZa.EvneZa
 Imports CalneZa.BriraLix
 Imports CalneZa.StringModule
 Imports DorroLio
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools

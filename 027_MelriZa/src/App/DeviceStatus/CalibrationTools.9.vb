@@ -474,7 +474,7 @@ Partial Module CalibrationTools
             For row = 0 To rowCount - 1
 
                 ' Markers are stored column by column, so cellIndex = column * rowCount + row.
-                _activeHooks(cellIndex) = New W7kHE9rWcbWLx9JQ3mTM.MelriZaCommonModule.PixelMarker
+                _activeHooks(cellIndex) = New MelriZaCommon.MelriZaCommonModule.PixelMarker
                 _activeHooks(cellIndex).X = CInt(column * cellWidth)
                 _activeHooks(cellIndex).Y = CInt(row * cellHeight)
                 ' These are the shared system Pen and Brush objects, so no marker may dispose

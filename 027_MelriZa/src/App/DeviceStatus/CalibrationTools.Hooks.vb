@@ -9,6 +9,6 @@ Partial Module CalibrationTools
     End Class
     Public HookConfig As New HookBounds
     ''' <summary>The grid markers drawn on the hook overlay, one a cell, column by column.</summary>
-    Private _activeHooks() As W7kHE9rWcbWLx9JQ3mTM.MelriZaCommonModule.PixelMarker
+    Private _activeHooks() As MelriZaCommon.MelriZaCommonModule.PixelMarker
 End Module
 End Namespace

@@ -5,7 +5,7 @@ Imports CalneZa.ECTConst
 Imports CalneZa.EvneZa
 Imports TalvaLor
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools

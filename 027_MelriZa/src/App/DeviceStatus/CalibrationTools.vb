@@ -40,7 +40,7 @@ Imports RemoteDeviceManagementStartStop
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.BriraLix
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 #End Region
 

@@ -1,4 +1,4 @@
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Imports CalneZa.ECTConst
 Imports CalneZa.CommonModuleAC

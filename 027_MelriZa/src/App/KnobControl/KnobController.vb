@@ -12,7 +12,7 @@ Imports TalvaLor.ECUBaseClass
 
 Imports System.IO.Ports
 Imports TalvaLor.ECUtechnicalData
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace App.KnobControl
 Module KnobController

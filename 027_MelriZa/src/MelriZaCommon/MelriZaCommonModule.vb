@@ -5,7 +5,7 @@ Imports MelriZa
 Imports TalvaLor
 Imports qIvtJsrW8v5l3pMirm7C.FormController
 
-Namespace W7kHE9rWcbWLx9JQ3mTM
+Namespace MelriZaCommon
 Partial Friend Module MelriZaCommonModule
 
     Public ZoomFactor As Single = 1
