@@ -57,7 +57,7 @@ Public Class MelriZaCalibrationArrayTests
 
         ' A page, and the map added to it as the editor's map item adds it once M1 is picked.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.ShowWindow()
         ' The main window that holds the page, on screen as the program shows it.
         page.ContentPanel.FindForm().MdiParent.Show()

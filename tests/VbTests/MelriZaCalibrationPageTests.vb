@@ -48,7 +48,7 @@ Public Class MelriZaCalibrationPageTests
 
         ' A calibration page of the profile's folder (CAL.CWD\CAL.CDB, as the workspace and save-as keep one), as its opening leaves it.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("CAL")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         Dim state As MelriZa.DisplayFormStateClass = MelriZaCommonModule.FormStates(slot)
         state.Databasepath = Path.ChangeExtension(state.Databasepath, ".CWD")
         Directory.CreateDirectory(state.Databasepath)
@@ -118,7 +118,7 @@ Public Class MelriZaCalibrationPageTests
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         ' A page with a text, saved in the profile's folder (USER\<profile>.USR\PAGE.WIN\PAGE.WDBX).
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")

@@ -86,7 +86,7 @@ Public Class MelriZaDisplayTests
     End Sub
 
     ' An empty page as the display list's New page makes it (slot 0, USER\<profile>.USR\PAGE.WIN).
-    Private Function NewPage() As VEAXKUri1SumupvQThgK.DisplayController
+    Private Function NewPage() As DisplayEditor.DisplayController
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
         Return MelriZaCommonModule.ItemControllers(slot)
     End Function
@@ -97,7 +97,7 @@ Public Class MelriZaDisplayTests
 
     <Fact>
     Public Sub EditorAddsTextUndoesAndRedoesIt()
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
+        Dim page As DisplayEditor.DisplayController = NewPage()
         ' A right press on the page opens its popup there; the text is placed at that point, on the
         ' editor's 8-pixel grid.
         page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
@@ -113,7 +113,7 @@ Public Class MelriZaDisplayTests
 
     <Fact>
     Public Sub EditorAlignsTheSelectionOnThePickedControl()
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
+        Dim page As DisplayEditor.DisplayController = NewPage()
         For Each point As Point In {New Point(43, 21), New Point(91, 61)}
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, point.X, point.Y, 0))
             page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
@@ -131,7 +131,7 @@ Public Class MelriZaDisplayTests
     Public Sub PageWithGaugeAndMeasureIsSavedAndOpenedBack()
         WriteTemplateDevice()
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
+        Dim page As DisplayEditor.DisplayController = NewPage()
         Dim base, model, device As String
         base = "" : model = "" : device = ""
         AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown("ENGINE", base, model, device)
@@ -199,7 +199,7 @@ Public Class MelriZaMainMenuCloseTests
     Public Sub MainMenusCloseEndsTheProgramWritingItsWorkspace()
         ' A page of a text, saved in the profile's folder and open in the fixed area.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
         Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"

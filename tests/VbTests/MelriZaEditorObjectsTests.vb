@@ -54,7 +54,7 @@ Public Class MelriZaEditorObjectsTests
     End Sub
 
     ' The popup's command on a page, the picker answered as the user answers it once it shows.
-    Friend Shared Sub AddThroughPicker(ByVal page As VEAXKUri1SumupvQThgK.DisplayController, ByVal command As String, ByVal answer As Action(Of MelriZa.frmDeviceChannel))
+    Friend Shared Sub AddThroughPicker(ByVal page As DisplayEditor.DisplayController, ByVal command As String, ByVal answer As Action(Of MelriZa.frmDeviceChannel))
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim picker As MelriZa.frmDeviceChannel = Application.OpenForms.OfType(Of MelriZa.frmDeviceChannel)().FirstOrDefault()
@@ -80,7 +80,7 @@ Public Class MelriZaEditorObjectsTests
     ' A page of the popup's commands, made off line, then opened on line: its controls.
     Private Shared Function PageOnLine(ByVal ParamArray adds As String()) As List(Of TalvaLor.CtrlWinClass)
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each add As String In adds
             ' Each placed where the popup was opened, 120 px apart.
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(adds, add), 21, 0))
@@ -123,7 +123,7 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub PickerListsTheMeasuresAndItsPickLandsOnTheLed()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         Dim listed As String() = Nothing
         AddThroughPicker(page, "WINEDITOR_POPUP_LED", Sub(picker)
                                                           listed = picker.ListaCanali.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FactoryName").Value)).ToArray()
@@ -158,7 +158,7 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub PageOfPotAndMemoryValueIsSavedAndOpenedBack()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         Dim listed As String() = Nothing
         AddThroughPicker(page, "WINEDITOR_POPUP_POT", Sub(picker)
                                                           listed = picker.ListaCanali.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FactoryName").Value)).ToArray()
@@ -187,7 +187,7 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub PageWhoseDeviceIsGoneAsksForAnotherOne()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
         Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
@@ -235,7 +235,7 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub ReopenedPageShowsItsObjectsAtTheirPlacesWithTheirPolledValues()
         Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_MEASURE", "WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT", "WINEDITOR_POPUP_GAUGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(made(0).windowindex)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(made(0).windowindex)
         Poll(Function() made.All(Function(c) c.RisultatoUltimaLettura))
         ' Measure (2), LED (4), gauge (5) and pot (6) where they were placed.
         Dim shown As Control() = made.Select(Function(c) CType(page.ControlsByKey(c.MyKeyInCollection), Control)).ToArray()
@@ -285,7 +285,7 @@ Public Class MelriZaEditorObjectsTests
     Public Sub CalibrationValueAndMapArePickedFromTheDescriptorsCalibrations()
         ' A calibration page (the mode its opening sets).
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         MelriZaCommonModule.FormStates(slot).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
         Dim listed As String() = Nothing
         AddThroughPicker(page, "WINEDITOR_POPUP_CALIBRATIONVALUE", Sub(picker)
@@ -349,7 +349,7 @@ Public Class MelriZaEditorObjectsTests
     Public Sub StripChartDrawsThePolledChannelOverTime()
         Dim measure As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_MEASURE"))
         ' The popup's strip chart item on the page.
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
         page.HandlePopupCommand("WINEDITOR_POPUP_SEND_TO_CHART")
         Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZaCommonModule.FormStates(measure.windowindex).Sottomodalita_comunicazione)
         Dim line As Nevron.Chart.NLineSeries = CType(page.ChartPane.ChartControl.Charts(0).Series(0), Nevron.Chart.NLineSeries)
@@ -368,7 +368,7 @@ Public Class MelriZaEditorObjectsTests
     ' and polled; the rights of the interface key (refused by the stand-in) set as a test sets them.
     Private Shared Function RpmMeasuresOnLine(ByVal ParamArray settings As Action(Of TalvaLor.CtrlWinClass)()) As List(Of TalvaLor.CtrlWinClass)
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each setting As Action(Of TalvaLor.CtrlWinClass) In settings
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(settings, setting), 21, 0))
             AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
@@ -384,7 +384,7 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub ValueTypedInTheMeasureIsWrittenToTheEcu()
         Dim measure As TalvaLor.CtrlWinClass = Assert.Single(RpmMeasuresOnLine(Sub(c) c.CustomFormat = "0"))
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
         page.OnValueTextDoubleClick(CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValue, EventArgs.Empty)
         Dim editor As TextBox = page.EditorsByKey(measure.MyKeyInCollection).EditFreedomTextBox
         ' The editor opens over the value it edits.
@@ -414,7 +414,7 @@ Public Class MelriZaEditorObjectsTests
                                                                            End Sub)
         ' RPM, 42, is the first command's OFF value; of the second's bits 0 and 3, 0 is clear.
         For Each command As TalvaLor.CtrlWinClass In commands
-            Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(command.windowindex)
+            Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(command.windowindex)
             Dim shown As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(command.MyKeyInCollection), MelriZa.Controllo_tipo_misura)
             For Each sent As Byte In If(command.BitSequence = "", New Byte() {200, 42}, New Byte() {43, 34})
                 ' Each click on the state polled since the last one.
@@ -441,7 +441,7 @@ Public Class MelriZaEditorObjectsTests
     ' The page saved, closed and opened again, as the program started again (with what comes
     ' first): its objects.
     Friend Shared Function SavedAndOpenedAgain(ByVal slot As Integer, Optional ByVal beforeOpening As Action = Nothing) As List(Of TalvaLor.CtrlWinClass)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
         Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
         page.Modified = False

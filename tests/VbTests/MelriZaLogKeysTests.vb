@@ -17,7 +17,7 @@ Public Class MelriZaLogKeysTests
     Public Sub GeneralLogStartsAndStopsFromTheKeys()
         ' A page with a text, its log enabled from its popup.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
         page.HandlePopupCommand("WINEDITOR_POPUP_LOGENABLE")

@@ -144,7 +144,7 @@ Public Class MelriZaLogTests
             .Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
         End With
         CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", "PAGE", True, True)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.ShowWindow()
         Dim base, model, device As String
         base = "" : model = "" : device = ""

@@ -56,7 +56,7 @@ Public Class MelriZaPollingTests
             .Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
         End With
         CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", "PAGE", True, True)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.ShowWindow()
         Dim base, model, device As String
         base = "" : model = "" : device = ""
@@ -115,7 +115,7 @@ Public Class MelriZaPollingTests
         WriteEcuMemory(&H4000, Text.Encoding.ASCII.GetBytes("HELLO"))
         WriteEcuMemory(&H4100, Enumerable.Range(&H41, 32).Select(Function(b) CByte(b)).ToArray())
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
         MelriZaEditorObjectsTests.AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) MelriZaEditorObjectsTests.TickChannel(picker, "RPM"))
         For Each add As String In {"WINEDITOR_POPUP_MEMORYADDRESS", "WINEDITOR_POPUP_MEMORYDUMP"}
@@ -193,7 +193,7 @@ Public Class MelriZaPollingTests
         WriteEcuMemory(&H300C, {2, &H20, 0, 0, 1, 0})
         WriteEcuMemory(&H2002, {&H2A})
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         MelriZaEditorObjectsTests.AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) MelriZaEditorObjectsTests.TickChannel(picker, "RPM"))
         Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaEditorObjectsTests.SavedAndOpenedAgain(slot, Sub()
                                                                                                              ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))

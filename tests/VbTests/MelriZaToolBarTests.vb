@@ -186,7 +186,7 @@ Public Class MelriZaToolBarTests
     Public Sub SearchBoxSelectsTheControlWhoseTitleMatches()
         ' Two texts on a page, as the editor's popup places them; one titled RPM.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each point As Point In {New Point(43, 21), New Point(91, 61)}
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, point.X, point.Y, 0))
             page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")

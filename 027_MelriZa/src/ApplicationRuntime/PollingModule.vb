@@ -13,7 +13,7 @@ Imports ECTColorPicker
 Imports ECT3StateControl
 Imports DevComponents.DotNetBar.Layout
 Imports MelriZaCommon
-Imports VEAXKUri1SumupvQThgK
+Imports DisplayEditor
 Imports App.KnobControl
 Imports App.DeviceStatus
 Imports PotentiometerCalibration

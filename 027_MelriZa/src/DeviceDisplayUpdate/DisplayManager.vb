@@ -5,7 +5,7 @@ Imports MelriZa
 Imports MelriZaCommon
 Imports AppContext
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     ''' <summary>
     ''' Index into FormStates used for the column checks and the dataset lookups.

@@ -11,7 +11,7 @@ Imports ECTBaseDisplayClass
 Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports PotentiometerCalibration
-Imports VEAXKUri1SumupvQThgK
+Imports DisplayEditor
 Imports App.KnobControl
 Imports PropertiesEditing
 

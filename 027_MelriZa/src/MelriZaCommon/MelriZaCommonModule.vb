@@ -98,7 +98,7 @@ Partial Friend Module MelriZaCommonModule
     ''' CanShowForm and ShowForm index ItemControllers and FormStates with the same display index,
     ''' so the two arrays must stay aligned. Both are Nothing until assigned.
     ''' </summary>
-    Public ItemControllers() As VEAXKUri1SumupvQThgK.DisplayController
+    Public ItemControllers() As DisplayEditor.DisplayController
 
     Public CurrentIndex As Integer
     Public OffsetX As Integer

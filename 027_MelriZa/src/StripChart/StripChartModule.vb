@@ -61,7 +61,7 @@ Namespace StripChart
 
             Public _channelIds() As Integer
             Private _channelBounds() As ChannelBounds
-            Private _owner As VEAXKUri1SumupvQThgK.DisplayController
+            Private _owner As DisplayEditor.DisplayController
 
             Private _windowIndex As Integer
 
@@ -2216,7 +2216,7 @@ Namespace StripChart
             End Function
 
 
-            Public Sub New(ByVal owner As VEAXKUri1SumupvQThgK.DisplayController)
+            Public Sub New(ByVal owner As DisplayEditor.DisplayController)
 
                 MyBase.New()
 

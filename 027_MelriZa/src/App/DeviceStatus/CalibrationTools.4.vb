@@ -5,7 +5,7 @@ Imports TalvaLor
 Imports MelriZa
 Imports CalneZa
 Imports MainWindow
-Imports VEAXKUri1SumupvQThgK
+Imports DisplayEditor
 Imports MelriZaCommon
 
 Namespace App.DeviceStatus
@@ -147,7 +147,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_NATIVE).Top = y
                     CType(ChildForms(indice), ChildForm_NATIVE).Width = lungh
                     CType(ChildForms(indice), ChildForm_NATIVE).Height = altezz
-                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New DisplayEditor.DisplayController(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
                 Else
                     ChildForms(indice) = New ChildForm_METRO(indice)
                     CType(ChildForms(indice), ChildForm_METRO).MaximizeBox = maxBoxAttivato
@@ -166,7 +166,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_METRO).Top = y
                     CType(ChildForms(indice), ChildForm_METRO).Width = lungh
                     CType(ChildForms(indice), ChildForm_METRO).Height = altezz
-                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New DisplayEditor.DisplayController(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
                 End If
 
 
@@ -177,7 +177,7 @@ Partial Module CalibrationTools
                 ItemControllers(indice).PageKey = barradima
             Else
                 ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
-                Dim nuovaFinestra As New VEAXKUri1SumupvQThgK.DisplayController(ScreenContents(indice), ScreenContents(indice), indice)
+                Dim nuovaFinestra As New DisplayEditor.DisplayController(ScreenContents(indice), ScreenContents(indice), indice)
                 nuovaFinestra.SetChildLeft(x)
                 nuovaFinestra.SetChildTop(y)
                 nuovaFinestra.SetChildWidth(lungh)

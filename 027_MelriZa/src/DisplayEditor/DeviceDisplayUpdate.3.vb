@@ -4,7 +4,7 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.EvneZa
 Imports CalneZa.ECTCalibrationMethods
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
 
         Public ScreenIndex As Short

@@ -4,7 +4,7 @@ Imports CalneZa
 Imports EvneZa = CalneZa.EvneZa
 
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 

@@ -16,7 +16,7 @@ Imports Nevron.Presentation
 Imports App.DeviceStatus
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     Public Sub MoveMarker(ByVal x As Integer, ByVal y As Integer)

@@ -1,7 +1,7 @@
 Imports TalvaLor
 Imports MelriZa
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     ''' <summary>
     ''' Sets the state of the context menu entries for this editor window. The order of steps

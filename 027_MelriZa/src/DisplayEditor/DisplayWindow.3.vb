@@ -12,7 +12,7 @@ Imports gLW5RSrSGkRMrniuSOLR
 Imports iuFauErhMHZQtTOM0FKF
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports qIvtJsrW8v5l3pMirm7C
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 

@@ -9,7 +9,7 @@ Imports gLW5RSrSGkRMrniuSOLR
 Imports ApplicationRuntime
 Imports qIvtJsrW8v5l3pMirm7C
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 #Region " DECLARATIONS "
 #End Region

@@ -1,6 +1,6 @@
 Imports TalvaLor
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     Private _dragStartX, _dragStartY As Integer
 

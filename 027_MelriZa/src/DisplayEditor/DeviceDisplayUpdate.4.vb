@@ -6,7 +6,7 @@ Imports App.DeviceStatus
 Imports AccessControl
 Imports ApplicationRuntime
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     Public Sub RefreshControls()

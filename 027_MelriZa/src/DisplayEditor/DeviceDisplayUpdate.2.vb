@@ -9,7 +9,7 @@ Imports ApplicationRuntime
 Imports MelriZaCommon
 Imports AppContext.AppContext
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
 
         ''' <summary>

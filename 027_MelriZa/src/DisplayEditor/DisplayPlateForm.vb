@@ -9,7 +9,7 @@ Imports CalneZa.MathModule
 Imports CalneZa.StringModule
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
         ''' <summary>
         ''' This is a re-entrancy guard for ProcessNextWrite. It is set only while a write is in

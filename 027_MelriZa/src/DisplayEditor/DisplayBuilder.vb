@@ -15,7 +15,7 @@ Imports GallaNor.WinClassAC.ListAC_ECT
 Imports TalvaLor.ECTDeviceClass
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 #Region "   TryLoadCalibration()"

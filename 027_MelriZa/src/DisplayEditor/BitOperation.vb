@@ -1,4 +1,4 @@
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 ''' <summary>
 ''' What a command control does to its bits (set on or off, toggle, clear) and the state its
 ''' picture shows (normal, pressed, the value selected, not selected or invalid). ON and SETATO_ON

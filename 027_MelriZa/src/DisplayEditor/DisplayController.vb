@@ -4,7 +4,7 @@ Imports MelriZa.DisplayFormStateClass
 Imports App.DeviceStatus
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 

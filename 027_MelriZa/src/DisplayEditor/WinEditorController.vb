@@ -5,7 +5,7 @@ Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports App.KnobControl
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     Public Function ReadControls(ByVal subset As String, ByVal lowpriority As Boolean) As Integer

@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar
 Imports TalvaLor
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
    ''' <summary>

@@ -11,7 +11,7 @@ Imports qIvtJsrW8v5l3pMirm7C
 Imports MelriZaCommon
 Imports CalneZa.MessageModule
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
 
         ''' <summary>

@@ -7,7 +7,7 @@ Imports ApplicationRuntime
 Imports MelriZaCommon
 Imports FormHandling
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 

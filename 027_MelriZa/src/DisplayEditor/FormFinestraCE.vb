@@ -15,7 +15,7 @@ Imports MainWindow
 Imports MenuHelpers
 Imports qIvtJsrW8v5l3pMirm7C
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
 

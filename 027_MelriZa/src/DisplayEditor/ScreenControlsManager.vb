@@ -16,7 +16,7 @@ Imports App.DeviceStatus
 Imports gLW5RSrSGkRMrniuSOLR
 Imports AppAccessors
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     ''' <summary>

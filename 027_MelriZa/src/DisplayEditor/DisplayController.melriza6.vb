@@ -1,6 +1,6 @@
 Imports MelriZa
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 ''' <summary>The display window's members that the program's start, workspace, pages and knobs call.</summary>
 Partial Friend Class DisplayController
 

@@ -3,7 +3,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 ''' <summary>
 ''' The display editor's members that its page, menus and the properties form call and that no
 ''' other piece of the controller holds.

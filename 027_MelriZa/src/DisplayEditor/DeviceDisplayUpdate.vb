@@ -16,7 +16,7 @@ Imports App.DeviceStatus
 Imports AppContext
 
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     Dim _backgroundFolder As String = ""
     Dim _dirtyMarker As String = ""

@@ -9,7 +9,7 @@ Imports MainWindow
 Imports DialogService
 Imports MelriZaCommon
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     Public FormIndex As Short

@@ -1,7 +1,7 @@
 Imports B = TalvaLor
 Imports C = CalneZa
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
 
 #Region "VARIABILI"

@@ -6,7 +6,7 @@ Imports TalvaLor
 Imports MelriZa
 Imports App.DeviceStatus
 Imports CalneZa.MessageModule
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 #Region "Screen"
     Private Sub PictureMouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)

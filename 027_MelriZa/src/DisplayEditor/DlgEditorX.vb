@@ -8,7 +8,7 @@ Imports MelriZa
 Imports BRISATIX3StateControl
 Imports DevComponents.Instrumentation
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
 
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports MelriZa
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     Public PageKey As String
     Public WindowIcon As Icon

@@ -12,7 +12,7 @@ Imports ClientHelpers
 Imports App.DeviceStatus
 Imports AppAccessors
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
     Partial Friend Class DisplayController
         Sub OnStatusLabelClick(ByVal sender As Object, ByVal e As System.EventArgs)
             Dim StatusLabel = DirectCast(sender, ToolStripStatusLabel)
