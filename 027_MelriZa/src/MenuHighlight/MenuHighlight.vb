@@ -1,4 +1,4 @@
-Namespace nW2DCLLD3ZYYEXL2gR
+Namespace MenuHighlight
 Module MenuHighlight
     ''' <summary>
     ''' Items are tested by exact BackColor match, so changing these shared colours leaves
