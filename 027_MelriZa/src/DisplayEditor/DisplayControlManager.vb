@@ -7,7 +7,7 @@ Imports CalneZa.EvneZa
 Imports CalneZa.FormAndControlModule
 Imports CalneZa.MathModule
 Imports PotentiometerCalibration
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports MelriZaCommon
 Imports CalneZa.MessageModule
 

@@ -83,13 +83,13 @@ Partial Friend Class DisplayController
                         If ctrl.MyKeyInCollection = pastedKeys(keyIndex) Then ctrl.Selected = True : Exit For
                     Next
                 Next
-                qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = Nothing
+                PropertiesPanel.FormController.ActiveControl = Nothing
                 PendingItems.Clear()
                 RefreshSelection(3, False)
                 ' For a copy from another window, the source window's active control and pending
                 ' list are cleared too, so neither window keeps a stale selection.
                 If FormIndex <> CalibrationTools.Offset Then
-                    qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = Nothing
+                    PropertiesPanel.FormController.ActiveControl = Nothing
                     MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).PendingItems.Clear()
                     MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).RefreshSelection(3, False)
                     CalibrationTools.ActivateWindowByIndex(FormIndex)

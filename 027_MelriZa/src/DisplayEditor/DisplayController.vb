@@ -152,7 +152,7 @@ Partial Friend Class DisplayController
                     ' for the new size.
                     If ResolveKind() = CalibrationTools.LoadStatus.UMBOUNDED And b = True Then
                         RefreshLayout(False, False)
-                        qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = Nothing
+                        PropertiesPanel.FormController.ActiveControl = Nothing
                         PendingItems.Clear()
                         RefreshSelection(3, False)
                     End If
@@ -194,7 +194,7 @@ Partial Friend Class DisplayController
                     If someChangeinctrlccfound Then
                         If ResolveKind() = CalibrationTools.LoadStatus.UMBOUNDED Then
                             RefreshLayout(False, False)
-                            qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = Nothing
+                            PropertiesPanel.FormController.ActiveControl = Nothing
                             PendingItems.Clear()
                             RefreshSelection(3, False)
                         End If
@@ -506,7 +506,7 @@ Partial Friend Class DisplayController
         If Not changed Then
             ' With no active control, the frames and properties are rebuilt even if the selection
             ' matches.
-            If qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl Is Nothing Then changed = True
+            If PropertiesPanel.FormController.ActiveControl Is Nothing Then changed = True
         End If
         If changed Then
             count = 0
@@ -535,12 +535,12 @@ Partial Friend Class DisplayController
                             If count = 1 Then
                                 Select Case mode
                                     Case 2, 3
-                                        qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = New CtrlWinClass()
-                                        qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = CType(cnt.Clone(), CtrlWinClass)
+                                        PropertiesPanel.FormController.ActiveControl = New CtrlWinClass()
+                                        PropertiesPanel.FormController.ActiveControl = CType(cnt.Clone(), CtrlWinClass)
                                     Case Else
                                         If sizeChanged Then
-                                            qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = New CtrlWinClass()
-                                            qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = CType(cnt.Clone(), CtrlWinClass)
+                                            PropertiesPanel.FormController.ActiveControl = New CtrlWinClass()
+                                            PropertiesPanel.FormController.ActiveControl = CType(cnt.Clone(), CtrlWinClass)
                                         End If
                                 End Select
                             End If
@@ -613,13 +613,13 @@ Partial Friend Class DisplayController
                 Select Case mode
                     Case 1
                     Case 2
-                        If qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
+                        If PropertiesPanel.FormController.ShowForm(FormIndex) Then
                             AppContext.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
                         End If
                     Case 3
                         ' With AndAlso, ShowForm is not called at all when either earlier test
                         ' fails.
-                        If MelriZaCommonModule.IsFormPending AndAlso changed AndAlso qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
+                        If MelriZaCommonModule.IsFormPending AndAlso changed AndAlso PropertiesPanel.FormController.ShowForm(FormIndex) Then
                             AppContext.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
                         End If
                 End Select

@@ -46,17 +46,17 @@ Partial Friend Class DisplayController
                 ' address and dump items use the text in parentheses in their title. If there is
                 ' none, they use the whole title when it starts with "0x" in any case. Otherwise
                 ' the name stays empty. All other items use the variable's factory name.
-                Select Case qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.tipo
+                Select Case PropertiesPanel.FormController.ActiveControl.tipo
 
                     Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, enumDisplayObjectType.TIPO_MEMORY_DUMP
-                        referenceName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle)
+                        referenceName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(PropertiesPanel.FormController.ActiveControl.CustomTitle)
                         If referenceName = "" Then
-                            If UCase(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle).StartsWith("0X") Then
-                                referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle
+                            If UCase(PropertiesPanel.FormController.ActiveControl.CustomTitle).StartsWith("0X") Then
+                                referenceName = PropertiesPanel.FormController.ActiveControl.CustomTitle
                             End If
                         End If
                     Case Else
-                        referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                        referenceName = PropertiesPanel.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                 End Select
                 For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     Dim itemName As String = ""
@@ -75,7 +75,7 @@ Partial Friend Class DisplayController
                     ' A match needs the same DbMisCompleto, compared ignoring case, and an exactly
                     ' equal name. Two memory items whose names both came out empty therefore match
                     ' each other.
-                    If item.DbMisCompleto_get().ToUpper = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.DbMisCompleto_get.ToUpper And itemName = referenceName Then
+                    If item.DbMisCompleto_get().ToUpper = PropertiesPanel.FormController.ActiveControl.DbMisCompleto_get.ToUpper And itemName = referenceName Then
                         item.Selected = True
                     End If
                 Next

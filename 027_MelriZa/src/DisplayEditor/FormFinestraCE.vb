@@ -13,7 +13,7 @@ Imports App.KnobControl
 Imports CalibrationData
 Imports MainWindow
 Imports MenuHelpers
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 
 Namespace DisplayEditor
 Partial Friend Class DisplayController

@@ -4,7 +4,7 @@ Imports MelriZa
 Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports App.KnobControl
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 
 Namespace DisplayEditor
 Partial Friend Class DisplayController

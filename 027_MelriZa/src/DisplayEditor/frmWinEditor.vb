@@ -7,7 +7,7 @@ Imports MenuHelpers
 Imports MelriZaCommon
 Imports gLW5RSrSGkRMrniuSOLR
 Imports ApplicationRuntime
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 
 Namespace DisplayEditor
 Partial Friend Class DisplayController

@@ -18,7 +18,7 @@ Imports DorroLio.ClsBindings
 Imports DorroLio.ClsCalibrateDBFile
 Imports MelriZa
 Imports MenuHelpers
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports MelriZaCommon
 Imports App.DeviceStatus
 

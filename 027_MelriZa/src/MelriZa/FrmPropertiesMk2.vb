@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports TalvaLor
 Imports CalneZa
 Imports MelriZaCommon
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports App.DeviceStatus
 Imports PotentiometerCalibration
 Imports CalibrationData

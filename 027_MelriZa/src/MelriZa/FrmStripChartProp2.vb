@@ -9,7 +9,7 @@ Imports App.DeviceStatus
 Imports MelriZaCommon
 Imports StripChartRefresh
 Imports gLW5RSrSGkRMrniuSOLR
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 
 Namespace MelriZa
 Public Class FrmStripChartProp2

@@ -7,7 +7,7 @@ Imports RemoteDeviceManagementInterface
 Imports ECTSCLibrary
 Imports ECTSCLibrary2
 Imports NetComm
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 
 #End Region
 

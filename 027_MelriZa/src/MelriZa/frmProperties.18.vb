@@ -5,7 +5,7 @@ Imports ECTSCLibrary
 Imports DevComponents.DotNetBar.Controls
 Imports App.DeviceStatus
 Imports AppContext
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports MelriZaCommon
 
 Namespace MelriZa

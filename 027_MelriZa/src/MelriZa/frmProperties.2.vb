@@ -66,7 +66,7 @@ Partial Public Class frmProperties
         MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).UpdateStatusItems()
 
         If closethewindow Then
-            qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
+            PropertiesPanel.FormController.HideForm(True)
         End If
         Dim SuperBuff_Minimo As Integer
         Dim SuperBuff_Massimo As Integer
@@ -138,7 +138,7 @@ Partial Public Class frmProperties
     ''' and without the CtrlAggiornabile or selection-count checks used in Apply_gen.
     ''' </summary>
     Private Sub PropModific()
-        qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
+        PropertiesPanel.FormController.HideForm(True)
         MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ClearControls()
         For Each ctrlW As CtrlWinClass In MelriZaCommonModule.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
             If ctrlW.Selected Then
@@ -153,7 +153,7 @@ Partial Public Class frmProperties
     Private Sub OnTabPageChanged(ByVal b As Object, ByVal e As System.EventArgs) Handles Prop.SelectedIndexChanged
         ' Runs on every tab change, even while the form controller is locked.
         RisistemaColonne()
-        If Not qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then
+        If Not PropertiesPanel.FormController.IsLocked Then
             ' SelectedIndex is -1 when no tab is selected, so no name is stored then.
             If Prop.SelectedIndex >= 0 Then
                 MelriZaCommonModule.SelectedDisplayName = Prop.TabPages(Prop.SelectedIndex).Name

@@ -14,7 +14,7 @@ Imports App.DeviceStatus
 Imports Calibration
 Imports MelriZaCommon
 Imports ClientHelpers
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports AppAccessors
 
 Namespace MelriZa

@@ -53,7 +53,7 @@ Partial Public Class frmProperties
 
     Private Sub OnGridCellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If _isLoaded Then Exit Sub
-        If qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then Exit Sub
+        If PropertiesPanel.FormController.IsLocked Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
         AzioneSuCellaGriglia_Valore(CType(sender, DBDataGridView), e.RowIndex, e.ColumnIndex)
     End Sub
@@ -64,12 +64,12 @@ Partial Public Class frmProperties
         ' (OnGridCellEndEdit) still does; nor while the pages are being filled (IsLocked), when a
         ' combo cell's first read under Mono can move the current cell.
         If WaitPlease Then Exit Sub
-        If qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then Exit Sub
+        If PropertiesPanel.FormController.IsLocked Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
 
         ' Validation and applying values to the item run only when the active window's controller
         ' holds at least one item.
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(PropertiesPanel.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             Dim Ok As Boolean
             validazione(CalibrationTools.GetActiveWindowIndex(), Ok)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
@@ -78,7 +78,7 @@ Partial Public Class frmProperties
     Private Sub OnGridCellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If _isLoaded Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(PropertiesPanel.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             Dim Ok As Boolean
             validazione(CalibrationTools.GetActiveWindowIndex(), Ok)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
@@ -88,7 +88,7 @@ Partial Public Class frmProperties
         If _isLoaded Then Exit Sub
         If WaitPlease Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(PropertiesPanel.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             validazione(CalibrationTools.GetActiveWindowIndex(), e.Cancel)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
         End If

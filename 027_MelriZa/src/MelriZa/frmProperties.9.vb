@@ -15,7 +15,7 @@ Imports TalvaLor.ECTGrids
 Imports TalvaLor.ECTGrids.DBDataGridView
 Imports RemDevManager_SS
 Imports TalvaLor.ElfClassLibrary
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports gLW5RSrSGkRMrniuSOLR
 Imports App.KnobControl
 

@@ -3,7 +3,7 @@ Imports Nevron.Chart.WinForm.Controls
 Imports System.Runtime.InteropServices
 Imports MelriZa
 Imports TalvaLor
-Imports qIvtJsrW8v5l3pMirm7C.FormController
+Imports PropertiesPanel.FormController
 
 Namespace MelriZaCommon
 Partial Friend Module MelriZaCommonModule

@@ -1253,7 +1253,7 @@ Namespace StripChart
                 End If
 
 
-                qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
+                PropertiesPanel.FormController.HideForm(True)
 
                 _owner.ContentPanel.Refresh()
 

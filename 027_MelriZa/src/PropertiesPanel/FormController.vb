@@ -5,7 +5,7 @@ Imports TalvaLor
 Imports MelriZa
 Imports MelriZaCommon
 
-Namespace qIvtJsrW8v5l3pMirm7C
+Namespace PropertiesPanel
 Friend Module FormController
     Public IsLocked As Boolean
     ''' <summary>
