@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports gLW5RSrSGkRMrniuSOLR
 Imports MelriZaCommon
 Imports System.Math
 Imports TalvaLor

@@ -8,8 +8,6 @@ Imports ApplicationRuntime
 Imports Calibration
 Imports CalibrationMessaging
 Imports ClientHelpers
-Imports gLW5RSrSGkRMrniuSOLR
-Imports iuFauErhMHZQtTOM0FKF
 Imports MelriZaCommon
 
 Namespace DisplayEditor

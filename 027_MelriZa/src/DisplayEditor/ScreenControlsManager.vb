@@ -13,7 +13,6 @@ Imports CalneZa
 Imports PotentiometerCalibration
 Imports App.KnobControl
 Imports App.DeviceStatus
-Imports gLW5RSrSGkRMrniuSOLR
 Imports AppAccessors
 
 Namespace DisplayEditor

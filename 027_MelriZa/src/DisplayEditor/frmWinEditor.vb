@@ -5,7 +5,6 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 Imports MenuHelpers
 Imports MelriZaCommon
-Imports gLW5RSrSGkRMrniuSOLR
 Imports ApplicationRuntime
 Imports PropertiesPanel
 

@@ -8,7 +8,6 @@ Imports CalneZa
 Imports App.DeviceStatus
 Imports MelriZaCommon
 Imports StripChartRefresh
-Imports gLW5RSrSGkRMrniuSOLR
 Imports PropertiesPanel
 
 Namespace MelriZa

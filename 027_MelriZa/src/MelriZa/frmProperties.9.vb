@@ -16,7 +16,6 @@ Imports TalvaLor.ECTGrids.DBDataGridView
 Imports RemDevManager_SS
 Imports TalvaLor.ElfClassLibrary
 Imports PropertiesPanel
-Imports gLW5RSrSGkRMrniuSOLR
 Imports App.KnobControl
 
 

@@ -9,7 +9,6 @@ Imports CalneZa.EvneZa
 Imports System.IO
 Imports MelriZa
 Imports MelriZaCommon
-Imports gLW5RSrSGkRMrniuSOLR
 Imports ClientHelpers
 Imports CalneZa.MessageModule
 Namespace App.DeviceStatus

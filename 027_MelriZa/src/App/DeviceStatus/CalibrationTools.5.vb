@@ -7,10 +7,8 @@ Imports RemoteDeviceManagementInterface
 Imports RemoteDeviceManagementStartStop
 Imports ECTColorPicker.ColorPicker
 Imports MelriZaCommon
-Imports gLW5RSrSGkRMrniuSOLR
 Imports Calibration
 Imports DeviceVersionLoader
-Imports QtSkuJrZie8yqlymKWCS
 
 Namespace App.DeviceStatus
     Partial Module CalibrationTools
