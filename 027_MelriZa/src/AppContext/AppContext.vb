@@ -62,7 +62,7 @@ Module AppContext
     Public SKIP_OPERATORLEVEL_MACRO_BoolVal As Boolean
     Public Enable_disable_ControlForColorChangeManagement As Boolean
     Public testoobby As Boolean
-    Public fZmrxgv2bml As Boolean
+    Public InStripChartLogging As Boolean
     Public Q8PrxqlCDJL As Boolean
     Public Chart3DVertical As Boolean
     Public AxisRight As Boolean

@@ -509,13 +509,13 @@ Namespace StripChart
                 'Disattiva aggiornamento dati
                 StripChartTimer.RefreshEnabled = False
 
-                ' Both the refresh and the fZmrxgv2bml flag are off before WaitForPendingWorker
+                ' Both the refresh and the InStripChartLogging flag are off before WaitForPendingWorker
                 ' runs. The flag's earlier value is restored only after the chart has been rebuilt
                 ' below.
                 App.DeviceStatus.CalibrationTools.currentActivePageNO = _windowIndex
 
-                Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.fZmrxgv2bml
-                AppContext.AppContext.fZmrxgv2bml = False
+                Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.InStripChartLogging
+                AppContext.AppContext.InStripChartLogging = False
 
                 ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -539,7 +539,7 @@ Namespace StripChart
 
                 EnterDisplayMode(True, MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track)
 
-                AppContext.AppContext.fZmrxgv2bml = InStripChartLoggingOld
+                AppContext.AppContext.InStripChartLogging = InStripChartLoggingOld
 
             End Sub
 
@@ -654,8 +654,8 @@ Namespace StripChart
                 If _snapshotMode = True Then
                     Return
                 Else
-                    Dim loggingEnabled As Boolean = AppContext.AppContext.fZmrxgv2bml
-                    AppContext.AppContext.fZmrxgv2bml = False
+                    Dim loggingEnabled As Boolean = AppContext.AppContext.InStripChartLogging
+                    AppContext.AppContext.InStripChartLogging = False
 
                     ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -678,7 +678,7 @@ Namespace StripChart
 
                     MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
-                    AppContext.AppContext.fZmrxgv2bml = loggingEnabled
+                    AppContext.AppContext.InStripChartLogging = loggingEnabled
 
                 End If
 
@@ -749,8 +749,8 @@ Namespace StripChart
                 ' the interval unchanged. The list is disposed on both paths.
                 If intervalList.ListContainer_SelectedCount = 1 Then
 
-                    Dim loggingEnabled As Boolean = AppContext.AppContext.fZmrxgv2bml
-                    AppContext.AppContext.fZmrxgv2bml = False
+                    Dim loggingEnabled As Boolean = AppContext.AppContext.InStripChartLogging
+                    AppContext.AppContext.InStripChartLogging = False
 
                     ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -767,7 +767,7 @@ Namespace StripChart
 
                     MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
-                    AppContext.AppContext.fZmrxgv2bml = loggingEnabled
+                    AppContext.AppContext.InStripChartLogging = loggingEnabled
 
                 Else
 
