@@ -589,7 +589,7 @@ Partial Friend Module MelriZaCommonModule
     Public DisplayPreviewImageMaxSize As Integer
     Public LastConnectionCheckTicks As Integer
     Public StripChartStartTick As Integer
-    Public kCeraFEvBTv As Integer
+    Public ScreenActivationTick As Integer
     Public nomeapparato() As String = New String() {}
     Public FixedAreaContainer As UserControlTabContainer
     Public FixedPageContainer As UserControlTabContainer

@@ -2011,10 +2011,10 @@ Namespace StripChart
                 currentTick = My.Computer.Clock.TickCount
 
                 Dim Rott_Main_Time As Double
-                ' X values are seconds since the reference tick kCeraFEvBTv. A tick difference of
+                ' X values are seconds since the reference tick ScreenActivationTick. A tick difference of
                 ' 12500 gives 12.5, and with a 64 s interval the view then runs from -51.5 to
                 ' 12.5.
-                Rott_Main_Time = (currentTick - MelriZaCommonModule.kCeraFEvBTv) / 1000
+                Rott_Main_Time = (currentTick - MelriZaCommonModule.ScreenActivationTick) / 1000
 
                 ' Set the visible range
                 Dim ChartIndex As Integer
