@@ -75,7 +75,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 BoundingBoxValueX2Y2 = mContenutoArray.Vettore_visualizzato(0, Rows2, Columns2)
             Else
                 ' With no upper neighbour, the range ends at the largest raw value for the size
-                ' returned by T34rLM7ZOoM.
+                ' returned by GetDataSize.
                 BoundingBoxValueX2Y2 = MAXBYTEWORD(DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow))
             End If
 
