@@ -364,18 +364,18 @@ Public Class frmSetCom
                 ListaCOM_AMC.SelectedIndex = 0
                 MelriZaCommonModule.ComPort = -1
             Else
-                Dim ESITO_a9e8aa As Boolean
-                ESITO_a9e8aa = False
+                Dim ESITO As Boolean
+                ESITO = False
                 For Each qqe In ListaCOM_AMC.Items
                     ' Str puts a leading space before a positive number, so Trim is needed. Str(3)
                     ' is " 3", and the compare is against "COM3".
                     If qqe.ToString = "COM" & Trim(Str(vall)) Then
                         ListaCOM_AMC.SelectedItem = qqe
-                        ESITO_a9e8aa = True
+                        ESITO = True
                         Exit For
                     End If
                 Next
-                If ESITO_a9e8aa = False Then
+                If ESITO = False Then
                     ListaCOM_AMC.SelectedIndex = 0
                     MelriZaCommonModule.ComPort = -1
                 End If
@@ -400,16 +400,16 @@ Public Class frmSetCom
                 ListaCOM_ASAP.SelectedIndex = 0
                 MelriZaCommonModule.AsapComPort = -1
             Else
-                Dim ESITO1_a9e8aa As Boolean
-                ESITO1_a9e8aa = False
+                Dim ESITO1 As Boolean
+                ESITO1 = False
                 For Each qqe In ListaCOM_ASAP.Items
                     If qqe.ToString = "COM" & Trim(Str(vall)) Then
                         ListaCOM_ASAP.SelectedItem = qqe
-                        ESITO1_a9e8aa = True
+                        ESITO1 = True
                         Exit For
                     End If
                 Next
-                If ESITO1_a9e8aa = False Then
+                If ESITO1 = False Then
                     ListaCOM_ASAP.SelectedIndex = 0
                     MelriZaCommonModule.AsapComPort = -1
                 End If
