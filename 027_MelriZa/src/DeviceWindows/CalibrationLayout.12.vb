@@ -53,10 +53,10 @@ Partial Friend Class CalibrationLayout
     If _primaryVariable Is Nothing Then Exit Sub
     ' The highlight is built from the top line and the left line, so they must be placed first.
     ' With the frame example above it gets Left 98, Top 48, Width 204 and Height 34.
-    _highlightBox.Left = _primaryVariable.VXa02YkerB - 2
-    _highlightBox.Top = _primaryVariable.iKY0zR76bT
-    _highlightBox.Width = _primaryVariable.iqUkMBZOec + 4
-    _highlightBox.Height = _leftBounds.EwZkJE3s8u + 4
+    _highlightBox.Left = _primaryVariable.PosX - 2
+    _highlightBox.Top = _primaryVariable.PosY
+    _highlightBox.Width = _primaryVariable.Width + 4
+    _highlightBox.Height = _leftBounds.Height + 4
 
     SetBottomMarkerVisible(True)
 
@@ -415,22 +415,22 @@ Partial Friend Class CalibrationLayout
           ' The selection frame is four 1-pixel lines around the selection bounds. With bounds
           ' 100,50,200,30 the top line sits at y=48 from x=100 with width 200, the bottom line at
           ' y=80, the left line at x=98 with height 30, and the right line at x=300.
-          _primaryVariable.iKY0zR76bT = selTop - 2 + offsetY
-          _primaryVariable.VXa02YkerB = selLeft + offsetX
-          _primaryVariable.EwZkJE3s8u = 1
-          _primaryVariable.iqUkMBZOec = selWidth
-          _bottomBounds.iKY0zR76bT = selTop + selHeight + offsetY
-          _bottomBounds.VXa02YkerB = selLeft + offsetX
-          _bottomBounds.EwZkJE3s8u = 1
-          _bottomBounds.iqUkMBZOec = selWidth
-          _leftBounds.iKY0zR76bT = selTop + offsetY
-          _leftBounds.VXa02YkerB = selLeft - 2 + offsetX
-          _leftBounds.EwZkJE3s8u = selHeight
-          _leftBounds.iqUkMBZOec = 1
-          _quaternaryVariable.iKY0zR76bT = selTop + offsetY
-          _quaternaryVariable.VXa02YkerB = selLeft + selWidth + offsetX
-          _quaternaryVariable.EwZkJE3s8u = selHeight
-          _quaternaryVariable.iqUkMBZOec = 1
+          _primaryVariable.PosY = selTop - 2 + offsetY
+          _primaryVariable.PosX = selLeft + offsetX
+          _primaryVariable.Height = 1
+          _primaryVariable.Width = selWidth
+          _bottomBounds.PosY = selTop + selHeight + offsetY
+          _bottomBounds.PosX = selLeft + offsetX
+          _bottomBounds.Height = 1
+          _bottomBounds.Width = selWidth
+          _leftBounds.PosY = selTop + offsetY
+          _leftBounds.PosX = selLeft - 2 + offsetX
+          _leftBounds.Height = selHeight
+          _leftBounds.Width = 1
+          _quaternaryVariable.PosY = selTop + offsetY
+          _quaternaryVariable.PosX = selLeft + selWidth + offsetX
+          _quaternaryVariable.Height = selHeight
+          _quaternaryVariable.Width = 1
           PositionHighlight()
           ' The action button goes above and to the left of the selection and is clamped to the
           ' screen edge. A 24-pixel button with selLeft 10 gives -14, which becomes 0.
