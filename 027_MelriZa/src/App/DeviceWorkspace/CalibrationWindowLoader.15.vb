@@ -7,38 +7,38 @@ Namespace App.DeviceWorkspace
     Partial Module CalibrationWindowLoader
 
         Public Sub RunStartupChecks(ByVal b As Integer)
-            PostLoadHandler.VHSfqPASAD()
-            DisplayMode.mEj3PyFMsu()
-            DisplayMode.YdC3ehWHBo(False)
+            PostLoadHandler.BuildExportWorkspace()
+            DisplayMode.ResetActiveWindow()
+            DisplayMode.SetSelectionActive(False)
             ResetUpdateStateIfIdle()
             UpdateCommandVisibility()
 
             ' Each prompt is shown only when its flag is set, IsLayoutLocked is True and the
-            ' matching I6pwoBa7Gb entry is 0. The entries checked are 0, 1 and 4, and the first
+            ' matching GetOptionFlag entry is 0. The entries checked are 0, 1 and 4, and the first
             ' two prompts share message 200.
-            If DebugFlags.nIOBB11jbX Then
-                If IsLayoutLocked And DebugFlags.I6pwoBa7Gb(0) = 0 Then
+            If DebugFlags.IsLoggingActive Then
+                If IsLayoutLocked And DebugFlags.GetOptionFlag(0) = 0 Then
                     Dim args(-1) As String
-                    If MessageBoxHelper.GtMlSNft3i(MainForm.Od8CAZwFnu, MainForm.vUgmmbrXZb, MainForm.RB8mUsoFcj, ApplicationState.Gt18gCyvLw, MsgBoxStyle.YesNo, 200, args) = MsgBoxResult.Yes Then
-                        DebugFlags.oybwc1en8k()
+                    If MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.YesNo, 200, args) = MsgBoxResult.Yes Then
+                        DebugFlags.StopLogging()
                     End If
                 End If
             End If
 
-            If DebugFlags.n8qBR9m4b8 Then
-                If IsLayoutLocked And DebugFlags.I6pwoBa7Gb(1) = 0 Then
+            If DebugFlags.IsTracingActive Then
+                If IsLayoutLocked And DebugFlags.GetOptionFlag(1) = 0 Then
                     Dim args(-1) As String
-                    If MessageBoxHelper.GtMlSNft3i(MainForm.Od8CAZwFnu, MainForm.vUgmmbrXZb, MainForm.RB8mUsoFcj, ApplicationState.Gt18gCyvLw, MsgBoxStyle.YesNo, 200, args) = MsgBoxResult.Yes Then
-                        DebugFlags.a8OwPfiHIF()
+                    If MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.YesNo, 200, args) = MsgBoxResult.Yes Then
+                        DebugFlags.StopTracing()
                     End If
                 End If
             End If
 
-            If DebugFlags.VvmBuIvVf4 Then
-                If IsLayoutLocked And DebugFlags.I6pwoBa7Gb(4) = 0 Then
+            If DebugFlags.IsRecordingActive Then
+                If IsLayoutLocked And DebugFlags.GetOptionFlag(4) = 0 Then
                     Dim args(-1) As String
-                    If MessageBoxHelper.GtMlSNft3i(MainForm.Od8CAZwFnu, MainForm.vUgmmbrXZb, MainForm.RB8mUsoFcj, ApplicationState.Gt18gCyvLw, MsgBoxStyle.YesNo, 202, args) = MsgBoxResult.Yes Then
-                        DebugFlags.W75w1UJchV()
+                    If MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.YesNo, 202, args) = MsgBoxResult.Yes Then
+                        DebugFlags.StopRecording()
                     End If
                 End If
             End If
@@ -47,7 +47,7 @@ Namespace App.DeviceWorkspace
         Public Function FindPageByKey(ByVal nomeSectionPage As String) As UserControlTabContainer
 
             ' The first page whose key matches is returned; Nothing means no page has that key.
-            For Each rec As UserControlTabContainer In ApplicationState.bw39ABSsC9
+            For Each rec As UserControlTabContainer In ApplicationState.TabContainers
                 If rec.PageKey = nomeSectionPage Then
                     Return rec
                 End If
@@ -66,8 +66,8 @@ Namespace App.DeviceWorkspace
             ' Worked example: with root "C:\CAL", "c:\cal\map.win\map.dat" becomes
             ' "C:\CAL\MAP.WIN\MAP" and then "MAP.WIN\MAP"; the pattern then looked for is
             ' "MAP.WIN\".
-            If z.StartsWith(DisplayMode.hfnOv7tZ2a().ToUpper()) And z.Length > DisplayMode.hfnOv7tZ2a().Length Then
-                z = z.Substring(DisplayMode.hfnOv7tZ2a().Length, z.Length - DisplayMode.hfnOv7tZ2a().Length)
+            If z.StartsWith(DisplayMode.GetProjectRootPath().ToUpper()) And z.Length > DisplayMode.GetProjectRootPath().Length Then
+                z = z.Substring(DisplayMode.GetProjectRootPath().Length, z.Length - DisplayMode.GetProjectRootPath().Length)
                 z = z.Trim(New Char() {"\"c})
                 SostituisciStringa(z, ".SUS", "")
                 Dim win As String = System.IO.Path.GetFileNameWithoutExtension(z) + ".WIN"
@@ -88,10 +88,10 @@ Namespace App.DeviceWorkspace
         End Function
 
         Public Function FindTabIndexByName(ByVal tabName As String) As Integer
-            For i As Integer = 0 To MainForm.HenmTEBP81.PagesTabStrip.Tabs.Count - 1
+            For i As Integer = 0 To MainForm.MainForm.PagesTabStrip.Tabs.Count - 1
                 Try
                     ' Both names are trimmed, so surrounding spaces do not prevent a match.
-                    If Trim(MainForm.HenmTEBP81.PagesTabStrip.Tabs(i).Name) = Trim(tabName) Then
+                    If Trim(MainForm.MainForm.PagesTabStrip.Tabs(i).Name) = Trim(tabName) Then
                         Return i
                     End If
                 Catch ex As Exception
@@ -104,10 +104,10 @@ Namespace App.DeviceWorkspace
         End Function
 
         Public Sub SetPageSmoothing(ByVal idFrame As Integer, ByVal level As Integer)
-            ApplicationState.SWnRwpu3We(idFrame).SmoothingLevel = level
-            ProgressControl.OqMGPMwntE(level, idFrame)
+            ApplicationState.FormStates(idFrame).SmoothingLevel = level
+            ProgressControl.SetSmoothingLevel(level, idFrame)
             ' The page is marked modified only after the level has been passed to ProgressControl.
-            ApplicationState.SWnRwpu3We(idFrame).StatoDatiModificati = True
+            ApplicationState.FormStates(idFrame).StatoDatiModificati = True
         End Sub
 
         Public Function ListMatchingFiles(ByVal digiPathAndName As String, ByVal separatore As String) As List(Of String)
@@ -239,9 +239,9 @@ Namespace App.DeviceWorkspace
                         If CBool(MainForm.DeviceTable.DevicesDataSet.Tables("Devices").Rows(i)("Unsupported")) Then
                             Dim args(0) As String
                             args(0) = devname
-                            MessageBoxHelper.GtMlSNft3i(MainForm.Od8CAZwFnu, MainForm.vUgmmbrXZb, MainForm.RB8mUsoFcj, ApplicationState.Gt18gCyvLw, MsgBoxStyle.OkOnly, 147, args)
-                            ApplicationState.SWnRwpu3We(index).StatoDatiModificati = False
-                            ApplicationState.SWnRwpu3We(index).Loaded = False 'non caricare questa finestra
+                            MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.OkOnly, 147, args)
+                            ApplicationState.FormStates(index).StatoDatiModificati = False
+                            ApplicationState.FormStates(index).Loaded = False 'non caricare questa finestra
                             Return False
                         End If
                         ch = i
@@ -251,7 +251,7 @@ Namespace App.DeviceWorkspace
                 If ch = -1 Then
                     Dim args(0) As String
                     args(0) = devname
-                    If MessageBoxHelper.GtMlSNft3i(MainForm.Od8CAZwFnu, MainForm.vUgmmbrXZb, MainForm.RB8mUsoFcj, ApplicationState.Gt18gCyvLw, MsgBoxStyle.YesNo, 18, args) = MsgBoxResult.Yes Then
+                    If MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.YesNo, 18, args) = MsgBoxResult.Yes Then
                         ' Every edit context field is reset before the dialog, so nothing from an
                         ' earlier add shows up in it.
                         ApplicationState.DtbEditContext.v8ki0XRWKd = ""
@@ -284,8 +284,8 @@ Namespace App.DeviceWorkspace
                         ' An empty dCgiHBUFfI after the dialog is taken as no device added; the
                         ' window is then marked not to load.
                         If ApplicationState.DtbEditContext.dCgiHBUFfI = "" Then
-                            ApplicationState.SWnRwpu3We(index).StatoDatiModificati = False
-                            ApplicationState.SWnRwpu3We(index).Loaded = False 'non caricare questa finestra
+                            ApplicationState.FormStates(index).StatoDatiModificati = False
+                            ApplicationState.FormStates(index).Loaded = False 'non caricare questa finestra
                             Return False
                         Else
                             ApplicationState.DtbEditContext.bCdi9VrJMQ = ""
@@ -296,8 +296,8 @@ Namespace App.DeviceWorkspace
                             ch = ApplicationState.DtbEditContext.GkKiUt9DI8
                         End If
                     Else
-                        ApplicationState.SWnRwpu3We(index).StatoDatiModificati = False
-                        ApplicationState.SWnRwpu3We(index).Loaded = False 'non caricare questa finestra
+                        ApplicationState.FormStates(index).StatoDatiModificati = False
+                        ApplicationState.FormStates(index).Loaded = False 'non caricare questa finestra
                         Return False
                     End If
                 Else
@@ -310,19 +310,19 @@ Namespace App.DeviceWorkspace
                 d = MainForm.DeviceTable.GetDevice_MainIndex(db)
                 Dim nc$ = MainForm.DeviceTable.GetDevice_PathAndCompleteName(d)
                 Dim ncn As String = System.IO.Path.GetFileNameWithoutExtension(nc)
-                ApplicationState.SWnRwpu3We(index).Base.DeviceShortName_base = devname
-                ApplicationState.SWnRwpu3We(index).Base.DeviceShortName_full = ncn
-                ApplicationState.SWnRwpu3We(index).Base.DeviceCompleFileName_full = nc
+                ApplicationState.FormStates(index).Base.DeviceShortName_base = devname
+                ApplicationState.FormStates(index).Base.DeviceShortName_full = ncn
+                ApplicationState.FormStates(index).Base.DeviceCompleFileName_full = nc
             End If
 
 
-            ApplicationState.SWnRwpu3We(index).Base.IndiceDevice_Base = ch
-            ApplicationState.SWnRwpu3We(index).Base.IndiceDevice_full = d
-            ApplicationState.SWnRwpu3We(index).Base.Descriptor = descr
+            ApplicationState.FormStates(index).Base.IndiceDevice_Base = ch
+            ApplicationState.FormStates(index).Base.IndiceDevice_full = d
+            ApplicationState.FormStates(index).Base.Descriptor = descr
             ' CalibrationNumber is stored zero-based, so a stored 2 becomes 3 here.
-            ApplicationState.SWnRwpu3We(index).Base.Calibration1BasedIndex = calibrationnumber + 1
-            ApplicationState.SWnRwpu3We(index).Base.DescriptorCategory = indexcategory
-            ApplicationState.SWnRwpu3We(index).CalibrationListType = indexlist
+            ApplicationState.FormStates(index).Base.Calibration1BasedIndex = calibrationnumber + 1
+            ApplicationState.FormStates(index).Base.DescriptorCategory = indexcategory
+            ApplicationState.FormStates(index).CalibrationListType = indexlist
             Return True
         End Function
 
