@@ -254,43 +254,43 @@ Namespace App.DeviceWorkspace
                     If MessageBoxHelper.xMsgBox(MainForm.MainForm, MainForm.LanguageData, MainForm.CommonMenu, ApplicationState.OperatorName, MsgBoxStyle.YesNo, 18, args) = MsgBoxResult.Yes Then
                         ' Every edit context field is reset before the dialog, so nothing from an
                         ' earlier add shows up in it.
-                        ApplicationState.DtbEditContext.v8ki0XRWKd = ""
-                        ApplicationState.DtbEditContext.dpCiEDXoIf = 0
-                        ApplicationState.DtbEditContext.bCdi9VrJMQ = ""
-                        ApplicationState.DtbEditContext.PHCiRuGhTR = 0
-                        ApplicationState.DtbEditContext.dl2im5WwmF = ""
-                        ApplicationState.DtbEditContext.dCgiHBUFfI = ""
-                        ApplicationState.DtbEditContext.Bx7iCqqpDT = ""
+                        ApplicationState.DtbEditContext.NewDevice_DeviceFilter = ""
+                        ApplicationState.DtbEditContext.NewDevice_RestFilter = 0
+                        ApplicationState.DtbEditContext.NewDevice_hTabelle = ""
+                        ApplicationState.DtbEditContext.NewDevice_iIndex_0_Based = 0
+                        ApplicationState.DtbEditContext.NewDevice_Descriptor = ""
+                        ApplicationState.DtbEditContext.NewDevice_SelectedDevice = ""
+                        ApplicationState.DtbEditContext.NewDevice_BaseDescription = ""
                         ApplicationState.DtbEditContext.GkKiUt9DI8 = 0
                         ApplicationState.DtbEditContext.cULirHBirC = 0
 
-                        ApplicationState.DtbEditContext.DV1i8gGsUf = False
-                        ApplicationState.DtbEditContext.wMriueDJgJ = True
+                        ApplicationState.DtbEditContext.NewDevice_MainDevice = False
+                        ApplicationState.DtbEditContext.NewDevice_Abort = True
 
-                        ApplicationState.DtbEditContext.JKkiGrAsxG = descr
-                        ApplicationState.DtbEditContext.ge6iwUSROa = calibrationnumber
-                        ApplicationState.DtbEditContext.qH5iBCHfJw = indexcategory
-                        ApplicationState.DtbEditContext.dlFilOX7Vb = tablename
-                        ApplicationState.DtbEditContext.CtUiyFhPnQ = False
+                        ApplicationState.DtbEditContext.NewDevice_Descriptor_TabellaImmagine = descr
+                        ApplicationState.DtbEditContext.NewDevice_NextIndex_0BasedForMultipleSameNameCalibration = calibrationnumber
+                        ApplicationState.DtbEditContext.NewDevice_RestCategory = indexcategory
+                        ApplicationState.DtbEditContext.NewDevice_ListName = tablename
+                        ApplicationState.DtbEditContext.NewDevice_NeedToBePrepared = False
 
                         ' The modal flag is forced True only while the dialog is open, and the
                         ' saved value is put back afterwards.
                         Dim bModal_MDI As Boolean = MainForm.n2YmKHqdGs
                         MainForm.n2YmKHqdGs = True
-                        ApplicationState.AJt93nwBak = index
+                        ApplicationState.RetryCount = index
                         frmDeviceChannel.ShowDialog(frmMDI)
                         MainForm.n2YmKHqdGs = bModal_MDI
 
-                        ' An empty dCgiHBUFfI after the dialog is taken as no device added; the
+                        ' An empty NewDevice_SelectedDevice after the dialog is taken as no device added; the
                         ' window is then marked not to load.
-                        If ApplicationState.DtbEditContext.dCgiHBUFfI = "" Then
+                        If ApplicationState.DtbEditContext.NewDevice_SelectedDevice = "" Then
                             ApplicationState.FormStates(index).StatoDatiModificati = False
                             ApplicationState.FormStates(index).Loaded = False 'non caricare questa finestra
                             Return False
                         Else
-                            ApplicationState.DtbEditContext.bCdi9VrJMQ = ""
-                            ApplicationState.DtbEditContext.PHCiRuGhTR = 0
-                            devname = ApplicationState.DtbEditContext.dCgiHBUFfI
+                            ApplicationState.DtbEditContext.NewDevice_hTabelle = ""
+                            ApplicationState.DtbEditContext.NewDevice_iIndex_0_Based = 0
+                            devname = ApplicationState.DtbEditContext.NewDevice_SelectedDevice
                             ' After an add, the device row comes from the dialog result and not
                             ' from the search above.
                             ch = ApplicationState.DtbEditContext.GkKiUt9DI8
