@@ -86,7 +86,7 @@ Partial Module CalibrationWindowLoader
         ' The close message goes only to controls with a non-blank object GUID. Removal by key
         ' happens either way.
         If New String(oCtrl.CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
-            OAG8gaWA8i3betxS4a.CommandSender.SendMessage(oCtrl.CalibrazionePassaggio, 1100, Nothing)
+            CalibrationMessaging.CommandSender.SendMessage(oCtrl.CalibrazionePassaggio, 1100, Nothing)
         End If
 
         'destroy
@@ -132,7 +132,7 @@ Partial Module CalibrationWindowLoader
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE).Top = py_top
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE).Width = py_width
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE).Height = py_height
-                AppData.ApplicationState.WindowHandlers(alreadyConnected) = New Iqdix2m4s3O1rYgDgZ.WindowHandler(CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE), CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE).MainContainer, alreadyConnected)
+                AppData.ApplicationState.WindowHandlers(alreadyConnected) = New DisplayEditor.WindowHandler(CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE), CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_NATIVE).MainContainer, alreadyConnected)
             Else
                 AppConfig.MainForm.ChildForms(alreadyConnected) = New ChildForm_METRO(alreadyConnected)
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).MaximizeBox = nascondiMaximize
@@ -143,7 +143,7 @@ Partial Module CalibrationWindowLoader
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).Top = py_top
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).Width = py_width
                 CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).Height = py_height
-                AppData.ApplicationState.WindowHandlers(alreadyConnected) = New Iqdix2m4s3O1rYgDgZ.WindowHandler(CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO), CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).MainContainer, alreadyConnected)
+                AppData.ApplicationState.WindowHandlers(alreadyConnected) = New DisplayEditor.WindowHandler(CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO), CType(AppConfig.MainForm.ChildForms(alreadyConnected), ChildForm_METRO).MainContainer, alreadyConnected)
             End If
             AppData.ApplicationState.WindowHandlers(alreadyConnected).WindowIcon = pyIcona
             AppData.ApplicationState.WindowHandlers(alreadyConnected).DatabaseMap = mappaDb
@@ -152,7 +152,7 @@ Partial Module CalibrationWindowLoader
             AppData.ApplicationState.ScreenContents(alreadyConnected) = New ScreenContent(alreadyConnected)
             AppData.ApplicationState.ScreenContents(alreadyConnected).Visible = False
             AppData.ApplicationState.ScreenContents(alreadyConnected).Text = NormalizeDevicePath(nomeDef)
-            AppData.ApplicationState.WindowHandlers(alreadyConnected) = New Iqdix2m4s3O1rYgDgZ.WindowHandler(AppData.ApplicationState.ScreenContents(alreadyConnected), AppData.ApplicationState.ScreenContents(alreadyConnected), alreadyConnected)
+            AppData.ApplicationState.WindowHandlers(alreadyConnected) = New DisplayEditor.WindowHandler(AppData.ApplicationState.ScreenContents(alreadyConnected), AppData.ApplicationState.ScreenContents(alreadyConnected), alreadyConnected)
             AppData.ApplicationState.WindowHandlers(alreadyConnected).SetLeft(py_left)
             AppData.ApplicationState.WindowHandlers(alreadyConnected).SetTop(py_top)
             AppData.ApplicationState.WindowHandlers(alreadyConnected).SetWidth(py_width)
@@ -200,7 +200,7 @@ Partial Module CalibrationWindowLoader
 
             RemoveHandler bar1.DockTabChange, AddressOf OnDockTabChanged
             AddHandler bar1.DockTabChange, AddressOf OnDockTabChanged
-            AppData.ApplicationState.WindowHandlers(alreadyConnected).SetCloseTabCallback(New Iqdix2m4s3O1rYgDgZ.WindowHandler.VoidCallback(AddressOf CloseFirstDockTab))
+            AppData.ApplicationState.WindowHandlers(alreadyConnected).SetCloseTabCallback(New DisplayEditor.WindowHandler.VoidCallback(AddressOf CloseFirstDockTab))
         End If
 
         Return True
