@@ -22,13 +22,13 @@ Partial Friend Class CalibrationLayout
 
     Dim durata As Integer = 16
 
-    Dim MyCTRLPressed As Boolean = UiServices.MainForms.Hhh8NxfSy.Keyboard.ShiftKeyDown
+    Dim MyCTRLPressed As Boolean = UiServices.MainForms.Computer.Keyboard.ShiftKeyDown
     Dim INCREMENT As Integer = 0
     ' The step is 1 while Shift is held and 0 otherwise.
     If MyCTRLPressed Then INCREMENT = 1 Else INCREMENT = 0
 
     ' The wheel acts only when the display's edit freedom flag is set.
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).EditFreedomFlag Then ' SE NEL DISPLAY E' SBLOCCATO IL MOUSE
+    If AppContext.AppState.FormStates(WindowIndex).EditFreedomFlag Then ' SE NEL DISPLAY E' SBLOCCATO IL MOUSE
 
       ' A zero Delta changes nothing. Each notch moves the slider and then pushes its binary value
       ' back through SetSliderValue.
@@ -75,7 +75,7 @@ Partial Friend Class CalibrationLayout
     Else
       _lastWidth = Screen.Width
       _lastHeight = Screen.Height
-      Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione
+      Select Case AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione
         Case MODALITA_COMUNICAZIONE_DISPLAY
           UpdateBackground()
           If GetDisplayMode() = Common.WindowManager.Compact.Edit And rebuild Then
@@ -127,7 +127,7 @@ Partial Friend Class CalibrationLayout
   End Function
 
   Public Sub UpdateBackground()
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).Flag_disegna_puntini Then
+    If AppContext.AppState.FormStates(WindowIndex).Flag_disegna_puntini Then
       ' With the dot flag set and no stored image, the dot resource is tiled. A stored image is
       ' handed to SVVGblMjQL instead.
       If _backgroundImage Is Nothing Then
@@ -151,7 +151,7 @@ Partial Friend Class CalibrationLayout
   End Sub
 
   Public Sub RefreshStatusIcons()
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable Then
+    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then
       DisableLogging()
     Else
       vSiJob71UL()
@@ -164,38 +164,38 @@ Partial Friend Class CalibrationLayout
     ' and the Items access fails.
     CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Image = logImage
     ' The log, channel and clock icons are visible only while logging is enabled. The channel icon
-    ' also needs Hrkiq9L6WJ.
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
-    If ANkbHXuknydLcoZluO.ChannelLogger.Hrkiq9L6WJ Then
+    ' also needs IsWriteEnabled.
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
+    If ANkbHXuknydLcoZluO.ChannelLogger.IsWriteEnabled Then
       CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Image = channelImage
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     Else
       CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = False
     End If
     CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Image = clockImage
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     CType(Screen.Controls("info"), StatusStrip).Refresh()
-    Dim dbPath As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).Databasepath)
-    Dim dbName As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).DatabaseName)
-    Dim dbExtension As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).DatabaseExtension)
+    Dim dbPath As String = Trim(AppContext.AppState.FormStates(WindowIndex).Databasepath)
+    Dim dbName As String = Trim(AppContext.AppState.FormStates(WindowIndex).DatabaseName)
+    Dim dbExtension As String = Trim(AppContext.AppState.FormStates(WindowIndex).DatabaseExtension)
     ' No separator is added before the extension, so it must carry its own dot. For example "D",
     ' "log" and ".db" give "D\log.db". A trailing backslash on the path gives a double separator.
     Dim fullPath As String = dbPath & "\" & dbName & dbExtension
     If ChildForm IsNot Nothing Then
-      If Not Appearance.AppearanceSettings.R2udgYmaZW Then
+      If Not Appearance.AppearanceSettings.IsMetroStyle Then
         ' The form's concrete type must match the appearance setting, or the cast fails.
-        CType(ChildForm, ChildForm_NATIVE).Icon = Common.WindowManager.vC5U4kRRkk(AppContext.AppState.ds7nxjLEy9(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable)
+        CType(ChildForm, ChildForm_NATIVE).Icon = Common.WindowManager.GetContainerIcon(AppContext.AppState.FormStates(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.FormStates(WindowIndex).LogEnable)
       Else
-        CType(ChildForm, ChildForm_METRO).Icon = Common.WindowManager.vC5U4kRRkk(AppContext.AppState.ds7nxjLEy9(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable)
+        CType(ChildForm, ChildForm_METRO).Icon = Common.WindowManager.GetContainerIcon(AppContext.AppState.FormStates(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.FormStates(WindowIndex).LogEnable)
       End If
     End If
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable Then ANkbHXuknydLcoZluO.ChannelLogger.QQcx5jEtk9(AppContext.AppState.gxKnJpk27J(WindowIndex).UseDisplayFormat)
-    If ANkbHXuknydLcoZluO.ChannelLogger.wHAi1GJR5S Then ANkbHXuknydLcoZluO.ChannelLogger.WK3i8iSZPs()
-    Common.WindowManager.MqwGt0BGts()
+    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then ANkbHXuknydLcoZluO.ChannelLogger.ApplyFlag(AppContext.AppState.ItemControllers(WindowIndex).UseDisplayFormat)
+    If ANkbHXuknydLcoZluO.ChannelLogger.NeedsUpdate Then ANkbHXuknydLcoZluO.ChannelLogger.UpdateNow()
+    Common.WindowManager.UpdateCommandVisibility()
   End Sub
 
   Public Sub FocusFirstEditor()
-    Common.WindowManager.Dt2GYeNknK(WindowIndex)
+    Common.WindowManager.RenumberControlsOrder(WindowIndex)
     ' Write orders are sorted ascending. The first type 6 control found at the lowest order gets
     ' the click, and the search stops there. With no type 6 control nothing is clicked. Duplicate
     ' orders are harmless because the first match exits.
@@ -213,7 +213,7 @@ Partial Friend Class CalibrationLayout
           If item.CtrlAggiornabile Then
             If item.OrdineScritturaPerLogStoreEChart = order Then
               If item.tipo = 6 Then
-                AppContext.AppState.gxKnJpk27J(WindowIndex).OnControlClicked(item)
+                AppContext.AppState.ItemControllers(WindowIndex).OnControlClicked(item)
                 Exit Sub
               End If
             End If
@@ -225,12 +225,12 @@ Partial Friend Class CalibrationLayout
 
   Public Sub OnControlClicked(ByVal clicked As CtrlWinClass)
     Screen.Select()
-    Common.WindowManager.gXBG1fh2IX(WindowIndex)
-    ' Read-only mode returns only after the screen has taken focus and gXBG1fh2IX has run.
+    Common.WindowManager.ActivateWindowByIndex(WindowIndex)
+    ' Read-only mode returns only after the screen has taken focus and ActivateWindowByIndex has run.
     If _isReadOnly Then Exit Sub
     If Common.WindowManager.J2YUugL2CS Then Exit Sub
-    If Common.WindowManager.m6jUCQIuYp Then
-      Select Case Common.WindowManager.Pm4Ukgq9Zx
+    If Common.WindowManager.IsRunning Then
+      Select Case Common.WindowManager.FlagBits
         ' Values 3, 4 and 5 start horizontal, vertical and combined alignment, using the clicked
         ' control as the reference. Any other value does nothing.
         Case 3
@@ -243,7 +243,7 @@ Partial Friend Class CalibrationLayout
     Else
       ' With Ctrl held the click adds to the selection. Without it, only the control with the
       ' clicked ID stays selected, and Selected is written only when its value changes.
-      If UiServices.MainForms.Hhh8NxfSy.Keyboard.CtrlKeyDown Then
+      If UiServices.MainForms.Computer.Keyboard.CtrlKeyDown Then
         clicked.Selected = True
       Else
         For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
@@ -265,13 +265,13 @@ Partial Friend Class CalibrationLayout
     Dim controlFound As Boolean
     ' An editable type 6 control takes the focus as soon as it is clicked.
     If clicked.tipo = 6 And clicked.CtrlAggiornabile Then
-      AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = clicked.ID
+      AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = clicked.ID
     Else
       focusedExists = False
       For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
         If ctrl.windowindex = WindowIndex Then
           If ctrl.tipo = 6 And ctrl.CtrlAggiornabile Then
-            If AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = ctrl.ID Then
+            If AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = ctrl.ID Then
               focusedExists = True
               Exit For
             End If
@@ -308,7 +308,7 @@ Partial Friend Class CalibrationLayout
           Dim target As New System.Windows.Forms.Control()
           TryGetControl(candidate.MyKeyInCollection, controlFound, target)
           If found Then
-            If target.Visible Then AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = candidate.ID
+            If target.Visible Then AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = candidate.ID
           End If
         End If
       End If
@@ -369,8 +369,8 @@ Partial Friend Class CalibrationLayout
     If changed Then
       count = 0
       Dim showControls As Boolean = True
-      If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-        Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).CalibrationListType
+      If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+        Select Case AppContext.AppState.FormStates(WindowIndex).CalibrationListType
           Case 104, 105
             showControls = False
         End Select
@@ -443,11 +443,11 @@ Partial Friend Class CalibrationLayout
           ' The button is shown only when the window is not frozen and editing is enabled. Display
           ' mode also shows the move handle; calibration mode hides it. Otherwise the button's
           ' visibility is left as it was.
-          If Not AppContext.AppState.ds7nxjLEy9(WindowIndex).Frozen And AppContext.AppState.ds7nxjLEy9(WindowIndex).Modifica_Abilitata Then
-            If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_DISPLAY Then
+          If Not AppContext.AppState.FormStates(WindowIndex).Frozen And AppContext.AppState.FormStates(WindowIndex).Modifica_Abilitata Then
+            If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_DISPLAY Then
               ShowMoveHandle(True)
               _actionButton.Visible = True
-            ElseIf AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            ElseIf AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
               ShowMoveHandle(False)
               _actionButton.Visible = True
             End If
@@ -464,7 +464,7 @@ Partial Friend Class CalibrationLayout
     If count > 0 Then
       ' The properties panel is never touched in calibration mode. Mode 2 always reloads and shows
       ' it. Mode 3 acts only when fANTdq9KAU is set, and reloads only when the selection changed.
-      If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         Select Case mode
           Case 2
             UiServices.MainForms.FormHost.frmProperties.ridefinisci_properties_da_controdamodificare(WindowIndex, noControls)
@@ -486,7 +486,7 @@ Partial Friend Class CalibrationLayout
 
   Private Sub OnSelectorMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     If e.Button = MouseButtons.Left Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         ' Box-local mouse coordinates are shifted by the box position to get screen coordinates.
         ' Calibration mode ignores the click.
         ApplySelection(AppContext2.AppContext.c9Eh2o27uE, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
@@ -497,7 +497,7 @@ Partial Friend Class CalibrationLayout
   Private Sub OnSelectorMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     ' Moving is blocked in read-only mode, but a click still applies.
     If Not _isReadOnly Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         MoveMarker(_selectionBox.Left + e.X, _selectionBox.Top + e.Y)
       End If
     End If

@@ -14,32 +14,32 @@ Partial Friend Class CalibrationLayout
         ' True is the default. Only the failure branches below set False.
         LayoutCalibrationControls = True
         ' A negative device index means no device is loaded, so nothing is laid out.
-        If AppContext.AppState.ds7nxjLEy9(WindowIndex).Base.IndiceDevice_full < 0 Then Return False
+        If AppContext.AppState.FormStates(WindowIndex).Base.IndiceDevice_full < 0 Then Return False
 
         Dim nCol, altezza, RigheMax As Integer
 
         nCol = 0 : RigheMax = 0 : altezza = 0
 
-        If AppContext.AppState.ds7nxjLEy9(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, AppContext.AppState.ds7nxjLEy9(WindowIndex).Base.DeviceCompleFileName_full, AppContext2.AppContext.GWdR3Z4cPG) Then
+        If AppContext.AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, AppContext.AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext2.AppContext.GWdR3Z4cPG) Then
             Dim ErrMessage As String = ""
             Dim SomethingChangedFromAcquisition As Boolean = False
             'QUI PUO CAPITARE UN ERRORE CON DEVICE DIVERSI
 
             'QUESTO SERVE ANCHE PER IMPOSTARE LA RIGA PER AGGIUNGERE NODI
-            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.GWdR3Z4cPG, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.ds7nxjLEy9(WindowIndex).Base.IndiceDevice_full)
+            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.GWdR3Z4cPG, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.FormStates(WindowIndex).Base.IndiceDevice_full)
 
-            Common.WindowManager.mQhGZhmyVL(AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            Common.WindowManager.mQhGZhmyVL(AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
             'Attenzione a questa procedura! bisognerà prendere l'indice
             'del primo device che abbia lo stesso grp di acqua
             Dim MyTB As DataTable
-            Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).CalibrationListType
+            Select Case AppContext.AppState.FormStates(WindowIndex).CalibrationListType
                 Case ECTParameters.enumCalibrationListType.CalibrationValue
-                    MyTB = AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
+                    MyTB = AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
                 Case ECTParameters.enumCalibrationListType.Curve
-                    MyTB = AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
+                    MyTB = AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
                 Case ECTParameters.enumCalibrationListType.Map
-                    MyTB = AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
+                    MyTB = AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
                 Case Else
                     ' An unknown list type returns False before any control is touched.
                     LayoutCalibrationControls = False : Exit Function
@@ -54,13 +54,13 @@ Partial Friend Class CalibrationLayout
 
                     MyCtrlWin.DbMisBasePuro_set(ErrMessage)
 
-                    If Not LoadCalibrationData(AppContext2.AppContext.c9Eh2o27uE, MyCtrlWin, MyTB, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, WindowIndex, ErrMessage) Then
+                    If Not LoadCalibrationData(AppContext2.AppContext.c9Eh2o27uE, MyCtrlWin, MyTB, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, WindowIndex, ErrMessage) Then
 
                         ' The parameter was not found in the device data. Its factory name goes
                         ' back to the caller.
                         NodiNonEsistenti.Add(MyCtrlWin.VarAddressAndSize.VarSource.FactoryName)
 
-                        Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).CalibrationListType
+                        Select Case AppContext.AppState.FormStates(WindowIndex).CalibrationListType
                             Case ECTParameters.enumCalibrationListType.CalibrationValue
                                 ' A missing calibration value still shows, as a plain variable
                                 ' titled with its factory name.
@@ -76,7 +76,7 @@ Partial Friend Class CalibrationLayout
                                 LayoutCalibrationControls = False : Exit Function
                         End Select
                     Else
-                        MyCtrlWin.tipo = AppContext.AppState.ds7nxjLEy9(WindowIndex).CalibrationListType
+                        MyCtrlWin.tipo = AppContext.AppState.FormStates(WindowIndex).CalibrationListType
                         MyCtrlWin.AbilitatoAllaComunicazione = True
                     End If
 
@@ -125,10 +125,10 @@ Partial Friend Class CalibrationLayout
                 ' message 43 and leaves the result as Cancel.
                 Select Case dtr.Length
                     Case Is > 1
-                        Dim DeviceQuery As String = " (" & System.IO.Path.GetFileNameWithoutExtension(AppContext.AppState.ds7nxjLEy9(myDeviceIndex).DatabaseName).Trim & ", " & GraphSubTitle & ")"
+                        Dim DeviceQuery As String = " (" & System.IO.Path.GetFileNameWithoutExtension(AppContext.AppState.FormStates(myDeviceIndex).DatabaseName).Trim & ", " & GraphSubTitle & ")"
                         md = New frmDescriptorType(DeviceQuery, Parameter_ID)
-                        md.DeviceName = AppContext.AppState.ds7nxjLEy9(myDeviceIndex).Base.Devicename
-                        md.DeviceGroup.Text = AppContext.AppState.ds7nxjLEy9(myDeviceIndex).Base.DeviceShortName_base
+                        md.DeviceName = AppContext.AppState.FormStates(myDeviceIndex).Base.Devicename
+                        md.DeviceGroup.Text = AppContext.AppState.FormStates(myDeviceIndex).Base.DeviceShortName_base
                         md.MyDb = dbtgt
                         md.Categoria = categoria
 

@@ -38,7 +38,7 @@ Partial Friend Class CalibrationLayout
         End Select
 
         ' Called with the control's full reference before the Channels table is read below.
-        AppState.ds7nxjLEy9(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, ctrl.DbMisCompleto_get(), AppContext2.AppContext.GWdR3Z4cPG)
+        AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, ctrl.DbMisCompleto_get(), AppContext2.AppContext.GWdR3Z4cPG)
 
         Dim bIsElfOriented As Boolean = AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
 
@@ -48,7 +48,7 @@ Partial Friend Class CalibrationLayout
         If (bIsElfOriented And ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ELF_ADDRESS) Or (Not bIsElfOriented And ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS) Then
             Dim dvwChn As DataView = Nothing
             Dim CompleteDatatable As DataTable
-            CompleteDatatable = AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+            CompleteDatatable = AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
             ' These columns are optional in the Channels table, and each related filter or field
             ' is used only when its column exists.
             Dim ELFVarTypeExists As Boolean = CompleteDatatable IsNot Nothing AndAlso CompleteDatatable.Columns.Contains("ELFVarType")
@@ -59,7 +59,7 @@ Partial Friend Class CalibrationLayout
             Dim result() As DataRowView = New DataRowView() {}
 
             If CompleteDatatable IsNot Nothing Then
-                dvwChn = AppState.ds7nxjLEy9(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
+                dvwChn = AppState.FormStates(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
                 '
                 ' Filter Row
                 '
@@ -79,7 +79,7 @@ Partial Friend Class CalibrationLayout
                     If OpenExists Then
                         ' The Open filter applies only when the column exists and the device is
                         ' encrypted.
-                        If AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                        If AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                             Filter = Filter & " AND (Open = True)"
                         End If
                     End If
@@ -91,7 +91,7 @@ Partial Friend Class CalibrationLayout
                     Dim Filter2 As String
                     Filter2 = "TabAdr = " & Str(ctrl.VarAddressAndSize.VarSource.StaticTableIndex)
                     If OpenExists Then
-                        If AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                        If AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                             Filter2 = Filter2 & " AND (Open = True)"
                         End If
                     End If
@@ -129,7 +129,7 @@ Partial Friend Class CalibrationLayout
                     ' The outputs come back in the order forceno, forceof, forcenc, forceoc, which
                     ' is gain, offset, gain, offset and not the declaration order above. G1 takes
                     ' forceno, O1 takes forceof, G2 takes forcenc and O2 takes forceoc.
-                    EvneZa.GetScalingParameters(result(0), AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
+                    EvneZa.GetScalingParameters(result(0), AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
 
                     ctrl.DtbG1 = forceno
                     ctrl.DtbO1 = forceof
@@ -217,7 +217,7 @@ Partial Friend Class CalibrationLayout
                     Dim forceof As Double = 0
                     Dim forceoc As Double = 0
 
-                    EvneZa.GetScalingParameters(result(0), AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
+                    EvneZa.GetScalingParameters(result(0), AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
                     ctrl.DtbG1 = forceno
                     ctrl.DtbO1 = forceof
                     ctrl.DtbG2 = forcenc
