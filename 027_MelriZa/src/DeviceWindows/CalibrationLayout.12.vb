@@ -166,7 +166,7 @@ Partial Friend Class CalibrationLayout
     ' The log, channel and clock icons are visible only while logging is enabled. The channel icon
     ' also needs IsWriteEnabled.
     CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
-    If ANkbHXuknydLcoZluO.ChannelLogger.IsWriteEnabled Then
+    If MelriZa.ChannelLogger.IsWriteEnabled Then
       CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Image = channelImage
       CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     Else
@@ -189,8 +189,8 @@ Partial Friend Class CalibrationLayout
         CType(ChildForm, ChildForm_METRO).Icon = Common.WindowManager.GetContainerIcon(AppContext.AppState.FormStates(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.FormStates(WindowIndex).LogEnable)
       End If
     End If
-    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then ANkbHXuknydLcoZluO.ChannelLogger.ApplyFlag(AppContext.AppState.ItemControllers(WindowIndex).UseDisplayFormat)
-    If ANkbHXuknydLcoZluO.ChannelLogger.NeedsUpdate Then ANkbHXuknydLcoZluO.ChannelLogger.UpdateNow()
+    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then MelriZa.ChannelLogger.ApplyFlag(AppContext.AppState.ItemControllers(WindowIndex).UseDisplayFormat)
+    If MelriZa.ChannelLogger.NeedsUpdate Then MelriZa.ChannelLogger.UpdateNow()
     Common.WindowManager.UpdateCommandVisibility()
   End Sub
 
