@@ -379,10 +379,10 @@ Namespace App.DeviceWorkspace
         End Function
 
         Public Sub OnSplitterExpandedChanged(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.ExpandedChangeEventArgs)
-            ' The splitter state is saved only when ProgressControl.gyCw95PEur is set.
-            If ProgressControl.gyCw95PEur Then
+            ' The splitter state is saved only when ProgressControl.FormLoaded is set.
+            If ProgressControl.FormLoaded Then
                 MainForm.DeviceTable.Salva_Settaggi(MainForm.Y8SmHNurRH, CommModes.c7j5Gt2hrA, "FixedScreensExpandableSplitter", "Expanded", CStr(MathModule.BoolToInt01(e.NewExpandedValue)).Trim, False, False)
-                ProgressControl.OYKwNHxvgK()
+                ProgressControl.LayoutTabPages()
             End If
         End Sub
 
