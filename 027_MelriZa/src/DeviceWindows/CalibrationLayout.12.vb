@@ -489,7 +489,7 @@ Partial Friend Class CalibrationLayout
       If Common.WindowManager.J2YUugL2CS And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         ' Box-local mouse coordinates are shifted by the box position to get screen coordinates.
         ' Calibration mode ignores the click.
-        ApplySelection(AppContext2.AppContext.c9Eh2o27uE, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
+        ApplySelection(AppContext2.AppContext.MainForm, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
       End If
     End If
   End Sub

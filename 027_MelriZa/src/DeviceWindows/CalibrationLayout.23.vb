@@ -20,13 +20,13 @@ Partial Friend Class CalibrationLayout
 
         nCol = 0 : RigheMax = 0 : altezza = 0
 
-        If AppContext.AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, AppContext.AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext2.AppContext.GWdR3Z4cPG) Then
+        If AppContext.AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.MainForm, AppContext2.AppContext.RemoteDeviceManager, AppContext.AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext2.AppContext.DeviceCatalog) Then
             Dim ErrMessage As String = ""
             Dim SomethingChangedFromAcquisition As Boolean = False
             'QUI PUO CAPITARE UN ERRORE CON DEVICE DIVERSI
 
             'QUESTO SERVE ANCHE PER IMPOSTARE LA RIGA PER AGGIUNGERE NODI
-            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.GWdR3Z4cPG, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.FormStates(WindowIndex).Base.IndiceDevice_full)
+            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.DeviceCatalog, AppContext2.AppContext.Devices(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.FormStates(WindowIndex).Base.IndiceDevice_full)
 
             Common.WindowManager.mQhGZhmyVL(AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
@@ -54,7 +54,7 @@ Partial Friend Class CalibrationLayout
 
                     MyCtrlWin.DbMisBasePuro_set(ErrMessage)
 
-                    If Not LoadCalibrationData(AppContext2.AppContext.c9Eh2o27uE, MyCtrlWin, MyTB, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, WindowIndex, ErrMessage) Then
+                    If Not LoadCalibrationData(AppContext2.AppContext.MainForm, MyCtrlWin, MyTB, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, WindowIndex, ErrMessage) Then
 
                         ' The parameter was not found in the device data. Its factory name goes
                         ' back to the caller.
@@ -154,12 +154,12 @@ Partial Friend Class CalibrationLayout
                         SelectCalibrationType = System.Windows.Forms.DialogResult.OK
                     Case Else
                         Dim str1(-1) As String
-                        Dim MBOXRES As MsgBoxResult = MessageServices.MessageBoxService.n3ELcaaH4g(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.XcuRRvVOuN, AppContext2.AppContext.GrwRtsoCj3, AppContext.AppState.Ra4mrwvXHC, MsgBoxStyle.OkOnly, 43, str1)
+                        Dim MBOXRES As MsgBoxResult = MessageServices.MessageBoxService.MsgBox(AppContext2.AppContext.MainForm, AppContext2.AppContext.LanguageData, AppContext2.AppContext.CommonMenu, AppContext.AppState.OperatorName, MsgBoxStyle.OkOnly, 43, str1)
 
                 End Select
             Else
                 Dim str1(-1) As String
-                Dim MBOXRES As MsgBoxResult = MessageServices.MessageBoxService.n3ELcaaH4g(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.XcuRRvVOuN, AppContext2.AppContext.GrwRtsoCj3, AppContext.AppState.Ra4mrwvXHC, MsgBoxStyle.OkOnly, 43, str1)
+                Dim MBOXRES As MsgBoxResult = MessageServices.MessageBoxService.MsgBox(AppContext2.AppContext.MainForm, AppContext2.AppContext.LanguageData, AppContext2.AppContext.CommonMenu, AppContext.AppState.OperatorName, MsgBoxStyle.OkOnly, 43, str1)
                 Exit Function
             End If
 

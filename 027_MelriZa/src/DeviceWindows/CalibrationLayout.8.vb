@@ -38,9 +38,9 @@ Partial Friend Class CalibrationLayout
         End Select
 
         ' Called with the control's full reference before the Channels table is read below.
-        AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, ctrl.DbMisCompleto_get(), AppContext2.AppContext.GWdR3Z4cPG)
+        AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.MainForm, AppContext2.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), AppContext2.AppContext.DeviceCatalog)
 
-        Dim bIsElfOriented As Boolean = AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
+        Dim bIsElfOriented As Boolean = AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
 
         ' The database check runs only when the address type fits the device: an ELF address on an
         ' ELF-oriented device, or a static address on any other device. Otherwise the state stays
@@ -100,7 +100,7 @@ Partial Friend Class CalibrationLayout
                 End If
                 If bIsElfOriented Then
                     result = dvwChn.FindRows(New Object() {ctrl.VarAddressAndSize.VarSource.FactoryName})
-                    RiduciRigheInBaseACase2(result, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
+                    RiduciRigheInBaseACase2(result, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
                 Else
                     result = dvwChn.FindRows(New Object() {Str(ctrl.VarAddressAndSize.VarSource.StaticTableIndex)})
                 End If
@@ -161,7 +161,7 @@ Partial Friend Class CalibrationLayout
                     ctrl.DtbFormat = result(0)("Format")
                     ctrl.DtbChannelIndex = result(0)("TabAdr")
                     ctrl.DtbNByte = result(0)("NByte")
-                    If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                    If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                         ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.MainVariable) = ctrl.DtbNByte
                     End If
                     ctrl.DtbDatoDefaultInBinario_positivo = result(0)("Default")
@@ -172,7 +172,7 @@ Partial Friend Class CalibrationLayout
                         ' not updated.
                         Case 11, 13
                         Case 6
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -185,7 +185,7 @@ Partial Friend Class CalibrationLayout
                             ' when the default value or the send-default flag differs.
                             If Math.Abs(ctrl.DtbG1 - ctrl.CustomG1) > 0.0001 Or Math.Abs(ctrl.DtbG2 - ctrl.CustomG2) > 0.0001 Or Math.Abs(ctrl.DtbO1 - ctrl.CustomO1) > 0.0001 Or Math.Abs(ctrl.DtbO2 - ctrl.CustomO2) > 0.0001 Or Trim(UCase(ctrl.DtbAuxiliaryText)) <> Trim(UCase(ctrl.CustomAuxiliaryText)) Or IsSigned(ctrl.DtbConversionANDType) <> IsSigned(ctrl.CustomConversionANDType) Or ctrl.DtbDatoDefaultInBinario_positivo <> ctrl.CustomDatoDefaultInBinario_positivo Or ctrl.DtbSpedDefaultSeDisab <> ctrl.CustomSpedDefaultSeDisab Then ctrl.CondizioneRispettoADatabase = 1
                         Case Else
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -246,7 +246,7 @@ Partial Friend Class CalibrationLayout
                     ctrl.DtbChannelIndex = result(0)("TabAdr")
                     ctrl.DtbNByte = result(0)("NByte")
 
-                    If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                    If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                         ' Only when several rows match on an ELF-oriented device is the address
                         ' type forced to ELF.
                         ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ELF_ADDRESS
@@ -264,7 +264,7 @@ Partial Friend Class CalibrationLayout
                         Case 11, 13
                         Case Else
 
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -488,12 +488,12 @@ Partial Friend Class CalibrationLayout
 
                     ' Addresses are rebuilt only for non-ELF devices or static addresses. An ELF
                     ' address on an ELF-oriented device keeps its title.
-                    If (Not AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS Then
+                    If (Not AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS Then
                         ' With checkAddress False the address is always recalculated. With True it
                         ' is recalculated only when it is not valid and the variable is not marked
                         ' Illeggibile.
                         If Not checkAddress Or ((Not ctrl.VarAddressAndSize.AddressIsOk(AppState.MainVariable)) And (Not ctrl.VarAddressAndSize.VarSource.Illeggibile)) Then
-                            ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, ctrl.DbMisBasePuro_get(), AppState.MainVariable)
+                            ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext2.AppContext.Devices(0).ECTCommObj, ctrl.DbMisBasePuro_get(), AppState.MainVariable)
                             Select Case ctrl.VarAddressAndSize.VarSource.Type
                                 Case ECTConst.AddressType.STATIC_ADDRESS
                                     ' Example: address 6699 with static table index 5 gives
