@@ -90,8 +90,8 @@ Partial Friend Class CalibrationLayout
           area.Top2 = 0
           area.Right2 = Screen.Width - 0
           ' Only the height of this area is used. With Screen.Height 600 and
-          ' StripChart.WeGkGZSVnh() returning 120, areaHeight is 480.
-          area.Bottom2 = Screen.Height - StripChart.WeGkGZSVnh()
+          ' StripChart.GetStatusBarHeight() returning 120, areaHeight is 480.
+          area.Bottom2 = Screen.Height - StripChart.GetStatusBarHeight()
           areaHeight = area.Bottom2 - area.Top2
           For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
             If ctrl.windowindex = WindowIndex Then
@@ -117,7 +117,7 @@ Partial Friend Class CalibrationLayout
             End If
           End If
         Case MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
-          StripChart.GRakXS66Fk()
+          StripChart.EnforceMinimumSize()
       End Select
       ' These two calls run after every real size change, whatever the mode.
       Call SelectOutsideControls(True, False)
@@ -129,12 +129,12 @@ Partial Friend Class CalibrationLayout
   Public Sub UpdateBackground()
     If AppContext.AppState.FormStates(WindowIndex).Flag_disegna_puntini Then
       ' With the dot flag set and no stored image, the dot resource is tiled. A stored image is
-      ' handed to SVVGblMjQL instead.
+      ' handed to SetScaledBackgroundImage instead.
       If _backgroundImage Is Nothing Then
         Screen.BackgroundImage = My.Resources.puntino_modifica_W1
         Screen.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Tile
       Else
-        Common.WindowManager.SVVGblMjQL(Screen, _backgroundImage)
+        Common.WindowManager.SetScaledBackgroundImage(Screen, _backgroundImage)
       End If
     Else
       ' Without the flag, a stored image is stretched; with no image, the screen falls back to the
@@ -154,7 +154,7 @@ Partial Friend Class CalibrationLayout
     If AppContext.AppState.FormStates(WindowIndex).LogEnable Then
       DisableLogging()
     Else
-      vSiJob71UL()
+      EnableLogging()
     End If
     Dim logImage As System.Drawing.Image = Nothing
     Dim channelImage As System.Drawing.Image = Nothing

@@ -28,7 +28,7 @@ Partial Friend Class CalibrationLayout
             'QUESTO SERVE ANCHE PER IMPOSTARE LA RIGA PER AGGIUNGERE NODI
             TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.DeviceCatalog, AppContext2.AppContext.Devices(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.FormStates(WindowIndex).Base.IndiceDevice_full)
 
-            Common.WindowManager.mQhGZhmyVL(AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            Common.WindowManager.LoadColorSettings(AppContext.AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
             'Attenzione a questa procedura! bisognerà prendere l'indice
             'del primo device che abbia lo stesso grp di acqua
@@ -91,10 +91,10 @@ Partial Friend Class CalibrationLayout
 
                     If MyWinControlTemp.Width > MaxWitdhofAllControls Then MaxWitdhofAllControls = MyWinControlTemp.Width
 
-                    ' Each control takes 16 units before griU3Biscg sets the next row. The first
-                    ' sits at y = 0, the second at griU3Biscg(16).
+                    ' Each control takes 16 units before SnapToNearestEightValue sets the next row. The first
+                    ' sits at y = 0, the second at SnapToNearestEightValue(16).
                     RigheMax = RigheMax + 16
-                    RigheMax = Common.WindowManager.griU3Biscg(RigheMax)
+                    RigheMax = Common.WindowManager.SnapToNearestEightValue(RigheMax)
                 End If
             Next
         Else

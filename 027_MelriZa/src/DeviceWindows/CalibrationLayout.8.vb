@@ -311,7 +311,7 @@ Partial Friend Class CalibrationLayout
                 Dim potCtrl As Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, Itm)
                 If Itm Then
                     If Not potCtrl.MyPotTitle.Font.Equals(ctrl.Fonte) Then potCtrl.MyPotTitle.Font = FontCopy(ctrl.Fonte)
-                    If Not potCtrl.QIOwMmhcu0.Font.Equals(ctrl.Fonte) Then potCtrl.QIOwMmhcu0.Font = FontCopy(ctrl.Fonte)
+                    If Not potCtrl.MyPotValue.Font.Equals(ctrl.Fonte) Then potCtrl.MyPotValue.Font = FontCopy(ctrl.Fonte)
                     If Not potCtrl.MySideGrid.Font.Equals(ctrl.Fonte) Then potCtrl.MySideGrid.Font = FontCopy(ctrl.Fonte)
                 End If
             Case 4
@@ -404,7 +404,7 @@ Partial Friend Class CalibrationLayout
         MeasureText(ctrl.Fonte, TxtStr, textWidth, textHeight)
     End Sub
 
-    Private Sub FitSizedText(ByVal ctrl As CtrlWinClass, ByRef target As lTJshvfydpb5WkJKnY0.gKs53efflaCrx8Y6AH4.MemoryDumpPanel)
+    Private Sub FitSizedText(ByVal ctrl As CtrlWinClass, ByRef target As DumpControls.Panels.MemoryDumpPanel)
         Dim TxtStr As String
         TxtStr = target.Text
         TxtStr = PULISCI_STRINGA(TxtStr)

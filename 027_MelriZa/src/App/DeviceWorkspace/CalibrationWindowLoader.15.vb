@@ -140,10 +140,10 @@ Namespace App.DeviceWorkspace
                     ' Values in a .WDB are divided by the MainForm scale factors, and XML values
                     ' are used unscaled. CInt rounds half to even, so with a divisor of 15 a
                     ' stored 1500 gives 100.
-                    y = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Top")) / MainForm.tiFmdqcmEh)
-                    x = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Left")) / MainForm.TEGmbrmNqV)
-                    h = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Height")) / MainForm.tiFmdqcmEh)
-                    w = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Width")) / MainForm.TEGmbrmNqV)
+                    y = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Top")) / MainForm.ScaleY)
+                    x = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Left")) / MainForm.ScaleX)
+                    h = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Height")) / MainForm.ScaleY)
+                    w = CInt(CInt(tBaseDb.EFIDtbTableRecordSet("Width")) / MainForm.ScaleX)
                     ris = True
                 End If
                 tBaseDb.Dispose()
