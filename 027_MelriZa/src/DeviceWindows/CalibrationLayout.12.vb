@@ -228,7 +228,7 @@ Partial Friend Class CalibrationLayout
     Common.WindowManager.ActivateWindowByIndex(WindowIndex)
     ' Read-only mode returns only after the screen has taken focus and ActivateWindowByIndex has run.
     If _isReadOnly Then Exit Sub
-    If Common.WindowManager.J2YUugL2CS Then Exit Sub
+    If Common.WindowManager.IsLocked Then Exit Sub
     If Common.WindowManager.IsRunning Then
       Select Case Common.WindowManager.FlagBits
         ' Values 3, 4 and 5 start horizontal, vertical and combined alignment, using the clicked
@@ -463,14 +463,14 @@ Partial Friend Class CalibrationLayout
     End If
     If count > 0 Then
       ' The properties panel is never touched in calibration mode. Mode 2 always reloads and shows
-      ' it. Mode 3 acts only when fANTdq9KAU is set, and reloads only when the selection changed.
+      ' it. Mode 3 acts only when IsFormPending is set, and reloads only when the selection changed.
       If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         Select Case mode
           Case 2
             UiServices.MainForms.FormHost.frmProperties.ridefinisci_properties_da_controdamodificare(WindowIndex, noControls)
             FormManagement.FormManager.ShowProperties(WindowIndex, "")
           Case 3
-            If AppContext.AppState.fANTdq9KAU Then
+            If AppContext.AppState.IsFormPending Then
               If changed Then UiServices.MainForms.FormHost.frmProperties.ridefinisci_properties_da_controdamodificare(WindowIndex, noControls)
               FormManagement.FormManager.ShowProperties(WindowIndex, AppContext.AppState.UP4TylrUED)
             End If
@@ -486,7 +486,7 @@ Partial Friend Class CalibrationLayout
 
   Private Sub OnSelectorMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     If e.Button = MouseButtons.Left Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.IsLocked And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         ' Box-local mouse coordinates are shifted by the box position to get screen coordinates.
         ' Calibration mode ignores the click.
         ApplySelection(AppContext2.AppContext.MainForm, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
@@ -497,7 +497,7 @@ Partial Friend Class CalibrationLayout
   Private Sub OnSelectorMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     ' Moving is blocked in read-only mode, but a click still applies.
     If Not _isReadOnly Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.IsLocked And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         MoveMarker(_selectionBox.Left + e.X, _selectionBox.Top + e.Y)
       End If
     End If
