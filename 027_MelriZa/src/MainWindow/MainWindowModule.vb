@@ -952,7 +952,7 @@ Module MainWindowModule
         End If
 
         If AppContext.AppContext.PropertyController IsNot Nothing Then
-            CType(AppContext.AppContext.PropertyController, Control).Visible = False
+            AppContext.AppContext.PropertyController.Visible = False
             AppContext.AppContext.PropertyController.Pialla()
             AppContext.AppContext.PropertyController.DisabilitaTimer()
         End If

@@ -104,23 +104,23 @@ Friend Module FormController
         MelriZaCommonModule.IsFormPending = True
         AppContext.AppContext.PropertyController = New frmProperties
         If MelriZaCommonModule.HasSavedLocation Then
-            CType(AppContext.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
-            CType(AppContext.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
-            CType(AppContext.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
-            CType(AppContext.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
+            AppContext.AppContext.PropertyController.Location = MelriZaCommonModule.SavedFormLocation
+            AppContext.AppContext.PropertyController.Size = MelriZaCommonModule.SavedFormSize
+            AppContext.AppContext.PropertyController.Left = MelriZaCommonModule.SavedFormLocation.X
+            AppContext.AppContext.PropertyController.Top = MelriZaCommonModule.SavedFormLocation.Y
         End If
         MelriZaCommonModule.SelectedDisplayIndex = gs_index
         ' IsPositioning is True only while Show runs.
         MelriZaCommonModule.IsPositioning = True
-        CType(AppContext.AppContext.PropertyController, Control).Show()
+        AppContext.AppContext.PropertyController.Show()
         MelriZaCommonModule.IsPositioning = False
         ' Placement is applied again after Show because, unless StartPosition is Manual, showing a
         ' form can replace a Location set before it.
         If MelriZaCommonModule.HasSavedLocation Then
-            CType(AppContext.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
-            CType(AppContext.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
-            CType(AppContext.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
-            CType(AppContext.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
+            AppContext.AppContext.PropertyController.Location = MelriZaCommonModule.SavedFormLocation
+            AppContext.AppContext.PropertyController.Size = MelriZaCommonModule.SavedFormSize
+            AppContext.AppContext.PropertyController.Left = MelriZaCommonModule.SavedFormLocation.X
+            AppContext.AppContext.PropertyController.Top = MelriZaCommonModule.SavedFormLocation.Y
         End If
         AppContext.AppContext.PropertyController.RisistemaColonne()
         AppContext.AppContext.PropertyController.ResetVariabili()
@@ -140,9 +140,9 @@ Friend Module FormController
             MelriZaCommonModule.IsFormPending = False
             If Not AppContext.AppContext.PropertyController Is Nothing Then
                 MelriZaCommonModule.HasSavedLocation = True
-                MelriZaCommonModule.SavedFormLocation = CType(AppContext.AppContext.PropertyController, Form).Location
-                MelriZaCommonModule.SavedFormSize = CType(AppContext.AppContext.PropertyController, Form).Size
-                CType(AppContext.AppContext.PropertyController, Control).Visible = False
+                MelriZaCommonModule.SavedFormLocation = AppContext.AppContext.PropertyController.Location
+                MelriZaCommonModule.SavedFormSize = AppContext.AppContext.PropertyController.Size
+                AppContext.AppContext.PropertyController.Visible = False
                 AppContext.AppContext.PropertyController.Pialla()
                 AppContext.AppContext.PropertyController.DisabilitaTimer()
             End If
