@@ -30,8 +30,6 @@ Friend Module FormController
     ''' already lie within FormStates and ItemControllers.
     ''' </summary>
     Public Function CanShowForm(ByVal gs_index As Integer) As Boolean
-        Dim b1 As Boolean
-
         If gs_index < 0 Then
             CanShowForm = False
             Exit Function
@@ -52,13 +50,11 @@ Friend Module FormController
             Exit Function
         End If
 
-        b1 = App.DeviceStatus.CalibrationTools.IsRunning
-        If b1 Then
+        If App.DeviceStatus.CalibrationTools.IsRunning Then
             CanShowForm = False
             Exit Function
         End If
-        b1 = MelriZaCommonModule.ItemControllers(gs_index).HasEnabledWriters()
-        If b1 Then
+        If MelriZaCommonModule.ItemControllers(gs_index).HasEnabledWriters() Then
             CanShowForm = False
             Exit Function
         End If
