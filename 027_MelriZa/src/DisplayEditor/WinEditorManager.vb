@@ -265,14 +265,14 @@ Partial Friend Class DisplayController
                 If HasSelection() = True Then
                     ' A selection does not guarantee an active control. Each failed condition
                     ' below hides the factory-name entry.
-                    If CurrPrgSDK.FormController.ActiveControl IsNot Nothing Then
+                    If PropertiesPanel.FormController.ActiveControl IsNot Nothing Then
                         ' VB And evaluates both sides, so DbMisCompleto_get runs even when the
                         ' active control is DIMMI.
-                        If CurrPrgSDK.FormController.ActiveControl.tipo <> Ctrl_Type.DIMMI And CurrPrgSDK.FormController.ActiveControl.DbMisCompleto_get() <> "" Then
+                        If PropertiesPanel.FormController.ActiveControl.tipo <> Ctrl_Type.DIMMI And PropertiesPanel.FormController.ActiveControl.DbMisCompleto_get() <> "" Then
                             ' Only the first entry of CommDevices is consulted. DevIDVAR is
                             ' indexed by the active control's DbMisBasePuro_get value.
-                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CurrPrgSDK.FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
-                                Dim CurrCtrlDbMisc As String = CurrPrgSDK.FormController.ActiveControl.DbMisCompleto_get.ToUpper
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(PropertiesPanel.FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                Dim CurrCtrlDbMisc As String = PropertiesPanel.FormController.ActiveControl.DbMisCompleto_get.ToUpper
                                 Dim CurrCtrlFactoryName As String = ""
                                 ' Starts True and is cleared only by a mismatch. It stays True
                                 ' when several selected controls share the active control's
@@ -281,19 +281,19 @@ Partial Friend Class DisplayController
                                 Dim CtrlColl As Dictionary(Of Integer, CtrlWinClass).ValueCollection.Enumerator
                                 Dim ctrl_sel As CtrlWinClass
 
-                                Select Case CurrPrgSDK.FormController.ActiveControl.tipo
+                                Select Case PropertiesPanel.FormController.ActiveControl.tipo
                                     Case Ctrl_Type.CALBLOCK_DO_SCRITTURA, Ctrl_Type.CALBLOCK_DO_CONFRONTO
                                         ' Calibration blocks take their factory name from the text
                                         ' ExtractParenthesizedText returns for CustomTitle. When
                                         ' that is "", a title starting with 0x in either case is
                                         ' used whole. Otherwise the name stays "" and the entry is
                                         ' hidden. Other types read VarSource.FactoryName.
-                                        CurrCtrlFactoryName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(CurrPrgSDK.FormController.ActiveControl.CustomTitle)
+                                        CurrCtrlFactoryName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(PropertiesPanel.FormController.ActiveControl.CustomTitle)
                                         If CurrCtrlFactoryName = "" Then
-                                            If UCase(CurrPrgSDK.FormController.ActiveControl.CustomTitle).StartsWith("0X") Then CurrCtrlFactoryName = CurrPrgSDK.FormController.ActiveControl.CustomTitle
+                                            If UCase(PropertiesPanel.FormController.ActiveControl.CustomTitle).StartsWith("0X") Then CurrCtrlFactoryName = PropertiesPanel.FormController.ActiveControl.CustomTitle
                                         End If
                                     Case Else
-                                        CurrCtrlFactoryName = CurrPrgSDK.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                        CurrCtrlFactoryName = PropertiesPanel.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                                 End Select
 
                                 If CurrCtrlFactoryName <> "" Then
