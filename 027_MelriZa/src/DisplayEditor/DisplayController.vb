@@ -265,16 +265,16 @@ Partial Friend Class DisplayController
 
         ' The items are found by indexes held in CalibrationTools. They are shown only while
         ' logging is on, and the write icon is hidden whenever LogService.IsWriteEnabled is False.
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Image = back_img
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.ClockIconIndex).Image = back_img
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.ClockIconIndex).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         If LogService.IsWriteEnabled Then
-            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Image = write_img
-            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
+            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.WriteIconIndex).Image = write_img
+            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.WriteIconIndex).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         Else
-            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = False
+            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.WriteIconIndex).Visible = False
         End If
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.PollIntervalMs).Image = var_img
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.PollIntervalMs).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.VariableIconIndex).Image = var_img
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.VariableIconIndex).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Refresh()
 
 

@@ -268,14 +268,14 @@ Partial Friend Class DisplayController
         SetdFgicoBIcon(iconaclock, FGICO, PGICO)
 
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(iconaclock)
-        ' These CalibrationTools fields store item positions in the strip, not timings. With the
+        ' These CalibrationTools fields store item positions in the strip. With the
         ' three labels above, the clock is item 3, FGICO item 4 and PGICO item 5. Adding or
         ' removing a label before here shifts all three.
-        CalibrationTools.RetryCount = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
+        CalibrationTools.ClockIconIndex = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(FGICO)
-        CalibrationTools.DelayMilliseconds = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
+        CalibrationTools.WriteIconIndex = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(PGICO)
-        CalibrationTools.PollIntervalMs = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
+        CalibrationTools.VariableIconIndex = CType(ContentPanel.Controls("info"), StatusStrip).Items.Count - 1
 
         Dim ConnectionRateLbl As New ToolStripDropDownButton
 

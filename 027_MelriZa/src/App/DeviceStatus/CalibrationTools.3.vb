@@ -89,7 +89,7 @@ Partial Module CalibrationTools
                     Dim oldvirtualform As Boolean
                     oldvirtualform = AppContext.AppContext.ChannelDialogMode
                     AppContext.AppContext.ChannelDialogMode = True
-                    RetryCount = num_form
+                    ClockIconIndex = num_form
                     Call frmDeviceChannel.ShowDialog(frmMDI)
                     AppContext.AppContext.ChannelDialogMode = oldvirtualform
                     CurrentConfig.DeviceBaseName = ""

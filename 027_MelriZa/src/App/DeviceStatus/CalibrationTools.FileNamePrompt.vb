@@ -14,7 +14,7 @@ Partial Module CalibrationTools
     Public Const DEFAULT_ColoreSfondoMisure As Integer = &HFFFFFF
 
     ''' <summary>The positions in a window's status strip of its log icons: the clock, the write and the variable icon.</summary>
-    Public RetryCount, DelayMilliseconds, PollIntervalMs As Integer
+    Public ClockIconIndex, WriteIconIndex, VariableIconIndex As Integer
     ''' <summary>The longer side of a page's preview picture, in pixels.</summary>
     Public Counter As Integer = 200
     ''' <summary>The general and fixed-area log settings as a window found them when it closed.</summary>

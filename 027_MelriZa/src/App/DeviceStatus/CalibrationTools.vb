@@ -368,7 +368,7 @@ Partial Module CalibrationTools
                             ' the previous lock state is restored afterwards.
                             Dim ActiveMdiChildOldState As Boolean = AppContext.AppContext.ActiveMdiChildLocked
                             AppContext.AppContext.ActiveMdiChildLocked = True
-                            RetryCount = newFormIndex
+                            ClockIconIndex = newFormIndex
 
                             My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
