@@ -162,18 +162,18 @@ Partial Friend Class CalibrationLayout
     GetClockImages(logImage, channelImage, clockImage)
     ' Screen must contain a StatusStrip named "info". If it is missing, Controls returns Nothing
     ' and the Items access fails.
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Image = logImage
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.ClockIconIndex).Image = logImage
     ' The log, channel and clock icons are visible only while logging is enabled. The channel icon
     ' also needs IsWriteEnabled.
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.ClockIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     If MelriZa.ChannelLogger.IsWriteEnabled Then
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Image = channelImage
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Image = channelImage
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     Else
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = False
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Visible = False
     End If
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Image = clockImage
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.VariableIconIndex).Image = clockImage
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.VariableIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     CType(Screen.Controls("info"), StatusStrip).Refresh()
     Dim dbPath As String = Trim(AppContext.AppState.FormStates(WindowIndex).Databasepath)
     Dim dbName As String = Trim(AppContext.AppState.FormStates(WindowIndex).DatabaseName)
