@@ -82,8 +82,8 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
                 ' The flag is saved, forced True for the dialog and restored afterwards.
-                ' RetryCount carries the window index into frmDeviceChannel.
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                ' DeviceChannelWindowIndex carries the window index into frmDeviceChannel.
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.DeviceChannelWindowIndex = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 ' On cancel this branch exits and skips the common refresh at the end. If
                 ' setCurrentDtb fails, no control is added but the refresh still runs.
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
@@ -173,7 +173,7 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.DeviceChannelWindowIndex = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
@@ -271,7 +271,7 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.DeviceChannelWindowIndex = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
 
                 ' If no device was picked, nothing is added. Unlike the other branches this does
                 ' not exit, so the common refresh after the Select still runs.
@@ -394,7 +394,7 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.DeviceChannelWindowIndex = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" Then
                     Dim newid As Integer = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, newid)
                     Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}

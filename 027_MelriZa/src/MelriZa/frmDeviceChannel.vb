@@ -7,8 +7,8 @@ Partial Public Class frmDeviceChannel
     Private SizeEtichetta() As Integer
 
     ''' <summary>
-    ''' This is used only when RetryCount is negative. Otherwise the same state is taken from
-    ''' FormStates(RetryCount).
+    ''' This is used only when DeviceChannelWindowIndex is negative. Otherwise the same state is taken from
+    ''' FormStates(DeviceChannelWindowIndex).
     ''' </summary>
     Private update_controllo_da_vettore_DbDeviceDiverso As DisplayFormStateClass.update_controllo_da_vettore_DbDeviceDiverso_Type
     ''' <summary>
@@ -160,11 +160,11 @@ Partial Public Class frmDeviceChannel
         Dim bDeviceRefreshable As Boolean
         bDeviceRefreshable = False
 
-        ' A negative RetryCount means there is no FormStates entry. Otherwise a cached control
+        ' A negative DeviceChannelWindowIndex means there is no FormStates entry. Otherwise a cached control
         ' with CtrlAggiornabile set keeps the configured calibration choice.
-        If Not RetryCount < 0 Then
-            If ControlCache.ContainsKey(RetryCount) Then
-                For Each itemCtrlw As CtrlWinClass In ControlCache.Item(RetryCount).Values
+        If Not DeviceChannelWindowIndex < 0 Then
+            If ControlCache.ContainsKey(DeviceChannelWindowIndex) Then
+                For Each itemCtrlw As CtrlWinClass In ControlCache.Item(DeviceChannelWindowIndex).Values
                     If itemCtrlw.CtrlAggiornabile Then
                         bDeviceRefreshable = True
                         Exit For
@@ -363,9 +363,9 @@ Partial Public Class frmDeviceChannel
         bCreaDataGrid = True
 
         '*********************
-        If Not RetryCount < 0 Then
-            If ControlCache.ContainsKey(RetryCount) Then
-                For Each itemCtrlw As CtrlWinClass In ControlCache.Item(RetryCount).Values
+        If Not DeviceChannelWindowIndex < 0 Then
+            If ControlCache.ContainsKey(DeviceChannelWindowIndex) Then
+                For Each itemCtrlw As CtrlWinClass In ControlCache.Item(DeviceChannelWindowIndex).Values
                     If itemCtrlw.CtrlAggiornabile Then
                         If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.ContainsKey(itemCtrlw.DbMisBasePuro_get()) Then
                             MachineLine = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).LineString_Application
@@ -664,18 +664,18 @@ Partial Public Class frmDeviceChannel
 #Region "Methods"
 
     ''' <summary>
-    ''' When RetryCount is 0 or more, views come from FormStates. Otherwise they come from the local
+    ''' When DeviceChannelWindowIndex is 0 or more, views come from FormStates. Otherwise they come from the local
     ''' data set. "Channels" selects the channel view, and any other name a calibration table view.
     ''' </summary>
     Private Function GetDataView(ByVal tabellaname As String) As Data.DataView
 
-        If Not RetryCount < 0 Then
+        If Not DeviceChannelWindowIndex < 0 Then
 
             If tabellaname = "Channels" Then
-                Return FormStates(RetryCount).CurrentChannelBaseView(CurrentConfig.ElfOriented)
+                Return FormStates(DeviceChannelWindowIndex).CurrentChannelBaseView(CurrentConfig.ElfOriented)
 
             Else
-                Return FormStates(RetryCount).CurrentCalibrationBaseView(tabellaname, CurrentConfig.ElfOriented)
+                Return FormStates(DeviceChannelWindowIndex).CurrentCalibrationBaseView(tabellaname, CurrentConfig.ElfOriented)
             End If
         Else
             If tabellaname = "Channels" Then
@@ -690,16 +690,16 @@ Partial Public Class frmDeviceChannel
     End Function
 
     Private Function setCurrentDtb(ByVal Dtbname As String, ByVal pdm As DorroLio.EvmeLor) As Boolean
-        If Not RetryCount < 0 Then
-            Return FormStates(RetryCount).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, Dtbname, pdm)
+        If Not DeviceChannelWindowIndex < 0 Then
+            Return FormStates(DeviceChannelWindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, Dtbname, pdm)
         Else
             Return Protected_Simulated_setCurrentDtb(Dtbname, pdm)
         End If
     End Function
 
     Private Function CurrentDeviceDataSet() As Data.DataSet
-        If Not RetryCount < 0 Then
-            Return FormStates(RetryCount).update_controllo_da_vettore_DbDeviceDiverso.Dataset
+        If Not DeviceChannelWindowIndex < 0 Then
+            Return FormStates(DeviceChannelWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset
         Else
             Return update_controllo_da_vettore_DbDeviceDiverso.Dataset
         End If
@@ -707,8 +707,8 @@ Partial Public Class frmDeviceChannel
     End Function
 
     Private Function CurrentDeviceIsEncrypted() As Boolean
-        If Not RetryCount < 0 Then
-            Return FormStates(RetryCount).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted
+        If Not DeviceChannelWindowIndex < 0 Then
+            Return FormStates(DeviceChannelWindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted
         Else
             Return update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted
         End If
@@ -787,9 +787,9 @@ Partial Public Class frmDeviceChannel
                     ' combo is refilled.
                     bLoadingDescriptors = True
                     Dim bHasConnctions As Boolean = False
-                    If Not RetryCount < 0 Then
-                        If ControlCache.ContainsKey(RetryCount) Then
-                            For Each itemCtrlw As CtrlWinClass In ControlCache.Item(RetryCount).Values
+                    If Not DeviceChannelWindowIndex < 0 Then
+                        If ControlCache.ContainsKey(DeviceChannelWindowIndex) Then
+                            For Each itemCtrlw As CtrlWinClass In ControlCache.Item(DeviceChannelWindowIndex).Values
                                 If itemCtrlw.CtrlAggiornabile Then
                                     bHasConnctions = True
                                     Exit For

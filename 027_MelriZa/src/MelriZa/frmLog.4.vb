@@ -225,7 +225,7 @@ Partial Public Class frmLog
                     bStampaVecchioStato = AppContext.AppContext.PrintState
                     AppContext.AppContext.PrintState = True
 
-                    MelriZaCommonModule.RetryCount = -1
+                    MelriZaCommonModule.DeviceChannelWindowIndex = -1
                     My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
                     AppContext.AppContext.PrintState = bStampaVecchioStato

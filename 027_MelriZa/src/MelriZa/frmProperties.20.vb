@@ -194,7 +194,7 @@ Partial Public Class frmProperties
 
                                     AppContext.AppContext.Frozen = True
 
-                                    MelriZaCommonModule.RetryCount = FormController.ActiveControl.windowindex
+                                    MelriZaCommonModule.DeviceChannelWindowIndex = FormController.ActiveControl.windowindex
                                     My.Forms.frmDeviceChannel.ShowDialog(Me)
                                     AppContext.AppContext.Frozen = myfroz
                                     AbilitaTimer()

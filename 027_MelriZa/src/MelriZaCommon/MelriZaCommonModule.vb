@@ -44,7 +44,7 @@ Partial Friend Module MelriZaCommonModule
     Public IsCalibrating As Boolean
     Public DisplayMode As Integer = 3
     Public CurrentLanguage As String
-    Public RetryCount As Integer
+    Public DeviceChannelWindowIndex As Integer
     Public IsFormPending As Boolean
     Public IsPositioning As Boolean
     Public SelectedDisplayIndex As Integer

@@ -483,7 +483,7 @@ Partial Module CalibrationTools
 					' restored to its previous value.
 					Dim previousOnlyOpen As Boolean = AppContext.AppContext.FindDevSelectOnlyOpen
 					AppContext.AppContext.FindDevSelectOnlyOpen = True
-					MelriZaCommonModule.RetryCount = indexVariableCalibrationDetails
+					MelriZaCommonModule.DeviceChannelWindowIndex = indexVariableCalibrationDetails
 
 					' visualizza i device desiderati
 					My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)

@@ -761,7 +761,7 @@ Partial Module CalibrationTools
                                                 ' afterwards, whatever the operator chose.
                                                 previousDialogMode = AppContext.AppContext.ChannelDialogMode
                                                 AppContext.AppContext.ChannelDialogMode = True
-                                                MelriZaCommonModule.RetryCount = winIndex
+                                                MelriZaCommonModule.DeviceChannelWindowIndex = winIndex
 
                                                 My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 

@@ -277,7 +277,7 @@ Namespace App.DeviceWorkspace
                         ' saved value is put back afterwards.
                         Dim bModal_MDI As Boolean = MainForm.n2YmKHqdGs
                         MainForm.n2YmKHqdGs = True
-                        ApplicationState.RetryCount = index
+                        ApplicationState.DeviceChannelWindowIndex = index
                         frmDeviceChannel.ShowDialog(frmMDI)
                         MainForm.n2YmKHqdGs = bModal_MDI
 
