@@ -400,7 +400,7 @@ Namespace DisplayEditor
                             RefreshLayoutForMode(True)
                         End If
                     Else
-                        If CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Visible Then
+                        If CType(ChildForm, MelriZa.ChildForm_METRO).Visible Then
                             RefreshLayoutForMode(True)
                         End If
                     End If
@@ -446,7 +446,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Top
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Top
                 End If
             Else
                 Return _dragStartY
@@ -458,7 +458,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Top = value
                 Else
-                    CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top = value
+                    CType(ChildForm, MelriZa.ChildForm_METRO).Top = value
                 End If
             End If
             ' Unlike the other setters, the stored top is updated even when a child exists.
@@ -472,7 +472,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Bottom
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Bottom
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Bottom
                 End If
             Else
                 ' Fallback bottom is top plus height: 40 + 100 gives 140.
@@ -485,7 +485,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Left
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Left
                 End If
             Else
                 Return _dragStartX2
@@ -497,7 +497,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Left = value
                 Else
-                    CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left = value
+                    CType(ChildForm, MelriZa.ChildForm_METRO).Left = value
                 End If
             Else
                 _dragStartX2 = value
@@ -509,7 +509,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Right
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Right
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Right
                 End If
             Else
                 ' Fallback right is left plus width: 15 + 250 gives 265.
@@ -521,7 +521,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Width
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Width
                 End If
             Else
                 Return _fallbackWidth
@@ -533,7 +533,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Width = value
                 Else
-                    CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width = value
+                    CType(ChildForm, MelriZa.ChildForm_METRO).Width = value
                 End If
             Else
                 _fallbackWidth = value
@@ -545,7 +545,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Height
                 Else
-                    Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height
+                    Return CType(ChildForm, MelriZa.ChildForm_METRO).Height
                 End If
             Else
                 Return _fallbackHeight
@@ -557,7 +557,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Height = value
                 Else
-                    CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height = value
+                    CType(ChildForm, MelriZa.ChildForm_METRO).Height = value
                 End If
             Else
                 _fallbackHeight = value
@@ -569,7 +569,7 @@ Namespace DisplayEditor
                 If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Refresh()
                 Else
-                    CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Refresh()
+                    CType(ChildForm, MelriZa.ChildForm_METRO).Refresh()
                 End If
             Else
                 ' Without a child, _fallbackScreen must be set, since it is not checked for
