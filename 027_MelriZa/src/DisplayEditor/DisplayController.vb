@@ -261,7 +261,7 @@ Partial Friend Class DisplayController
         Dim back_img As Image = Nothing
         Dim write_img As Image = Nothing
         Dim var_img As Image = Nothing
-        SetdFgicoBIcon(back_img, write_img, var_img)
+        GetLogIcons(back_img, write_img, var_img)
 
         ' The items are found by indexes held in CalibrationTools. They are shown only while
         ' logging is on, and the write icon is hidden whenever LogService.IsWriteEnabled is False.

@@ -265,7 +265,7 @@ Partial Friend Class DisplayController
         Dim PGICO As Image = Nothing
         ' All three start as Nothing and stay so when LogEnable is off. FGICO is filled through
         ' the pgif parameter and PGICO through ppag.
-        SetdFgicoBIcon(iconaclock, FGICO, PGICO)
+        GetLogIcons(iconaclock, FGICO, PGICO)
 
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(iconaclock)
         ' These CalibrationTools fields store item positions in the strip. With the
@@ -309,7 +309,7 @@ Partial Friend Class DisplayController
     End Sub
 
 
-    Public Sub SetdFgicoBIcon(ByRef iconaclock As Drawing.Image, ByRef pgif As Drawing.Image, ByRef ppag As Drawing.Image)
+    Public Sub GetLogIcons(ByRef iconaclock As Drawing.Image, ByRef pgif As Drawing.Image, ByRef ppag As Drawing.Image)
         Dim issubscadaeditmod As Boolean = False
         Dim klistamodificata As Boolean = False
         If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then
