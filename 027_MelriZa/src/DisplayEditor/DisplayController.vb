@@ -256,7 +256,7 @@ Partial Friend Class DisplayController
         End If
 
 
-        ' The three images start as Nothing. Whatever SetActionStatus leaves in them is assigned
+        ' The three images start as Nothing. Whatever GetLogIcons leaves in them is assigned
         ' to the status items below.
         Dim back_img As Image = Nothing
         Dim write_img As Image = Nothing
