@@ -401,7 +401,7 @@ Partial Friend Class DisplayController
         ' A frozen screen is never prompted for or saved here.
         If Modified And Not FormStates(FormIndex).Frozen Then
             Dim options As MsgBoxStyle
-            ' Cancel is offered only when neither CalibrationTools.IsVisibleState nor a fallback
+            ' Cancel is offered only when neither MelriZaCommonModule.IsClosing nor a fallback
             ' screen is set. With Yes/No, cancelled always stays False.
             If (MelriZaCommonModule.IsClosing Or Not _fallbackScreen Is Nothing) Then
                 options = MsgBoxStyle.YesNo
