@@ -71,8 +71,8 @@ Partial Friend Module MelriZaCommonModule
     Public PageHeight As Integer
     Public MarginLeft As Integer
     Public MarginTop As Integer
-    Public ShowRulers As Boolean
-    Public TotalBytes As Long
+    Public CalibrationTimerArmed As Boolean
+    Public CalibrationTimerStartTick As Long
     Public MarginRight As Integer
     Public MarginBottom As Integer
     Public CellPadding As Integer

@@ -1014,44 +1014,44 @@ ErrorHandler:
 
                                     IsDataValid = True
                                 Else
-                                    ShowRulers = False
+                                    CalibrationTimerArmed = False
                                     IsDataValid = False
 
                                 End If
                             End If
                         Else
-                            ShowRulers = False
+                            CalibrationTimerArmed = False
                             IsDataValid = False
                         End If
                     Next
 
                 Else
-                    ShowRulers = False
+                    CalibrationTimerArmed = False
                     IsDataValid = False
 
                 End If
                 If _channelValues(5) = 0 And _channelValues(6) = 0 Then
-                    ShowRulers = False
+                    CalibrationTimerArmed = False
                     IsDataValid = False
 
                 Else
-                    ' ShowRulers and TotalBytes act as a timer. The first poll that meets this
+                    ' CalibrationTimerArmed and CalibrationTimerStartTick act as a timer. The first poll that meets this
                     ' condition arms it. A later poll more than 500 ms after that sends the
                     ' calibration and immediately re-arms it, so the calibration repeats every 500
                     ' ms or more while the condition holds. A failed read disarms it.
                     If _channelValues(5) < 40 And _channelValues(6) > 40 Then
 
-                        If ShowRulers Then
-                            If My.Computer.Clock.TickCount - TotalBytes > 500 Then
+                        If CalibrationTimerArmed Then
+                            If My.Computer.Clock.TickCount - CalibrationTimerStartTick > 500 Then
                                 PotentiometerCalibration.CalibrationTableTools.SendCalibrationToDevice()
-                                ShowRulers = False
+                                CalibrationTimerArmed = False
                             End If
 
                         End If
 
-                        If ShowRulers = False Then
-                            ShowRulers = True
-                            TotalBytes = My.Computer.Clock.TickCount
+                        If CalibrationTimerArmed = False Then
+                            CalibrationTimerArmed = True
+                            CalibrationTimerStartTick = My.Computer.Clock.TickCount
                         End If
 
                     End If
