@@ -428,14 +428,14 @@ Namespace MelriZa
         ' OperationMode.Connected.
         rangeModify = MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
                       MelriZaCommonModule.FormStates(_currentIndex).Frozen = False And
-                      MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected
+                      MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected
 
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON08"), rangeModify)
 
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON09"),
                                     MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
                                     MelriZaCommonModule.FormStates(_currentIndex).Frozen = False And
-                                    MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
+                                    MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected)
 
         ' Cell (0,0,0) of Vettore_colori holds the header colour: the values colour when the table
         ' is unchanged, the modified colour otherwise. partialModify repaints the header only when
@@ -455,8 +455,8 @@ Namespace MelriZa
                 VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0) = ECTConst.COLORE_MODIFICHE_G
                 partialModify = True
             End If
-            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
-            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON09"), MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
+            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected)
+            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON09"), MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected)
 
         End If
 
@@ -471,10 +471,10 @@ Namespace MelriZa
         ' BUTTON24 is shown and enabled only while the mouse is captured in connected mode.
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON24"),
                                   IsMouseCaptured _
-                                  And MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
+                                  And MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected)
         SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON24"),
                                 IsMouseCaptured _
-                                And MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
+                                And MelriZaCommonModule.CalibrationArrayMode = OperationMode.Connected)
 
 
         If partialModify Then

@@ -108,7 +108,7 @@ Partial Friend Module MelriZaCommonModule
     Public MinItems As Integer
     Public PreviousIndex As Integer
     Public NextIndex As Integer
-    Public TimerIntervalMs As Integer
+    Public CalibrationArrayMode As Integer
     Public RetryLimit As Integer
 
     Public RecentFiles As New List(Of String)
@@ -648,7 +648,7 @@ Partial Friend Module MelriZaCommonModule
         Return App.DeviceStatus.CalibrationTools.CountLoadedDatabases()
     End Function
 End Module
-''' <summary>What MelriZaCommonModule.TimerIntervalMs holds for a calibration array: Connected (0) writes each change to the ECU at once.</summary>
+''' <summary>What MelriZaCommonModule.CalibrationArrayMode holds for a calibration array: Connected (0) writes each change to the ECU at once.</summary>
 Public Enum OperationMode
     Connected = 0
 End Enum
