@@ -188,9 +188,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     Public Sub VerificaSeScrivereImmediatamenteLeModificheAlVettoreInCentralina()
 
-        ' The change is written here only when CalibrationArrayMode is 0. It is written only when the
+        ' The change is written here only when CalibrationArrayMode is Connected. It is written only when the
         ' displayed array differs from the default.
-        If CalibrationArrayMode = 0 Then
+        If CalibrationArrayMode = OperationMode.Connected Then
 
             If Not vettore_immutato() Then
 
