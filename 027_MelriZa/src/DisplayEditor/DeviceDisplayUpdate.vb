@@ -430,9 +430,9 @@ Partial Friend Class DisplayController
                         txtedit.Text = ttt_FTthr
                         txtedit.SelectionStart = txtedit.TextLength
                 End Select
-                ' When PrintCopies is 1 the change is pushed at once, but a control with
+                ' When InstantApplyMode is 1 the change is pushed at once, but a control with
                 ' CustomSliderManagement decides by its own flag instead.
-                Dim bInviaSmart As Boolean = (PrintCopies = 1)
+                Dim bInviaSmart As Boolean = (InstantApplyMode = 1)
                 If co.CustomSliderManagement Then
                     bInviaSmart = co.SliderChangeInstantlyApplied
                 End If

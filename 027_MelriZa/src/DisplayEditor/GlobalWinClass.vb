@@ -185,9 +185,9 @@ Partial Friend Class DisplayController
 
         If Not found Then Exit Sub
 
-        ' Live typing is applied only when PrintCopies is 1. A control with custom slider
+        ' Live typing is applied only when InstantApplyMode is 1. A control with custom slider
         ' management decides this through SliderChangeInstantlyApplied instead.
-        Dim applyNow As Boolean = MelriZaCommonModule.PrintCopies = 1
+        Dim applyNow As Boolean = MelriZaCommonModule.InstantApplyMode = 1
         If ctrl.CustomSliderManagement Then
             applyNow = ctrl.SliderChangeInstantlyApplied
         End If

@@ -523,9 +523,9 @@ Partial Friend Class DisplayController
             Call DisableOtherEditors(Nothing, kCurrentTag_, False)
             PlaceEditorControls(kCurrentTag_)
 
-            ' By default the change is applied at once only when PrintCopies is 1. A control with
+            ' By default the change is applied at once only when InstantApplyMode is 1. A control with
             ' CustomSliderManagement uses its own setting instead.
-            Dim ManageSliderChangeCondition As Boolean = (MelriZaCommonModule.PrintCopies = 1)
+            Dim ManageSliderChangeCondition As Boolean = (MelriZaCommonModule.InstantApplyMode = 1)
 
             If kCurrentTag_.CustomSliderManagement Then
                 ManageSliderChangeCondition = kCurrentTag_.SliderChangeInstantlyApplied

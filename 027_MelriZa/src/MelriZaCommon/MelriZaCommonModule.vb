@@ -117,7 +117,7 @@ Partial Friend Module MelriZaCommonModule
     ''' </summary>
     Public ExcludedNames As List(Of String)
 
-    Public PrintCopies As Integer
+    Public InstantApplyMode As Integer
     Public PrintQuality As Integer
     Public PrintMarginLeft As Integer
     Public PrintMarginTop As Integer
