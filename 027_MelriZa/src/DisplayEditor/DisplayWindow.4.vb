@@ -273,7 +273,7 @@ Partial Friend Class DisplayController
         ' Or and And do not short-circuit, so both sides always run and FormStates(FormIndex)
         ' must exist even when the first test fails. In VB a Nothing PageKey also compares equal
         ' to "". The result is Loaded only when RealChild is set.
-        If (MelriZaCommonModule.LastErrorCode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(FormIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
+        If (MelriZaCommonModule.DockedTabsMode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(FormIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
         Return kind
     End Function
 

@@ -396,9 +396,9 @@ Module WorkspaceModule
                     dr("PageName") = xSuperTabItem.Name
                     dr("Current") = (ActiveWindowProvider.GetActivePageKey() = xSuperTabItem.Name)
 
-                    ' Bars and layouts exist only in docked mode (LastErrorCode = 1). Otherwise
+                    ' Bars and layouts exist only in docked mode (DockedTabsMode = 1). Otherwise
                     ' BarCount and Layout stay empty for this page.
-                    If MelriZaCommonModule.LastErrorCode = 1 Then
+                    If MelriZaCommonModule.DockedTabsMode = 1 Then
                         'Se non giro in docked tabs non ho barre e non bisogna esaminare il layout
                         Try
                             Dim xUserControlTabContainer As UserControlTabContainer
@@ -453,7 +453,7 @@ Module WorkspaceModule
                                     ' PageIndex is the position in the full tab strip. On import
                                     ' it is used directly as an index into MainTabStrip.Tabs.
                                     dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
-                                    If MelriZaCommonModule.LastErrorCode = 1 Then
+                                    If MelriZaCommonModule.DockedTabsMode = 1 Then
                                         Dim xUserControlTabContainer As UserControlTabContainer
                                         xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                         dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
@@ -527,7 +527,7 @@ Module WorkspaceModule
                                 .Rows.Add()
                                 dr = .Rows(.Rows.Count - 1)
                                 dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
-                                If MelriZaCommonModule.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.DockedTabsMode = 1 Then
                                     Dim xUserControlTabContainer As UserControlTabContainer
                                     xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                     dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
@@ -916,17 +916,17 @@ Module WorkspaceModule
                             If .Columns.Contains("DockedWindows") Then
                                 If CBool(.Rows(0)("DockedWindows")) Then
                                     ' The DockedWindows flag from the file is stored in the
-                                    ' DockedTabs/Enabled setting and also sets LastErrorCode.
-                                    ' Throughout this module, LastErrorCode = 1 is the docked mode
+                                    ' DockedTabs/Enabled setting and also sets DockedTabsMode.
+                                    ' Throughout this module, DockedTabsMode = 1 is the docked mode
                                     ' in which pages have bars and layouts. It has to be set here,
                                     ' before the pages and windows below read it.
                                     bSaved = False
                                     AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
-                                    MelriZaCommonModule.LastErrorCode = 1
+                                    MelriZaCommonModule.DockedTabsMode = 1
                                 Else
                                     bSaved = False
                                     AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
-                                    MelriZaCommonModule.LastErrorCode = 0
+                                    MelriZaCommonModule.DockedTabsMode = 0
                                 End If
                             End If
                         End With
@@ -1037,7 +1037,7 @@ Module WorkspaceModule
                                 End If
                                 Dim BarIndex As String = ""
                                 'Testo l'esistenza del campo barind
-                                If MelriZaCommonModule.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.DockedTabsMode = 1 Then
                                     If .Columns.Contains("BarIndex") Then
                                         Try
                                             BarIndex = "Bar" & (CInt(dr("BarIndex")) + 1).ToString
@@ -1184,7 +1184,7 @@ Module WorkspaceModule
                                 End If
                                 Dim BarIndex As String = ""
                                 'Testo l'esistenza del campo barind
-                                If MelriZaCommonModule.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.DockedTabsMode = 1 Then
                                     If .Columns.Contains("BarIndex") Then
                                         Try
                                             BarIndex = "Bar" & (CInt(dr("BarIndex")) + 1).ToString
@@ -1251,7 +1251,7 @@ Module WorkspaceModule
                 End Try
                 ' Docked layouts are restored last, after every window has been placed on its bar.
                 ' Temporary file "@L" & i follows the DisplayPages row order.
-                If MelriZaCommonModule.LastErrorCode = 1 Then
+                If MelriZaCommonModule.DockedTabsMode = 1 Then
                     If ds.Tables.Contains("DisplayPages") Then
                         If ds.Tables("DisplayPages").Rows.Count > 0 Then
                             With ds.Tables("DisplayPages")
@@ -1301,7 +1301,7 @@ Module WorkspaceModule
                     ' are skipped.
                     If MelriZaCommonModule.ItemControllers.Length > j Then
                         If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(j).PageKey = MainWindowModule.GetHiddenTabName() Then
-                            If MelriZaCommonModule.LastErrorCode = 1 Then
+                            If MelriZaCommonModule.DockedTabsMode = 1 Then
                                 Dim xUserControlTabContainer As UserControlTabContainer
                                 xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                                 Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)

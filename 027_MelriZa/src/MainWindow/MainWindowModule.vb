@@ -711,7 +711,7 @@ Module MainWindowModule
 
     End Sub
     ''' <summary>
-    ''' Keeps each tab tooltip as "name (windows)", or "name (bars,windows)" in the LastErrorCode 1
+    ''' Keeps each tab tooltip as "name (windows)", or "name (bars,windows)" in the DockedTabsMode 1
     ''' layout; for example, "Main (2,3)" for 2 bars and 3 loaded windows. Tooltips are written only
     ''' when they change. A failure on one tab is logged and the remaining tabs are still processed.
     ''' </summary>
@@ -729,7 +729,7 @@ Module MainWindowModule
                         End If
                     End If
                 Next
-                If MelriZaCommonModule.LastErrorCode = 1 Then
+                If MelriZaCommonModule.DockedTabsMode = 1 Then
                     Dim ucx As UserControlTabContainer = CalibrationTools.FindPageByKey(unMdiChild.Name)
                     If unMdiChild.Tooltip <> unMdiChild.Name & " (" & CStr(ucx.GetBarManager().Bars.Count) & "," & CStr(indice) & ")" Then
                         unMdiChild.Tooltip = unMdiChild.Name & " (" & CStr(ucx.GetBarManager().Bars.Count) & "," & CStr(indice) & ")"
@@ -740,7 +740,7 @@ Module MainWindowModule
                         For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
                             If MelriZaCommonModule.TabContainers.Item(i).PageKey = activeKey Then
 
-                                If MelriZaCommonModule.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.DockedTabsMode = 1 Then
                                     ' The active container is moved only when its top no longer
                                     ' sits right under the tab strip. For example, with the strip
                                     ' at top 30 and height 25 and the status strip at 600, it gets
@@ -1403,9 +1403,9 @@ Module MainWindowModule
                 If MelriZaCommonModule.FormStates(bargood_cbnel_mntab).Loaded Then
                     If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey = ActiveWindowProvider.GetActivePageKey() Or _
                     MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey = GetHiddenTabName() Then
-                        ' In the LastErrorCode 1 layout a window is shown through its bar in the
+                        ' In the DockedTabsMode 1 layout a window is shown through its bar in the
                         ' active page's container. Windows with no bar there are left unchanged.
-                        If MelriZaCommonModule.LastErrorCode = 1 Then
+                        If MelriZaCommonModule.DockedTabsMode = 1 Then
                             Dim msuciNew As UserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
 
                             Dim bb As DevComponents.DotNetBar.Bar = msuciNew.GetBarFromWindowIndex(bargood_cbnel_mntab)
@@ -1457,7 +1457,7 @@ Module MainWindowModule
 
                 For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
                     If MelriZaCommonModule.TabContainers.Item(i).PageKey = activeKey Then
-                        If MelriZaCommonModule.LastErrorCode = 1 Then
+                        If MelriZaCommonModule.DockedTabsMode = 1 Then
                             Try
                                 MelriZaCommonModule.TabContainers.Item(i).Dock = DockStyle.None
 
@@ -1603,7 +1603,7 @@ Module MainWindowModule
     Public Sub ShowTabPages()
         ' Nothing changes while any page is still pending.
         If CalibrationTools.CountPendingPages() > 0 Then Exit Sub
-        If MelriZaCommonModule.LastErrorCode = 1 Then
+        If MelriZaCommonModule.DockedTabsMode = 1 Then
             MainWindowModule.ArrangeTabContainers()
         Else
             Dim myvi As Integer
@@ -1720,7 +1720,7 @@ Module MainWindowModule
             End If
 
         Next
-        If MelriZaCommonModule.LastErrorCode = 1 Then
+        If MelriZaCommonModule.DockedTabsMode = 1 Then
             Dim i As Integer
             For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
                 If MainTabStrip.Tabs.Contains(MelriZaCommonModule.TabContainers.Item(i).PageKey) = False Then

@@ -13,7 +13,7 @@ Partial Friend Module MelriZaCommonModule
     Public IsRunning As Boolean = False
     Public ActiveTabIndex As Integer
     Public AutoScroll As Boolean
-    Public LastErrorCode As Integer
+    Public DockedTabsMode As Integer
 
     ''' <summary>
     ''' A new ColumnDefinition has Nothing strings and zero numbers. Reset sets empty strings and -1

@@ -294,9 +294,9 @@ Namespace App.DeviceStatus
                     Return True
                 End If
 
-                ' When LastErrorCode is 1 and the slot is a real child, windows are looked up as
+                ' When DockedTabsMode is 1 and the slot is a real child, windows are looked up as
                 ' docked document tabs. Otherwise they are looked up as child forms.
-                If LastErrorCode = 1 And FormStates(dbindex).RealChild Then
+                If DockedTabsMode = 1 And FormStates(dbindex).RealChild Then
 
                     For Each DockContainerItem In TabContainers
 

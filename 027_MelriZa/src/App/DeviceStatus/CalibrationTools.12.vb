@@ -555,9 +555,9 @@ Partial Module CalibrationTools
                     BackgroundControl.BackgroundImage = Nothing
                 End If
             Else
-                ' With LastErrorCode 1 the picture is cleared and the page keyed by the current
+                ' With DockedTabsMode 1 the picture is cleared and the page keyed by the current
                 ' background image path is activated, if that path is set and the page is found.
-                If LastErrorCode = 1 Then
+                If DockedTabsMode = 1 Then
                     If IsNothing(BackgroundControl.BackgroundImage) = False Then
                         BackgroundControl.BackgroundImage = Nothing
                     End If

@@ -124,10 +124,10 @@ Partial Module CalibrationTools
                 End If
             End If
 
-            ' And binds tighter than Or, so this reads (LastErrorCode = 0 And barradima <> "") Or
+            ' And binds tighter than Or, so this reads (DockedTabsMode = 0 And barradima <> "") Or
             ' Not visibleParent. A window without a visible parent always becomes a separate form,
             ' and a docked tab is built only when the whole test is false.
-            If LastErrorCode = 0 And barradima <> "" Or Not visibleParent Then
+            If DockedTabsMode = 0 And barradima <> "" Or Not visibleParent Then
 
                 If Not ActiveWindowProvider.IsMetroStyle Then
                     ChildForms(indice) = New ChildForm_NATIVE(indice)
