@@ -831,8 +831,8 @@ Namespace DisplayEditor
                     ' Equal foreground and background would make the value unreadable, so both are
                     ' replaced with the application defaults and stored in e.
                     If e.CustomValueForecolor = e.CustomValueBackcolor Then
-                        e.CustomValueForecolor = MelriZaCommonModule.CellPadding
-                        e.CustomValueBackcolor = MelriZaCommonModule.CellSpacing
+                        e.CustomValueForecolor = MelriZaCommonModule.DefaultValueTextColor
+                        e.CustomValueBackcolor = MelriZaCommonModule.DefaultValueBackColor
                     End If
                     SetForeColor(e, e.CustomValueForecolor)
                     SetBackColor(e, e.CustomValueBackcolor)

@@ -263,10 +263,10 @@ Partial Friend Class DisplayController
 					End If
 					ctrl.DtbAuxiliaryText = CStr(.Item("Var_Unit"))
 					ctrl.CustomAuxiliaryText = ctrl.DtbAuxiliaryText
-					ctrl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
-					ctrl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
-					ctrl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
-					ctrl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
+					ctrl.CustomTitleForeColor = MelriZaCommonModule.MeasureTextColor
+					ctrl.CustomTitleBackColor = MelriZaCommonModule.MeasureBackColor
+					ctrl.CustomValueForecolor = MelriZaCommonModule.ValueTextColor
+					ctrl.CustomValueBackcolor = MelriZaCommonModule.ValueBackColor
 					ctrl.CustomTitlePosition = 1
 					ctrl.CustomAuxiliaryTextPosition = 1
 					ctrl.Fonte = MelriZaCommonModule.FontDefaultNew

@@ -46,7 +46,7 @@ Partial Friend Class DisplayController
             Case 1
                 ' The key is built from the same ID, so the cache entry and its key match.
                 gn = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, gn)
-                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.DefaultValueTextColor, .CustomValueBackcolor = MelriZaCommonModule.DefaultValueBackColor}
                 fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                 ' The control is marked not updatable until it is fully configured. It becomes
                 ' updatable just before it enters the cache.
@@ -103,7 +103,7 @@ Partial Friend Class DisplayController
                                 Case 4 : cCt.LedOrGaugeOrCustomControlSize = 27
                                 Case 5 : cCt.LedOrGaugeOrCustomControlSize = 300
                             End Select
-                            cCt.CustomTitleForeColor = MelriZaCommonModule.PageWidth : cCt.CustomTitleBackColor = MelriZaCommonModule.PageHeight : cCt.CustomValueForecolor = MelriZaCommonModule.MarginLeft : cCt.CustomValueBackcolor = MelriZaCommonModule.MarginTop
+                            cCt.CustomTitleForeColor = MelriZaCommonModule.MeasureTextColor : cCt.CustomTitleBackColor = MelriZaCommonModule.MeasureBackColor : cCt.CustomValueForecolor = MelriZaCommonModule.ValueTextColor : cCt.CustomValueBackcolor = MelriZaCommonModule.ValueBackColor
                             fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.GridStep : cCt.posy = _dragStartY * AppContext.GridStep : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 1 : cCt.CustomAuxiliaryTextPosition = 1
                             PushUndoState(cCt)
@@ -184,7 +184,7 @@ Partial Friend Class DisplayController
                         Dim newid As Integer, KeyInCollectio1 As String
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
                             newid = CalibrationTools.NextControlId(FormIndex) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(FormIndex, newid)
-                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.DefaultValueTextColor, .CustomValueBackcolor = MelriZaCommonModule.DefaultValueBackColor}
                             fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.GridStep : cCt.posy = _dragStartY * AppContext.GridStep : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 0 : cCt.CustomAuxiliaryTextPosition = 0
                             cCt.PotSliderID = 7 : cCt.PotSliderOrientation = 1
@@ -397,7 +397,7 @@ Partial Friend Class DisplayController
                 Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.DeviceChannelWindowIndex = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" Then
                     Dim newid As Integer = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, newid)
-                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.DefaultValueTextColor, .CustomValueBackcolor = MelriZaCommonModule.DefaultValueBackColor}
                     Dim fnt1 As Font = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                     cCt.Fonte = fnt1
                     cCt.posx = _dragStartX * AppContext.GridStep

@@ -123,16 +123,16 @@ Partial Public Class frmProperties
 
             ' Colours are shown through the cell back colour, not a value. Even rows hold these
             ' base colours, and the odd rows hold the control's custom colours.
-            _appearanceGrid.Rows(2).Cells(iCol).Style.BackColor = GetNETColorFromInt(MarginLeft)
+            _appearanceGrid.Rows(2).Cells(iCol).Style.BackColor = GetNETColorFromInt(ValueTextColor)
             _appearanceGrid.Rows(2).Visible = True
 
-            _appearanceGrid.Rows(4).Cells(iCol).Style.BackColor = GetNETColorFromInt(MarginTop)
+            _appearanceGrid.Rows(4).Cells(iCol).Style.BackColor = GetNETColorFromInt(ValueBackColor)
             _appearanceGrid.Rows(4).Visible = True
 
-            _appearanceGrid.Rows(6).Cells(iCol).Style.BackColor = GetNETColorFromInt(PageWidth)
+            _appearanceGrid.Rows(6).Cells(iCol).Style.BackColor = GetNETColorFromInt(MeasureTextColor)
             _appearanceGrid.Rows(6).Visible = True
 
-            _appearanceGrid.Rows(8).Cells(iCol).Style.BackColor = GetNETColorFromInt(PageHeight)
+            _appearanceGrid.Rows(8).Cells(iCol).Style.BackColor = GetNETColorFromInt(MeasureBackColor)
             _appearanceGrid.Rows(8).Visible = True
 
             '10 e 12 vanno visualizzati nel caso Frame_variable

@@ -157,7 +157,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(0).Visible = False
 
         Try
-            _appearanceGrid.Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
+            _appearanceGrid.Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueTextColor)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -165,7 +165,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(2).Visible = True
 
         Try
-            _appearanceGrid.Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
+            _appearanceGrid.Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueBackColor)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -173,7 +173,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(4).Visible = True
 
         Try
-            _appearanceGrid.Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
+            _appearanceGrid.Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureTextColor)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -181,7 +181,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(6).Visible = True
 
         Try
-            _appearanceGrid.Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
+            _appearanceGrid.Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureBackColor)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try

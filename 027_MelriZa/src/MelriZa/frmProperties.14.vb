@@ -115,18 +115,18 @@ Partial Public Class frmProperties
             ' The default font is still written to row 0 even though the row is hidden.
             .Rows(0).Visible = False
 
-            .Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
+            .Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueTextColor)
             .Rows(2).Visible = True
 
-            .Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
+            .Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueBackColor)
 
             .Rows(4).Visible = True
 
-            .Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
+            .Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureTextColor)
 
             .Rows(6).Visible = True
 
-            .Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
+            .Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureBackColor)
 
             .Rows(8).Visible = True
 

@@ -121,14 +121,14 @@ Partial Public Class frmProperties
             _appearanceGrid.Rows(0).Visible = False
             ' The even rows show colours taken from the settings, and the odd rows show the
             ' control's own colours. Rows 10 to 13 stay hidden for this control type.
-            _appearanceGrid.Rows(2).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
+            _appearanceGrid.Rows(2).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueTextColor)
             _appearanceGrid.Rows(2).Visible = True
 
-            _appearanceGrid.Rows(4).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
+            _appearanceGrid.Rows(4).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.ValueBackColor)
             _appearanceGrid.Rows(4).Visible = True
-            _appearanceGrid.Rows(6).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
+            _appearanceGrid.Rows(6).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureTextColor)
             _appearanceGrid.Rows(6).Visible = True
-            _appearanceGrid.Rows(8).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
+            _appearanceGrid.Rows(8).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MeasureBackColor)
             _appearanceGrid.Rows(8).Visible = True
 
             _appearanceGrid.Rows(10).Visible = False

@@ -258,13 +258,13 @@ Partial Public Class frmProperties
 
             ' Grids that are Nothing are skipped.
             If Not Me._appearanceGrid Is Nothing Then
-                FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
+                FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.MeasureTextColor
                 Me._appearanceGrid.Rows(7).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
-                FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
+                FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.MeasureBackColor
                 Me._appearanceGrid.Rows(9).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
-                FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
+                FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.ValueTextColor
                 Me._appearanceGrid.Rows(3).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
-                FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
+                FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.ValueBackColor
                 Me._appearanceGrid.Rows(5).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
             End If
 

@@ -59,15 +59,15 @@ Partial Public Class frmProperties
                     _scalingGrid.Rows(14).Cells(ColumnDB).Value = FormController.ActiveControl.DtbAuxiliaryText
                     If Not _appearanceGrid Is Nothing Then
                         ' titolo font color
-                        FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
+                        FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.MeasureTextColor
                         _appearanceGrid.Rows(7).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
                         ' titolo background color
-                        FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
+                        FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.MeasureBackColor
                         _appearanceGrid.Rows(9).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
                         ' valori field color
-                        FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
+                        FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.ValueTextColor
                         _appearanceGrid.Rows(3).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
-                        FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
+                        FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.ValueBackColor
                         _appearanceGrid.Rows(5).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
                     End If
                     If Not _potGrid Is Nothing Then

@@ -67,16 +67,16 @@ Partial Friend Module MelriZaCommonModule
     Public ConfigFilePath As String
     Public DataFolder As String
     Public LogFilePath As String
-    Public PageWidth As Integer
-    Public PageHeight As Integer
-    Public MarginLeft As Integer
-    Public MarginTop As Integer
+    Public MeasureTextColor As Integer
+    Public MeasureBackColor As Integer
+    Public ValueTextColor As Integer
+    Public ValueBackColor As Integer
     Public CalibrationTimerArmed As Boolean
     Public CalibrationTimerStartTick As Long
     Public MarginRight As Integer
     Public MarginBottom As Integer
-    Public CellPadding As Integer
-    Public CellSpacing As Integer
+    Public DefaultValueTextColor As Integer
+    Public DefaultValueBackColor As Integer
     Public CurrentConfig As ConfigurationRecord
 
     'in xml file

@@ -404,7 +404,7 @@ Partial Module CalibrationTools
 #End Region
 
     ''' <summary>
-    ''' LoadColorSettings stores the measure text and back colours in PageWidth and PageHeight. The
+    ''' LoadColorSettings stores the measure text and back colours in MeasureTextColor and MeasureBackColor. The
     ''' result is True when either colour had to change.
     ''' </summary>
     Function ApplyMeasureColors(ByVal dtsc As System.Data.DataSet, ByRef CtrlWinStrc As CtrlWinClass) As Boolean
@@ -413,12 +413,12 @@ Partial Module CalibrationTools
 
         LoadColorSettings(dtsc)
 
-        If CtrlWinStrc.CustomTitleForeColor <> PageWidth Then
-            CtrlWinStrc.CustomTitleForeColor = PageWidth
+        If CtrlWinStrc.CustomTitleForeColor <> MeasureTextColor Then
+            CtrlWinStrc.CustomTitleForeColor = MeasureTextColor
             bRet = True
         End If
-        If CtrlWinStrc.CustomTitleBackColor <> PageHeight Then
-            CtrlWinStrc.CustomTitleBackColor = PageHeight
+        If CtrlWinStrc.CustomTitleBackColor <> MeasureBackColor Then
+            CtrlWinStrc.CustomTitleBackColor = MeasureBackColor
             bRet = True
         End If
 
@@ -426,7 +426,7 @@ Partial Module CalibrationTools
     End Function
 
     ''' <summary>
-    ''' The value colours come from MarginLeft and MarginTop, which LoadColorSettings fills again on
+    ''' The value colours come from ValueTextColor and ValueBackColor, which LoadColorSettings fills again on
     ''' every call.
     ''' </summary>
     Function ApplyValueColors(ByVal dtsc As System.Data.DataSet, ByRef CtrlWinStrc As CtrlWinClass) As Boolean
@@ -434,12 +434,12 @@ Partial Module CalibrationTools
 
         LoadColorSettings(dtsc)
 
-        If CtrlWinStrc.CustomValueForecolor <> MarginLeft Then
-            CtrlWinStrc.CustomValueForecolor = MarginLeft
+        If CtrlWinStrc.CustomValueForecolor <> ValueTextColor Then
+            CtrlWinStrc.CustomValueForecolor = ValueTextColor
             bRet = True
         End If
-        If CtrlWinStrc.CustomValueBackcolor <> MarginTop Then
-            CtrlWinStrc.CustomValueBackcolor = MarginTop
+        If CtrlWinStrc.CustomValueBackcolor <> ValueBackColor Then
+            CtrlWinStrc.CustomValueBackcolor = ValueBackColor
             bRet = True
         End If
 
@@ -454,27 +454,27 @@ Partial Module CalibrationTools
 
         With dtsc
             If .Tables("TabCan").Columns.Contains("ColoreTestoMisure") = True Then
-                PageWidth = CType(.Tables("TabCan").Rows(0).Item("ColoreTestoMisure"), Integer)
+                MeasureTextColor = CType(.Tables("TabCan").Rows(0).Item("ColoreTestoMisure"), Integer)
             Else
-                PageWidth = DEFAULT_ColoreTestoMisure
+                MeasureTextColor = DEFAULT_ColoreTestoMisure
             End If
 
             If .Tables("TabCan").Columns.Contains("ColoreSfondoMisure") = True Then
-                PageHeight = CType(.Tables("TabCan").Rows(0).Item("ColoreSfondoMisure"), Integer)
+                MeasureBackColor = CType(.Tables("TabCan").Rows(0).Item("ColoreSfondoMisure"), Integer)
             Else
-                PageHeight = DEFAULT_ColoreSfondoMisure
+                MeasureBackColor = DEFAULT_ColoreSfondoMisure
             End If
 
             If .Tables("TabCan").Columns.Contains("ColoreTestoValori") = True Then
-                MarginLeft = CType(.Tables("TabCan").Rows(0).Item("ColoreTestoValori"), Integer)
+                ValueTextColor = CType(.Tables("TabCan").Rows(0).Item("ColoreTestoValori"), Integer)
             Else
-                MarginLeft = CellPadding
+                ValueTextColor = DefaultValueTextColor
             End If
 
             If .Tables("TabCan").Columns.Contains("ColoreSfondoValori") = True Then
-                MarginTop = CType(.Tables("TabCan").Rows(0).Item("ColoreSfondoValori"), Integer)
+                ValueBackColor = CType(.Tables("TabCan").Rows(0).Item("ColoreSfondoValori"), Integer)
             Else
-                MarginTop = CellSpacing
+                ValueBackColor = DefaultValueBackColor
             End If
         End With
     End Sub
