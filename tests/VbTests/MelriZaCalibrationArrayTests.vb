@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: a page's calibration-array control on a map shows the map
 ' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart; a cell changed
@@ -57,7 +57,7 @@ Public Class MelriZaCalibrationArrayTests
 
         ' A page, and the map added to it as the editor's map item adds it once M1 is picked.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.ShowWindow()
         ' The main window that holds the page, on screen as the program shows it.
         page.ContentPanel.FindForm().MdiParent.Show()

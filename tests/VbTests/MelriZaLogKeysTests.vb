@@ -1,5 +1,5 @@
 Imports Xunit
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: the general log started and stopped from the keys (F10, F3).
 Public Class MelriZaLogKeysTests
@@ -17,7 +17,7 @@ Public Class MelriZaLogKeysTests
     Public Sub GeneralLogStartsAndStopsFromTheKeys()
         ' A page with a text, its log enabled from its popup.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
         page.HandlePopupCommand("WINEDITOR_POPUP_LOGENABLE")

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 Imports App.DeviceStatus
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' The log settings window (frmLog) that a log's start opens, answered as the user answers it.
 Friend Module MelriZaLogSettingsWindow
@@ -144,7 +144,7 @@ Public Class MelriZaLogTests
             .Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
         End With
         CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", "PAGE", True, True)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.ShowWindow()
         Dim base, model, device As String
         base = "" : model = "" : device = ""

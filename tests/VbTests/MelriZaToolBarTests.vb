@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports App.KnobControl
 Imports MainWindow
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 ' 027 MelriZa, the display program: the main window's tool bar and keys (the communication line,
 ' the knobs F4, Ctrl+Tab between pages) and the options form, its settings read at the next start.
@@ -186,7 +186,7 @@ Public Class MelriZaToolBarTests
     Public Sub SearchBoxSelectsTheControlWhoseTitleMatches()
         ' Two texts on a page, as the editor's popup places them; one titled RPM.
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each point As Point In {New Point(43, 21), New Point(91, 61)}
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, point.X, point.Y, 0))
             page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")

@@ -12,8 +12,8 @@ Imports ECTSCLibrary2
 Imports ECTColorPicker
 Imports ECT3StateControl
 Imports DevComponents.DotNetBar.Layout
-Imports W7kHE9rWcbWLx9JQ3mTM
-Imports VEAXKUri1SumupvQThgK
+Imports MelriZaCommon
+Imports DisplayEditor
 Imports App.KnobControl
 Imports App.DeviceStatus
 Imports PotentiometerCalibration

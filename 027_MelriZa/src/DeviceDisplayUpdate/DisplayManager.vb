@@ -2,10 +2,10 @@ Imports TalvaLor
 Imports GallaNor
 Imports CalneZa
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports AppContext
 
-Namespace VEAXKUri1SumupvQThgK
+Namespace DisplayEditor
 Partial Friend Class DisplayController
     ''' <summary>
     ''' Index into FormStates used for the column checks and the dataset lookups.

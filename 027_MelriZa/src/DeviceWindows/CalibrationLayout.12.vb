@@ -22,13 +22,13 @@ Partial Friend Class CalibrationLayout
 
     Dim durata As Integer = 16
 
-    Dim MyCTRLPressed As Boolean = UiServices.MainForms.Hhh8NxfSy.Keyboard.ShiftKeyDown
+    Dim MyCTRLPressed As Boolean = UiServices.MainForms.Computer.Keyboard.ShiftKeyDown
     Dim INCREMENT As Integer = 0
     ' The step is 1 while Shift is held and 0 otherwise.
     If MyCTRLPressed Then INCREMENT = 1 Else INCREMENT = 0
 
     ' The wheel acts only when the display's edit freedom flag is set.
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).EditFreedomFlag Then ' SE NEL DISPLAY E' SBLOCCATO IL MOUSE
+    If AppContext.AppState.FormStates(WindowIndex).EditFreedomFlag Then ' SE NEL DISPLAY E' SBLOCCATO IL MOUSE
 
       ' A zero Delta changes nothing. Each notch moves the slider and then pushes its binary value
       ' back through SetSliderValue.
@@ -53,10 +53,10 @@ Partial Friend Class CalibrationLayout
     If _primaryVariable Is Nothing Then Exit Sub
     ' The highlight is built from the top line and the left line, so they must be placed first.
     ' With the frame example above it gets Left 98, Top 48, Width 204 and Height 34.
-    _highlightBox.Left = _primaryVariable.VXa02YkerB - 2
-    _highlightBox.Top = _primaryVariable.iKY0zR76bT
-    _highlightBox.Width = _primaryVariable.iqUkMBZOec + 4
-    _highlightBox.Height = _leftBounds.EwZkJE3s8u + 4
+    _highlightBox.Left = _primaryVariable.PosX - 2
+    _highlightBox.Top = _primaryVariable.PosY
+    _highlightBox.Width = _primaryVariable.Width + 4
+    _highlightBox.Height = _leftBounds.Height + 4
 
     SetBottomMarkerVisible(True)
 
@@ -75,7 +75,7 @@ Partial Friend Class CalibrationLayout
     Else
       _lastWidth = Screen.Width
       _lastHeight = Screen.Height
-      Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione
+      Select Case AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione
         Case MODALITA_COMUNICAZIONE_DISPLAY
           UpdateBackground()
           If GetDisplayMode() = Common.WindowManager.Compact.Edit And rebuild Then
@@ -90,8 +90,8 @@ Partial Friend Class CalibrationLayout
           area.Top2 = 0
           area.Right2 = Screen.Width - 0
           ' Only the height of this area is used. With Screen.Height 600 and
-          ' StripChart.WeGkGZSVnh() returning 120, areaHeight is 480.
-          area.Bottom2 = Screen.Height - StripChart.WeGkGZSVnh()
+          ' StripChart.GetStatusBarHeight() returning 120, areaHeight is 480.
+          area.Bottom2 = Screen.Height - StripChart.GetStatusBarHeight()
           areaHeight = area.Bottom2 - area.Top2
           For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
             If ctrl.windowindex = WindowIndex Then
@@ -117,7 +117,7 @@ Partial Friend Class CalibrationLayout
             End If
           End If
         Case MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
-          StripChart.GRakXS66Fk()
+          StripChart.EnforceMinimumSize()
       End Select
       ' These two calls run after every real size change, whatever the mode.
       Call SelectOutsideControls(True, False)
@@ -127,14 +127,14 @@ Partial Friend Class CalibrationLayout
   End Function
 
   Public Sub UpdateBackground()
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).Flag_disegna_puntini Then
+    If AppContext.AppState.FormStates(WindowIndex).Flag_disegna_puntini Then
       ' With the dot flag set and no stored image, the dot resource is tiled. A stored image is
-      ' handed to SVVGblMjQL instead.
+      ' handed to SetScaledBackgroundImage instead.
       If _backgroundImage Is Nothing Then
         Screen.BackgroundImage = My.Resources.puntino_modifica_W1
         Screen.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Tile
       Else
-        Common.WindowManager.SVVGblMjQL(Screen, _backgroundImage)
+        Common.WindowManager.SetScaledBackgroundImage(Screen, _backgroundImage)
       End If
     Else
       ' Without the flag, a stored image is stretched; with no image, the screen falls back to the
@@ -151,10 +151,10 @@ Partial Friend Class CalibrationLayout
   End Sub
 
   Public Sub RefreshStatusIcons()
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable Then
+    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then
       DisableLogging()
     Else
-      vSiJob71UL()
+      EnableLogging()
     End If
     Dim logImage As System.Drawing.Image = Nothing
     Dim channelImage As System.Drawing.Image = Nothing
@@ -162,40 +162,40 @@ Partial Friend Class CalibrationLayout
     GetClockImages(logImage, channelImage, clockImage)
     ' Screen must contain a StatusStrip named "info". If it is missing, Controls returns Nothing
     ' and the Items access fails.
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Image = logImage
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.ClockIconIndex).Image = logImage
     ' The log, channel and clock icons are visible only while logging is enabled. The channel icon
-    ' also needs Hrkiq9L6WJ.
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.T8SUqNTDuc).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
-    If ANkbHXuknydLcoZluO.ChannelLogger.Hrkiq9L6WJ Then
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Image = channelImage
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
+    ' also needs IsWriteEnabled.
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.ClockIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
+    If MelriZa.ChannelLogger.IsWriteEnabled Then
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Image = channelImage
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     Else
-      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.lbJU7of801).Visible = False
+      CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.WriteIconIndex).Visible = False
     End If
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Image = clockImage
-    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.iXnUKm1OXQ).Visible = AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.VariableIconIndex).Image = clockImage
+    CType(Screen.Controls("info"), StatusStrip).Items(Common.WindowManager.VariableIconIndex).Visible = AppContext.AppState.FormStates(WindowIndex).LogEnable
     CType(Screen.Controls("info"), StatusStrip).Refresh()
-    Dim dbPath As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).Databasepath)
-    Dim dbName As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).DatabaseName)
-    Dim dbExtension As String = Trim(AppContext.AppState.ds7nxjLEy9(WindowIndex).DatabaseExtension)
+    Dim dbPath As String = Trim(AppContext.AppState.FormStates(WindowIndex).Databasepath)
+    Dim dbName As String = Trim(AppContext.AppState.FormStates(WindowIndex).DatabaseName)
+    Dim dbExtension As String = Trim(AppContext.AppState.FormStates(WindowIndex).DatabaseExtension)
     ' No separator is added before the extension, so it must carry its own dot. For example "D",
     ' "log" and ".db" give "D\log.db". A trailing backslash on the path gives a double separator.
     Dim fullPath As String = dbPath & "\" & dbName & dbExtension
     If ChildForm IsNot Nothing Then
-      If Not Appearance.AppearanceSettings.R2udgYmaZW Then
+      If Not Appearance.AppearanceSettings.IsMetroStyle Then
         ' The form's concrete type must match the appearance setting, or the cast fails.
-        CType(ChildForm, ChildForm_NATIVE).Icon = Common.WindowManager.vC5U4kRRkk(AppContext.AppState.ds7nxjLEy9(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable)
+        CType(ChildForm, ChildForm_NATIVE).Icon = Common.WindowManager.GetContainerIcon(AppContext.AppState.FormStates(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.FormStates(WindowIndex).LogEnable)
       Else
-        CType(ChildForm, ChildForm_METRO).Icon = Common.WindowManager.vC5U4kRRkk(AppContext.AppState.ds7nxjLEy9(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable)
+        CType(ChildForm, ChildForm_METRO).Icon = Common.WindowManager.GetContainerIcon(AppContext.AppState.FormStates(WindowIndex).ContainerType, fullPath, True, AppContext.AppState.FormStates(WindowIndex).LogEnable)
       End If
     End If
-    If AppContext.AppState.ds7nxjLEy9(WindowIndex).LogEnable Then ANkbHXuknydLcoZluO.ChannelLogger.QQcx5jEtk9(AppContext.AppState.gxKnJpk27J(WindowIndex).UseDisplayFormat)
-    If ANkbHXuknydLcoZluO.ChannelLogger.wHAi1GJR5S Then ANkbHXuknydLcoZluO.ChannelLogger.WK3i8iSZPs()
-    Common.WindowManager.MqwGt0BGts()
+    If AppContext.AppState.FormStates(WindowIndex).LogEnable Then MelriZa.ChannelLogger.ApplyFlag(AppContext.AppState.ItemControllers(WindowIndex).UseDisplayFormat)
+    If MelriZa.ChannelLogger.NeedsUpdate Then MelriZa.ChannelLogger.UpdateNow()
+    Common.WindowManager.UpdateCommandVisibility()
   End Sub
 
   Public Sub FocusFirstEditor()
-    Common.WindowManager.Dt2GYeNknK(WindowIndex)
+    Common.WindowManager.RenumberControlsOrder(WindowIndex)
     ' Write orders are sorted ascending. The first type 6 control found at the lowest order gets
     ' the click, and the search stops there. With no type 6 control nothing is clicked. Duplicate
     ' orders are harmless because the first match exits.
@@ -213,7 +213,7 @@ Partial Friend Class CalibrationLayout
           If item.CtrlAggiornabile Then
             If item.OrdineScritturaPerLogStoreEChart = order Then
               If item.tipo = 6 Then
-                AppContext.AppState.gxKnJpk27J(WindowIndex).OnControlClicked(item)
+                AppContext.AppState.ItemControllers(WindowIndex).OnControlClicked(item)
                 Exit Sub
               End If
             End If
@@ -225,12 +225,12 @@ Partial Friend Class CalibrationLayout
 
   Public Sub OnControlClicked(ByVal clicked As CtrlWinClass)
     Screen.Select()
-    Common.WindowManager.gXBG1fh2IX(WindowIndex)
-    ' Read-only mode returns only after the screen has taken focus and gXBG1fh2IX has run.
+    Common.WindowManager.ActivateWindowByIndex(WindowIndex)
+    ' Read-only mode returns only after the screen has taken focus and ActivateWindowByIndex has run.
     If _isReadOnly Then Exit Sub
-    If Common.WindowManager.J2YUugL2CS Then Exit Sub
-    If Common.WindowManager.m6jUCQIuYp Then
-      Select Case Common.WindowManager.Pm4Ukgq9Zx
+    If Common.WindowManager.IsLocked Then Exit Sub
+    If Common.WindowManager.IsRunning Then
+      Select Case Common.WindowManager.FlagBits
         ' Values 3, 4 and 5 start horizontal, vertical and combined alignment, using the clicked
         ' control as the reference. Any other value does nothing.
         Case 3
@@ -243,7 +243,7 @@ Partial Friend Class CalibrationLayout
     Else
       ' With Ctrl held the click adds to the selection. Without it, only the control with the
       ' clicked ID stays selected, and Selected is written only when its value changes.
-      If UiServices.MainForms.Hhh8NxfSy.Keyboard.CtrlKeyDown Then
+      If UiServices.MainForms.Computer.Keyboard.CtrlKeyDown Then
         clicked.Selected = True
       Else
         For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
@@ -265,13 +265,13 @@ Partial Friend Class CalibrationLayout
     Dim controlFound As Boolean
     ' An editable type 6 control takes the focus as soon as it is clicked.
     If clicked.tipo = 6 And clicked.CtrlAggiornabile Then
-      AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = clicked.ID
+      AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = clicked.ID
     Else
       focusedExists = False
       For Each ctrl As CtrlWinClass In AppContext.AppState.SWtmKJTMXC
         If ctrl.windowindex = WindowIndex Then
           If ctrl.tipo = 6 And ctrl.CtrlAggiornabile Then
-            If AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = ctrl.ID Then
+            If AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = ctrl.ID Then
               focusedExists = True
               Exit For
             End If
@@ -308,7 +308,7 @@ Partial Friend Class CalibrationLayout
           Dim target As New System.Windows.Forms.Control()
           TryGetControl(candidate.MyKeyInCollection, controlFound, target)
           If found Then
-            If target.Visible Then AppContext.AppState.ds7nxjLEy9(WindowIndex).Oggetto_focusato = candidate.ID
+            If target.Visible Then AppContext.AppState.FormStates(WindowIndex).Oggetto_focusato = candidate.ID
           End If
         End If
       End If
@@ -369,8 +369,8 @@ Partial Friend Class CalibrationLayout
     If changed Then
       count = 0
       Dim showControls As Boolean = True
-      If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-        Select Case AppContext.AppState.ds7nxjLEy9(WindowIndex).CalibrationListType
+      If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+        Select Case AppContext.AppState.FormStates(WindowIndex).CalibrationListType
           Case 104, 105
             showControls = False
         End Select
@@ -415,22 +415,22 @@ Partial Friend Class CalibrationLayout
           ' The selection frame is four 1-pixel lines around the selection bounds. With bounds
           ' 100,50,200,30 the top line sits at y=48 from x=100 with width 200, the bottom line at
           ' y=80, the left line at x=98 with height 30, and the right line at x=300.
-          _primaryVariable.iKY0zR76bT = selTop - 2 + offsetY
-          _primaryVariable.VXa02YkerB = selLeft + offsetX
-          _primaryVariable.EwZkJE3s8u = 1
-          _primaryVariable.iqUkMBZOec = selWidth
-          _bottomBounds.iKY0zR76bT = selTop + selHeight + offsetY
-          _bottomBounds.VXa02YkerB = selLeft + offsetX
-          _bottomBounds.EwZkJE3s8u = 1
-          _bottomBounds.iqUkMBZOec = selWidth
-          _leftBounds.iKY0zR76bT = selTop + offsetY
-          _leftBounds.VXa02YkerB = selLeft - 2 + offsetX
-          _leftBounds.EwZkJE3s8u = selHeight
-          _leftBounds.iqUkMBZOec = 1
-          _quaternaryVariable.iKY0zR76bT = selTop + offsetY
-          _quaternaryVariable.VXa02YkerB = selLeft + selWidth + offsetX
-          _quaternaryVariable.EwZkJE3s8u = selHeight
-          _quaternaryVariable.iqUkMBZOec = 1
+          _primaryVariable.PosY = selTop - 2 + offsetY
+          _primaryVariable.PosX = selLeft + offsetX
+          _primaryVariable.Height = 1
+          _primaryVariable.Width = selWidth
+          _bottomBounds.PosY = selTop + selHeight + offsetY
+          _bottomBounds.PosX = selLeft + offsetX
+          _bottomBounds.Height = 1
+          _bottomBounds.Width = selWidth
+          _leftBounds.PosY = selTop + offsetY
+          _leftBounds.PosX = selLeft - 2 + offsetX
+          _leftBounds.Height = selHeight
+          _leftBounds.Width = 1
+          _quaternaryVariable.PosY = selTop + offsetY
+          _quaternaryVariable.PosX = selLeft + selWidth + offsetX
+          _quaternaryVariable.Height = selHeight
+          _quaternaryVariable.Width = 1
           PositionHighlight()
           ' The action button goes above and to the left of the selection and is clamped to the
           ' screen edge. A 24-pixel button with selLeft 10 gives -14, which becomes 0.
@@ -443,11 +443,11 @@ Partial Friend Class CalibrationLayout
           ' The button is shown only when the window is not frozen and editing is enabled. Display
           ' mode also shows the move handle; calibration mode hides it. Otherwise the button's
           ' visibility is left as it was.
-          If Not AppContext.AppState.ds7nxjLEy9(WindowIndex).Frozen And AppContext.AppState.ds7nxjLEy9(WindowIndex).Modifica_Abilitata Then
-            If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_DISPLAY Then
+          If Not AppContext.AppState.FormStates(WindowIndex).Frozen And AppContext.AppState.FormStates(WindowIndex).Modifica_Abilitata Then
+            If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_DISPLAY Then
               ShowMoveHandle(True)
               _actionButton.Visible = True
-            ElseIf AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            ElseIf AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione = MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
               ShowMoveHandle(False)
               _actionButton.Visible = True
             End If
@@ -463,14 +463,14 @@ Partial Friend Class CalibrationLayout
     End If
     If count > 0 Then
       ' The properties panel is never touched in calibration mode. Mode 2 always reloads and shows
-      ' it. Mode 3 acts only when fANTdq9KAU is set, and reloads only when the selection changed.
-      If AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      ' it. Mode 3 acts only when IsFormPending is set, and reloads only when the selection changed.
+      If AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         Select Case mode
           Case 2
             UiServices.MainForms.FormHost.frmProperties.ridefinisci_properties_da_controdamodificare(WindowIndex, noControls)
             FormManagement.FormManager.ShowProperties(WindowIndex, "")
           Case 3
-            If AppContext.AppState.fANTdq9KAU Then
+            If AppContext.AppState.IsFormPending Then
               If changed Then UiServices.MainForms.FormHost.frmProperties.ridefinisci_properties_da_controdamodificare(WindowIndex, noControls)
               FormManagement.FormManager.ShowProperties(WindowIndex, AppContext.AppState.UP4TylrUED)
             End If
@@ -486,10 +486,10 @@ Partial Friend Class CalibrationLayout
 
   Private Sub OnSelectorMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     If e.Button = MouseButtons.Left Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.IsLocked And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         ' Box-local mouse coordinates are shifted by the box position to get screen coordinates.
         ' Calibration mode ignores the click.
-        ApplySelection(AppContext2.AppContext.c9Eh2o27uE, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
+        ApplySelection(AppContext2.AppContext.MainForm, _selectionBox.Left + e.X, _selectionBox.Top + e.Y)
       End If
     End If
   End Sub
@@ -497,7 +497,7 @@ Partial Friend Class CalibrationLayout
   Private Sub OnSelectorMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     ' Moving is blocked in read-only mode, but a click still applies.
     If Not _isReadOnly Then
-      If Common.WindowManager.J2YUugL2CS And AppContext.AppState.ds7nxjLEy9(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+      If Common.WindowManager.IsLocked And AppContext.AppState.FormStates(WindowIndex).Sottomodalita_comunicazione <> MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
         MoveMarker(_selectionBox.Left + e.X, _selectionBox.Top + e.Y)
       End If
     End If

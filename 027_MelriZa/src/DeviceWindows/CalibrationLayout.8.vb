@@ -38,9 +38,9 @@ Partial Friend Class CalibrationLayout
         End Select
 
         ' Called with the control's full reference before the Channels table is read below.
-        AppState.ds7nxjLEy9(WindowIndex).setCurrentDtb(AppContext2.AppContext.c9Eh2o27uE, AppContext2.AppContext.kerRKadfFV, ctrl.DbMisCompleto_get(), AppContext2.AppContext.GWdR3Z4cPG)
+        AppState.FormStates(WindowIndex).setCurrentDtb(AppContext2.AppContext.MainForm, AppContext2.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), AppContext2.AppContext.DeviceCatalog)
 
-        Dim bIsElfOriented As Boolean = AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
+        Dim bIsElfOriented As Boolean = AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
 
         ' The database check runs only when the address type fits the device: an ELF address on an
         ' ELF-oriented device, or a static address on any other device. Otherwise the state stays
@@ -48,7 +48,7 @@ Partial Friend Class CalibrationLayout
         If (bIsElfOriented And ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ELF_ADDRESS) Or (Not bIsElfOriented And ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS) Then
             Dim dvwChn As DataView = Nothing
             Dim CompleteDatatable As DataTable
-            CompleteDatatable = AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+            CompleteDatatable = AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
             ' These columns are optional in the Channels table, and each related filter or field
             ' is used only when its column exists.
             Dim ELFVarTypeExists As Boolean = CompleteDatatable IsNot Nothing AndAlso CompleteDatatable.Columns.Contains("ELFVarType")
@@ -59,7 +59,7 @@ Partial Friend Class CalibrationLayout
             Dim result() As DataRowView = New DataRowView() {}
 
             If CompleteDatatable IsNot Nothing Then
-                dvwChn = AppState.ds7nxjLEy9(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
+                dvwChn = AppState.FormStates(ctrl.windowindex).CurrentChannelBaseView(bIsElfOriented)
                 '
                 ' Filter Row
                 '
@@ -79,7 +79,7 @@ Partial Friend Class CalibrationLayout
                     If OpenExists Then
                         ' The Open filter applies only when the column exists and the device is
                         ' encrypted.
-                        If AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                        If AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                             Filter = Filter & " AND (Open = True)"
                         End If
                     End If
@@ -91,7 +91,7 @@ Partial Friend Class CalibrationLayout
                     Dim Filter2 As String
                     Filter2 = "TabAdr = " & Str(ctrl.VarAddressAndSize.VarSource.StaticTableIndex)
                     If OpenExists Then
-                        If AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                        If AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                             Filter2 = Filter2 & " AND (Open = True)"
                         End If
                     End If
@@ -100,7 +100,7 @@ Partial Friend Class CalibrationLayout
                 End If
                 If bIsElfOriented Then
                     result = dvwChn.FindRows(New Object() {ctrl.VarAddressAndSize.VarSource.FactoryName})
-                    RiduciRigheInBaseACase2(result, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
+                    RiduciRigheInBaseACase2(result, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
                 Else
                     result = dvwChn.FindRows(New Object() {Str(ctrl.VarAddressAndSize.VarSource.StaticTableIndex)})
                 End If
@@ -129,7 +129,7 @@ Partial Friend Class CalibrationLayout
                     ' The outputs come back in the order forceno, forceof, forcenc, forceoc, which
                     ' is gain, offset, gain, offset and not the declaration order above. G1 takes
                     ' forceno, O1 takes forceof, G2 takes forcenc and O2 takes forceoc.
-                    EvneZa.GetScalingParameters(result(0), AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
+                    EvneZa.GetScalingParameters(result(0), AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
 
                     ctrl.DtbG1 = forceno
                     ctrl.DtbO1 = forceof
@@ -161,7 +161,7 @@ Partial Friend Class CalibrationLayout
                     ctrl.DtbFormat = result(0)("Format")
                     ctrl.DtbChannelIndex = result(0)("TabAdr")
                     ctrl.DtbNByte = result(0)("NByte")
-                    If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                    If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                         ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.MainVariable) = ctrl.DtbNByte
                     End If
                     ctrl.DtbDatoDefaultInBinario_positivo = result(0)("Default")
@@ -172,7 +172,7 @@ Partial Friend Class CalibrationLayout
                         ' not updated.
                         Case 11, 13
                         Case 6
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -185,7 +185,7 @@ Partial Friend Class CalibrationLayout
                             ' when the default value or the send-default flag differs.
                             If Math.Abs(ctrl.DtbG1 - ctrl.CustomG1) > 0.0001 Or Math.Abs(ctrl.DtbG2 - ctrl.CustomG2) > 0.0001 Or Math.Abs(ctrl.DtbO1 - ctrl.CustomO1) > 0.0001 Or Math.Abs(ctrl.DtbO2 - ctrl.CustomO2) > 0.0001 Or Trim(UCase(ctrl.DtbAuxiliaryText)) <> Trim(UCase(ctrl.CustomAuxiliaryText)) Or IsSigned(ctrl.DtbConversionANDType) <> IsSigned(ctrl.CustomConversionANDType) Or ctrl.DtbDatoDefaultInBinario_positivo <> ctrl.CustomDatoDefaultInBinario_positivo Or ctrl.DtbSpedDefaultSeDisab <> ctrl.CustomSpedDefaultSeDisab Then ctrl.CondizioneRispettoADatabase = 1
                         Case Else
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -217,7 +217,7 @@ Partial Friend Class CalibrationLayout
                     Dim forceof As Double = 0
                     Dim forceoc As Double = 0
 
-                    EvneZa.GetScalingParameters(result(0), AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
+                    EvneZa.GetScalingParameters(result(0), AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", forceno, forceof, forcenc, forceoc)
                     ctrl.DtbG1 = forceno
                     ctrl.DtbO1 = forceof
                     ctrl.DtbG2 = forcenc
@@ -246,7 +246,7 @@ Partial Friend Class CalibrationLayout
                     ctrl.DtbChannelIndex = result(0)("TabAdr")
                     ctrl.DtbNByte = result(0)("NByte")
 
-                    If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                    If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                         ' Only when several rows match on an ELF-oriented device is the address
                         ' type forced to ELF.
                         ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ELF_ADDRESS
@@ -264,7 +264,7 @@ Partial Friend Class CalibrationLayout
                         Case 11, 13
                         Case Else
 
-                            If AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                 ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.MainVariable) = ctrl.DtbNByte
                             Else
                                 '
@@ -311,7 +311,7 @@ Partial Friend Class CalibrationLayout
                 Dim potCtrl As Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, Itm)
                 If Itm Then
                     If Not potCtrl.MyPotTitle.Font.Equals(ctrl.Fonte) Then potCtrl.MyPotTitle.Font = FontCopy(ctrl.Fonte)
-                    If Not potCtrl.QIOwMmhcu0.Font.Equals(ctrl.Fonte) Then potCtrl.QIOwMmhcu0.Font = FontCopy(ctrl.Fonte)
+                    If Not potCtrl.MyPotValue.Font.Equals(ctrl.Fonte) Then potCtrl.MyPotValue.Font = FontCopy(ctrl.Fonte)
                     If Not potCtrl.MySideGrid.Font.Equals(ctrl.Fonte) Then potCtrl.MySideGrid.Font = FontCopy(ctrl.Fonte)
                 End If
             Case 4
@@ -404,7 +404,7 @@ Partial Friend Class CalibrationLayout
         MeasureText(ctrl.Fonte, TxtStr, textWidth, textHeight)
     End Sub
 
-    Private Sub FitSizedText(ByVal ctrl As CtrlWinClass, ByRef target As lTJshvfydpb5WkJKnY0.gKs53efflaCrx8Y6AH4.MemoryDumpPanel)
+    Private Sub FitSizedText(ByVal ctrl As CtrlWinClass, ByRef target As DumpControls.Panels.MemoryDumpPanel)
         Dim TxtStr As String
         TxtStr = target.Text
         TxtStr = PULISCI_STRINGA(TxtStr)
@@ -488,12 +488,12 @@ Partial Friend Class CalibrationLayout
 
                     ' Addresses are rebuilt only for non-ELF devices or static addresses. An ELF
                     ' address on an ELF-oriented device keeps its title.
-                    If (Not AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS Then
+                    If (Not AppContext2.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATIC_ADDRESS Then
                         ' With checkAddress False the address is always recalculated. With True it
                         ' is recalculated only when it is not valid and the variable is not marked
                         ' Illeggibile.
                         If Not checkAddress Or ((Not ctrl.VarAddressAndSize.AddressIsOk(AppState.MainVariable)) And (Not ctrl.VarAddressAndSize.VarSource.Illeggibile)) Then
-                            ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, ctrl.DbMisBasePuro_get(), AppState.MainVariable)
+                            ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext2.AppContext.Devices(0).ECTCommObj, ctrl.DbMisBasePuro_get(), AppState.MainVariable)
                             Select Case ctrl.VarAddressAndSize.VarSource.Type
                                 Case ECTConst.AddressType.STATIC_ADDRESS
                                     ' Example: address 6699 with static table index 5 gives

@@ -2,7 +2,7 @@ Imports TALVALOR
 Imports GallaNor
 Imports CalneZa
 Imports System.Threading
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray
@@ -188,9 +188,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     Public Sub VerificaSeScrivereImmediatamenteLeModificheAlVettoreInCentralina()
 
-        ' The change is written here only when TimerIntervalMs is 0. It is written only when the
+        ' The change is written here only when CalibrationArrayMode is Connected. It is written only when the
         ' displayed array differs from the default.
-        If TimerIntervalMs = 0 Then
+        If CalibrationArrayMode = OperationMode.Connected Then
 
             If Not vettore_immutato() Then
 

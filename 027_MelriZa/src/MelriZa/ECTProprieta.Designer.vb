@@ -18,8 +18,8 @@ Imports DorroLio.ClsBindings
 Imports DorroLio.ClsCalibrateDBFile
 Imports MelriZa
 Imports MenuHelpers
-Imports qIvtJsrW8v5l3pMirm7C
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports PropertiesPanel
+Imports MelriZaCommon
 Imports App.DeviceStatus
 
 Namespace MelriZa

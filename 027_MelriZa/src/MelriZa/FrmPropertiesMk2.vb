@@ -1,8 +1,8 @@
 Imports System.Windows.Forms
 Imports TalvaLor
 Imports CalneZa
-Imports W7kHE9rWcbWLx9JQ3mTM
-Imports qIvtJsrW8v5l3pMirm7C
+Imports MelriZaCommon
+Imports PropertiesPanel
 Imports App.DeviceStatus
 Imports PotentiometerCalibration
 Imports CalibrationData

@@ -12,9 +12,9 @@ Imports System.Drawing
 Imports ECT
 Imports App.DeviceStatus
 Imports Calibration
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ClientHelpers
-Imports qIvtJsrW8v5l3pMirm7C
+Imports PropertiesPanel
 Imports AppAccessors
 
 Namespace MelriZa
@@ -194,7 +194,7 @@ Partial Public Class frmProperties
 
                                     AppContext.AppContext.Frozen = True
 
-                                    MelriZaCommonModule.RetryCount = FormController.ActiveControl.windowindex
+                                    MelriZaCommonModule.DeviceChannelWindowIndex = FormController.ActiveControl.windowindex
                                     My.Forms.frmDeviceChannel.ShowDialog(Me)
                                     AppContext.AppContext.Frozen = myfroz
                                     AbilitaTimer()

@@ -10,7 +10,7 @@ Imports CalneZa.FontModule
 Imports CalneZa.FormAndControlModule
 Imports CalneZa.EvneZa
 Imports CalneZa.CommonModuleAC
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports App.DeviceStatus
 Imports StripChartRefresh
 
@@ -61,7 +61,7 @@ Namespace StripChart
 
             Public _channelIds() As Integer
             Private _channelBounds() As ChannelBounds
-            Private _owner As VEAXKUri1SumupvQThgK.DisplayController
+            Private _owner As DisplayEditor.DisplayController
 
             Private _windowIndex As Integer
 
@@ -509,13 +509,13 @@ Namespace StripChart
                 'Disattiva aggiornamento dati
                 StripChartTimer.RefreshEnabled = False
 
-                ' Both the refresh and the fZmrxgv2bml flag are off before WaitForPendingWorker
+                ' Both the refresh and the InStripChartLogging flag are off before WaitForPendingWorker
                 ' runs. The flag's earlier value is restored only after the chart has been rebuilt
                 ' below.
                 App.DeviceStatus.CalibrationTools.currentActivePageNO = _windowIndex
 
-                Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.fZmrxgv2bml
-                AppContext.AppContext.fZmrxgv2bml = False
+                Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.InStripChartLogging
+                AppContext.AppContext.InStripChartLogging = False
 
                 ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -539,7 +539,7 @@ Namespace StripChart
 
                 EnterDisplayMode(True, MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track)
 
-                AppContext.AppContext.fZmrxgv2bml = InStripChartLoggingOld
+                AppContext.AppContext.InStripChartLogging = InStripChartLoggingOld
 
             End Sub
 
@@ -654,8 +654,8 @@ Namespace StripChart
                 If _snapshotMode = True Then
                     Return
                 Else
-                    Dim loggingEnabled As Boolean = AppContext.AppContext.fZmrxgv2bml
-                    AppContext.AppContext.fZmrxgv2bml = False
+                    Dim loggingEnabled As Boolean = AppContext.AppContext.InStripChartLogging
+                    AppContext.AppContext.InStripChartLogging = False
 
                     ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -678,7 +678,7 @@ Namespace StripChart
 
                     MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
-                    AppContext.AppContext.fZmrxgv2bml = loggingEnabled
+                    AppContext.AppContext.InStripChartLogging = loggingEnabled
 
                 End If
 
@@ -749,8 +749,8 @@ Namespace StripChart
                 ' the interval unchanged. The list is disposed on both paths.
                 If intervalList.ListContainer_SelectedCount = 1 Then
 
-                    Dim loggingEnabled As Boolean = AppContext.AppContext.fZmrxgv2bml
-                    AppContext.AppContext.fZmrxgv2bml = False
+                    Dim loggingEnabled As Boolean = AppContext.AppContext.InStripChartLogging
+                    AppContext.AppContext.InStripChartLogging = False
 
                     ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
@@ -767,7 +767,7 @@ Namespace StripChart
 
                     MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
-                    AppContext.AppContext.fZmrxgv2bml = loggingEnabled
+                    AppContext.AppContext.InStripChartLogging = loggingEnabled
 
                 Else
 
@@ -1253,7 +1253,7 @@ Namespace StripChart
                 End If
 
 
-                qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
+                PropertiesPanel.FormController.HideForm(True)
 
                 _owner.ContentPanel.Refresh()
 
@@ -2011,10 +2011,10 @@ Namespace StripChart
                 currentTick = My.Computer.Clock.TickCount
 
                 Dim Rott_Main_Time As Double
-                ' X values are seconds since the reference tick kCeraFEvBTv. A tick difference of
+                ' X values are seconds since the reference tick ScreenActivationTick. A tick difference of
                 ' 12500 gives 12.5, and with a 64 s interval the view then runs from -51.5 to
                 ' 12.5.
-                Rott_Main_Time = (currentTick - MelriZaCommonModule.kCeraFEvBTv) / 1000
+                Rott_Main_Time = (currentTick - MelriZaCommonModule.ScreenActivationTick) / 1000
 
                 ' Set the visible range
                 Dim ChartIndex As Integer
@@ -2216,7 +2216,7 @@ Namespace StripChart
             End Function
 
 
-            Public Sub New(ByVal owner As VEAXKUri1SumupvQThgK.DisplayController)
+            Public Sub New(ByVal owner As DisplayEditor.DisplayController)
 
                 MyBase.New()
 

@@ -9,7 +9,7 @@ Imports System.IO
 Imports System.Xml
 Imports System.Text
 Imports ECTSCLibrary
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 Imports ClientHelpers
 Imports PotentiometerCalibration
 Imports App.KnobControl
@@ -761,7 +761,7 @@ Partial Module CalibrationTools
                                                 ' afterwards, whatever the operator chose.
                                                 previousDialogMode = AppContext.AppContext.ChannelDialogMode
                                                 AppContext.AppContext.ChannelDialogMode = True
-                                                MelriZaCommonModule.RetryCount = winIndex
+                                                MelriZaCommonModule.DeviceChannelWindowIndex = winIndex
 
                                                 My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 

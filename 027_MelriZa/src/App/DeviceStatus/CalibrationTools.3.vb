@@ -8,8 +8,7 @@ Imports CalneZa
 Imports CalneZa.EvneZa
 Imports System.IO
 Imports MelriZa
-Imports W7kHE9rWcbWLx9JQ3mTM
-Imports gLW5RSrSGkRMrniuSOLR
+Imports MelriZaCommon
 Imports ClientHelpers
 Imports CalneZa.MessageModule
 Namespace App.DeviceStatus
@@ -90,7 +89,7 @@ Partial Module CalibrationTools
                     Dim oldvirtualform As Boolean
                     oldvirtualform = AppContext.AppContext.ChannelDialogMode
                     AppContext.AppContext.ChannelDialogMode = True
-                    RetryCount = num_form
+                    ClockIconIndex = num_form
                     Call frmDeviceChannel.ShowDialog(frmMDI)
                     AppContext.AppContext.ChannelDialogMode = oldvirtualform
                     CurrentConfig.DeviceBaseName = ""

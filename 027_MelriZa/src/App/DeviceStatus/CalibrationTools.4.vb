@@ -5,8 +5,8 @@ Imports TalvaLor
 Imports MelriZa
 Imports CalneZa
 Imports MainWindow
-Imports VEAXKUri1SumupvQThgK
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports DisplayEditor
+Imports MelriZaCommon
 
 Namespace App.DeviceStatus
 Partial Module CalibrationTools
@@ -124,10 +124,10 @@ Partial Module CalibrationTools
                 End If
             End If
 
-            ' And binds tighter than Or, so this reads (LastErrorCode = 0 And barradima <> "") Or
+            ' And binds tighter than Or, so this reads (DockedTabsMode = 0 And barradima <> "") Or
             ' Not visibleParent. A window without a visible parent always becomes a separate form,
             ' and a docked tab is built only when the whole test is false.
-            If LastErrorCode = 0 And barradima <> "" Or Not visibleParent Then
+            If DockedTabsMode = 0 And barradima <> "" Or Not visibleParent Then
 
                 If Not ActiveWindowProvider.IsMetroStyle Then
                     ChildForms(indice) = New ChildForm_NATIVE(indice)
@@ -147,7 +147,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_NATIVE).Top = y
                     CType(ChildForms(indice), ChildForm_NATIVE).Width = lungh
                     CType(ChildForms(indice), ChildForm_NATIVE).Height = altezz
-                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New DisplayEditor.DisplayController(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
                 Else
                     ChildForms(indice) = New ChildForm_METRO(indice)
                     CType(ChildForms(indice), ChildForm_METRO).MaximizeBox = maxBoxAttivato
@@ -166,7 +166,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_METRO).Top = y
                     CType(ChildForms(indice), ChildForm_METRO).Width = lungh
                     CType(ChildForms(indice), ChildForm_METRO).Height = altezz
-                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New DisplayEditor.DisplayController(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
                 End If
 
 
@@ -177,7 +177,7 @@ Partial Module CalibrationTools
                 ItemControllers(indice).PageKey = barradima
             Else
                 ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
-                Dim nuovaFinestra As New VEAXKUri1SumupvQThgK.DisplayController(ScreenContents(indice), ScreenContents(indice), indice)
+                Dim nuovaFinestra As New DisplayEditor.DisplayController(ScreenContents(indice), ScreenContents(indice), indice)
                 nuovaFinestra.SetChildLeft(x)
                 nuovaFinestra.SetChildTop(y)
                 nuovaFinestra.SetChildWidth(lungh)

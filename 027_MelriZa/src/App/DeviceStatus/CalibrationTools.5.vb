@@ -6,11 +6,9 @@ Imports System.IO
 Imports RemoteDeviceManagementInterface
 Imports RemoteDeviceManagementStartStop
 Imports ECTColorPicker.ColorPicker
-Imports W7kHE9rWcbWLx9JQ3mTM
-Imports gLW5RSrSGkRMrniuSOLR
+Imports MelriZaCommon
 Imports Calibration
 Imports DeviceVersionLoader
-Imports QtSkuJrZie8yqlymKWCS
 
 Namespace App.DeviceStatus
     Partial Module CalibrationTools

@@ -40,7 +40,7 @@ Imports RemoteDeviceManagementStartStop
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.BriraLix
-Imports W7kHE9rWcbWLx9JQ3mTM
+Imports MelriZaCommon
 
 #End Region
 
@@ -368,7 +368,7 @@ Partial Module CalibrationTools
                             ' the previous lock state is restored afterwards.
                             Dim ActiveMdiChildOldState As Boolean = AppContext.AppContext.ActiveMdiChildLocked
                             AppContext.AppContext.ActiveMdiChildLocked = True
-                            RetryCount = newFormIndex
+                            ClockIconIndex = newFormIndex
 
                             My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
