@@ -231,6 +231,26 @@ Public Class Asap3ChannelSyncTests
     End Sub
 
     ''' <summary>
+    ''' A row whose limits come from a formula: a placeholder that names no calibration value leaves the row as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub RowLimitsFormulaNamingNoValueLeavesTheRow()
+        Dim obj As New OggettoDescrittoreClass()
+        obj.riga(1).indice_correlato = -1
+        obj.riga(1).dtbFormula = "{GAIN}*#B"
+        Dim oldDevice As Asap3Device = Asap3ChannelSync.AsapDataSync.Device
+        Asap3ChannelSync.AsapDataSync.Device = New Asap3Device("", "", Nothing)
+        Asap3ChannelSync.AsapDataSync.Device.Calibration(0) = New Asap3Calibration With {.OGGETTI_ARRAY = {obj}}
+        Try
+            Dim run = Threading.Tasks.Task.Run(Function() Asap3ChannelSync.AsapDataSync.UpdateRowLimits(0, 0, 1, New Dictionary(Of String, CalibrationValueStructureAndContent)))
+            Assert.True(run.Wait(5000))
+            Assert.False(run.Result)
+        Finally
+            Asap3ChannelSync.AsapDataSync.Device = oldDevice
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' What the server's Start does behind the key (the grids laid out, the session made, listening on a free TCP
     ''' port), and a client connected to it.
     ''' </summary>

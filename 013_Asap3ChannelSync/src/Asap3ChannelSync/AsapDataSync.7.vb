@@ -230,8 +230,8 @@ Partial Module AsapDataSync
             Dim posDaAgg As Integer = 0
             Dim lenDaAgg As Integer = 0
 
-            ' Each {name} is replaced with its value from coll. Names not in coll are left in the
-            ' formula.
+            ' Each {name} is replaced with its value from coll. A name not in coll leaves the row
+            ' unchanged and False is returned.
             Do While (InStr(strFormula, "{") > 0) And (InStr(strFormula, "}") > InStr(strFormula, "{"))
                 Dim varname As String = ""
                 CalneZa.StringModule.EstrapolaStringaFraDelimitatori(1, strFormula, "{", "}", varname, posDaAgg, lenDaAgg)
@@ -242,6 +242,8 @@ Partial Module AsapDataSync
                 End If
                 If coll.ContainsKey(varname) Then
                     strFormula = Replace(strFormula, "{" & varname & "}", coll(varname).Value)
+                Else
+                    Return flagFine
                 End If
             Loop
 
