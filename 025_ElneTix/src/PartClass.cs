@@ -372,6 +372,7 @@ namespace ElneTix
             byteCount = reader.ReadInt32();
             tableStream = new MemoryStream(reader.ReadBytes(byteCount));
             formatter = new BinaryFormatter();
+            formatter.Binder = new ChannelTableBinder();
             tableStream.Seek(0, SeekOrigin.Begin);
             Channels = (DataTable)formatter.Deserialize(tableStream);
             tableStream.Close();
@@ -3050,6 +3051,26 @@ namespace ElneTix
             foreach (MemoryBasedChannel canale in CoordinatePuntiCanale)
             {
                 canale.Clean();
+            }
+        }
+
+        /// <summary>
+        /// The channel table of a session file is a DataTable (its rows kept as XML inside it, with the
+        /// serialization's Version): the file may name no other type, and one that names another is refused.
+        /// </summary>
+        private sealed class ChannelTableBinder : System.Runtime.Serialization.SerializationBinder
+        {
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                if (typeName == typeof(DataTable).FullName)
+                {
+                    return typeof(DataTable);
+                }
+                if (typeName == typeof(Version).FullName)
+                {
+                    return typeof(Version);
+                }
+                throw new System.Runtime.Serialization.SerializationException(typeName);
             }
         }
 

@@ -87,6 +87,32 @@ public class ChartingToolTests
     }
 
     [Fact]
+    public void SessionSavedAsEblOpensAgainAndAnotherTypeInItIsRefused()
+    {
+        Assert.True(Open(WriteMdfLog(), out var sessions, out _));
+        // Written as the chart's EBL export writes it: version 2, the session count, each session.
+        string ebl = TempFile(".EBL");
+        using (var writer = new BinaryWriter(File.Create(ebl)))
+        {
+            writer.Write(2); writer.Write(1);
+            sessions[0].WriteToEBLFile(null, writer);
+        }
+        Assert.True(Open(ebl, out var saved, out _));
+        PartClass part = Assert.Single(Assert.Single(saved).parti);
+        Assert.Equal("CoolantTemperature", part.Channels.Rows[1]["Name"]);
+        Assert.Equal(new[] { 20, 21.5, 23 }, Values(part.CoordinatePuntiCanale[1]));
+        // A session whose channel table is another framework type (a list) is refused before that type is made.
+        var table = new MemoryStream();
+        new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(table, new System.Collections.ArrayList { "EngineSpeed" });
+        using (var writer = new BinaryWriter(File.Create(ebl)))
+        {
+            writer.Write(2); writer.Write(1); writer.Write(0); writer.Write(0L); writer.Write(0L); writer.Write(1);
+            writer.Write((int)table.Length); writer.Write(table.ToArray());
+        }
+        Assert.Throws<System.Runtime.Serialization.SerializationException>(() => Open(ebl, out _, out _));
+    }
+
+    [Fact]
     public void SignedChannelNotByteAlignedKeepsItsValue()
     {
         // -100 as a 12-bit field that starts at bit 4 of its two bytes.
