@@ -439,7 +439,7 @@ Public Class ZenteVexTests
 
     ''' <summary>
     ''' The settings page (Impostazioni) names its options (lang/ZenteVex.SDBX, section frmSetCom), and its learn option,
-    ''' ticked, brings the Autoapprendimento menu, which goes again once it is cleared.
+    ''' ticked, brings the Autoapprendimento menu, which goes again once it is cleared; its options are kept.
     ''' </summary>
     <Fact>
     Public Sub SettingsPageNamesItsOptionsAndLearnBringsItsMenu()
@@ -454,6 +454,16 @@ Public Class ZenteVexTests
             settings._LEARNENABLE_0.Checked = False
         End Try
         Assert.False(learnMenu.Available)
+        ' The show-active-device option is kept in the profile, and a page loaded again shows it.
+        settings.showActiveDeviceCheck.Checked = True
+        Try
+            Using again As New ZenteVex.frmSetCom
+                again.Gestione_frmSetCom_LOAD_FRMSETCOM()
+                Assert.True(again.showActiveDeviceCheck.Checked)
+            End Using
+        Finally
+            settings.showActiveDeviceCheck.Checked = False
+        End Try
     End Sub
 
     ''' <summary>

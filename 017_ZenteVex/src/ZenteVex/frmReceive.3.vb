@@ -444,6 +444,7 @@ Partial Public Class frmReceive
                                         Dim MyAddressLearn As CalneZa.AddressS
                                         Dim MyValoreLetto As UInt64 = MyMapType
                                         StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
+                                        MyMapType = MyValoreLetto
                                         'mantis 2740
                                         numberOfBrkT = 1 'default value in non class 2 devices
                                         ' Map type 2 uses a single 3D table. Its address goes into

@@ -99,6 +99,7 @@ Public Class frmSetCom
         _ResetDiagEnable_0.Checked = StartupModule.ResetDiagEnabled = 1
         _DiagnosiOutput_0.Checked = StartupModule.OutputDiagnosisEnabled = 1
         _CounterReset_0.Checked = StartupModule.CounterResetEnabled = 1
+        showActiveDeviceCheck.Checked = Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ShowActiveDevice", "Enabled", False)) <> 0
 
         ' Cleared only after every box has its value, so the first save always sees a complete
         ' state.
@@ -170,6 +171,8 @@ Public Class frmSetCom
 
         StartupModule.MemoryAreasReadingEnabled = CalneZa.MathModule.BoolToInt01(LetturaMemoriaEnabled.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryAreasReading", "Enabled", CStr(StartupModule.MemoryAreasReadingEnabled), False, False)
+
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ShowActiveDevice", "Enabled", CStr(CalneZa.MathModule.BoolToInt01(showActiveDeviceCheck.Checked)), False, False)
 
         ' Runs after all writes so the menu is rebuilt from the complete, updated flag set.
         App.MenuNavigation.MenuNavigator.UpdateMenuVisibility()
