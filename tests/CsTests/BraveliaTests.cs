@@ -156,6 +156,29 @@ public class BraveliaTests
         }
     }
 
+    // A channel hierarchy whose first element is a channel group (its channel link zero), and the
+    // group's reduction data held in an RD block.
+    [Fact]
+    public void Mdf4HierarchyAndReductionDataAreRead()
+    {
+        string file = MakeMdf4(false);
+        using (var w = new BinaryWriter(File.OpenWrite(file)))
+        {
+            Put(w, 104, 1104L);
+            Put(w, 1104, "##CH", 0u, 112L, 10L, 0L, 0L, 832L, 0L, 168L, 232L, 0L, 168L, 232L, 496L, 2u, (byte)1, new byte[3]);
+            Put(w, 288, 1216L);
+            Put(w, 1216, "##SR", 0u, 64L, 2L, 0L, 1280L, 3UL, 0.1, (byte)1, (byte)0, new byte[6]);
+            Put(w, 1280, "##RD", 0u, 28L, 0L, new byte[] { 1, 2, 3, 4 });
+        }
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            var hierarchy = ((bravelia.MDF.V4.HDBLOCKV4)mdf.Header).CHBlocks[0];
+            Assert.Equal(new[] { 0L, 496L }, hierarchy.Dependencies.ConvertAll(d => d.LinkCN));
+            var reduction = (bravelia.MDF.V4.SRBLOCKV4)mdf.OpenChannelGroups[0].SRBlocks[0];
+            Assert.Equal(new byte[] { 1, 2, 3, 4 }, ((bravelia.MDF.V4.RDSDBLOCKV4)reduction.Blocks[0]).Data);
+        }
+    }
+
     [Fact]
     public void DamagedMdfHeaderIsRefused()
     {
@@ -268,6 +291,45 @@ public class BraveliaTests
             A2LCOMPU_METHOD half = parser.Project.MeasDict["M2"].RefCompuMethod;
             Assert.Equal(8.0, half.ToPhysical(16), 6);
             Assert.Equal(16.0, half.ToRaw(DATA_TYPE.UWORD, 8), 6);
+        }
+    }
+
+    // A measurement's XCP preset events: read from its IF_DATA, and added to one that has none.
+    [Fact]
+    public void A2lXcpPresetDaqEventsAreReadAndAdded()
+    {
+        string file = MakeA2l(string.Join("\n",
+            "    /begin MEASUREMENT EngineSpeed \"\" UWORD CM_RPM 0 0 0 8000 ECU_ADDRESS 0x4000",
+            "      /begin IF_DATA XCP /begin DAQ_EVENT FIXED_EVENT_LIST EVENT 2 /end DAQ_EVENT /end IF_DATA",
+            "    /end MEASUREMENT",
+            "    /begin MEASUREMENT Lambda \"\" UWORD CM_RPM 0 0 0 8000 ECU_ADDRESS 0x4002 /end MEASUREMENT"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            Assert.Equal(2, parser.Project.MeasDict["EngineSpeed"].GetPresetDAQEvent(DAQEventType.XCP));
+            A2LMEASUREMENT lambda = parser.Project.MeasDict["Lambda"];
+            lambda.AddPresetDAQEvent(DAQEventType.XCP, 5);
+            lambda.AddPresetDAQEvent(DAQEventType.XCP, 3, 0);
+            Assert.Equal(new ushort[] { 3, 5 }, lambda.GetPresetDAQEvents(DAQEventType.XCP));
+            Assert.Equal("Lambda", lambda.Name);
+        }
+    }
+
+    // XCP on USB: a DAQ list's fixed IN and OUT endpoints with their numbers.
+    [Fact]
+    public void A2lXcpUsbDaqListEndpointKeepsItsNumber()
+    {
+        string file = MakeA2l(string.Join("\n",
+            "    /begin IF_DATA XCP /begin XCP_ON_USB 0x0100 0x1234 0x5678 1 HEADER_LEN_BYTE",
+            "      /begin DAQ_LIST_USB_ENDPOINT 0 FIXED_IN 0x81 /end DAQ_LIST_USB_ENDPOINT",
+            "      /begin DAQ_LIST_USB_ENDPOINT 1 FIXED_OUT 0x02 /end DAQ_LIST_USB_ENDPOINT",
+            "    /end XCP_ON_USB /end IF_DATA"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            var endpoints = parser.Project.getNodeList<bravelia.ASAP2.XCP.A2LXCP_DAQ_LIST_USB_ENDPOINT>(true);
+            Assert.Equal(new byte[] { 0x81, 0x02 }, new[] { endpoints[0].EPNo, endpoints[1].EPNo });
+            Assert.Equal(new[] { bravelia.ASAP2.XCP.XCP_ENDPOINT.IN, bravelia.ASAP2.XCP.XCP_ENDPOINT.OUT }, new[] { endpoints[0].EPType, endpoints[1].EPType });
         }
     }
 

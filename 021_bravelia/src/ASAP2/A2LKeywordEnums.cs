@@ -207,6 +207,8 @@ namespace bravelia.ASAP2.XCP {
         NotSet,
         USB_CMD_STIM,
         USB_ONLY_STIM,
+        IN,
+        OUT,
     }
     public enum XCP_GROUP_MODE {
     }

@@ -549,7 +549,7 @@ namespace bravelia.ASAP2
             switch (eventType)
             {
                 case DAQEventType.XCP:
-                    A2LXCP_DAQ_EVENT pd = getNode<A2LXCP_DAQ_EVENT>();
+                    A2LXCP_DAQ_EVENT pd = getNode<A2LXCP_DAQ_EVENT>(true);
                     if (pd != null && pd.Events?.Length > 0)
                         return pd.Events;
                     break;
@@ -572,11 +572,12 @@ namespace bravelia.ASAP2
             switch (eventType)
             {
                 case DAQEventType.XCP:
-                    // The XCP event node is looked up through getNode with its default argument,
-                    // which differs from the CCP lookup that passes false.
-                    A2LXCP_DAQ_EVENT presetDAQEvent = getNode<A2LXCP_DAQ_EVENT>();
-                    if (presetDAQEvent != null)
+                    // The XCP event node stands in the measurement's IF_DATA, so it is looked up
+                    // recursively, unlike the CCP lookup that passes false.
+                    A2LXCP_DAQ_EVENT presetDAQEvent = getNode<A2LXCP_DAQ_EVENT>(true);
+                    if (presetDAQEvent == null)
                     {
+                        presetDAQEvent = new A2LXCP_DAQ_EVENT(-1) { Type = A2LType.DAQ_EVENT, Name = A2LC_FIXED_EVENT_LIST };
                         // IF_DATA.Content
                         A2LIF_DATA ifData = getNode<A2LIF_DATA>(false);
                         if (ifData == null)

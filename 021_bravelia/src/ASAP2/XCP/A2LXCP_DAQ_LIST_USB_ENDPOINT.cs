@@ -7,8 +7,8 @@ using bravelia.Helpers;
 namespace bravelia.ASAP2.XCP
 {
     /// <summary>
-    /// Ties one DAQ list to a USB endpoint; EPNo stays 0xFF unless an OUT endpoint type supplies a
-    /// number.
+    /// Ties one DAQ list to a USB endpoint; EPNo stays 0xFF unless a fixed IN or OUT endpoint
+    /// supplies a number.
     /// </summary>
     public sealed class A2LXCP_DAQ_LIST_USB_ENDPOINT : A2LXCP_NODE
     {
@@ -50,10 +50,12 @@ namespace bravelia.ASAP2.XCP
                             EPType = this.parse2Enum<XCP_ENDPOINT>(parameterList[paramIdx - 1].Substring(6), parser, false);
                             switch (EPType)
                             {
-                                // Only the two OUT endpoint types take a following endpoint
+                                // The fixed IN and OUT endpoint types take a following endpoint
                                 // number; other types consume just their own token.
                                 case XCP_ENDPOINT.USB_CMD_STIM:
                                 case XCP_ENDPOINT.USB_ONLY_STIM:
+                                case XCP_ENDPOINT.IN:
+                                case XCP_ENDPOINT.OUT:
                                     EPNo = (byte)Math.Min(parameterList[paramIdx++].parse2IntVal(), (UInt16)Byte.MaxValue);
                                     break;
                             }

@@ -59,14 +59,10 @@ namespace bravelia.MDF.V4
                     case 1: l = link; break;
                     case 2: nameAddr = link; break;
                     case 3: commentAddr = link; break;
-                    // Links from index 4 on are dependency triples; zero links are dropped, which
-                    // can shift the later entries out of triple alignment.
+                    // Links from index 4 on are dependency triples; zero links are kept so the
+                    // triples stay aligned.
                     default:
-                        if (link > 0)
-                        {
-                            _linkList.Add(link);
-                        }
-
+                        _linkList.Add(link);
                         break;
                 }
             }
@@ -75,8 +71,7 @@ namespace bravelia.MDF.V4
             _hierarchyType = (HierarchyType)br.ReadByte();
             _ = br.BaseStream.Position += 3;
 
-            // Takes at most ldn triples and stops once fewer than three remaining links can start
-            // one. j + 2 still fails when the count is not a multiple of 3.
+            // Takes at most ldn triples and stops once no link is left to start one.
             for (int i = 0, j = 0; i < ldn && j < _linkList.Count; i++, j += 3)
             {
                 _dependencies.Add(new(_linkList[j], _linkList[j + 1], _linkList[j + 2]));

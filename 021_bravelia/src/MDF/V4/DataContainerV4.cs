@@ -63,8 +63,8 @@ namespace bravelia.MDF.V4
                         case RD:
                             // Only a DL block continues the chain here; every other type ends the
                             // walk after one block.
-                            blockOffset = 0;
                             Blocks.Add(new RDSDBLOCKV4(br, blockOffset));
+                            blockOffset = 0;
                             break;
                         case HL:
                             blockOffset = 0;
