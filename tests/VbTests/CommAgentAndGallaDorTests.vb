@@ -182,6 +182,13 @@ Public Class GallaDorTests
         Assert.True(saved.Tables("CalibrationScalings").Columns.Contains("OFFSET1"))
         Assert.False(saved.Tables("CalibrationScalings").Columns.Contains("O1"))
         Assert.False(saved.Tables("CalibrationScalings").Columns.Contains("_ELVENO_SF_FILLER_"))
+        ' A row header click tells the host of the row, a column header click of the column alone.
+        Dim rowClicks As Integer
+        AddHandler pane.TableRowHeaderMouseClick, Sub(e As DataGridViewCellMouseEventArgs) rowClicks += 1
+        Raise(pane.Tabella, "OnColumnHeaderMouseClick", New DataGridViewCellMouseEventArgs(o1, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        Assert.Equal(0, rowClicks)
+        Raise(pane.Tabella, "OnRowHeaderMouseClick", New DataGridViewCellMouseEventArgs(-1, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        Assert.Equal(1, rowClicks)
     End Sub
 
     <Fact>

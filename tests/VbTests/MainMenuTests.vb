@@ -129,6 +129,12 @@ Public Class MainMenuTests
         Dim description As String = ""
         Assert.True(ProfileModule.TryGetProfileInfo("TESTC", description, 0))
         Assert.Equal("Bench B", description)
+        ' Left as it was, the name renames nothing; a name in use is refused with a message.
+        profiles.ListaNomi.Text = "TESTC"
+        Assert.Empty(ZenteVexTests.Answered(Sub() profiles.RenameProfileFolder(profiles, profiles.ListaNomi), "TESTC", ""))
+        Dim messages As List(Of String) = ZenteVexTests.Answered(Sub() profiles.RenameProfileFolder(profiles, profiles.ListaNomi), "TESTA", "")
+        Assert.Contains(messages.Single(), {"ECT Main Menu: Esiste già un profilo con questo nome.", "ECT Main Menu: A profile with this name exists already."})
+        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTC"), "TESTC.PDBX")))
 
         ' Exported to a .XIP archive, its files relative to the data folder.
         Dim archive As String = Path.Combine(start.DataDir, "TESTC.XIP")

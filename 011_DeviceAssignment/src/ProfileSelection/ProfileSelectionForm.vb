@@ -311,13 +311,27 @@ Partial Friend Class ProfileSelectionForm
 
             If _profilenew = "" Or _annulla Then Exit Sub
         Loop Until ProfileNameIsOK(_profilenew)
+        ' The name left as it was renames nothing.
+        If _profilenew = _profileold Then Exit Sub
 
         Dim _profiledirold As String = GET_Directory_Data_ECT("") & "\USER\" & _profileold & ".USR"
         Dim _profiledirnew As String = GET_Directory_Data_ECT("") & "\USER\" & _profilenew & ".USR"
 
-        ' Directory.Move throws if the target folder already exists, and nothing after it runs in
-        ' that case. The database files are renamed only after the folder has moved, because they
-        ' are looked up under the new folder path.
+        ' An existing profile folder is never overwritten: message 16 is shown and nothing is renamed.
+        If System.IO.Directory.Exists(_profiledirnew) Then
+            Dim _str(-1) As String
+            Gestione_MsgBox(My.Forms.MainMenuForm, _
+                            My.Application.Info.Title, _
+                            LanguageHelper.MainMenuData, _
+                            LanguageHelper.CommonMenuData, _
+                            MainMenuStartup.ProductName, _
+                            MsgBoxStyle.OkOnly, _
+                            16, _
+                            _str)
+            Exit Sub
+        End If
+        ' The database files are renamed only after the folder has moved, because they are looked
+        ' up under the new folder path.
         System.IO.Directory.Move(_profiledirold, _profiledirnew)
         If System.IO.Directory.Exists(_profiledirnew) Then
             If System.IO.File.Exists(_profiledirnew & "\" & _profileold & ".PDBX") Then System.IO.File.Move(_profiledirnew & "\" & _profileold & ".PDBX", _profiledirnew & "\" & _profilenew & ".PDBX")
