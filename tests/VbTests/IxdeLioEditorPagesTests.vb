@@ -86,6 +86,10 @@ Public Class IxdeLioEditorPagesTests
         Assert.Equal({Color.Red, Color.Red}, {ecu.BackColor, pc.BackColor})
         pc.Text = "0xFFFF809"
         Assert.Equal(Color.White, ecu.BackColor)
+        ' An ECU id past the Integer range (ten characters) is red.
+        ecu.Text = "0x80000000"
+        Assert.Equal(Color.Red, ecu.BackColor)
+        ecu.Text = "0xFFFF828"
         Dim ids As DataRow = Save(window, "BITS").Tables("CAN_Id").Rows(0)
         Assert.Equal({"true", "0xFFFF828", "0xFFFF809"}, {ids("App_Extended_CAN_Id_Flag"), ids("ToEcu_App_CAN_Id"), ids("App_CAN_Id")})
     End Sub

@@ -171,6 +171,17 @@ Public Class IxdeLioEditorSaveTests
         OnDialog("FrmELFSymbolsCheck", Sub(check As Object) check.Close())
         CallModule("IxdeLio.CommonModule", "ScegliVariabiliElf", "CalibrationValues", window)
         Assert.Null(values.GetChanges())
+        ' Opened again, it only shows the rows: the device stays unchanged; a row added in it changes the device.
+        CallModule("IxdeLio.CommonModule", "SetChangedflag", False)
+        OnDialog("FrmELFSymbolsCheck", Sub(check As Object) check.Close())
+        CallModule("IxdeLio.CommonModule", "ScegliVariabiliElf", "CalibrationValues", window)
+        Assert.False(CBool(Member("IxdeLio.CommonModule", "DeviceChanged")))
+        OnDialog("FrmELFSymbolsCheck", Sub(check As Object)
+                                           CType(Member(check, "Aggiungi"), Button).PerformClick()
+                                           check.Close()
+                                       End Sub)
+        CallModule("IxdeLio.CommonModule", "ScegliVariabiliElf", "CalibrationValues", window)
+        Assert.True(CBool(Member("IxdeLio.CommonModule", "DeviceChanged")))
         window.Dispose()
     End Sub
 

@@ -287,7 +287,7 @@ Partial Friend Class frmDeviceEditor
                 ' final check.
                 If ValidEsa0x(Txt) Then
 
-                    If Txt.Length > 10 Then
+                    If Txt.Length > 10 OrElse ValTollerante_EsaDecSeparatori(Txt) > Integer.MaxValue Then
                         Completo = False
                     Else
                         CanID_int = CInt(ValTollerante_EsaDecSeparatori((Txt)))

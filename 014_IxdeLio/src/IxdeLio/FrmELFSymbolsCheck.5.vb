@@ -20,7 +20,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         'x gestione arraygrande
         If row.Table.Columns.Contains("UseMaxSize") = True Then
-            If CBool(row("UseMaxSize")) <> globale.UseMaxSize Then
+            If CBool(row("UseMaxSize")) <> globale.UseMaxSize AndAlso Not justcheck Then
                 row("UseMaxSize") = globale.UseMaxSize
             End If
         End If
@@ -43,6 +43,9 @@ Partial Public Class FrmELFSymbolsCheck
             SistemaAspettoArrayPortionScrollBarESize()
 
         End If
+
+        ' Check only (a record shown): the size is shown, the record is neither changed nor saved.
+        If justcheck Then Return
 
         Dim NameErrors As Boolean = False
         Dim GraphErrors As Boolean = False
@@ -520,8 +523,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         End If
 
-        ' Showing a record also runs AggiornaDatabase, so any field that differs from the symbol
-        ' data is written back and saved just by moving to that record.
+        ' Showing a record runs AggiornaDatabase only as a check: the record is written by Update.
         AggiornaDatabase(True)
         AggiornaTipoInLista()
 

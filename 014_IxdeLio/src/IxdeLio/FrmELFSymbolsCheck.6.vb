@@ -109,10 +109,11 @@ Partial Public Class FrmELFSymbolsCheck
         End Select
         RowRugIndex = CaricaRecord(CurrentTable, "", "", "", "", "", 1, 1, "", "", IndiceSezione, 0.0, "", 0, 1, False, 0, True, "", IsCalibration, IsCalibrationTable, False, False)
         CurrentTable.AcceptChanges()
-        ' The two image arrays hold one byte per table row. They are rebuilt after every add or
+        SetChangedflag(True)
+        ' The two colour-state arrays hold one byte per table row. They are rebuilt after every add or
         ' delete so their length matches the row count.
-        ReDim WaveTableUpImage(CurrentTable.Rows.Count - 1)
-        ReDim WaveTableDownImage(CurrentTable.Rows.Count - 1)
+        ReDim PreviousErrorArrayRowColored(CurrentTable.Rows.Count - 1)
+        ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
         CurrentTableGrid.Visible = True
         CurrentTableGrid.Enabled = True
         CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
@@ -228,8 +229,8 @@ Partial Public Class FrmELFSymbolsCheck
                 End If
                 CalneZa.MessageModule.WriteLog("eliminazione - righe dtb  " & Str(CurrentTable.Rows.Count), False)
                 CalneZa.MessageModule.WriteLog("eliminazione - righe grid " & Str(CurrentTableGrid.Rows.Count), False)
-                ReDim WaveTableUpImage(CurrentTable.Rows.Count - 1)
-                ReDim WaveTableDownImage(CurrentTable.Rows.Count - 1)
+                ReDim PreviousErrorArrayRowColored(CurrentTable.Rows.Count - 1)
+                ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
                 UpdateProgressBar.Visible = False
                 CurrentTableGrid.Enabled = True
                 CurrentTableGrid.Visible = True

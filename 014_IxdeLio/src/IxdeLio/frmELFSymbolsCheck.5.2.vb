@@ -12,7 +12,7 @@ Partial Public Class frmELFSymbolsCheck
     Dim lcR As DataRow = CType(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
 
     If lcR.Table.Columns.Contains("UseMaxSize") Then
-      If CBool(lcR("UseMaxSize")) <> SessionHelpers.ArraySettings.UseMaxSize Then
+      If CBool(lcR("UseMaxSize")) <> SessionHelpers.ArraySettings.UseMaxSize AndAlso Not justcheck Then
         lcR("UseMaxSize") = SessionHelpers.ArraySettings.UseMaxSize
       End If
     End If
@@ -31,6 +31,9 @@ Partial Public Class frmELFSymbolsCheck
 
       SistemaAspettoArrayPortionScrollBarESize()
     End If
+
+    ' Check only (a record shown): the size is shown, the record is neither changed nor saved.
+    If justcheck Then Exit Sub
 
 
     Dim FactoryNameChanged As Boolean = False
@@ -566,9 +569,7 @@ Partial Public Class frmELFSymbolsCheck
 
       End If
 
-      ' This writes the row back from the settings just loaded. When KeepTheSameSearchString is
-      ' True, NewName keeps the typed text, so a differing text is stored as FactoryName and the
-      ' label rename question may be asked.
+      ' Only a check: the row is written by Update, not by showing it.
       Call AggiornaDatabase(True)
       Call AggiornaTipoInLista()
       Call ChiarisciMessaggiSuErrori()

@@ -339,6 +339,7 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
             ' Marks the added rows as Unchanged, so later GetChanges calls do not report them as
             ' Added.
             CurrentTable.AcceptChanges()
+            SetChangedflag(True)
 
             Leggo_Dati_DaTabella(True)
 
