@@ -14,8 +14,8 @@ Partial Public Class ArrayContainerControl
 
     ''' <summary>
     ''' Fills the grid from the columns named prefisso plus a field, e.g. "BreakPoint1_" reads
-    ''' "BreakPoint1_Label" and "BreakPoint1_Min". Every such column must exist and be non-null,
-    ''' since CStr on DBNull throws.
+    ''' "BreakPoint1_Label" and "BreakPoint1_Min". Every such column but the optional Count must exist
+    ''' and be non-null, since CStr on DBNull throws.
     ''' </summary>
     Sub AggiornaVariabiliModificabiliBpArray_AssiInclusi(ByVal V_Control As BpControl, ByVal prefisso As String, ByVal riga As DataRow)
         ' variabili uguali per tutti gli asselli e sempre editabili (descrizione)
@@ -66,7 +66,7 @@ Partial Public Class ArrayContainerControl
         If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpBar.ChangeItem(92, , V_Control.GetDescrizioneMonotonicityDaIDMonotonicy(riga.Item(prefisso & "Monotonicity")))
 
         ' count
-        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpBar.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpBar.ChangeItem(91, , , , False, False)
+        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" AndAlso riga.Table.Columns.Contains(prefisso & "Count") Then V_Control.BpBar.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpBar.ChangeItem(91, , , , False, False)
 
         ' formato
         V_Control.BpBar.ChangeItem(33, , CStr(riga.Item(prefisso & "Format")))

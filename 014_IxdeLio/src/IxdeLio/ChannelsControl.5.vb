@@ -87,10 +87,10 @@ Partial Public Class ChannelsControl
       ' Several selected cells can belong to one row, so each row index is collected once.
       If Not DeviceReportRiscalato.Contains(RowIndex) Then
         Dim CanRowG1 As DataRow = CType(CHANNELS_ALL.Rows(RowIndex).DataBoundItem, DataRowView).Row
-        ' Bits 8–15 of Type are taken by dividing by 256, rounding with CInt, masking to 8 bits
-        ' and scaling back up. For example, Type 300 gives 300/256 = 1.17, which becomes 1 and
-        ' then 256, so that row matches the Case below.
-        Select Case (CInt(CType(CanRowG1("Type"), Integer) / (256.0)) And 255) * 256
+        ' Bits 8–15 of Type are taken by dividing by 256 without remainder, masking to 8 bits
+        ' and scaling back up. For example, Type 300 gives 300 \ 256 = 1, then 256, so that row
+        ' matches the Case below.
+        Select Case ((CType(CanRowG1("Type"), Integer) \ 256) And 255) * 256
           Case 0, 256
             ' Aggiorna canale Analogico normale
             If CByte(CanRowG1("ELFVarType")) <> 3 Then

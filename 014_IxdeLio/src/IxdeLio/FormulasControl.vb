@@ -396,6 +396,8 @@ Public Class FormulasControl
             Dim i As Integer
             Dim this_Formula As String
             For i = 0 To DeviceDataSet.Tables("CalibrationFormulas").Rows.Count - 1
+                ' A formula deleted before (only marked Deleted until changes are accepted) is passed over.
+                If DeviceDataSet.Tables("CalibrationFormulas").Rows(i).RowState = DataRowState.Deleted Then Continue For
                 this_Formula = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("ID")
                 Dim CalibrationID As String = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("CalibrationTypeID")
                 Dim listaReferenze As New List(Of RelatedObjectsType)

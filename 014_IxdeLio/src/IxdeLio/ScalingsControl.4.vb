@@ -143,9 +143,9 @@ Partial Public Class ScalingsControl
                 Next
             ElseIf tableName = "VirtualChannels" Then
                 Dim cdtTable As DataTable = DeviceDataSet.Tables(tableName)
-                ' Virtual channels are matched on the old scaling ID alone. Every virtual channel
-                ' on that scaling moves, not just the selected one.
-                Dim rows() As DataRow = cdtTable.Select("VirtualChannel_ScalingID = '" & oldScalingID.Replace("'", "''") & "'")
+                ' Virtual channels are matched by their ID (the list's name), so only the selected
+                ' virtual channel moves.
+                Dim rows() As DataRow = cdtTable.Select("ID = '" & FactoryName.Replace("'", "''") & "' AND VirtualChannel_ScalingID = '" & oldScalingID.Replace("'", "''") & "'")
                 For Each row As DataRow In rows
                     If StringaNonNull(row, "VirtualChannel_ScalingID") = oldScalingID Then
                         row.BeginEdit()

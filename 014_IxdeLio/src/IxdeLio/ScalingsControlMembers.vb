@@ -83,9 +83,11 @@ Partial Module CommonModule
     Public Sub GET_SCALING_related_objects(ByVal dati As DataSet, ByVal idScaling As String, ByVal lista As List(Of _RelatedScaling))
         For Each uso As KeyValuePair(Of DataRow, Integer) In OggettiCollegati(dati, "ScalingID", idScaling)
             Dim riga As DataRow = uso.Key
-            Dim nome As String = StringaNonNull(riga, If(uso.Value = 0, "FactoryName", "BreakPoint" & uso.Value & "_FactoryName"))
-            lista.Add(New _RelatedScaling With {.tableName = riga.Table.TableName, .factoryName = If(nome = "", StringaNonNull(riga, "FactoryName"), nome), .Descriptor = StringaNonNull(riga, "CalibrationTypeID"),
-                .Dimension = uso.Value, .ScalingOFFSET = CInt(Val(StringaNonNull(riga, "TabAdr"))), .IndexDim1 = CInt(Val(StringaNonNull(riga, "OffsetByte")))})
+            ' A table lacking a column gives "" for it (channels have no descriptor, virtual channels are named by their ID).
+            Dim campo As Func(Of String, String) = Function(colonna) If(riga.Table.Columns.Contains(colonna), StringaNonNull(riga, colonna), "")
+            Dim nome As String = campo(If(uso.Value = 0, "FactoryName", "BreakPoint" & uso.Value & "_FactoryName"))
+            lista.Add(New _RelatedScaling With {.tableName = riga.Table.TableName, .factoryName = If(nome = "", If(riga.Table.Columns.Contains("FactoryName"), campo("FactoryName"), campo("ID")), nome), .Descriptor = campo("CalibrationTypeID"),
+                .Dimension = uso.Value, .ScalingOFFSET = CInt(Val(campo("TabAdr"))), .IndexDim1 = CInt(Val(campo("OffsetByte")))})
         Next
     End Sub
 
