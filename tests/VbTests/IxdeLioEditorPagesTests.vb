@@ -219,6 +219,26 @@ Public Class IxdeLioEditorPagesTests
         Assert.Equal("The name is already used.", shown)
         Assert.Equal(1, Save(window, "TWINS").Tables("CalibrationFormulas").Select("ID = 'F1'").Length)
     End Sub
+    <Fact>
+    Public Sub DeleteUnusedAfterAFormulaDeletedRemovesTheOthersAndLeavesTheWindowEnabled()
+        Assert.Equal(0, data.Run("/CREATE UNUSED 8"))
+        Dim window As Form = editor.OpenWindow("UNUSED")
+        Dim formulas As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetFormulasControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        For Each name As String In {"F1", "F2"}
+            MainMenuStart.AnswerNextDialog(name)
+            CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        Next
+        Save(window, "UNUSED")
+        ' Opened again (its formulas read from the file), F1 deleted (only marked), then Delete unused.
+        window = editor.OpenWindow("UNUSED")
+        formulas = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetFormulasControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        CType(Member(formulas, "Formulas_Navigator_Elimina"), ToolStripItem).PerformClick()
+        CType(Member(formulas, "Formulas_Navigator_EliminaInutilizzati"), ToolStripItem).PerformClick()
+        Assert.True(window.Enabled)
+        ' No formula left: the saved file holds no CalibrationFormulas row.
+        Assert.Null(Save(window, "UNUSED").Tables("CalibrationFormulas"))
+    End Sub
+
     ''' <summary>
     ''' The interface key's programming right (byte 15, bit 1) in every key read of this process while a test holds the
     ''' patch (Harmony): the stand-in's key grants nothing, and the page reads the key anew each time.
