@@ -243,6 +243,63 @@ Public Class IxdeLioEditorPagesTests
         Assert.Null(Save(window, "UNUSED").Tables("CalibrationFormulas"))
     End Sub
 
+    <Fact>
+    Public Sub RescaleFindsAnAnalogChannelWhoseTypesLowByteIsHigh()
+        Assert.Equal(0, data.Run("/CREATE RESCALE 4"))
+        Dim window As Form = editor.OpenWindow("RESCALE")
+        Member("IxdeLio.Generico", "SharedVars").Extern_LinguaSel = "L1"
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
+        Application.DoEvents()
+        Dim channels As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetChannelsControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        MainMenuStart.AnswerNextDialog("1")
+        CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
+        ' Type 384: conversion 1 (high byte), data type 128; its graph limits inside its limits.
+        Dim channel As DataRow = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet).Tables("Channels").Rows(0)
+        For Each field As Object() In {({"Type", 384}), ({"ELFVarType", 0}), ({"Min", 0}), ({"Max", 100}), ({"MinGraph", 10}), ({"MaxGraph", 50})}
+            channel(CStr(field(0))) = field(1)
+        Next
+        Dim grid As DataGridView = CType(Member(channels, "CHANNELS_ALL"), DataGridView)
+        grid.CurrentCell = grid.Rows(0).Cells("FactoryName")
+        Dim shown As String = Nothing
+        OnDialogs(window, Sub(box As Form)
+                              shown = CStr(box.GetType().GetField("msgbox_text", AnyMember).GetValue(box))
+                              box.Close()
+                          End Sub)
+        channels.RiscalaAlMassimoCanali_Click(Nothing, EventArgs.Empty)
+        Assert.StartsWith("Set the limits of 1 ", shown)
+        Save(window, "RESCALE")
+    End Sub
+
+    <Fact>
+    Public Sub AVirtualChannelMovedToAnotherScalingMovesAlone()
+        Assert.Equal(0, data.Run("/CREATE VIRTUAL 3"))
+        Dim window As Form = editor.OpenWindow("VIRTUAL")
+        ' Two virtual channels on the template's scaling IDENTITY, and a second scaling S2.
+        Dim device As DataSet = CType(Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet)
+        Dim virtuals As DataTable = device.Tables.Add("VirtualChannels")
+        virtuals.Columns.Add("ID")
+        virtuals.Columns.Add("VirtualChannel_ScalingID")
+        virtuals.Rows.Add("V1", "IDENTITY")
+        virtuals.Rows.Add("V2", "IDENTITY")
+        Dim s2 As DataRow = device.Tables("CalibrationScalings").NewRow()
+        s2.ItemArray = device.Tables("CalibrationScalings").Rows(0).ItemArray
+        s2("ID") = "S2"
+        device.Tables("CalibrationScalings").Rows.Add(s2)
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageScalings"), TabPage)
+        Application.DoEvents()
+        Dim scalings As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetScalingsControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        scalings.AggiornaListaScalingCollegati()
+        ' V1 chosen in the list of the objects that use IDENTITY, moved to S2 (its context menu's item).
+        Dim list As DataGridView = CType(Member(scalings, "ScalingRelatedObjectsList"), DataGridView)
+        Dim v1 As DataGridViewRow = list.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("FactoryName").Value) = "V1")
+        list.ClearSelection()
+        v1.Cells("FactoryName").Selected = True
+        scalings.spostainscalatura_Click(New ToolStripMenuItem("S2"), EventArgs.Empty)
+        Assert.Equal({"S2", "IDENTITY"}, virtuals.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("VirtualChannel_ScalingID"))).ToArray())
+        Save(window, "VIRTUAL")
+    End Sub
+
+
     ''' <summary>
     ''' The interface key's programming right (byte 15, bit 1) in every key read of this process while a test holds the
     ''' patch (Harmony): the stand-in's key grants nothing, and the page reads the key anew each time.
