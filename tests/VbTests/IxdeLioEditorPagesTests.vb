@@ -227,15 +227,17 @@ Public Class IxdeLioEditorPagesTests
     Public Sub DeleteUnusedAfterAFormulaDeletedRemovesTheOthersAndLeavesTheWindowEnabled()
         Assert.Equal(0, data.Run("/CREATE UNUSED 8"))
         Dim window As Form = editor.OpenWindow("UNUSED")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationFormulas"), TabPage)
+        Application.DoEvents()
         Dim formulas As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetFormulasControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
         For Each name As String In {"F1", "F2"}
             MainMenuStart.AnswerNextDialog(name)
             CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
         Next
-        Save(window, "UNUSED")
-        ' Opened again (its formulas read from the file), F1 deleted (only marked), then Delete unused.
-        window = editor.OpenWindow("UNUSED")
-        formulas = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetFormulasControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        ' Saved (the changes accepted), the first formula deleted (only marked Deleted), then Delete unused.
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        CType(Member(formulas, "Formulas_Navigator"), BindingNavigator).BindingSource.Position = 0
         CType(Member(formulas, "Formulas_Navigator_Elimina"), ToolStripItem).PerformClick()
         CType(Member(formulas, "Formulas_Navigator_EliminaInutilizzati"), ToolStripItem).PerformClick()
         Assert.True(window.Enabled)
