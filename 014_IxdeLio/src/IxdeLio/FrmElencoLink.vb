@@ -27,7 +27,7 @@ Public Class FrmElencoLink
                 If riga Is canale OrElse riga.RowState = DataRowState.Deleted Then Continue For
                 For Each colonna As DataColumn In tabella.Columns
                     If colonna.DataType Is GetType(String) AndAlso StringaNonNull(riga, colonna.ColumnName) = nome Then
-                        Dim oggetto As String = If(tabella.Columns.Contains("FactoryName"), StringaNonNull(riga, "FactoryName"), If(tabella.Columns.Contains("ID"), StringaNonNull(riga, "ID"), ""))
+                        Dim oggetto As String = NomeOggetto(riga)
                         Elenco.Rows.Add(tabella.TableName, oggetto, colonna.ColumnName)
                     End If
                 Next

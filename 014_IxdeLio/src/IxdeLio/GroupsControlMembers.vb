@@ -90,10 +90,9 @@ Partial Public Class GroupsControl
             For Each riga As DataRow In tabella.Rows
                 If riga.RowState = DataRowState.Deleted Then Continue For
                 ' Channels have no CalibrationTypeID, TabAdr or OffsetByte: those read as empty.
-                Dim campo = Function(nome As String) If(tabella.Columns.Contains(nome), StringaNonNull(riga, nome), "")
                 If scelto(StringaNonNull(riga, "GroupID").ToUpper.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)) Then
-                    lista.Add(New DatiRicerca With {.GrupponeOutput = StringaNonNull(riga, "FactoryName"), .AttributoOutput = campo("CalibrationTypeID"), .NomeParentTable = tabella.TableName,
-                        .OffsetTable = CInt(Val(campo("TabAdr"))), .OffsetLogico = CInt(Val(campo("OffsetByte")))})
+                    lista.Add(New DatiRicerca With {.GrupponeOutput = StringaNonNull(riga, "FactoryName"), .AttributoOutput = CampoOVuoto(riga, "CalibrationTypeID"), .NomeParentTable = tabella.TableName,
+                        .OffsetTable = CInt(Val(CampoOVuoto(riga, "TabAdr"))), .OffsetLogico = CInt(Val(CampoOVuoto(riga, "OffsetByte")))})
                 End If
             Next
         Next

@@ -83,13 +83,22 @@ Partial Module CommonModule
     Public Sub GET_SCALING_related_objects(ByVal dati As DataSet, ByVal idScaling As String, ByVal lista As List(Of _RelatedScaling))
         For Each uso As KeyValuePair(Of DataRow, Integer) In OggettiCollegati(dati, "ScalingID", idScaling)
             Dim riga As DataRow = uso.Key
-            ' A table lacking a column gives "" for it (channels have no descriptor, virtual channels are named by their ID).
-            Dim campo As Func(Of String, String) = Function(colonna) If(riga.Table.Columns.Contains(colonna), StringaNonNull(riga, colonna), "")
-            Dim nome As String = campo(If(uso.Value = 0, "FactoryName", "BreakPoint" & uso.Value & "_FactoryName"))
-            lista.Add(New _RelatedScaling With {.tableName = riga.Table.TableName, .factoryName = If(nome = "", If(riga.Table.Columns.Contains("FactoryName"), campo("FactoryName"), campo("ID")), nome), .Descriptor = campo("CalibrationTypeID"),
-                .Dimension = uso.Value, .ScalingOFFSET = CInt(Val(campo("TabAdr"))), .IndexDim1 = CInt(Val(campo("OffsetByte")))})
+            ' Channels have no descriptor, virtual channels are named by their ID.
+            Dim nome As String = CampoOVuoto(riga, If(uso.Value = 0, "FactoryName", "BreakPoint" & uso.Value & "_FactoryName"))
+            lista.Add(New _RelatedScaling With {.tableName = riga.Table.TableName, .factoryName = If(nome = "", NomeOggetto(riga), nome), .Descriptor = CampoOVuoto(riga, "CalibrationTypeID"),
+                .Dimension = uso.Value, .ScalingOFFSET = CInt(Val(CampoOVuoto(riga, "TabAdr"))), .IndexDim1 = CInt(Val(CampoOVuoto(riga, "OffsetByte")))})
         Next
     End Sub
+
+    ''' <summary>A field of a record, or "" where its table lacks the column.</summary>
+    Public Function CampoOVuoto(ByVal riga As DataRow, ByVal colonna As String) As String
+        Return If(riga.Table.Columns.Contains(colonna), StringaNonNull(riga, colonna), "")
+    End Function
+
+    ''' <summary>An object's name: its FactoryName, or its ID where its table has no FactoryName (virtual channels).</summary>
+    Public Function NomeOggetto(ByVal riga As DataRow) As String
+        Return If(riga.Table.Columns.Contains("FactoryName"), StringaNonNull(riga, "FactoryName"), CampoOVuoto(riga, "ID"))
+    End Function
 
     ''' <summary>True when table nomeTabella holds a row that fits filtro, the row whose ID is idEscluso left aside.</summary>
     Public Function uTrovaRecord(ByVal nomeTabella As String, ByVal filtro As String, ByVal chiave As String, ByVal idEscluso As String) As Boolean
