@@ -6,9 +6,9 @@ Imports Xunit
 Public Module DalmeTraDevice
     ''' <summary>The template's device with one 16-byte calibration table, selected in the window: a K1
     ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values), and
-    ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table; elf: the device of an ELF file.</summary>
-    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False)
-        WriteCalibrationDevice(checksum, square, elf)
+    ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table; elf: the device of an ELF file; locked: its table not editable.</summary>
+    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False, Optional ByVal locked As Boolean = False)
+        WriteCalibrationDevice(checksum, square, elf, locked)
         CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
         ' As the window's opening leaves them: type 1 (main calibration), no notes, no table yet.
         For window As Integer = 0 To 1
@@ -23,7 +23,7 @@ Public Module DalmeTraDevice
     End Sub
 
     ''' <summary>The device of UseCalibrationDevice, written to DEVICE\ENGINE.DEV\ENGINE.XML.</summary>
-    Public Sub WriteCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False)
+    Public Sub WriteCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False, Optional ByVal locked As Boolean = False)
         Dim device As New DataSet
         device.ReadXml(Path.Combine("Templates", "template.XML"))
         device.Tables("CalibrationScalings").Rows(0)("Type") = 1
@@ -38,7 +38,7 @@ Public Module DalmeTraDevice
         AddRow(device, "CalibrationMaps", map.Distinct().ToArray())
         If checksum Then AddRow(device, "CalibrationValues", "FactoryName=CHK", "CalibrationTypeID=MAIN", "Address=0x100E", "VarNameL0=CHK", "VarNameL1=CHK", "DescL0=CHK", "DescL1=CHK", "Type=10", "NByte=2", "NByteSingleValue=2", "Signed=false",
                "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=14", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=1", "ASAPName=CHK")
-        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x10" & If(square, "11", "0F"), "XAV_SizeValue=" & If(square, 18, 16), "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
+        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x10" & If(square, "11", "0F"), "XAV_SizeValue=" & If(square, 18, 16), "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=" & Not locked, "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
                "SRecordStartAddress=0x1000", "SRecordMaxSize=" & If(square, 18, 16), "SRecordFill=0xFF", "DescL0=Table", "DescL1=Table")
         AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
         ' The microchip LSB first (the template's row, or a new one).
@@ -56,7 +56,7 @@ Public Module DalmeTraDevice
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         ' Devices are read through a cache keyed on the file's time to the second: each kind its own.
-        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, If(elf, 3, 0)))))
+        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, If(elf, 3, If(locked, 4, 0))))))
     End Sub
 
     Private Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())

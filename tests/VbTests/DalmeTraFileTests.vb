@@ -138,6 +138,30 @@ Public Class DalmeTraFileTests
         End Try
     End Sub
     <Fact>
+    Public Sub AnEcuPageOfADeviceWithNoEditableTableEndsTheOpening()
+        ' A window on line (the ECU's static table at 0x4000), its device's one table not editable.
+        DalmeTraDevice.UseCalibrationDevice(locked:=True)
+        ZenteVexTests.EcuMemory(0, 4, {0, 0, &H40, 0})
+        Dim window As DalmeTra.CalibC = AppState.CalibrationGlobals.CalibrationMenus(1)
+        window.DeviceName.Text = "ENGINE"
+        With AppState.CalibrationGlobals.Calibrations(1)
+            Assert.True(.ECTCommObj.SCO_InitComunicazione("tests"))
+            .FormLoaded = True
+            .BasicCalibrationInfo.TabelType = 1
+        End With
+        AppState2.CalibrationEditorModule.IsOnline = True
+        Try
+            ' The first table asked: there is none, so the window is emptied.
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.LoadCalibrationTable(1, 1)))
+            Assert.Equal("", window.DeviceName.Text)
+        Finally
+            AppState2.CalibrationEditorModule.IsOnline = False
+            AppState.CalibrationGlobals.Calibrations(1).FormLoaded = False
+            AppState.CalibrationGlobals.Calibrations(1).BasicCalibrationInfo.TabelType = 0
+            AppState.CalibrationGlobals.Calibrations(1).ECTCommObj.SCO_ChiudiServerComunicazione()
+        End Try
+    End Sub
+    <Fact>
     Public Sub ReloadOpensTheWindowsCalibrationAgainFromItsFile()
         DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)

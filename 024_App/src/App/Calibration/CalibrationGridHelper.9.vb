@@ -135,10 +135,15 @@ Partial Module CalibrationGridHelper
 
 				CalibrationGlobals.Calibrations(NumeroDaCalibrare).CalibECTDevicesXMLClassObj.RicavaInsiemi_download_upload_editable_exportable(manRows, CalibrationTypeEnum.EditorCalibration, downloadRows,
 																	   editableRows, editableExportableRows, exportableRows)
-				' Requires at least one editable-exportable row, because index 0 is read before n
-				' is checked. These page size, pause, buffer and read-only values come from the
-				' first row and are overwritten from the selected row once the password check has
-				' passed.
+				' With no editable-exportable row there is no table to open. These page size,
+				' pause, buffer and read-only values come from the first row and are overwritten
+				' from the selected row once the password check has passed.
+				If editableExportableRows.Length = 0 Then
+					CalibrationStateReset.VariabileCalibrazioneTerminata(CalibrationGlobals.CalibrationMenus(NumeroDaCalibrare))
+					dtXMLDOC_DOCUMENT.Dispose()
+					CalibrationLoader.ResetCalibrationView(NumeroDaCalibrare)
+					Exit Sub
+				End If
 				CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.DD_PageSize = PageSizeFromOpenedDatabase(editableExportableRows(0), "", PausaFlagForLongTextField)
 				CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.PausaFlag = PausaFlagForLongTextField
 				CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.MaxDownloadBuffer = editableExportableRows(0).Item("MaxDownloadBuffer")
