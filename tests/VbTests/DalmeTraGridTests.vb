@@ -316,6 +316,26 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub AReadOnlyVectorWhoseEcuReadFailsIsNotMarkedRead()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        ' The map as a read-only vector of a page on line, whose ECU does not answer (the line is not open).
+        Dim objectIndex As Integer = Array.FindIndex(AppState.CalibrationGlobals.Calibrations(0).OGGETTI_ARRAY, Function(o) o IsNot Nothing AndAlso o.FactoryName = "M1")
+        Dim vector As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(0).OGGETTI_ARRAY(objectIndex)
+        vector.GiaLetto = False
+        AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.TabelType = 1
+        AppState2.CalibrationEditorModule.IsOnline = True
+        Try
+            ' The communication problem is reported, and the object stays unread: read from the ECU again when shown next.
+            Assert.NotEmpty(DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.ShowReadOnlyObject(0, objectIndex)))
+            Assert.False(vector.GiaLetto)
+        Finally
+            AppState2.CalibrationEditorModule.IsOnline = False
+            AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.TabelType = 0
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CompareWithAReferenceFileMarksTheDifferingCells()
         DalmeTraDevice.UseCalibrationDevice()
         ' The reference file in a window of its own (File -> Load reference calibration), linked as that menu links it.

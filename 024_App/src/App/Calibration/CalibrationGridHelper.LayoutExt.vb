@@ -18,6 +18,7 @@ Partial Module CalibrationGridHelper
     Dim dvalue As Double
     Dim EsitoConfronto As Boolean
     Dim LeggiBytePotenzaDiDueFlag As Boolean
+    Dim LetturaRiuscita As Boolean = True
 
 
     LeggiBytePotenzaDiDueFlag = True
@@ -123,13 +124,15 @@ Partial Module CalibrationGridHelper
       'indice_punto_dati è 0 based ovvero 0 , 1 ....
       Indice_punto_dati2 = 0
       ' Indice_punto_dati2 is 0 here, so the values start right at QByte and take 2 bytes each:
-      ' with QByte = 40 the reads go to 40, 42, 44 ... A failed read shows 0 for that point.
+      ' with QByte = 40 the reads go to 40, 42, 44 ... A failed read shows 0 for that point and
+      ' leaves the object unread.
       For Indice_punto_dati As Integer = 0 To .OGGETTI_ARRAY(mIndiceOggetto).Bp1Count - 1
 
 
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
+          LetturaRiuscita = False
         End If
         ' The value row is scaled with the format of riga(2), the same row the caption name comes
         ' from.
@@ -156,7 +159,8 @@ Partial Module CalibrationGridHelper
         AppState.CalibrationGlobals.CalibrationMenus(eIndiceTabella).Grid_Filter.SetFilteredCellBackColor(1, i, ECTConst.COLORE_VALORI)
       Next i
       'è già stato letto
-      .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
+      ' Only when every point was read, so a failed read is tried again the next time.
+      If LetturaRiuscita Then .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
 
     End With
 
@@ -257,6 +261,7 @@ Partial Module CalibrationGridHelper
     Dim dvalue As Double
     Dim EsitoConfronto As Boolean
     Dim LeggiBytePotenzaDiDueFlag As Boolean
+    Dim LetturaRiuscita As Boolean = True
 
 
     LeggiBytePotenzaDiDueFlag = True
@@ -343,6 +348,7 @@ Partial Module CalibrationGridHelper
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + Indice_punto_dati * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
+          LetturaRiuscita = False
         End If
 
         ' Breakpoints come first in the device block, 2 bytes each from QByte, and are scaled with
@@ -371,6 +377,7 @@ Partial Module CalibrationGridHelper
         'valore pescato dal pc remoto
         If Not (ReadPackedValue(eIndiceTabella, .OGGETTI_ARRAY(mIndiceOggetto), .OGGETTI_ARRAY(mIndiceOggetto).byte_inizio.QByte + (Indice_punto_dati + Indice_punto_dati2) * 2, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, addr, LeggiBytePotenzaDiDueFlag)) Then
           addr = 0
+          LetturaRiuscita = False
         End If
         dvalue = ConvertRawValue(addr,
                .OGGETTI_ARRAY(mIndiceOggetto).riga(2),
@@ -394,7 +401,8 @@ Partial Module CalibrationGridHelper
       Next i
 
       'è già stato letto
-      .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
+      ' Only when every point was read, so a failed read is tried again the next time.
+      If LetturaRiuscita Then .OGGETTI_ARRAY(mIndiceOggetto).GiaLetto = True
 
     End With
 
