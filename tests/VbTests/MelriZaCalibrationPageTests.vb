@@ -165,6 +165,37 @@ Public Class MelriZaCalibrationPageTests
         End Try
     End Sub
 
+    ''' <summary>A page on a tab the user added after the hidden tab (of the windows shown on every page), exported to the main menu's workspace and imported: it opens on its tab.</summary>
+    <Fact>
+    Public Sub ExportedPageOnATabAfterTheHiddenTabIsImportedOnItsTab()
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        ClosePages()
+        Dim strip As DevComponents.DotNetBar.SuperTabStrip = MainWindow.MainWindowModule.MainTabStrip
+        Try
+            strip.Tabs.Clear()
+            MainWindow.MainWindowModule.EnsureHiddenTab()
+            Dim tab As New DevComponents.DotNetBar.SuperTabItem With {.Name = "P1", .Text = "P1"}
+            strip.Tabs.Add(tab)
+            AppContext.AppContext.AddPageContainer("P1")
+            strip.SelectedTab = tab
+            Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE"))
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
+            page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+            page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+            Directory.CreateDirectory(CalneZa.EvneZa.GetWorkspaceDirectory(""))
+            DisplayWorkspace.WorkspaceModule.IsExportPending = True
+            Dim exported As String = DisplayWorkspace.WorkspaceModule.BuildExportWorkspace()
+            ClosePages()
+            File.Copy(exported, DisplayWorkspace.WorkspaceModule.GetImportFilePath(), True)
+            DisplayWorkspace.WorkspaceModule.ImportWorkspace()
+            Dim opened As Integer = Array.IndexOf(MelriZaCommonModule.FormStates, Assert.Single(MelriZaCommonModule.FormStates.Where(Function(f) f.Loaded)))
+            Assert.Equal("PAGE", MelriZaCommonModule.FormStates(opened).DatabaseName)
+            Assert.Equal("P1", MelriZaCommonModule.ItemControllers(opened).PageKey)
+        Finally
+            strip.Tabs.Clear()
+        End Try
+    End Sub
+
     ' The open pages closed as the program closes them, their changes dropped, and the program's page list emptied.
     Private Shared Sub ClosePages()
         MelriZaDisplayTests.ClosePages()

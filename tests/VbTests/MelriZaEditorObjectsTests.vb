@@ -330,6 +330,24 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({"SPEED", "0.0", "2", "40"}, {measure.CustomTitle, measure.CustomFormat, CStr(measure.CommandShortCutIndex), CStr(measure.CommandSize)})
     End Sub
 
+    ''' <summary>The popup's reset of a measure's properties with no ECU node set up (the node list empty): its title is read again from its channel, found by its static table entry.</summary>
+    <Fact>
+    Public Sub ResetPropertiesWithNoEcuNodeReadsTheChannelByItsTableEntry()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+        Dim measure As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
+        measure.CustomTitle = "SPEED"
+        measure.Selected = True
+        Dim nodes As List(Of TalvaLor.ECTServerNode) = AppContext.AppContext.Devices
+        AppContext.AppContext.Devices = New List(Of TalvaLor.ECTServerNode)
+        Try
+            MelriZaCommonModule.ItemControllers(slot).HandlePopupCommand("WINEDITOR_POPUP_RESET_PROPERTIES")
+        Finally
+            AppContext.AppContext.Devices = nodes
+        End Try
+        Assert.Equal("RPM", measure.CustomTitle)
+    End Sub
+
     <Fact>
     Public Sub PropertiesWindowNamesItsPagesAndRowsWithTheShippedTexts()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")

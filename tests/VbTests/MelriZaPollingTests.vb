@@ -101,6 +101,20 @@ Public Class MelriZaPollingTests
         Assert.Equal(42UL, measure.Valore_ULONG_DaDevice)
     End Sub
 
+    ' The read plan of two devices, the second's bytes past the end of the list: the list grows
+    ' and keeps the first device's entries.
+    <Fact>
+    Public Sub ReadPlanOfTwoDevicesGrowsItsListKeepingTheFirstDevicesEntries()
+        Dim plan As New Dictionary(Of String, ApplicationRuntime.PollingModule.DeviceBlockInfo)
+        Dim ranges(10) As MelriZaCommonModule.ReadRangeEntry
+        Dim entryCount As Integer = 0
+        ApplicationRuntime.PollingModule.AddReadRange(plan, "ENGINE", ranges, entryCount, &H1000, 8)
+        ApplicationRuntime.PollingModule.AddReadRange(plan, "GEARBOX", ranges, entryCount, &H2000, 8)
+        Assert.Equal(16, entryCount)
+        Assert.Equal({"ENGINE", "GEARBOX"}, {ranges(1).FileName, ranges(16).FileName})
+        Assert.Equal({&H1000UI, &H2007UI}, {ranges(1).StartAddress, ranges(16).StartAddress})
+    End Sub
+
     ' Behind the key (the rights set here): a page of a measure on RPM, a memory value (5 bytes at
     ' &H4000 shown as Text (ASCII)) and a memory dump (32 bytes at &H4100), made from the popup and
     ' the properties window, saved and opened again on line, then polled: each shows what was

@@ -78,6 +78,27 @@ Public Class MelriZaRuntimeTests
         Assert.Equal(1234UI, KnobController._wordValues(1))
     End Sub
 
+    ''' <summary>A pot's value stored into its knob (over TCP, and on a serial box of single values): the raw word is the value over scale / (256 ^ bytes - 1), and reads back as the value.</summary>
+    <Fact>
+    Public Sub KnobValueStoredIsItsRawWordAndReadsBack()
+        Dim saved As Object() = {KnobController.IsEnabled, KnobController.ConnectionMode, KnobController.DeviceType, KnobController._wordValues, KnobController._channelValues}
+        Try
+            KnobController.IsEnabled = True
+            KnobController._wordValues = New UInteger(6) {}
+            KnobController._channelValues = New UInteger(6) {}
+            For Each mode As Integer In {1, 0}
+                KnobController.ConnectionMode = mode
+                KnobController.DeviceType = 2
+                KnobController.StoreKnobRaw(1, 65535, 0, 0, 1234, 2)
+                Assert.Equal(1234UI, If(mode = 1, KnobController._wordValues, KnobController._channelValues)(1))
+                Assert.Equal(1234L, KnobController.ConvertKnobToRaw(1, 65535, 0, 0, 2))
+            Next
+        Finally
+            KnobController.IsEnabled = CBool(saved(0)) : KnobController.ConnectionMode = CInt(saved(1)) : KnobController.DeviceType = CInt(saved(2))
+            KnobController._wordValues = CType(saved(3), UInteger()) : KnobController._channelValues = CType(saved(4), UInteger())
+        End Try
+    End Sub
+
     ''' <summary>A log session of the general log with one channel (engine speed, 2 bytes, rpm = raw / 4) and three rows half a second apart.</summary>
     Private Shared Function RecordedSession(ByVal start As Date) As MelriZa.LoggerSessionClass
         Dim session As New MelriZa.LoggerSessionClass(MelriZa.LogModeEnum.GENERAL, True, False, True, start)

@@ -1287,7 +1287,7 @@ Namespace ApplicationRuntime
             ' A device seen only here, such as one used only by a logger or alarm channel, gets a
             ' default block so the lookups below cannot fail.
             If Not plan.ContainsKey(deviceName) Then plan.Add(deviceName, New DeviceBlockInfo)
-            If plan(deviceName).ChannelCount + size > UBound(ranges) Then ReDim ranges(UBound(ranges) * 2 + size)
+            If entryCount + size > UBound(ranges) Then ReDim Preserve ranges(UBound(ranges) * 2 + size)
             Dim firstIndex As Long = plan(deviceName).ChannelCount + 1
             Dim lastIndex As Long = firstIndex + size - 1
             Dim index As Long

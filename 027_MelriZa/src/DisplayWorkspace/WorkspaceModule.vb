@@ -450,9 +450,10 @@ Module WorkspaceModule
                                     Dim dr As DataRow
                                     .Rows.Add()
                                     dr = .Rows(.Rows.Count - 1)
-                                    ' PageIndex is the position in the full tab strip. On import
-                                    ' it is used directly as an index into MainTabStrip.Tabs.
-                                    dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
+                                    ' PageIndex is the position among the exported pages, which
+                                    ' the import uses as an index into the MainTabStrip.Tabs it
+                                    ' rebuilds from them.
+                                    dr("PageIndex") = ExportedPageIndex(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                     If MelriZaCommonModule.DockedTabsMode = 1 Then
                                         Dim xUserControlTabContainer As UserControlTabContainer
                                         xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
@@ -526,7 +527,7 @@ Module WorkspaceModule
                                 Dim dr As DataRow
                                 .Rows.Add()
                                 dr = .Rows(.Rows.Count - 1)
-                                dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
+                                dr("PageIndex") = ExportedPageIndex(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                 If MelriZaCommonModule.DockedTabsMode = 1 Then
                                     Dim xUserControlTabContainer As UserControlTabContainer
                                     xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
@@ -566,6 +567,21 @@ Module WorkspaceModule
         ds.Dispose()
         ' The return value is the same path that GetExportFilePath builds.
         BuildExportWorkspace = sNomeFile
+    End Function
+    ''' <summary>
+    ''' The index of a page's tab in the strip that the import rebuilds: the DisplayPages rows in
+    ''' order (every tab but the hidden one), then the hidden tab after them. A page with no tab
+    ''' gives 0.
+    ''' </summary>
+    Private Function ExportedPageIndex(ByVal pageKey As String) As Integer
+        Dim PageIndex As Integer = 0
+        For Each xTab As DevComponents.DotNetBar.BaseItem In AppContext.AppContext.MainForm.PagesTabStrip.Tabs
+            If xTab.Name <> MainWindowModule.GetHiddenTabName() Then
+                If Trim(xTab.Name) = Trim(pageKey) Then Return PageIndex
+                PageIndex += 1
+            End If
+        Next
+        Return If(pageKey = MainWindowModule.GetHiddenTabName(), PageIndex, 0)
     End Function
     ''' <summary>
     ''' The update and handled flags are cleared while the workspace loads and put back afterwards.

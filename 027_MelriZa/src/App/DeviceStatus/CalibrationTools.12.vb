@@ -162,7 +162,7 @@ Partial Module CalibrationTools
                     Case Costanti.CST_CTRL_TEXT, Costanti.CST_CTRL_2STATE_CHECKBOX, Costanti.CST_CTRL_2STATEC
                         TabellaDesc = "Channels"
                         Dim dtbchans As DataTable = .Dataset.Tables(TabellaDesc)
-                        Dim DtbViewChans As DataView = FormStates(ctrlWin.windowindex).CurrentChannelBaseView(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented)
+                        Dim DtbViewChans As DataView = FormStates(ctrlWin.windowindex).CurrentChannelBaseView(ZeroBaseAndNOTZeroBased)
                         Dim fnd As DataRowView()
                         ' On ElfOriented devices the row is matched by FactoryName. Two-state
                         ' checkboxes take rows with an odd Type and the other controls rows with

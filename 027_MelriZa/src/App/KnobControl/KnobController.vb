@@ -1108,7 +1108,7 @@ ErrorHandler:
             If ConnectionMode = 1 Then
 
                 ' The result is clamped to 0..256 ^ bytes - 1 before it is stored.
-                rawValue = ((knobValue / ((scale / (Math.Pow(256, NumByteLeggiPot))) - 1)))
+                rawValue = ((knobValue / (scale / (Math.Pow(256, NumByteLeggiPot) - 1))))
 
 
                 If rawValue < 0 Then rawValue = 0
@@ -1127,7 +1127,7 @@ ErrorHandler:
 
                     Case 2
                         'these are individual values
-                        rawValue = ((knobValue / ((scale / (Math.Pow(256, NumByteLeggiPot))) - 1)))
+                        rawValue = ((knobValue / (scale / (Math.Pow(256, NumByteLeggiPot) - 1))))
 
 
                         If rawValue < 0 Then rawValue = 0
