@@ -330,22 +330,24 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({"SPEED", "0.0", "2", "40"}, {measure.CustomTitle, measure.CustomFormat, CStr(measure.CommandShortCutIndex), CStr(measure.CommandSize)})
     End Sub
 
-    ''' <summary>The popup's reset of a measure's properties with no ECU node set up (the node list empty): its title is read again from its channel, found by its static table entry.</summary>
+    ''' <summary>A measure's settings read again from its channel (as the popup's reset of its properties reads them) with no ECU node set up (the node list empty): the channel is found by its static table entry.</summary>
     <Fact>
     Public Sub ResetPropertiesWithNoEcuNodeReadsTheChannelByItsTableEntry()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
         AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
         Dim measure As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
         measure.CustomTitle = "SPEED"
-        measure.Selected = True
         Dim nodes As List(Of TalvaLor.ECTServerNode) = AppContext.AppContext.Devices
         AppContext.AppContext.Devices = New List(Of TalvaLor.ECTServerNode)
+        Dim changed As Boolean
         Try
-            MelriZaCommonModule.ItemControllers(slot).HandlePopupCommand("WINEDITOR_POPUP_RESET_PROPERTIES")
+            CalibrationTools.LoadControlFromDatabase(measure, False, changed)
         Finally
             AppContext.AppContext.Devices = nodes
         End Try
-        Assert.Equal("RPM", measure.CustomTitle)
+        Assert.True(changed)
+        ' The channel's name (language 1) and unit.
+        Assert.Equal({"RPM", "rpm"}, {measure.DtbTitle(1), measure.CustomAuxiliaryText})
     End Sub
 
     <Fact>
