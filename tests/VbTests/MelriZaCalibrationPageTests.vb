@@ -178,7 +178,8 @@ Public Class MelriZaCalibrationPageTests
             strip.Tabs.Add(tab)
             AppContext.AppContext.AddPageContainer("P1")
             strip.SelectedTab = tab
-            Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE"))
+            Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+            Dim page As DisplayEditor.DisplayController = MelriZaCommonModule.ItemControllers(slot)
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
             page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
             page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
