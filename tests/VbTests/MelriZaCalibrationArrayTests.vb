@@ -27,8 +27,9 @@ Public Class MelriZaCalibrationArrayTests
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
-    ' The map M1 on a page, loaded as the program loads it, a step a call.
-    Private Function OpenMap() As MelriZa.Controllo_tipo_CalibrationArray
+    ' The map M1 on a page, loaded as the program loads it, a step a call; a calibration value
+    ' (tipo 103) placed before it on request.
+    Private Function OpenMap(Optional ByVal valueFirst As Boolean = False) As MelriZa.Controllo_tipo_CalibrationArray
         ' The calibration editor's test device: a 2 x 3 map of bytes in the table at &H1000.
         Directory.CreateDirectory("Templates")
         File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
@@ -73,6 +74,12 @@ Public Class MelriZaCalibrationArrayTests
         Dim base, model, device As String
         base = "" : model = "" : device = ""
         AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown("ENGINE", base, model, device)
+        If valueFirst Then
+            Dim valueId As Integer = CalibrationTools.NextControlId(slot)
+            Dim value As New TalvaLor.CtrlWinClass With {.MyKeyInCollection = CalibrationTools.BuildTimestampedId(slot, valueId), .windowindex = slot, .ID = valueId, .tipo = 103}
+            MelriZaCommonModule.ControlCache(slot).Add(value.ID, value)
+            page.BuildControl(value)
+        End If
         Dim id As Integer = CalibrationTools.NextControlId(slot)
         Dim map As New TalvaLor.CtrlWinClass With {.MyKeyInCollection = CalibrationTools.BuildTimestampedId(slot, id), .windowindex = slot, .ID = id, .tipo = 105}
         map.DbMis_set(base, model, device)
@@ -120,6 +127,30 @@ Public Class MelriZaCalibrationArrayTests
         Assert.Equal({3, 2}, {surface.Data.GridSizeX, surface.Data.GridSizeZ})
         Assert.Equal({1.0, 6.0}, {surface.Data.GetDoubleValue(0, 0), surface.Data.GetDoubleValue(2, 1)})
         Assert.True(editor.Chart3d.Height > 1)
+    End Sub
+
+    ''' <summary>
+    ''' Step mode (a type 8 map's animation) at 15 and 1.5, then at 15.01, the same at one decimal:
+    ''' the interval found first stays published.
+    ''' </summary>
+    <Fact>
+    Public Sub StepModeKeepsTheFoundIntervalWhileTheInputsStayTheSame()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        editor.Aggiorna_breakpoint_attivo_in_Grid_gradoni(15, 1.5)
+        Dim found As Integer() = {editor.ChartVar_animated_pre_C_BP, editor.ChartVar_animated_pre_R_BP}
+        Assert.Equal({2, 1}, found)
+        editor.Aggiorna_breakpoint_attivo_in_Grid_gradoni(15.01, 1.5)
+        Assert.Equal(found, {editor.ChartVar_animated_pre_C_BP, editor.ChartVar_animated_pre_R_BP})
+        Assert.Equal({20.0, 1.0}, {editor.ChartVar_animated_pre_C_BP_Val, editor.ChartVar_animated_pre_R_BP_Val})
+    End Sub
+
+    ''' <summary>A calibration page (its submode) holding a value before its map: the map's graphs are refreshed.</summary>
+    <Fact>
+    Public Sub CalibrationPageRefreshesItsMapsGraphsPastItsValues()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap(True)
+        Dim slot As Integer = CalibrationTools.FindControlByKey(editor.CtrlWinKey).windowindex
+        MelriZaCommonModule.FormStates(slot).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
+        Assert.Null(Record.Exception(Sub() MelriZaCommonModule.ItemControllers(slot).RefreshCalibrationGraphs()))
     End Sub
 
     ''' <summary>The byte at the address in the ECU stand-in's memory.</summary>

@@ -232,6 +232,16 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({42UL, 7UL}, made.Select(Function(c) c.Valore_ULONG_DaDevice).ToArray())
     End Sub
 
+    ''' <summary>A pass that reads another device's label (as ReadAllControls passes it) leaves a polled measure's last reading as it was.</summary>
+    <Fact>
+    Public Sub ReadingAnotherLabelKeepsThisLabelsLastReading()
+        Dim measure As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_MEASURE"))
+        Poll(Function() measure.RisultatoUltimaLettura)
+        Assert.True(measure.RisultatoUltimaLettura)
+        MelriZaCommonModule.ItemControllers(measure.windowindex).ReadControls("OTHER", False)
+        Assert.True(measure.RisultatoUltimaLettura)
+    End Sub
+
     <Fact>
     Public Sub ReopenedPageShowsItsObjectsAtTheirPlacesWithTheirPolledValues()
         Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_MEASURE", "WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT", "WINEDITOR_POPUP_GAUGE")

@@ -378,9 +378,8 @@ Partial Friend Class DisplayController
             For Each c As CtrlWinClass In ControlCache(FormIndex).Values
                 Select Case c.tipo
                     Case 104, 105
-                        ' This always refreshes item 1 of ControlsByKey, once for every tipo 104
-                        ' or 105 control, so with two such controls that item is refreshed twice.
-                        DirectCast((ControlsByKey.Item(1)), Controllo_tipo_CalibrationArray).refreshGraphs()
+                        ' Each tipo 104 or 105 control refreshes its own calibration array.
+                        DirectCast((ControlsByKey.Item(c.MyKeyInCollection)), Controllo_tipo_CalibrationArray).refreshGraphs()
                     Case Else
 
                 End Select

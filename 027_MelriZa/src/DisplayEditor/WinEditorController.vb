@@ -32,12 +32,6 @@ Partial Friend Class DisplayController
                         If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
                             'If want or device criticity is not Residente and variable is elettable
                             If (Not lowpriority And Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or (Not ctrl.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile()) Then
-                                ' Continuous reading is set, and the last result cleared, for
-                                ' every control passing the priority test. This happens even when
-                                ' the subset check below then skips it.
-                                ctrl.SettaLetturaContinua()
-                                ctrl.RisultatoUltimaLettura = False
-
                                 If IsNothing(subset) Then
                                     IsOk = True
                                 ElseIf subset = "" Then
@@ -49,6 +43,10 @@ Partial Friend Class DisplayController
                                 End If
 
                                 If IsOk Then
+                                    ' Continuous reading is set, and the last result cleared, only
+                                    ' for the controls read in this pass.
+                                    ctrl.SettaLetturaContinua()
+                                    ctrl.RisultatoUltimaLettura = False
                                     ' The counters change only through this call. If no call
                                     ' raises TotalVarNum, the function returns 2.
                                     Call ApplicationRuntime.PollingModule.ResolveChannelAddresses(FormIndex, ctrl, TotalVarNum, numetichettelette)

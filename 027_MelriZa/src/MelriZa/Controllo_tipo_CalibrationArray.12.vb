@@ -250,16 +250,18 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
                 End If
             End If
-            R = FormStates(_currentIndex).Lastr_trovato
-            C = FormStates(_currentIndex).Lastc_trovato
-
-            ' These are clamped to count minus 1 so the header reads below stay inside the grid.
-            If R > GetRowCount() - 1 Then R = GetRowCount() - 1
-            If C > GetColumnCount() - 1 Then C = GetColumnCount() - 1
             FormStates(_currentIndex).LastDato1_Grid = NUM_to_STRINGA_formato(dato1, "########0" & formato_numero_griglia2d)
             FormStates(_currentIndex).LastDato2_Grid = NUM_to_STRINGA_formato(dato2, "########0" & formato_numero_griglia2d)
             FormStates(_currentIndex).MandatoryGridRefresh = False
         End If
+        ' These are read on every call from the stored breakpoint, also when the search was
+        ' skipped.
+        R = FormStates(_currentIndex).Lastr_trovato
+        C = FormStates(_currentIndex).Lastc_trovato
+
+        ' These are clamped to count minus 1 so the header reads below stay inside the grid.
+        If R > GetRowCount() - 1 Then R = GetRowCount() - 1
+        If C > GetColumnCount() - 1 Then C = GetColumnCount() - 1
         ChartVar_animated_pre_C_BP = C
         ChartVar_animated_pre_R_BP = R
         ChartVar_animated_pre_C_BP_Val = ParseCellValue(GetHeaderText(0, ChartVar_animated_pre_C_BP))

@@ -218,6 +218,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
                         Else
                             AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                            Stability = ECTConst.ArrayStabilitylevels.WAIT_NUM_COL_GRIDS
                             AppContext.AppContext.PollingEnabled = bk
                             Exit Function
                         End If
@@ -231,6 +232,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
                             Else
                                 AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                                Stability = ECTConst.ArrayStabilitylevels.WAIT_NUM_COL_GRIDS
                                 AppContext.AppContext.PollingEnabled = bk
                                 Exit Function
                             End If

@@ -42,6 +42,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             win_class = App.DeviceStatus.CalibrationTools.FindControlByKey(Me.CtrlWinKey, False)
         Catch ex As Exception
             CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
+            IsResizing = False
             Exit Sub
         End Try
 
@@ -434,8 +435,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
         End Select
 
 
-        ' Clearing the guard here re-enables both handlers. It is cleared only when the Select
-        ' finishes normally.
+        ' Clearing the guard here re-enables both handlers. It is cleared when the Select
+        ' finishes normally or the control lookup above fails.
         IsResizing = False
 
 
@@ -463,6 +464,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             win_class = App.DeviceStatus.CalibrationTools.FindControlByKey(Me.CtrlWinKey, False)
         Catch ex As Exception
             CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
+            IsResizing = False
             Exit Sub
         End Try
 
