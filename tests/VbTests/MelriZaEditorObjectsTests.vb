@@ -281,6 +281,24 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({5UL, 200UL, 50UL}, {pot.PotLimMinCustom_NOT_scaled, pot.PotLimMaxCustom_NOT_scaled, pot.CustomDatoDefaultInBinario_positivo})
     End Sub
 
+    ' A default typed outside the typed min and max is set back to that limit, not to the
+    ' variable's own range (0 .. 255), as leaving its cell checks it.
+    <Fact>
+    Public Sub PotDefaultOutsideTheTypedLimitsIsSetToThatLimit()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_POT", Sub(picker) TickChannel(picker, "POT"))
+        Dim properties As MelriZa.frmProperties = OpenProperties(Assert.Single(MelriZaCommonModule.ControlCache(slot).Values))
+        Dim rows As DataGridViewRowCollection = Grid(properties, "_potGrid").Rows
+        Dim cancel As Boolean
+        rows(3).Cells(0).Value = "5" : rows(5).Cells(0).Value = "200" : rows(7).Cells(0).Value = "2"
+        properties.validazione(slot, cancel)
+        Assert.Equal("5", CStr(rows(7).Cells(0).Value))
+        rows(7).Cells(0).Value = "250"
+        properties.validazione(slot, cancel)
+        Assert.Equal("200", CStr(rows(7).Cells(0).Value))
+        properties.Apply_gen(True)
+    End Sub
+
     <Fact>
     Public Sub CalibrationValueAndMapArePickedFromTheDescriptorsCalibrations()
         ' A calibration page (the mode its opening sets).

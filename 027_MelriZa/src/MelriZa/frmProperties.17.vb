@@ -208,11 +208,11 @@ Partial Public Class frmProperties
                 ' tested after both limits have passed.
                 Dim valoreDefault As Double = Val(Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value)
                 If (valoreDefault + tolleranzadouble) < valore Then
-                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v1, 10, ".")
+                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(valore, 10, ".")
                     GoTo hail
                 End If
                 If (valoreDefault - tolleranzadouble) > valoreMax Then
-                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v2, 10, ".")
+                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(valoreMax, 10, ".")
                     GoTo hail
                 End If
 
