@@ -167,6 +167,25 @@ Public Class MelriZaToolBarTests
         End Try
     End Sub
 
+    ' A start with the persistent logger's backup set and no workspace folder (the current folder
+    ' has none) still ends: the tool bar enabled, the first load done, the update timer started.
+    <Fact>
+    Public Sub StartWithABackupButNoWorkspaceFolderStillEnablesTheWindow()
+        Dim timer As Timer = MainWindowModule.UpdateTimer
+        timer.Dispose()
+        AppContext.AppContext.FormFirstLoaded = False
+        Main.MainToolStrip.Enabled = False
+        CalneZa.BriraLix.SetFreezeRayStatus(True)
+        Try
+            GetType(Form).GetMethod("OnShown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {EventArgs.Empty})
+        Finally
+            CalneZa.BriraLix.SetFreezeRayStatus(False)
+        End Try
+        Assert.True(Main.MainToolStrip.Enabled)
+        Assert.True(AppContext.AppContext.FormFirstLoaded)
+        Assert.NotSame(timer, MainWindowModule.UpdateTimer)
+    End Sub
+
     ' Escape leaves the options as Cancel does: the port chosen in the list is not kept.
     <Fact>
     Public Sub EscapeDropsThePortChosenInTheOptions()

@@ -129,19 +129,17 @@ Public Class frmMDI
                 Dim fileName As String
                 Dim path As String = EvneZa.GetWorkspaceDirectory("")
 
-                ' If the workspace directory is missing, the sub returns here. The form and
-                ' MainToolStrip then stay disabled, FormFirstLoaded stays False and
-                ' StartUpdateTimer is not called.
-                If Not IO.Directory.Exists(path) Then
-                    Exit Sub
-                End If
-                fileName = WorkspaceModule.GetImportFilePath()
-                ' The backup DataSet is written to the import file path first, because
-                ' ImportWorkspace reads from that path.
-                currentSession.WriteXml(fileName)
-                ' solo ultima sessione
+                ' If the workspace directory is missing, there is nothing to restore into, and
+                ' the start goes on without the backup.
+                If IO.Directory.Exists(path) Then
+                    fileName = WorkspaceModule.GetImportFilePath()
+                    ' The backup DataSet is written to the import file path first, because
+                    ' ImportWorkspace reads from that path.
+                    currentSession.WriteXml(fileName)
+                    ' solo ultima sessione
 
-                WorkspaceModule.ImportWorkspace()
+                    WorkspaceModule.ImportWorkspace()
+                End If
 
             Else
 
