@@ -172,8 +172,9 @@ namespace EvteLio
         {
             // All three comparisons must pass before the recording status is read. The &&
             // operators short-circuit, so the status channel is never read while the on-screen
-            // trigger, period, buffer or channel settings differ from the ECU's.
-            if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
+            // trigger, period, buffer or channel settings differ from the ECU's; a period or
+            // buffer text that is empty or not a whole number differs too.
+            if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text) && Int32.TryParse(BasePeriodMultiplier.Text, out int basePeriodMultiplier) && Int32.TryParse(DataPercentage.Text, out int dataPercentage) && Int32.TryParse(DataPercentageAfterTrigger.Text, out int dataPercentageAfterTrigger) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(basePeriodMultiplier, dataPercentage, dataPercentageAfterTrigger) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
             {
                 string recordingStatus = "";
                 ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref recordingStatus);

@@ -343,9 +343,14 @@ namespace EvteLio
                 ProjectLibrary.ShowErrors(this);
                 return;
             }
-            // Convert.ToInt32 throws FormatException if any of these three texts is empty or not a
-            // whole number.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(this.BasePeriodMultiplier.Text), Convert.ToInt32(this.DataPercentage.Text), Convert.ToInt32(this.DataPercentageAfterTrigger.Text));
+            // Any of these three texts that is empty or not a whole number stops the start here,
+            // as a send that the device refuses does.
+            if (!Int32.TryParse(this.BasePeriodMultiplier.Text, out int basePeriodMultiplier) || !Int32.TryParse(this.DataPercentage.Text, out int dataPercentage) || !Int32.TryParse(this.DataPercentageAfterTrigger.Text, out int dataPercentageAfterTrigger)
+                || !ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(basePeriodMultiplier, dataPercentage, dataPercentageAfterTrigger))
+            {
+                ProjectLibrary.ShowErrors(this);
+                return;
+            }
             // Each send runs only if the one before it succeeded: trigger first, then period and
             // buffer usage, then the channel list.
             if (!ProjectLibrary.MyOscilloscope.SendAcquiredChannelsList())

@@ -354,13 +354,22 @@ namespace EvteLio
 		}
 
 		/// <summary>
-		/// Values are written as plain integers, with no range check here.
+		/// Values are written as plain integers, with no range check here. A write the device
+		/// refuses or fails records UnableToCommunicateWithTheDevice and returns false.
 		/// </summary>
-		public void SendPeriodAndDataBufferUsage(int BasePeriodMultiplier, int DataPercentage, int DataPercentageAfterTrigger)
+		public bool SendPeriodAndDataBufferUsage(int BasePeriodMultiplier, int DataPercentage, int DataPercentageAfterTrigger)
 		{
-			ectserver.WriteChannelValue(DeviceFullName, XA_PediodMultplierAddress.name, BasePeriodMultiplier.ToString("0"));
-			ectserver.WriteChannelValue(DeviceFullName, XA_DataBufferPercentageAddress.name, DataPercentage.ToString("0"));
-			ectserver.WriteChannelValue(DeviceFullName, XA_AfterTriggerEventDataBufferPercentageAddress.name, DataPercentageAfterTrigger.ToString("0"));
+			if (ectserver.WriteChannelValue(DeviceFullName, XA_PediodMultplierAddress.name, BasePeriodMultiplier.ToString("0"))
+				&& ectserver.WriteChannelValue(DeviceFullName, XA_DataBufferPercentageAddress.name, DataPercentage.ToString("0"))
+				&& ectserver.WriteChannelValue(DeviceFullName, XA_AfterTriggerEventDataBufferPercentageAddress.name, DataPercentageAfterTrigger.ToString("0")))
+			{
+				return true;
+			}
+			if (!OscilloscopeErrorList.Contains(OscilloscopeError.UnableToCommunicateWithTheDevice))
+			{
+				OscilloscopeErrorList.Add(OscilloscopeError.UnableToCommunicateWithTheDevice);
+			}
+			return false;
 		}
 
 		/// <summary>

@@ -181,9 +181,11 @@ namespace EvteLio
     private bool CheckSetupMatchesDevice()
     {
       // The checks short-circuit in this order: trigger, then period and buffer usage, then
-      // acquired channels. The recording status is read only when all three match.
+      // acquired channels. The recording status is read only when all three match; a period or
+      // buffer text that is empty or not a whole number does not match.
       if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text)
-        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text))
+        && Int32.TryParse(BasePeriodMultiplier.Text, out int basePeriodMultiplier) && Int32.TryParse(DataPercentage.Text, out int dataPercentage) && Int32.TryParse(DataPercentageAfterTrigger.Text, out int dataPercentageAfterTrigger)
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(basePeriodMultiplier, dataPercentage, dataPercentageAfterTrigger)
         && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
       {
         string recordingStatus = "";

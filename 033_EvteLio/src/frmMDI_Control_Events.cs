@@ -153,9 +153,14 @@ namespace EvteLio
                 ProjectLibrary.ShowErrors(this);
                 return;
             }
-            // Convert.ToInt32 throws on empty or non-integer text in any of the three combos, so
-            // they must hold whole numbers before Start is pressed.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text));
+            // Empty or non-integer text in any of the three combos, or a send that the device
+            // refuses, stops the start here.
+            if (!Int32.TryParse(BasePeriodMultiplier.Text, out int basePeriodMultiplier) || !Int32.TryParse(DataPercentage.Text, out int dataPercentage) || !Int32.TryParse(DataPercentageAfterTrigger.Text, out int dataPercentageAfterTrigger)
+                || !ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(basePeriodMultiplier, dataPercentage, dataPercentageAfterTrigger))
+            {
+                ProjectLibrary.ShowErrors(this);
+                return;
+            }
             
             // reportOperatioExeqution runs only after the channel list was accepted. Otherwise the
             // collected errors are shown.

@@ -126,7 +126,7 @@ public class OscilloscopeTests : IDisposable
         // whole buffer, half of it after the trigger, then the channels to record.
         scope.selectedChannelFactoryNamesList.AddRange(new[] { "SPEED", "LOAD" });
         Assert.True(scope.SendTrigger("SPEED", 1, "100"));
-        scope.SendPeriodAndDataBufferUsage(2, 100, 50);
+        Assert.True(scope.SendPeriodAndDataBufferUsage(2, 100, 50));
         Assert.True(scope.SendAcquiredChannelsList());
         scope.SendStartCommand();
 
@@ -292,6 +292,24 @@ public class OscilloscopeTests : IDisposable
         }
     }
 
+    /// <summary>The trigger set as the ECU holds it, then the data percentage cleared: the recording stays not ready to show.</summary>
+    [Fact]
+    public void ClearedDataPercentageDoesNotMatchTheEcu()
+    {
+        Directory.CreateDirectory(Path.Combine(data, "Common"));
+        using (var form = new MainForm())
+        {
+            form.Show();
+            Field<DevComponents.DotNetBar.ComboBoxItem>(form, "TriggerType").SelectedIndex = 1;
+            Field<DevComponents.DotNetBar.ComboBoxItem>(form, "TriggerChannelNameList").Text = "SPEED";
+            Field<DevComponents.DotNetBar.TextBoxItem>(form, "TriggerChannelValue").Text = "100";
+            Assert.True(ProjectLibrary.MyOscilloscope.SendTrigger("SPEED", 1, "100"));
+            Field<DevComponents.DotNetBar.ComboBoxItem>(form, "DataPercentage").Text = "";
+            Call(form, "DataPercentage_Changed", null, EventArgs.Empty);
+            Assert.False(Field<DevComponents.DotNetBar.ButtonItem>(form, "ReloadDataButton").Enabled);
+        }
+    }
+
     [Fact]
     public void DevicesWithoutOscilloscopeOrUnknownAreRefused()
     {
@@ -312,9 +330,11 @@ public class OscilloscopeTests : IDisposable
         Assert.False(scope.SendTrigger("SPEED", 2, "fast"));
         Assert.False(scope.SendTrigger("NONE", 2, "100"));
         Assert.Equal(triggerType, Ecu(scope.XA_TriggerTypeAddress.name));
+        // A buffer percentage past its variable's limit (30000) is refused by the ECU.
+        Assert.False(scope.SendPeriodAndDataBufferUsage(2, 40000, 50));
         scope.selectedChannelFactoryNamesList.AddRange(new[] { "SPEED", "NONE" });
         Assert.False(scope.SendAcquiredChannelsList());
-        Assert.Equal(new[] { ProjectLibrary.OscilloscopeError.InvalidTriggerChannelValue, ProjectLibrary.OscilloscopeError.UnableToFindAddressChannel },
+        Assert.Equal(new[] { ProjectLibrary.OscilloscopeError.InvalidTriggerChannelValue, ProjectLibrary.OscilloscopeError.UnableToCommunicateWithTheDevice, ProjectLibrary.OscilloscopeError.UnableToFindAddressChannel },
             ProjectLibrary.OscilloscopeErrorList.ToArray());
     }
 }
