@@ -26,6 +26,17 @@ public class A2lGeneratorTests
 
     static string Flat(string text) => Regex.Replace(text, @"\s+", " ");
 
+    // A record of the device's table, each field its empty value as the device editor fills a new record, then the given ones.
+    static void AddRecord(DataTable table, params (string, object)[] fields)
+    {
+        var row = table.NewRow();
+        foreach (DataColumn column in table.Columns)
+            row[column] = column.DataType == typeof(string) ? "" : column.DataType == typeof(bool) ? (object)false : Convert.ChangeType(0, column.DataType);
+        foreach (var field in fields)
+            row[field.Item1] = field.Item2;
+        table.Rows.Add(row);
+    }
+
     [Fact]
     public void DeviceAndIniGiveMeasurementAndCharacteristicWithNamesAddressesAndConversion()
     {
@@ -70,14 +81,7 @@ public class A2lGeneratorTests
         string device = MakeDevice("SPEED");
         var ds = new DataSet();
         ds.ReadXml(device, XmlReadMode.ReadSchema);
-        var axes = ds.Tables["CalibrationSharedAxes"];
-        var axis = axes.NewRow();
-        // Each field its empty value, as the device editor fills a new record; then the axis's own.
-        foreach (DataColumn column in axes.Columns)
-            axis[column] = column.DataType == typeof(string) ? "" : column.DataType == typeof(bool) ? (object)false : Convert.ChangeType(0, column.DataType);
-        foreach (var field in new (string, object)[] { ("FactoryName", "axis_rpm"), ("Address", "5000"), ("CalibrationTypeID", "MAIN"), ("BreakPoint1_ScalingID", "SPEED"), ("BreakPoint1_Format", "0"), ("Type", 60), ("NByte", 5), ("BreakPoint1_Count", 5), ("Exportable", true) })
-            axis[field.Item1] = field.Item2;
-        axes.Rows.Add(axis);
+        AddRecord(ds.Tables["CalibrationSharedAxes"], ("FactoryName", "axis_rpm"), ("Address", "5000"), ("CalibrationTypeID", "MAIN"), ("BreakPoint1_ScalingID", "SPEED"), ("BreakPoint1_Format", "0"), ("Type", 60), ("NByte", 5), ("BreakPoint1_Count", 5), ("Exportable", true));
         ds.WriteXml(device, XmlWriteMode.WriteSchema);
         string a2l = Path.ChangeExtension(device, ".a2l");
 
@@ -86,6 +90,32 @@ public class A2lGeneratorTests
         string text = Flat(File.ReadAllText(a2l));
         Assert.Contains("/begin COMPU_METHOD axis_rpm.bkp.CONV \"Conversione bkp\" RAT_FUNC \"%1.0\" \"\" COEFFS 0 -1.000000 0.000000 0 0.000000 -0.250000 /end COMPU_METHOD", text);
         Assert.Contains("/begin AXIS_PTS axis_rpm \"\" 0x5000 NO_INPUT_QUANTITY Com_Axis_Byte 0 axis_rpm.bkp.CONV 5", text);
+    }
+
+    [Fact]
+    public void AxesOnATextTableThatNoScalingNamesConvertByThatTable()
+    {
+        string device = MakeDevice("SPEED");
+        string dir = Path.GetDirectoryName(device);
+        var ds = new DataSet();
+        ds.ReadXml(device, XmlReadMode.ReadSchema);
+        AddRecord(ds.Tables["CalibrationCurves"], ("FactoryName", "gear_gain"), ("Address", "6000"), ("CalibrationTypeID", "MAIN"), ("Var_ScalingID", "SPEED"), ("BreakPoint1_ScalingID", "GEARS"), ("Type", 2), ("NByte", 4), ("BreakPoint1_Count", 2), ("Exportable", true));
+        AddRecord(ds.Tables["CalibrationMaps"], ("FactoryName", "gear_map"), ("Address", "7000"), ("CalibrationTypeID", "MAIN"), ("Var_ScalingID", "SPEED"), ("BreakPoint1_ScalingID", "GEARS"), ("BreakPoint2_ScalingID", "GEARS"), ("Type", 3), ("NByte", 4), ("BreakPoint1_Count", 2), ("BreakPoint2_Count", 2), ("Exportable", true));
+        ds.WriteXml(device, XmlWriteMode.WriteSchema);
+        // The generator's settings name a text table GEARS, which the device's scalings lack.
+        foreach (string file in Directory.GetFiles(Templates, "a2lgen_*"))
+            File.Copy(file, Path.Combine(dir, Path.GetFileName(file)));
+        File.WriteAllText(Path.Combine(dir, "gears.a2l"), "/begin COMPU_VTAB GEARS \"Gears\" TAB_VERB 2\n0 \"N\"\n1 \"D\"\n/end COMPU_VTAB\n");
+        File.WriteAllText(Path.Combine(dir, "a2lgen.ini"), File.ReadAllText(Path.Combine(Templates, "a2lgen.ini")) + "\n[COMPU_VTAB]\nSOURCE=gears.a2l\n");
+        string a2l = Path.ChangeExtension(device, ".a2l");
+
+        Assert.Equal(0, new Lib_a2lgen_DN().A2lgenDoA2L(Path.Combine(dir, "a2lgen.ini"), device, a2l, 0, 0));
+
+        string text = Flat(File.ReadAllText(a2l));
+        Assert.Contains("/begin COMPU_METHOD gear_gain.bkp.CONV \"Conversione bkp\" TAB_VERB \"%3.0\" \"\" COMPU_TAB_REF GEARS /end COMPU_METHOD", text);
+        Assert.Contains("/begin COMPU_METHOD gear_map.bkpX.CONV \"Conversione bkpX\" TAB_VERB \"%3.0\" \"\" COMPU_TAB_REF GEARS /end COMPU_METHOD", text);
+        Assert.Contains("/begin COMPU_METHOD gear_map.bkpY.CONV \"Conversione bkpY\" TAB_VERB \"%3.0\" \"\" COMPU_TAB_REF GEARS /end COMPU_METHOD", text);
+        Assert.Contains("/begin COMPU_VTAB GEARS", text);
     }
 
     [Fact]

@@ -96,8 +96,9 @@ namespace lib_a2lgen_DN
                 output.Append(s).Append("\t").Append("COMPU_TAB_REF ").Append(ObjSingleLable.BreakPoint1ScalingId).Append(StaticClass.NewLine);
 
                 calScaling.Id = ObjSingleLable.BreakPoint1ScalingId;
-                // The indexer is used here, so this id must be present in SetClassConvFactors.
-                axisScaling = scalingList.ScalingsById[calScaling.Id];
+                // An id that the scaling list lacks gives an empty entry; its four limits are set
+                // below.
+                scalingList.ScalingsById.TryGetValue(calScaling.Id, out axisScaling);
                 axisScaling.Min = 1.000;
                 axisScaling.Max = 0.000;
                 axisScaling.MinEdit = 0.000;

@@ -76,8 +76,8 @@ public partial class A2LGen
       output.Append(indent).Append("\t").Append( "TAB_VERB ").Append("\"").Append("%3.0").Append( "\"").Append(" ").Append("\"").Append( "\"").Append(StaticClass.NewLine);
       output.Append(indent).Append("\t").Append( "COMPU_TAB_REF ").Append(map.BkpXScalingId).Append( StaticClass.NewLine);
       scalingKey.Id = map.BkpXScalingId;
-      // Unlike the value case, this indexer lookup has no existence check before it.
-      bkpXScaling = scaling = scalingList.ScalingsById[scalingKey.Id];
+      // As in the value case, an id that the scaling list lacks gives an empty entry.
+      scalingList.ScalingsById.TryGetValue(scalingKey.Id, out bkpXScaling);
       bkpXScaling.Min = 1.0;
       bkpXScaling.Max = 0.0;
       bkpXScaling.MinEdit = 0.0;
@@ -119,7 +119,7 @@ public partial class A2LGen
       output.Append(indent).Append("\t").Append( "TAB_VERB ").Append("\"").Append("%3.0").Append( "\"").Append(" ").Append("\"").Append( "\"").Append(StaticClass.NewLine);
       output.Append(indent).Append("\t").Append( "COMPU_TAB_REF ").Append(map.Source).Append( StaticClass.NewLine);
       scalingKey.Id = map.Source;
-      bkpYScaling = scaling = scalingList.ScalingsById[scalingKey.Id];
+      scalingList.ScalingsById.TryGetValue(scalingKey.Id, out bkpYScaling);
       bkpYScaling.Min = 1.0;
       bkpYScaling.Max = 0.0;
       bkpYScaling.MinEdit = 0.0;
