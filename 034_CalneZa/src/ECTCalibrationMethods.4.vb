@@ -605,13 +605,11 @@ Partial Public Module ECTCalibrationMethods
                                 FormattedStringValuesMatrix(0, i + 1) = ValoreDecimale
                                 BinaryValuesMatrix(0, i + 1) = CLng(ValoreDecimale)
                             Else
-                                ' Own axis elements are addressed two bytes apart whatever
-                                ' BytesSingolaVar is, while the values below are addressed in
-                                ' BytesSingolaVar-sized steps. With two-byte elements the axes
-                                ' fill 2 × (Bp1Count + Bp2Count) bytes and the values follow right
-                                ' after them.
+                                ' Own axis elements are addressed in BytesSingolaVar-sized steps,
+                                ' as the values below: the axes fill BytesSingolaVar × (Bp1Count +
+                                ' Bp2Count) bytes and the values follow right after them.
                                 GetBinValueOfCalibrationarray(ArrayDescriptorObject, CalibrationContent, _
-                                                              (.byte_inizio.QByte + (i + Offset) * 2), _
+                                                              (.byte_inizio.QByte + (i + Offset) * .BytesSingolaVar), _
                                                               LSBMSB, _
                                                               ValoreBinario)
                                 ValoreDecimale = Bintoing_X(ValoreBinario, .riga(3).ParaDes1, .riga(3).ParaDes2, .riga(3).ParaDes3, .riga(3).ParaDes4, .BytesSingolaVar, .Signed)
@@ -642,7 +640,7 @@ Partial Public Module ECTCalibrationMethods
                                 BinaryValuesMatrix(1 + i, 0) = CLng(ValoreDecimale)
                             Else
                                 GetBinValueOfCalibrationarray(ArrayDescriptorObject, CalibrationContent, _
-                                                              (.byte_inizio.QByte + (i + Offset) * 2), _
+                                                              (.byte_inizio.QByte + (i + Offset) * .BytesSingolaVar), _
                                                               LSBMSB, _
                                                               ValoreBinario)
                                 ValoreDecimale = Bintoing_X(ValoreBinario, .riga(4).ParaDes1, .riga(4).ParaDes2, .riga(4).ParaDes3, .riga(4).ParaDes4, .BytesSingolaVar, .Signed)

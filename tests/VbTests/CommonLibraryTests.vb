@@ -102,6 +102,20 @@ Public Class CommonLibraryTests
     End Sub
 
     <Fact>
+    Public Sub MapWithItsOwnAxesIsReadFromItsBytes()
+        ' A 2 x 2 map of one-byte elements with its own axes (type 5): the first axis, the second, then the
+        ' values row by row, each element one byte after the other.
+        Dim map As New OggettoDescrittoreClass With {.tipo = 5, .Bp1Count = 2, .Bp2Count = 2}
+        For r As Integer = 2 To 4
+            map.riga(r).ParaDes1 = 1
+            map.riga(r).ParaDes4 = 1
+        Next
+        Dim eng(,) As Double = Nothing, text(,) As String = Nothing, raw(,) As Long = Nothing
+        ECTCalibrationMethods.GetIngMatrixOfCalibrationArray(map, Nothing, New Byte() {10, 20, 1, 2, 11, 12, 21, 22}, True, eng, text, raw)
+        Assert.Equal(New Double() {10, 20, 1, 2, 11, 12, 21, 22}, New Double() {eng(0, 1), eng(0, 2), eng(1, 0), eng(2, 0), eng(1, 1), eng(1, 2), eng(2, 1), eng(2, 2)})
+    End Sub
+
+    <Fact>
     Public Sub HexAndStringHelpers()
         Assert.True(ValidEsa0x("addr 0x1F"))
         Assert.False(ValidEsa0x("1F"))
@@ -257,6 +271,17 @@ Public Class CommonLibraryWindowTests
             box.caricoValori(Nothing, "")
             ' The buttons' row, below the text box in the table that fills the form, ends inside it.
             Assert.InRange(box._comandi_0.Parent.Bottom, 0, box.ClientSize.Height)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TwipsAndPixelsGoByTheScreensDotsPerInch()
+        ' 1440 twips are an inch, as many pixels as the screen has dots per inch.
+        Using c As New Windows.Forms.Control, g As Drawing.Graphics = c.CreateGraphics()
+            Assert.Equal(CInt(g.DpiX), FormAndControlModule.TwipsToPixelsX(c, 1440))
+            Assert.Equal(CInt(g.DpiY), FormAndControlModule.TwipsToPixelsY(c, 1440))
+            Assert.Equal(1440, FormAndControlModule.PixelsToTwipsX(c, CInt(g.DpiX)))
+            Assert.Equal(1440, FormAndControlModule.PixelsToTwipsY(c, CInt(g.DpiY)))
         End Using
     End Sub
 
