@@ -285,22 +285,22 @@ Module FormAndControlModule
     Public Function TwipsToPixelsX(ctrl As Control, valore As Integer) As Integer
         Dim g As Graphics
         g = ctrl.CreateGraphics
-        Return CInt(1440 / g.DpiX) * valore
+        Return CInt(valore * g.DpiX / 1440)
     End Function
     Public Function TwipsToPixelsY(ctrl As Control, valore As Integer) As Integer
         Dim g As Graphics
         g = ctrl.CreateGraphics
-        Return CInt(1440 / g.DpiY) * valore
+        Return CInt(valore * g.DpiY / 1440)
     End Function
     Public Function PixelsToTwipsX(ctrl As Control, valore As Integer) As Integer
         Dim g As Graphics
         g = ctrl.CreateGraphics
-        Return CInt(valore / (CInt(1440 / g.DpiX)))
+        Return CInt(1440 / g.DpiX * valore)
     End Function
     Public Function PixelsToTwipsY(ctrl As Control, valore As Integer) As Integer
         Dim g As Graphics
         g = ctrl.CreateGraphics
-        Return CInt(valore / (1440 / g.DpiY))
+        Return CInt(1440 / g.DpiY * valore)
     End Function
 
     ''' <summary>
