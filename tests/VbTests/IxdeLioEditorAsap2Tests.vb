@@ -60,4 +60,28 @@ Public Class IxdeLioEditorAsap2Tests
         kept.ReadXml(Path.Combine(data.DataDir, "DEVICE", "Devices.xml"))
         Assert.Equal(a2l, CStr(kept.Tables("Devices").Select("DeviceName = 'PUMP'")(0)("a2lOutputFileName")))
     End Sub
+
+    <Fact>
+    Public Sub WithNoDescriptorTheNamesCheckIsBuiltOverAllCalibrations()
+        Assert.Equal(0, data.Run("/CREATE VALVE 6"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("VALVE"), XmlReadMode.ReadSchema)
+        For Each arrays As String In {"CalibrationCurves", "CalibrationMaps", "CalibrationCuboids", "CalibrationSharedAxes"}
+            If Not device.Tables(arrays).Columns.Contains("CalibrationTypeID") Then device.Tables(arrays).Columns.Add("CalibrationTypeID")
+            If Not device.Tables(arrays).Columns.Contains("ELFVarType") Then device.Tables(arrays).Columns.Add("ELFVarType", GetType(Integer))
+        Next
+        device.WriteXml(data.DeviceFile("VALVE"), XmlWriteMode.WriteSchema)
+
+        Dim editorTests As New IxdeLioEditorSaveTests(data)
+        Dim window As Form = editorTests.OpenWindow("VALVE")
+        Dim editor As Assembly = window.GetType().Assembly
+        Dim export As Form = CType(Activator.CreateInstance(editor.GetType("Asap2Export.ExportForm"), BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {[Enum].Parse(editor.GetType("IxdeLio.AppSettings+ExportMode"), "Export")}, Nothing), Form)
+        export.Show(window)
+        ' A device without descriptors exports all its calibrations, and its names check covers them all.
+        Dim built As Boolean = editorTests.Member(export, "cuboidsChecker") IsNot Nothing AndAlso CType(editorTests.Member(export, "TABS_namesformat"), TabControl).Visible
+        export.Close()
+        CType(editorTests.Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Assert.True(built)
+    End Sub
 End Class

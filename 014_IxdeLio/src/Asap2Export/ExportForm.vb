@@ -503,8 +503,7 @@ Partial Friend Class ExportForm
             selectedDescriptors.Add(Descrittori.Items(Descrittori.SelectedIndex).ToString.ToUpper)
             Descrittori.Enabled = True
         Else
-            ' With no descriptors the list is empty, and later selectedDescriptors(0) throws
-            ' inside the callers' Catch blocks.
+            ' With no descriptors the list is empty, and the filters then take every descriptor.
             selectedDescriptors.Clear()
             Descrittori.Enabled = False
         End If
@@ -584,16 +583,15 @@ Partial Friend Class ExportForm
             End If
 
             namesFormatValid = (channelErrors = 0) And (valueErrors = 0) And (curveErrors = 0) And (mapErrors = 0) And (cuboidErrors = 0) And (sharedAxisErrors = 0)
-            ' Buttons are updated before selectedDescriptors(0) below. With no descriptors that
-            ' index throws, and the Catch skips only the text-records icon.
             UpdateExportButtons()
             Dim filterttypeappo As String = ""
-            Dim filtercalibrazionetype As String = selectedDescriptors(0)
+            Dim filtercalibrazionetype As String = If(selectedDescriptors.Count > 0, selectedDescriptors(0), "")
             Dim channelfilter As String = ""
             Dim valuesfilter As String = ""
             ' Example: descriptor "BASE" gives " AND (CalibrationTypeID='BASE')". Channels are
             ' never filtered by descriptor.
             Dim appo1 As String = " AND (CalibrationTypeID='" & filtercalibrazionetype & "')"
+            If selectedDescriptors.Count = 0 Then appo1 = ""
             Select Case activeMode
                 Case AppSettings.ExportMode.Export
                     filterttypeappo = "Exportable"
@@ -1210,7 +1208,8 @@ Partial Friend Class ExportForm
             channelsChecker.InFaseDiCaricamento = False
 
             ' Values selector --------------------------------------------------------------------------------------------------------------------------------------
-            Dim valuesfilter As String = "(CalibrationTypeID = '" & selectedDescriptors(0) & "') And "
+            ' With no descriptor there is no descriptor condition, as the export keeps every calibration.
+            Dim valuesfilter As String = If(selectedDescriptors.Count > 0, "(CalibrationTypeID = '" & selectedDescriptors(0) & "') And ", "")
             Select Case activeMode
                 Case AppSettings.ExportMode.Export
 
