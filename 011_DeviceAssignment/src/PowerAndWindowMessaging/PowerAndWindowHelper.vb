@@ -65,6 +65,7 @@ Namespace PowerAndWindowMessaging
                     ' Under WM_COPYDATA the receiver may read lpData only while it handles the
                     ' message, so it must copy out anything it keeps.
                     MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1001, DatiCopia)
+                    Marshal.FreeCoTaskMem(PuntatoreDati)
 
                 End If
 
@@ -85,6 +86,7 @@ Namespace PowerAndWindowMessaging
                     DatiCopia.dwData = IntPtr.Zero
                     DatiCopia.lpData = PuntatoreDati
                     MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1001, DatiCopia)
+                    Marshal.FreeCoTaskMem(PuntatoreDati)
 
                 End If
 
@@ -131,6 +133,7 @@ Namespace PowerAndWindowMessaging
                         DatiCopia.dwData = IntPtr.Zero
                         DatiCopia.lpData = PuntatoreDati
                         MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1301, DatiCopia)
+                        Marshal.FreeCoTaskMem(PuntatoreDati)
 
                     End If
 
@@ -158,6 +161,7 @@ Namespace PowerAndWindowMessaging
                         DatiCopia.dwData = IntPtr.Zero
                         DatiCopia.lpData = PuntatoreDati
                         MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1301, DatiCopia)
+                        Marshal.FreeCoTaskMem(PuntatoreDati)
 
                     End If
 

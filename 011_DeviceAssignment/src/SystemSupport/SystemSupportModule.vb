@@ -65,6 +65,7 @@ Public Module SystemSupportModule
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
                 CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1001, cds)
+                Marshal.FreeCoTaskMem(ipBuffer)
             End If
 #End Region
 #Region "CALIBRAZIONE"
@@ -79,6 +80,7 @@ Public Module SystemSupportModule
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
                 CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1001, cds)
+                Marshal.FreeCoTaskMem(ipBuffer)
             End If
 #End Region
         Catch
@@ -107,6 +109,7 @@ Public Module SystemSupportModule
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
                     CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1301, cds)
+                    Marshal.FreeCoTaskMem(ipBuffer)
                 End If
             End If
 #End Region
@@ -123,6 +126,7 @@ Public Module SystemSupportModule
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
                     CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1301, cds)
+                    Marshal.FreeCoTaskMem(ipBuffer)
                 End If
             End If
 #End Region
