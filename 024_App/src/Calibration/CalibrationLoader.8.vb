@@ -97,14 +97,14 @@ Namespace Calibration
                     righeEditabili = New DataRow(-1) {}
                     righeEsportabili = New DataRow(-1) {}
                     AppContext.AppState.CalibEditors(e).CalibECTDevicesXMLClassObj.ricavaInsiemi_download_upload_editable_exportable(righeCalibrazione, 2, righeDownload, righeUpload, righeEditabili, righeEsportabili)
-                    ' These settings come from the first editable row and are provisional. They
-                    ' are replaced from the selected row once the index and password checks pass.
                     If righeEditabili.Length = 0 Then
                         CalibrationCleanup.DeviceHelper.ReleaseEditor(AppContext.AppState.CalibEditors(e))
                         app.Dispose()
                         CalibrationIO.TableSession.CloseTable(e)
                         Exit Sub
                     End If
+                    ' These settings come from the first editable row and are provisional. They
+                    ' are replaced from the selected row once the index and password checks pass.
                     AppContext.AppState.GridStates(e).Base.DD_PageSize = AppContext.AppState.CalibEditors(e).servernodeslist(0).ECTCommObj.PageSizeFromOpenedDatabase(righeEditabili(0), "", PausaFlag)
                     AppContext.AppState.GridStates(e).Base.PausaFlag = PausaFlag
                     AppContext.AppState.GridStates(e).Base.MaxDownloadBuffer = CInt(righeEditabili(0)("MaxDownloadBuffer"))
