@@ -282,7 +282,7 @@ prova:
                                                                                                         Case "LABEL"
                                                                                                         Case "V"
                                                                                                             'inserire in byte inbuffer 
-                                                                                                            DaNomeVariabileEValoreNumericaAssegnaByteInBufferBinarioDellaTabella(finestra, Me.OGGETTI_ARRAY(valueindex_in_our_databse), 2, tableByteOffset, variablename_in_cdfx_file, L9.InnerText, Me.Tabella_array_0based)
+                                                                                                            DaNomeVariabileEValoreNumericaAssegnaByteInBufferBinarioDellaTabella(finestra, Me.OGGETTI_ARRAY(valueindex_in_our_databse), idx_numerazione, tableByteOffset, variablename_in_cdfx_file, L9.InnerText, Me.Tabella_array_0based)
 
                                                                                                     End Select
                                                                                                 Next

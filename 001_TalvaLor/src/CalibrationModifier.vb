@@ -2339,8 +2339,8 @@ SelezioneIncoerente:
 
         If Bp2Index > 0 And Bp1Index > 0 Then Exit Sub
 
-        Dim Bp2Count As Integer = Me.m_Bp1Count - 1
-        Dim Bp1Count As Integer = Me.m_Bp2Count - 1
+        Dim Bp2Count As Integer = Me.m_Bp2Count
+        Dim Bp1Count As Integer = Me.m_Bp1Count
         If Bp1Index = 0 Then
             If Bp2Index = Me.primo_Bp2_visibile_f Then
                 Dim bp2 As Integer

@@ -217,6 +217,76 @@ Public Class DeviceLibraryTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A CDFX file's values of a shared axis, given in a VG group, are written through the axis's own
+    ''' scaling (raw = value / 2 here).
+    ''' </summary>
+    <Fact>
+    Public Sub CdfxSharedAxisValuesInAGroupTakeTheAxisScaling()
+        Dim ds As New DataSet("ABC")
+        ds.Tables.Add("Microchip").Columns.Add("MC_LSBMSB", GetType(Boolean))
+        ds.Tables("Microchip").Rows.Add(True)
+        ds.Tables.Add("TabCan")
+        ds.Tables.Add("Groups").Columns.Add("ID")
+        ds.Tables("Groups").Rows.Add("G1")
+        ds.Tables.Add("CalibrationTypes").Columns.AddRange({New DataColumn("ID"), New DataColumn("Address")})
+        ds.Tables("CalibrationTypes").Rows.Add("CAL1", "0x1000")
+        For Each name As String In {"CalibrationLimits", "CalibrationValues", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids"}
+            ds.Tables.Add(name).Columns.Add("CalibrationTypeID")
+        Next
+        Dim scalings As DataTable = ds.Tables.Add("CalibrationScalings")
+        scalings.Columns.Add("ID")
+        scalings.Columns.Add("Type", GetType(Integer))
+        For Each column As String In {"G1", "O1", "G2", "O2", "RangeCorrectionModeForEquiSpacedBP"}
+            scalings.Columns.Add(column, GetType(Double))
+        Next
+        scalings.Rows.Add("HALF", 1, 2, 0, 0, 1, 0)
+        ' Axis AX1 of two bytes at the table's start.
+        Dim axes As DataTable = ds.Tables.Add("CalibrationSharedAxes")
+        For Each column As String In {"CalibrationTypeID", "FactoryName", "GroupID", "BreakPoint1_Format", "BreakPoint1_Unit", "BreakPoint1_ScalingID", "BreakPoint1_Label", "BreakPoint1_ReferenceChannel"}
+            axes.Columns.Add(column)
+        Next
+        For Each column As String In {"Type", "OffsetByte", "OffsetBit", "NByte", "NByteSingleValue", "BreakPoint1_Count", "BreakPoint1_Min", "BreakPoint1_Max", "BreakPoint1_MinEdit", "BreakPoint1_MaxEdit"}
+            axes.Columns.Add(column, GetType(Integer))
+        Next
+        axes.Columns.Add("Signed", GetType(Boolean))
+        axes.Rows.Add("CAL1", "AX1", "G1", "0", "-", "HALF", "AX1", "", 60, 0, 0, 2, 1, 2, 0, 510, 0, 510, False)
+        Dim file As String = Path.Combine(_data, "AX1.CDFX")
+        IO.File.WriteAllText(file, "<MSRSW><SW-SYSTEMS><SW-SYSTEM><SHORT-NAME>S</SHORT-NAME><SW-INSTANCE-SPEC><SW-INSTANCE-TREE><SW-INSTANCE><SHORT-NAME>AX1</SHORT-NAME>" &
+                             "<SW-VALUE-CONT><SW-VALUES-PHYS><VG><V>10</V><V>20</V></VG></SW-VALUES-PHYS></SW-VALUE-CONT></SW-INSTANCE></SW-INSTANCE-TREE></SW-INSTANCE-SPEC></SW-SYSTEM></SW-SYSTEMS></MSRSW>")
+        Dim ecu As New SyneBex("127.0.0.1", False)
+        ecu.DevIDVAR.Add("ABC", New DeviceMapClass With {.LSBMSB = True})
+        Using list As New EvmeLor()
+            Dim cal As New TalvaLor.Calibration(0, ecu, False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
+            cal.BasicCalibrationInfo.Devicename = "ABC"
+            cal.BasicCalibrationInfo.num_bytes_descrittore = 2
+            cal.nome_descrittore = "CAL1"
+            Dim matched, inFile, factory, display, asap As Integer
+            Assert.True(cal.ReadCdfx(False, True, Nothing, "ALL", 0, ds, file, True, TalvaLor.Calibration.KeyFieldEnum.FactoryName, matched, inFile, factory, display, asap))
+            Assert.Equal(1, matched)
+            Assert.Equal(New Byte() {5, 10}, cal.Tabella_array_0based)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A breakpoint typed on a map's row axis where it is the first visible one: the hidden row before
+    ''' it takes a copy of the whole edited row, on a map with more columns than rows.
+    ''' </summary>
+    <Fact>
+    Public Sub TypedFirstVisibleBreakpointIsCopiedOverTheWholeHiddenRow()
+        Dim map As New OggettoDescrittoreClass With {.tipo = 3, .Bp1Count = 4, .Bp2Count = 2, .BytesSingolaVar = 1}
+        Dim grid As New ContenutoArray(0)
+        Dim editor As New CalibrationModifier(Nothing, "", 0)
+        ' Rows 1 and 2 share breakpoint 5, so row 2 is the first visible one.
+        editor.InizializzaDati(0, New CalibrationInfoType, Nothing, Nothing, Nothing, Nothing, map, Nothing, Nothing, "", 0, grid, New Byte(13) {}, False, True, 0, 1, 2, 1, 2, 4, True, 0, New PassaggioDatiEditazioneCalibrazione)
+        For column As Integer = 0 To 4
+            grid(0, 1, column) = If(column = 0, 5, column)
+            grid(0, 2, column) = If(column = 0, 5, 10 + column)
+        Next
+        Assert.True(editor.Grid_key_filter(Nothing, True, 4, 2, 0, New GallaNor.ScaleConverter(1, 0, 0, 1), 0, 255, "", "0", "", New List(Of CalneZa.EvneZa.GridBPsIndexes), 0, 0, "", "", "", Nothing, "", "", "", Nothing, Nothing, Nothing, New ToolStripTextBox With {.Text = "7"}))
+        Assert.Equal({7, 11, 12, 13, 14}, Enumerable.Range(0, 5).Select(Function(c) grid(0, 1, c)))
+    End Sub
+
     <Fact>
     Public Sub ServerObjectAnswersACachedReadAfterAWrite()
         Dim file As String = Path.Combine(_data, "GENERAL.XML")
