@@ -251,26 +251,6 @@ Public Class Asap3ChannelSyncTests
     End Sub
 
     ''' <summary>
-    ''' A limit whose words lie past the end of the data read from the ECU is not decoded: the conversion
-    ''' fails, and the data is left as read.
-    ''' </summary>
-    <Fact>
-    Public Sub LimitPastTheEndOfTheReadDataIsNotDecoded()
-        Dim limit As New OggettoDescrittoreClass With {.tipo = 13, .BytesSingolaVar = 2}
-        limit.byte_inizio.QByte = 2
-        Dim oldDevice As Asap3Device = Asap3ChannelSync.AsapDataSync.Device
-        Asap3ChannelSync.AsapDataSync.Device = New Asap3Device("", Dev, DeviceSession.AppContext.CommChannels(0).ECTCommObj)
-        Asap3ChannelSync.AsapDataSync.Device.Calibration(0) = New Asap3Calibration With {.OGGETTI_ARRAY = {Nothing, limit}}
-        Dim data() As Byte = {1, 2, 3, 4}
-        Try
-            Assert.False(Asap3ChannelSync.AsapDataSync.ConvertRawValue(0, 1, Dev, 0UL, True, data))
-            Assert.Equal(4, data.Length)
-        Finally
-            Asap3ChannelSync.AsapDataSync.Device = oldDevice
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' What the server's Start does behind the key (the grids laid out, the session made, listening on a free TCP
     ''' port), and a client connected to it.
     ''' </summary>

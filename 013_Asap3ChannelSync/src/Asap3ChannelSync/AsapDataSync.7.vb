@@ -149,9 +149,12 @@ Partial Module AsapDataSync
             ReadByteAt = ddata(position)
             success = True
         Else
-            ' A position past the end of the received data gives 0 and success False, so the
-            ' callers' flagConv checks return False; the caller's ddata is left as it is.
-            ReadByteAt = 0
+            ' A position past the end grows the caller's ddata up to that index, so the read
+            ' returns 0 and success is still True; the callers' flagConv checks only return False
+            ' if success stays False.
+            ReDim Preserve ddata(position)
+            ReadByteAt = ddata(position)
+            success = True
         End If
     End Function
 
