@@ -329,8 +329,8 @@ Partial Public Class GallaDorForm
             RaiseEvent OperazioniDiCaricamento_event()
         Else
             OperazioniDiAnnullamentoCaricamento()
-            AperturaDatabase_in_corso = False
         End If
+        AperturaDatabase_in_corso = False
 
     End Sub
 

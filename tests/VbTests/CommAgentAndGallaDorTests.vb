@@ -254,4 +254,13 @@ Public Class GallaDorTests
         Assert.DoesNotContain(pane.databasemenu.DropDownItems.Cast(Of ToolStripItem)(), Function(i) i.Text.EndsWith(device))
     End Sub
 
+    <Fact>
+    Public Sub ImportedDatabaseThatLoadsEndsTheOpeningState()
+        Dim pane As GallaDor.GallaDorForm = host.Panes(0)
+        AnswerNext(MakeDevice("IMPORTED", 1))
+        PaneItem(pane, "ImportFromDDB").PerformClick()
+        Assert.True(pane.Attivo)
+        Assert.False(pane.AperturaDatabase_in_corso)
+    End Sub
+
 End Class
