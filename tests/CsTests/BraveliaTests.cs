@@ -179,6 +179,32 @@ public class BraveliaTests
         }
     }
 
+    // A chain of two data lists where only the second holds its record zipped: the first list's records come first.
+    [Fact]
+    public void Mdf4DataListChainZippedOnlyInItsSecondListReadsEveryRecord()
+    {
+        var record = new MemoryStream();
+        var r = new BinaryWriter(record);
+        r.Write(Times[2]); r.Write(Raw[2]);
+        var zipped = new MemoryStream();
+        zipped.WriteByte(0x78); zipped.WriteByte(0x9C);
+        using (var deflate = new System.IO.Compression.DeflateStream(zipped, System.IO.Compression.CompressionMode.Compress, true))
+            deflate.Write(record.ToArray(), 0, (int)record.Length);
+        string file = MakeMdf4(true);
+        using (var w = new BinaryWriter(File.OpenWrite(file)))
+        {
+            Put(w, 1136, 1200L);
+            Put(w, 1200, "##DZ", 0u, 48L + zipped.Length, 0L, "DT", (byte)0, (byte)0, 0u, record.Length, zipped.Length, zipped.ToArray());
+        }
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            ICNBLOCK speed = mdf.OpenChannels.Find(c => c.Name == "speed");
+            Assert.True(mdf.getRawData(0, 1, speed, out IList<RawDataRecord> raw, out _));
+            Assert.Equal(Times, new[] { raw[0].Timestamp, raw[1].Timestamp, raw[2].Timestamp });
+            Assert.Equal(110.0, MDFReader.getValue(speed, raw[1].Data, ValueObjectFormat.PhyValues));
+        }
+    }
+
     [Fact]
     public void DamagedMdfHeaderIsRefused()
     {
@@ -291,6 +317,22 @@ public class BraveliaTests
             A2LCOMPU_METHOD half = parser.Project.MeasDict["M2"].RefCompuMethod;
             Assert.Equal(8.0, half.ToPhysical(16), 6);
             Assert.Equal(16.0, half.ToRaw(DATA_TYPE.UWORD, 8), 6);
+        }
+    }
+
+    // A conversion table value that a float cannot hold exactly, one tenth, gives its raw key back from its text.
+    [Fact]
+    public void A2lConversionTableGivesTheRawKeyOfAValueText()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "/begin PROJECT P \"\" /begin MODULE M \"\" /begin MOD_PAR \"\" /end MOD_PAR",
+            "  /begin COMPU_TAB CT \"\" TAB_NOINTP 2 1 0.1 2 0.2 /end COMPU_TAB",
+            "/end MODULE /end PROJECT"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            Assert.Equal(1.0, parser.Project.CompTabDict["CT"].ToRaw("0.1"));
         }
     }
 

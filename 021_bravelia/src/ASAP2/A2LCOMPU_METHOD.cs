@@ -571,9 +571,7 @@ namespace bravelia.ASAP2
         /// <returns></returns>
         public double ToRaw(string strValue)
         {
-            // The string is parsed as a single-precision number and then compared against double
-            // values, so a value not exactly representable as float may fail to match.
-            return Values.Keys[Values.IndexOfValue(strValue.parse2SingleVal())];
+            return Values.Keys[Values.IndexOfValue(strValue.parse2DoubleVal(false))];
         }
 
         /// <summary>

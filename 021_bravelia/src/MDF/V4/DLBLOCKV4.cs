@@ -57,7 +57,7 @@ namespace bravelia.MDF.V4
             this.offsets.AddRange(offsets);
         }
 
-        internal DLBLOCKV4(BinaryReader br, ref MemoryManager reader)
+        internal DLBLOCKV4(BinaryReader br, ref MemoryManager reader, IEnumerable<DLBLOCKV4> listsBefore = null)
         {
             positions = new List<Position>();
             dataBlocks = new List<BLOCKBASEV4>();
@@ -92,7 +92,7 @@ namespace bravelia.MDF.V4
                         {
                             DZBLOCKV4 dz = new DZBLOCKV4(br, out byte[] compressedData);
                             DataBlocks.Add(dz);
-                            reader = reader ?? new MemoryManager(DataBlocks, br);
+                            reader = reader ?? new MemoryManager((listsBefore ?? Enumerable.Empty<DLBLOCKV4>()).SelectMany(dl => dl.DataBlocks).Concat(DataBlocks), br);
                             reader.set(dz, compressedData);
                         }
                         break;

@@ -76,7 +76,7 @@ namespace bravelia.MDF.V4
                             break;
                         case DL:
                             {
-                                DLBLOCKV4 dl = new DLBLOCKV4(br, ref mReader);
+                                DLBLOCKV4 dl = new DLBLOCKV4(br, ref mReader, Blocks.OfType<DLBLOCKV4>());
                                 Blocks.Add(dl);
                                 blockOffset = dl.nextPos;
                             }

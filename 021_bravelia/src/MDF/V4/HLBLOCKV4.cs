@@ -35,7 +35,7 @@ namespace bravelia.MDF.V4
             {
                 br.BaseStream.Position = offset;
 
-                DLBLOCKV4 dlBlock = new DLBLOCKV4(br, ref mReader);
+                DLBLOCKV4 dlBlock = new DLBLOCKV4(br, ref mReader, DLBlocks);
                 DLBlocks.Add(dlBlock);
                 offset = dlBlock.nextPos;
             };

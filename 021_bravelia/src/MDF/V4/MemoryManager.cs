@@ -21,7 +21,7 @@ namespace bravelia.MDF.V4
         }
 
         /// <summary>
-        /// Starts with the data of the plain blocks of a list read before the first zipped one.
+        /// Starts with the data of the plain blocks of the lists read before the first zipped one.
         /// </summary>
         internal MemoryManager(IEnumerable<BLOCKBASEV4> blocksBefore, BinaryReader br) : this()
         {
