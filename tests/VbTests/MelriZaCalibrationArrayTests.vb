@@ -129,6 +129,17 @@ Public Class MelriZaCalibrationArrayTests
         Assert.True(editor.Chart3d.Height > 1)
     End Sub
 
+    ''' <summary>The 3D view chosen while the curve chart is shown: the curve button is released, as a reload reads it.</summary>
+    <Fact>
+    Public Sub ThreeDViewChosenOverTheCurveChartReleasesTheCurveButton()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        For Each button As String In {"BUTTON11", "BUTTON14"}
+            GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items(button))})
+            Assert.True(MelriZa.DSCM_Module.isSel(editor.ToolStripVettore.Items(button)))
+        Next
+        Assert.False(MelriZa.DSCM_Module.isSel(editor.ToolStripVettore.Items("BUTTON11")))
+    End Sub
+
     ''' <summary>
     ''' Step mode (a type 8 map's animation) at 15 and 1.5, then at 15.01, the same at one decimal:
     ''' the interval found first stays published.

@@ -333,6 +333,7 @@ Namespace MelriZa
 
                 RegolaSplitteDistance3d()
 
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
                 DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                 DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
                 DSCM_Module.sel01(ToolStripVettore.Items("BUTTON14"))
