@@ -350,8 +350,14 @@ Public Class IxdeLioEditorPagesTests
             ' A second Add works: the first one's lock has ended.
             add.PerformClick()
             Assert.Equal(3, CType(Member(map, "MemoryMapNavigator"), BindingNavigator).BindingSource.Count)
-            Dim areas As DataRow() = Save(window, "MMAP").Tables("MemoryMap").Rows.Cast(Of DataRow).Take(2).ToArray()
-            Assert.Equal({"TAB", "0x1100", "LRN", "0x4000"}, areas.SelectMany(Function(r) {CStr(r("ID")), CStr(r("XA_AMMStartAddress"))}).ToArray())
+            ' A fourth added, the third deleted, then one more added: it takes a counter no area holds.
+            add.PerformClick()
+            CType(Member(map, "MemoryMapNavigatorPositionItem"), ToolStripItem).Text = "3"
+            CType(Member(map, "BindingNavigatorDeleteItem"), ToolStripItem).PerformClick()
+            add.PerformClick()
+            Dim areas As DataRow() = Save(window, "MMAP").Tables("MemoryMap").Rows.Cast(Of DataRow).ToArray()
+            Assert.Equal({"TAB", "0x1100", "LRN", "0x4000"}, areas.Take(2).SelectMany(Function(r) {CStr(r("ID")), CStr(r("XA_AMMStartAddress"))}).ToArray())
+            Assert.Equal({"1", "2", "4", "5"}, areas.Select(Function(r) CStr(r("Counter"))).ToArray())
         Finally
             harmony.UnpatchAll(NameOf(IxdeLioEditorPagesTests))
         End Try

@@ -242,8 +242,8 @@ Public Class IxdeLioTests
         answers.Stop()
         Assert.Empty(texts)
         Assert.False(Directory.Exists(Path.GetDirectoryName(data.DeviceFile("SENSOR"))))
-        ' Answered 255, the device is made with that address.
-        texts = New Queue(Of String)({"SENSOR", "0xFF"})
+        ' Answered 255, the device is made with that address; a new name with a forbidden character is asked again.
+        texts = New Queue(Of String)({"SEN$OR", "SENSOR", "0xFF"})
         answers = AnswerInputBoxes(texts)
         Assert.True(DeviceManagement.DeviceFileOperations.TryCreateDevice("", 0, ""))
         answers.Stop()

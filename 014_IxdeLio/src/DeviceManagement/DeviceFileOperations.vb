@@ -60,12 +60,13 @@ Friend Module DeviceFileOperations
                 deviceName = devnome
                 full_anyform_sourcedevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromStringa(devnome)
                 full_anyform_destinationDevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(devnome)
-                If IO.Directory.Exists(full_anyform_sourcedevice_path) = False Then
+                If IO.Directory.Exists(full_anyform_sourcedevice_path) = False And IsValidDeviceName(devnome) Then
                     ' Leaving the loop here is required. The loop test calls Directory.GetFiles on
-                    ' this folder, which throws when the folder does not exist.
+                    ' this folder, which throws when the folder does not exist; an invalid name
+                    ' repeats the loop before that call.
                     Exit Do
                 End If
-            Loop While IsValidDeviceName(devnome) = False Or UCase(fullpath) = UCase(full_anyform_destinationDevice_path) Or (IO.Directory.GetFiles(full_anyform_sourcedevice_path, devnome & "*.XML").Length > 0 Or IO.Directory.GetFiles(full_anyform_sourcedevice_path, devnome & ".DDB").Length > 0)
+            Loop While IsValidDeviceName(devnome) = False OrElse UCase(fullpath) = UCase(full_anyform_destinationDevice_path) OrElse (IO.Directory.GetFiles(full_anyform_sourcedevice_path, devnome & "*.XML").Length > 0 Or IO.Directory.GetFiles(full_anyform_sourcedevice_path, devnome & ".DDB").Length > 0)
         Else
             devnome = deviceName
             Try

@@ -30,7 +30,7 @@ Partial Public Class ChannelsControl
                 CopiaDataRow(rows(0), DeviceDataSet.Tables("Channels").Rows(MYRecCount)) ' aggiorna le eventuali modifiche
                 DeviceDataSet.AcceptChanges()
                 SetChangedflag(False)
-                If TabAdrCanaleCorrente = IndiceRecordCanaleCorrenteBase0 Then VisualizzaCanale(TabAdrCanaleCorrente + 1, False)
+                If TabAdrCanaleCorrente = IndiceRecordCanaleCorrenteBase0 Then VisualizzaCanale(TabAdrCanaleCorrente, False)
                 Exit For
               End If
             Next

@@ -271,8 +271,9 @@ Partial Public Class Memory_Control
         If myLockGrid Then Exit Sub
         Dim NewRow As System.Data.DataRow
         NewRow = DeviceDataSet.Tables("MemoryMap").NewRow
-        ' Counter comes from the current row count, e.g. with 3 rows the new row gets 4.
-        NewRow("Counter") = DeviceDataSet.Tables("MemoryMap").Rows.Count + 1
+        ' Counter follows the highest one in the table, e.g. counters 1, 2 and 4 give the new row 5.
+        Dim maxCounter As Object = DeviceDataSet.Tables("MemoryMap").Compute("Max(Counter)", "")
+        NewRow("Counter") = If(IsDBNull(maxCounter), 0, CInt(maxCounter)) + 1
         DeviceDataSet.Tables("MemoryMap").Rows.Add(NewRow)
         ' Moves to the last index, which is the row just added.
         MemoryMapNavigator.BindingSource.Position = DeviceDataSet.Tables("MemoryMap").Rows.Count - 1
@@ -294,9 +295,10 @@ Partial Public Class Memory_Control
             rowV = CType(MemoryMapNavigator.BindingSource.Current(), DataRowView)
             Dim row As DataRow = rowV.Row
             ' AcceptChanges on a deleted row removes it from the table at once, so Rows.Count and
-            ' the navigator list shrink immediately instead of keeping a row marked Deleted.
+            ' the navigator list shrink immediately instead of keeping a row marked Deleted. A row
+            ' added since the last save leaves the table at Delete already.
             row.Delete()
-            row.AcceptChanges()
+            If row.RowState = DataRowState.Deleted Then row.AcceptChanges()
             SetDirtyThings(False)
             myLockGrid = True
             SetChangedflag(True)
