@@ -1308,7 +1308,7 @@ Module WorkspaceModule
         ActiveWindowProvider.RimuoviInterrogativo()
         ActiveWindowProvider.SetFixedScreensExpanded(False)
         ' Windows on the current page and on the hidden tab are made visible and active. Their bar
-        ' is looked up only in docked mode, on the current page's container.
+        ' is looked up only in docked mode, on the current page's container (a floating window has none there).
         Dim MaxSubScreensIndex As Short = UBound(MelriZaCommonModule.FormStates, 1)
         For j As Integer = 0 To MaxSubScreensIndex
             If MelriZaCommonModule.FormStates(j).Loaded Then
@@ -1321,7 +1321,7 @@ Module WorkspaceModule
                                 Dim xUserControlTabContainer As UserControlTabContainer
                                 xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                                 Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
-                                If xBar.Visible = False Then
+                                If xBar IsNot Nothing AndAlso xBar.Visible = False Then
                                     xBar.Visible = True
                                     xBar.RecalcLayout()
                                     xBar.Refresh()
