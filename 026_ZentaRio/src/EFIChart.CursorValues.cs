@@ -320,8 +320,7 @@ namespace ZentaRio
                             else
                             {
                                 // yvalues is indexed from 0 for the lower index, and min and max
-                                // indices add cv1index back. This assumes cv1index is the lower of
-                                // the two indices.
+                                // indices add the lower of the two indices back.
                                 double[] yvalues = GetYValuesFromGUID(this.mainChart, theguid, cv1index, cv2index);
                                 try
                                 {
@@ -342,12 +341,12 @@ namespace ZentaRio
                                                 if (tv < minimum)
                                                 {
                                                     minimum = tv;
-                                                    minimumIndex = cursor2 + cv1index;
+                                                    minimumIndex = cursor2 + Math.Min(cv1index, cv2index);
                                                 }
                                                 if (tv > maximum)
                                                 {
                                                     maximum = tv;
-                                                    maximumIndex = cursor2 + cv1index;
+                                                    maximumIndex = cursor2 + Math.Min(cv1index, cv2index);
                                                 }
                                                 
                                                 totalValues += tv;

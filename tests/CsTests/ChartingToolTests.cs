@@ -188,6 +188,38 @@ public class ChartingToolTests
     }
 
     [Fact]
+    public void MinimumAndMaximumBetweenCursorsPointAtTheirSamplesWithCursorTwoOnTheLeft()
+    {
+        Assert.True(Open(WriteMdfLog(), out var sessions, out _));
+        using (var form = new Form())
+        using (var progress = new ProgressBar())
+        {
+            var chart = new ZentaRio.EFIChart(0, ZentaRio.EFIChart.ChartMode.FILEMODE, form, null, new DorroLio.EvmeLor(), progress);
+            form.Controls.Add(chart);
+            try
+            {
+                Assert.True(chart.LoadPartData(form, sessions[0], 0, sessions[0].parti[0], 0, CommonEnums.SIDE.MAIN, false));
+                chart.SetAllSeriesVisible(true);
+                object Field(string name) => typeof(ZentaRio.EFIChart).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(chart);
+                ((DataGridView)Field("seriesGrid")).Columns["MinimumBetweenCursorsC"].Visible = true;
+                // Two cursors, the second at the first sample (800) and the first at the last (1000).
+                chart.SetCursorsCount(2);
+                ((Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor)Field("primaryCursor")).ValueAtXAxis = 0.2;
+                ((Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor)Field("Cursor2")).ValueAtXAxis = 0.0;
+                typeof(ZentaRio.EFIChart).GetMethod("RefreshCursorValues", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(chart, new object[] { -1 });
+                string guid = null;
+                foreach (string g in chart.SeriesData.GetACopyOfPrivateDictionary().Keys)
+                    if (chart.SeriesData.GetChannelFactoryName(g) == "EngineSpeed") guid = g;
+                Assert.Equal(new[] { 0, 2 }, new[] { chart.SeriesData.GetMinimumBetweenCursorsIndex(guid), chart.SeriesData.GetMaximumBetweenCursorsIndex(guid) });
+            }
+            finally
+            {
+                chart.StopWorker2();
+            }
+        }
+    }
+
+    [Fact]
     public void ToConstantSamplingRateKeepsTheSamplesOfA600HzLog()
     {
         // 600 samples a second become 500 (a 2 ms step): each new point takes the sample within a

@@ -359,4 +359,55 @@ Public Class DalmeTraGridTests
             AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationIndex = -1
         End Try
     End Sub
+
+    <Fact>
+    Public Sub TablesOfSharedAxesThatNameNoneOpenWithoutError()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        ' The map as a table of one shared axis (type 64), then of two (type 65), whose descriptor names none: the indices -1.
+        Dim map As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(0).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(0).indice_oggetto)
+        Try
+            For Each kind As Short In {64, 65}
+                map.tipo = kind
+                App.Calibration.CalibrationGridHelper.EnterGridCell(0, window.ElencoGruppiEOggettiTreeDEV.SelectedNode)
+            Next
+        Finally
+            map.tipo = 3
+            AppState.CalibrationGlobals.Calibrations(0).Dentro_Grid_EnterCell = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ACurveWhoseSharedAxisLeavesTheComparedOnesLimitsIsNotCompatible()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(1)
+        OpenMap(0)
+        ' In both windows the map becomes a curve on a shared axis (type 64): the map itself, put in K1's place, its breakpoints 3, 4, 5.
+        Dim m As Integer = AppState.CalibrationGlobals.Calibrations(0).indice_oggetto
+        Dim k As Integer = Array.FindIndex(AppState.CalibrationGlobals.Calibrations(0).OGGETTI_ARRAY, Function(o) o IsNot Nothing AndAlso o.FactoryName = "K1")
+        For Each w As Integer In {0, 1}
+            With AppState.CalibrationGlobals.Calibrations(w)
+                Dim axis As CalneZa.OggettoDescrittoreClass = CType(.OGGETTI_ARRAY(m).Clone(), CalneZa.OggettoDescrittoreClass)
+                Dim curve As CalneZa.OggettoDescrittoreClass = CType(.OGGETTI_ARRAY(m).Clone(), CalneZa.OggettoDescrittoreClass)
+                curve.tipo = 64
+                curve.Bp1SharedAxes_Index = k
+                ' Another scaling of the first row in the compared window, so that the values are checked against its limits.
+                curve.riga(1).Scaling = New GallaNor.ScaleConverter(1 + w, 0, 0, 1)
+                ' The compared window's axis takes 0 to 2 only.
+                If w = 1 Then axis.riga(3).MaxEdit = 2
+                .OGGETTI_ARRAY(k) = axis
+                .OGGETTI_ARRAY(m) = curve
+            End With
+        Next
+        Dim compared As Integer = AppState.CalibrationGlobals.Calibrations(0).finestra_confronto
+        Dim mode As Integer = AppState.CalibrationGlobals.Calibrations(0).memberCompareMode
+        AppState.CalibrationGlobals.Calibrations(0).finestra_confronto = 1
+        AppState.CalibrationGlobals.Calibrations(0).memberCompareMode = 1
+        Try
+            Assert.False(Calibration.Comparison.ComparisonHelpers.AreObjectsCompatible(0, 1, m, m))
+        Finally
+            AppState.CalibrationGlobals.Calibrations(0).finestra_confronto = compared
+            AppState.CalibrationGlobals.Calibrations(0).memberCompareMode = mode
+        End Try
+    End Sub
 End Class

@@ -70,8 +70,9 @@ Partial Public Class CalibC
         Call Me.Grid_Filter.GetCurrentCellBPsIndexes(cpbp, rpbp)
 
 
-        ' Clicking the cell that is already current does nothing, not even a Ctrl toggle.
-        If attuale_gr + extern_current_z_index <> cpbp Or attuale_gc + extern_current_x_index <> rpbp Then
+        ' Clicking the cell that is already current does nothing, not even a Ctrl toggle. Nor does a
+        ' click off the surface (testo empty), which picks no vertex.
+        If testo <> "" AndAlso (attuale_gr + extern_current_z_index <> cpbp Or attuale_gc + extern_current_x_index <> rpbp) Then
 
 
             ' Ctrl-click toggles the picked cell in the selection list: it is removed if present

@@ -45,6 +45,10 @@ Partial Module CalibrationGridHelper
             End If
         End If
 
+        If AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).Bp1SharedAxes_Index < 0 Then
+            Exit Sub
+        End If
+
         ' The axis row always comes from the table at Bp1SharedAxes_Index, not from the table
         ' being shown.
         v_user_cal_class1 = AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto).Bp1SharedAxes_Index) '--- asse y

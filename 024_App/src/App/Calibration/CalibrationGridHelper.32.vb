@@ -58,6 +58,10 @@ Partial Module CalibrationGridHelper
 
         End If
 
+        If CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).Bp1SharedAxes_Index < 0 OrElse CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).Bp2SharedAxes_Index < 0 Then
+            Exit Sub
+        End If
+
         Dim MyTab1asse As OggettoDescrittoreClass
         Dim MyTab2asse As OggettoDescrittoreClass
 

@@ -676,7 +676,7 @@ Partial Module ComparisonHelpers
                     ' position, size, scaling and sign, not with this object's. Each point
                     ' advances by xAxis.BytesSingolaVar bytes.
                     Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                    Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                    Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
                         If Not (CalibrationGridHelper.ReadPackedValue(Index, xAxis,
@@ -764,7 +764,7 @@ Partial Module ComparisonHelpers
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
                 Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
@@ -861,7 +861,7 @@ Partial Module ComparisonHelpers
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
                 Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
                         If Not (CalibrationGridHelper.ReadPackedValue(Index, xAxis,
