@@ -280,8 +280,8 @@ namespace EvteLio
             {
 
                 // Disabling the form blocks user input while rows are switched and exported. The
-                // matching re-enable comes after the loop, and the per-row catch lets the loop
-                // reach it.
+                // matching re-enable comes after the loop and the reload, and their catches let
+                // it be reached.
                 this.Enabled = false;
 
                 // Remembers the active row so that its AcquisitionRecord can be reapplied after the
@@ -344,9 +344,16 @@ namespace EvteLio
                 }
                 if (gridIndex > -1)
                 {
-                    AcquisitionRecord sizeContainer = records[gridIndex];
+                    try
+                    {
+                        AcquisitionRecord sizeContainer = records[gridIndex];
 
-                    ShowRecord(sizeContainer);
+                        ShowRecord(sizeContainer);
+                    }
+                    catch (Exception ex)
+                    {
+                        CommonModuleAC.SuperDebugPrint(ex.Message);
+                    }
                 }
                 this.Enabled = true;
             }

@@ -550,11 +550,11 @@ namespace EvteLio
 				// Widths other than 2, 4 or 8 leave the decoded address at 0.
 				if (addrty == 2)
 				{
-					deviceAddress = BitConverter.ToInt16(data2, 0);
+					deviceAddress = BitConverter.ToUInt16(data2, 0);
 				}
 				else if (addrty == 4)
 				{
-					deviceAddress = BitConverter.ToInt32(data2, 0);
+					deviceAddress = BitConverter.ToUInt32(data2, 0);
 				}
 				else if (addrty == 8)
 				{

@@ -369,8 +369,15 @@ namespace EvteLio
         // export.
         if (activeIndex > -1)
         {
-          MainForm.AcquisitionRecord activeRecording = records[activeIndex];
-          ShowRecord(activeRecording);
+          try
+          {
+            MainForm.AcquisitionRecord activeRecording = records[activeIndex];
+            ShowRecord(activeRecording);
+          }
+          catch (Exception err)
+          {
+            CalneZa.CommonModuleAC.SuperDebugPrint(err.Message);
+          }
         }
 
         this.Enabled = true;

@@ -310,6 +310,23 @@ public class OscilloscopeTests : IDisposable
         }
     }
 
+    /// <summary>Behind the key, a channel at 0x80000000 sent in the ECU's address list (4-byte entries) matches the selection.</summary>
+    [Fact]
+    public void ChannelAddressWithTheTopBitSetMatchesTheEcuList()
+    {
+        Assert.Equal(MsgBoxResult.Yes, ProjectLibrary.SelectDevice(owner, "OSC"));
+        var scope = ProjectLibrary.MyOscilloscope;
+        typeof(ECTServer.ECT).GetField("callingAssemblyGuid", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(ProjectLibrary.ectserver, "c25d7dcb-b13d-4c09-ae16-4e24013e8625");
+        // SPEED by its static table entry (1, 6 bytes from 0x3000): address 0x80000000, 2 bytes.
+        var ecu = new TalvaLor.SyneBex("127.0.0.1", false);
+        Assert.True(ecu.SCO_InitComunicazione("OscilloscopeTests"));
+        ecu.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0x3006UL, new byte[] { 0, 0, 0, 0x80, 2, 0 }, 0, 6);
+        scope.selectedChannelFactoryNamesList.AddRange(new[] { "LOAD", "*1" });
+        Assert.True(scope.SendAcquiredChannelsList());
+        Assert.True(scope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList());
+        ecu.SCO_ChiudiServerComunicazione();
+    }
+
     [Fact]
     public void DevicesWithoutOscilloscopeOrUnknownAreRefused()
     {
