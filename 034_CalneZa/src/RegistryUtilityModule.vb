@@ -221,8 +221,9 @@ Public Module RegistryUtilityModule
 
             Dim ReturnValue As Object = GetKey32(RootKey & "\ECTSettings" & "\" & SubKeyName, False).GetValue(ValueName, Defaultvalue)
 
-            ' A value read from the machine key is copied into the user key.
-            If RootKey = "HKEY_LOCAL_MACHINE\Software\ELVENO Technology Srl\ECUCommClient" Then
+            ' A value read from the machine key is copied into the user key; a missing value with
+            ' no default copies nothing.
+            If RootKey = "HKEY_LOCAL_MACHINE\Software\ELVENO Technology Srl\ECUCommClient" AndAlso ReturnValue IsNot Nothing Then
                 SetJalriRiaSettingSubKeyRegistryValue(SubKeyName, ValueName, ReturnValue)
             End If
 

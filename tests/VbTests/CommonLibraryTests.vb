@@ -235,6 +235,23 @@ Public Class CommonLibraryTests
     End Sub
 
     <Fact>
+    Public Sub ASubkeyOnlyTheMachineHoldsIsCopiedToTheUser()
+        Dim name As String = "Test" & Guid.NewGuid().ToString("N")
+        Dim settings As String = "Software\ELVENO Technology Srl\ECUCommClient\ECTSettings"
+        CreateSubKey32("HKEY_CURRENT_USER\" & settings).Close()
+        CreateSubKey32("HKEY_LOCAL_MACHINE\" & settings & "\" & name).SetValue("Baud", "500")
+        Try
+            ' A value the subkey lacks, with no default, gives Nothing and copies nothing.
+            Assert.Null(GetJalriRiaSettingSubKeyRegistryValue(name, "Missing"))
+            Assert.Equal("500", GetJalriRiaSettingSubKeyRegistryValue(name, "Baud"))
+            Assert.Equal("500", GetValue("HKEY_CURRENT_USER\" & settings & "\" & name, "Baud"))
+        Finally
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(settings & "\" & name, False)
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(settings & "\" & name, False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProgramStartedWithARelativeDataFolderRunsInTheCallersFolder()
         ' As the oscilloscope starts the charting tool from Bin: with the data folder ".", the program
         ' must run where its caller does, or it reads another data folder (no texts, no devices).
