@@ -181,6 +181,21 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub AFreshDataFolderWithoutUserFolderListsNoProfile()
+        Dim fresh As String = Path.Combine(start.DataDir, "Fresh")
+        Directory.CreateDirectory(fresh)
+        Environment.CurrentDirectory = fresh
+        Try
+            Dim profiles As New ProfileSelection.ProfileSelectionForm
+            profiles.LoadProfileList()
+            Assert.Equal(0, profiles.ListaNomi.Items.Count)
+        Finally
+            Environment.CurrentDirectory = start.DataDir
+            ProfileModule.LoadProfileTable()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SettingsAreSavedAndReadBack()
         Dim settings As New ECTMainMenu.Settings
         settings.Show()

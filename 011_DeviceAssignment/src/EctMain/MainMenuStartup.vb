@@ -163,9 +163,9 @@ Module MainMenuStartup
 
         MessageModule.SendDebugMessage(1, "before profile check")
 
-        ' The USER folder must exist, because GetDirectories throws when it does not. No *.USR
-        ' subfolder means no profile exists yet.
-        If System.IO.Directory.GetDirectories(EvneZa.GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
+        ' No USER folder, as on a fresh installation, or no *.USR subfolder means no profile
+        ' exists yet.
+        If Not Directory.Exists(EvneZa.GET_Directory_Data_ECT("") & "\USER\") OrElse System.IO.Directory.GetDirectories(EvneZa.GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
 
             MessageModule.SendDebugMessage(1, "no profile")
 

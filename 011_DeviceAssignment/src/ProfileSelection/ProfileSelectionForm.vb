@@ -190,13 +190,13 @@ Partial Friend Class ProfileSelectionForm
         Dim _directory_list As String()
         Dim index As Integer
 
-        ' The list is disabled while it is rebuilt. If the USER folder is missing, GetDirectories
-        ' throws.
+        ' The list is disabled while it is rebuilt. A missing USER folder, as on a fresh
+        ' installation, lists no profile.
         ListaNomi.Enabled = False
         ListaNomi.Items.Clear()
         'cerco le directory con la estensione profilo
         _directory_list = New String() {}
-        _directory_list = System.IO.Directory.GetDirectories(GET_Directory_Data_ECT("") & "\USER\", "*.USR")
+        If System.IO.Directory.Exists(GET_Directory_Data_ECT("") & "\USER\") Then _directory_list = System.IO.Directory.GetDirectories(GET_Directory_Data_ECT("") & "\USER\", "*.USR")
 
         If _directory_list.Length > 0 Then
             For index = 0 To _directory_list.Length - 1
