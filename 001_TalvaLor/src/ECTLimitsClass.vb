@@ -642,7 +642,7 @@ EXT_REALTIME:
                                 tempint = trascaler.Bintoing_X(byteunsigned, NByteSingleValue, Signed)
                             End If
 
-                            calibrationstruct.Value = CULng(tempint)
+                            calibrationstruct.Value = CLng(tempint)
 
                         Else
 

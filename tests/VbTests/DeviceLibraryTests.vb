@@ -287,6 +287,42 @@ Public Class DeviceLibraryTests
         Assert.Equal({7, 11, 12, 13, 14}, Enumerable.Range(0, 5).Select(Function(c) grid(0, 1, c)))
     End Sub
 
+    ''' <summary>
+    ''' A formula variable read from the ECU: the calibration editor's test device, its constant K1 marked signed and
+    ''' holding -2 in the ECU stand-in's table at &H1000 (least significant byte first).
+    ''' </summary>
+    <Fact>
+    Public Sub SignedFormulaVariableIsReadFromTheEcu()
+        Dim oldDir As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = _data
+        Dim node As New ECTServerNode("127.0.0.1", False)
+        Try
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
+            DalmeTraDevice.WriteCalibrationDevice()
+            Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+                image.Write({0, 0, &H30, 0}, 0, 4)
+                image.Seek(&H1000, SeekOrigin.Begin)
+                image.Write({&HFE, &HFF}, 0, 2)
+            End Using
+            Assert.True(node.ECTCommObj.SCO_InitComunicazione("DeviceLibraryTests"))
+            Using list As New EvmeLor()
+                list.LoadDeviceList(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, "TEST", False, False, False)
+                Dim device As New DataSet
+                device.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+                Dim engine As String = list.GetDevice_PathAndCompleteName(list.GetDevice_Index("ENGINE"))
+                Dim k1 As DataRow = device.Tables("CalibrationValues").Select("FactoryName = 'K1'")(0)
+                k1("Signed") = True
+                Dim variables As New Dictionary(Of String, CalibrationValueStructureAndContent) From {{"K1", New CalibrationValueStructureAndContent With {.Valuerow = k1}}}
+                Dim limits As New ECTLimitsClass(node.ECTCommObj, list, Nothing, Nothing, Nothing, "")
+                Assert.True(limits.Leggi_valori_formula_on_line("", "", Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, engine, 1, variables))
+                Assert.Equal(-2.0, variables("K1").Value)
+            End Using
+        Finally
+            node.CloseCommunicationWithTheNode()
+            Environment.CurrentDirectory = oldDir
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ServerObjectAnswersACachedReadAfterAWrite()
         Dim file As String = Path.Combine(_data, "GENERAL.XML")
