@@ -2501,7 +2501,7 @@ Public Class ECT
             Return False
          End If
 
-         Dim s_parametroaString As String = laL
+         Dim s_parametroaString As String = Right(laL, Len(laL) - 2)
 
          If loadedDeviceKey <> "" Then
             '2014.10.21

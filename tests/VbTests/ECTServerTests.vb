@@ -37,7 +37,8 @@ Public Class ECTServerTests
         Return t
     End Function
 
-    ' Channels SPEED and LOAD (2 bytes at 0x3000 and 0x3002, gain 0.5), calibration value GAIN of
+    ' Channels SPEED and LOAD (2 bytes at 0x3000 and 0x3002, gain 0.5), FLAGS (type 768, 2 bytes at
+    ' 0x3004), calibration value GAIN of
     ' descriptor CAL1 (2 bytes at 0x3010), all ELF variables.
     Private Sub DeviceFile()
         Dim ds As New DataSet("OSC")
@@ -50,10 +51,12 @@ Public Class ECTServerTests
         v.Rows.Add("SPEED", CStr(&H3000), "2")
         v.Rows.Add("LOAD", CStr(&H3002), "2")
         v.Rows.Add("GAIN", CStr(&H3010), "2")
+        v.Rows.Add("FLAGS", CStr(&H3004), "2")
         Table(ds, "CalibrationScalings", "ID", "Type", "G1", "O1", "G2", "O2").Rows.Add("S1", "1", "0.5", "0", "0", "1")
         Dim ch As DataTable = Table(ds, "Channels", "FactoryName", "TabAdr", "Type", "MinGraph", "MaxGraph", "Format", "VarNameL0", "VarNameL1", "DescL0", "DescL1", "Channel_ScalingID", "NByte", "Unit", "Validated")
         ch.Rows.Add("SPEED", "1", "0", "0", "30000", "0", "Speed", "Speed", "", "", "S1", "2", "rpm", "true")
         ch.Rows.Add("LOAD", "2", "0", "0", "30000", "0", "Load", "Load", "", "", "S1", "2", "%", "true")
+        ch.Rows.Add("FLAGS", "3", "768", "0", "65535", "0", "Flags", "Flags", "", "", "S1", "2", "", "true")
         Table(ds, "CalibrationTypes", "ID", "Category", "Validated").Rows.Add("CAL1", "1", "true")
         Table(ds, "CalibrationValues", "FactoryName", "CalibrationTypeID", "OffsetByte", "Type", "signed", "Var_MinEdit", "Var_MaxEdit", "Var_Format", "VarNameL0", "VarNameL1", "DescL0", "DescL1", "Var_ScalingID", "NByte", "Validated") _
             .Rows.Add("GAIN", "CAL1", "0", "1", "false", "0", "65535", "0", "Gain", "Gain", "", "", "S1", "2", "true")
@@ -101,6 +104,16 @@ Public Class ECTServerTests
         Dim values(1) As Double
         Assert.True(ect.ReadChannelDoubleValue("OSC", {"LOAD", "SPEED"}, values))
         Assert.Equal({37.5, 800.0}, values)
+    End Sub
+
+    ' A channel of type 768 takes the number typed and shows it back in bits.
+    <Fact>
+    Public Sub BitChannelIsWrittenAndReadBackInBits()
+        Dim ect As ECTServer.ECT = Connected()
+        Assert.True(ect.WriteChannelValue("OSC", "FLAGS", "4660"))
+        Dim value As String = ""
+        Assert.True(ect.ReadChannelValue("OSC", "FLAGS", value))
+        Assert.Equal("0001.0010.0011.0100b", value)
     End Sub
 
     <Fact>
