@@ -251,6 +251,22 @@ Public Class Asap3ChannelSyncTests
     End Sub
 
     ''' <summary>
+    ''' A limit object of two one-byte words (type 13): the first word is the high part, the second the low part.
+    ''' </summary>
+    <Fact>
+    Public Sub OneByteWordPairGivesHighAndLowPart()
+        Dim oldDevice As Asap3Device = Asap3ChannelSync.AsapDataSync.Device
+        Asap3ChannelSync.AsapDataSync.Device = New Asap3Device("", "", Nothing)
+        Asap3ChannelSync.AsapDataSync.Device.Calibration(0) = New Asap3Calibration With {.OGGETTI_ARRAY = {New OggettoDescrittoreClass With {.tipo = 13, .BytesSingolaVar = 1}}}
+        Try
+            Assert.True(Asap3ChannelSync.AsapDataSync.ConvertRawValue(0, 0, Dev, 0UL, False, New Byte() {2, 5}))
+            Assert.Equal(2 * 256 + 5.0, Asap3ChannelSync.AsapDataSync.Device.Calibration(0).limitiCalcolati(13))
+        Finally
+            Asap3ChannelSync.AsapDataSync.Device = oldDevice
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' What the server's Start does behind the key (the grids laid out, the session made, listening on a free TCP
     ''' port), and a client connected to it.
     ''' </summary>

@@ -108,11 +108,9 @@ Partial Module AsapDataSync
             stepDir = 1
             firstStart = 0
             firstEnd = 0
-            ' With 1-byte variables the second byte goes into retArray1(1), the high slot. A
-            ' caller that computes retArray1(1) * 256 + retArray1(0) therefore gets that byte
-            ' times 256.
-            secondStart = 1
-            secondEnd = 1
+            ' With 1-byte variables each byte goes into slot 0, the low slot, of its array.
+            secondStart = 0
+            secondEnd = 0
         End If
 
         System.Array.Clear(retArray, 0, retArray.Length)
