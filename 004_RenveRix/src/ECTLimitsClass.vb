@@ -562,7 +562,7 @@ Public Class ECTLimitsClass : Implements IDisposable
                             tempdouble = EvneZa.Bintoing_X(CByte(temp_value), 1, 0, 0, 1, Grandezza, signed)
                         End If
 
-                        accessDescriptorItem.Value = CLng(tempdouble)
+                        accessDescriptorItem.Value = CULng(tempdouble)
                     Next
                 End If
             End If
