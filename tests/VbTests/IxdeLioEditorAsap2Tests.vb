@@ -84,4 +84,39 @@ Public Class IxdeLioEditorAsap2Tests
         window.Close()
         Assert.True(built)
     End Sub
+
+    <Fact>
+    Public Sub ATabOfATableTheDeviceLacksIsSelectedWithoutAFault()
+        Assert.Equal(0, data.Run("/CREATE GAUGE 6"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("GAUGE"), XmlReadMode.ReadSchema)
+        device.Tables.Remove("CalibrationCuboids")
+        For Each arrays As String In {"CalibrationCurves", "CalibrationMaps", "CalibrationSharedAxes"}
+            If Not device.Tables(arrays).Columns.Contains("CalibrationTypeID") Then device.Tables(arrays).Columns.Add("CalibrationTypeID")
+            If Not device.Tables(arrays).Columns.Contains("ELFVarType") Then device.Tables(arrays).Columns.Add("ELFVarType", GetType(Integer))
+        Next
+        device.WriteXml(data.DeviceFile("GAUGE"), XmlWriteMode.WriteSchema)
+
+        Dim editorTests As New IxdeLioEditorSaveTests(data)
+        Dim window As Form = editorTests.OpenWindow("GAUGE")
+        Dim editor As Assembly = window.GetType().Assembly
+        Dim export As Form = CType(Activator.CreateInstance(editor.GetType("Asap2Export.ExportForm"), BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {[Enum].Parse(editor.GetType("IxdeLio.AppSettings+ExportMode"), "Export")}, Nothing), Form)
+        export.Show(window)
+        CType(editorTests.Member(export, "LABEL_SETTINGSFILE_NAME"), TextBox).Text = Path.Combine(data.DataDir, "Templates", "a2lgen.ini")
+        CType(editorTests.Member(export, "LABEL_OUTPPUTNAME"), TextBox).Text = Path.Combine(data.DataDir, "GAUGE.a2l")
+        Dim shown As New Stopwatch
+        shown.Start()
+        While shown.ElapsedMilliseconds < 2500
+            Application.DoEvents()
+        End While
+        ' The cuboids' tab, on a device without cuboids: the page stays empty; saved, the device can be exported.
+        CType(editorTests.Member(export, "TABS_namesformat"), TabControl).SelectedIndex = 4
+        Dim save As Button = CType(editorTests.Member(export, "COMMAND_save"), Button)
+        If save.Enabled Then save.PerformClick()
+        Dim exportable As Boolean = CType(editorTests.Member(export, "COMMAND_Export"), Button).Enabled
+        export.Close()
+        CType(editorTests.Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Assert.True(exportable)
+    End Sub
 End Class

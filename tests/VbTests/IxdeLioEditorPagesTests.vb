@@ -302,6 +302,29 @@ Public Class IxdeLioEditorPagesTests
     End Sub
 
 
+    <Fact>
+    Public Sub AFreeObjectRightClickedWhileNoGroupExistsOpensNoMenu()
+        Assert.Equal(0, data.Run("/CREATE FREE 5"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("FREE"), XmlReadMode.ReadSchema)
+        Dim channel As DataRow = device.Tables("Channels").NewRow()
+        channel("FactoryName") = "RPM"
+        channel("Address") = "0x1000"
+        device.Tables("Channels").Rows.Add(channel)
+        device.WriteXml(data.DeviceFile("FREE"), XmlWriteMode.WriteSchema)
+        Dim window As Form = editor.OpenWindow("FREE")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageGroups"), TabPage)
+        Application.DoEvents()
+        Dim groups As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetGroupsControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        groups.Aggiorna_ListaOggettiCollegatiANessunGruppo()
+        ' The template's device has no group: its channel is in the free list, chosen and right-clicked.
+        Dim free As DataGridView = CType(Member(groups, "GroupFreeObjectsList"), DataGridView)
+        free.Rows(0).Cells("FactoryName").Selected = True
+        groups.GetType().GetMethod("GroupFreeObjectsList_MouseDown", AnyMember).Invoke(groups, {free, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0)})
+        Assert.Equal(0, CType(Member(groups, "ContextMenuStrip1"), ContextMenuStrip).Items.Count)
+        Save(window, "FREE")
+    End Sub
+
     ''' <summary>
     ''' The interface key's programming right (byte 15, bit 1) in every key read of this process while a test holds the
     ''' patch (Harmony): the stand-in's key grants nothing, and the page reads the key anew each time.

@@ -74,6 +74,12 @@ Public Class IxdeLioTests
         ' A device the list doesn't hold gives the export's code.
         ' (Its low byte: the exit code Linux keeps.)
         Assert.Equal(1001 And &HFF, data.Run("/ASAP2EXPORT_DEVICEFILENAME NONE /ASAP2EXPORT_INIFILE Templates/a2lgen.ini /ASAP2EXPORT_OUTPUTFILE NONE.a2l"))
+        ' A descriptor file that can't be read, or a device that fails its validation, adds nothing: one failure.
+        File.WriteAllText(Path.Combine(data.DataDir, "BAD.XML"), "<DESCRIPTOR>")
+        Assert.Equal(1, data.Run("/ADDDESCRIPTOR DEVICE/ENGINE.DEV/ENGINE.XML BAD.XML BAD"))
+        device.Tables("CalibrationValues").Select("FactoryName = 'K1'")(0)("Address") = "nowhere"
+        device.WriteXml(data.DeviceFile("ENGINE"), XmlWriteMode.WriteSchema)
+        Assert.Equal(1, data.Run("/ADDDESCRIPTOR DEVICE/ENGINE.DEV/ENGINE.XML DESC.XML DESC"))
     End Sub
 
     <Fact>

@@ -529,17 +529,13 @@ Partial Friend Class ExportForm
         Dim mapErrors As Integer
         Dim cuboidErrors As Integer
         Dim sharedAxisErrors As Integer
-        ' Checkers for missing tables stay Nothing, and calling ErrorCount on one throws. The
-        ' empty Catch then stops the method, so namesFormatValid and the tab icons keep their
-        ' previous values.
+        ' Checkers for missing tables stay Nothing and count no error.
         Try
             channelErrors = channelsChecker.ErrorCount()
-            valueErrors = valuesChecker.ErrorCount()
-            curveErrors = curvesChecker.ErrorCount()
-            mapErrors = mapsChecker.ErrorCount()
-            cuboidErrors = cuboidsChecker.ErrorCount()
-            ' The shared-axes checker exists only when its table does, so its error count defaults
-            ' to 0.
+            If valuesChecker IsNot Nothing Then valueErrors = valuesChecker.ErrorCount()
+            If curvesChecker IsNot Nothing Then curveErrors = curvesChecker.ErrorCount()
+            If mapsChecker IsNot Nothing Then mapErrors = mapsChecker.ErrorCount()
+            If cuboidsChecker IsNot Nothing Then cuboidErrors = cuboidsChecker.ErrorCount()
             If sharedAxesChecker IsNot Nothing Then
                 sharedAxisErrors = sharedAxesChecker.ErrorCount()
             End If
@@ -656,31 +652,39 @@ Partial Friend Class ExportForm
                 channelsChecker.ShowCheckResult()
                 channelsChecker.ShowFirstError()
             Case 1
-                CheckFormat(valuesChecker)
-                AttachChecker(valuesChecker)
-                valuesChecker.GridErrorChecker()
-                valuesChecker.ShowCheckResult()
-                valuesChecker.ShowFirstError()
+                If valuesChecker IsNot Nothing Then
+                    CheckFormat(valuesChecker)
+                    AttachChecker(valuesChecker)
+                    valuesChecker.GridErrorChecker()
+                    valuesChecker.ShowCheckResult()
+                    valuesChecker.ShowFirstError()
+                End If
             Case 2
-                CheckFormat(curvesChecker)
-                AttachChecker(curvesChecker)
-                curvesChecker.GridErrorChecker()
-                curvesChecker.ShowCheckResult()
-                curvesChecker.ShowFirstError()
+                If curvesChecker IsNot Nothing Then
+                    CheckFormat(curvesChecker)
+                    AttachChecker(curvesChecker)
+                    curvesChecker.GridErrorChecker()
+                    curvesChecker.ShowCheckResult()
+                    curvesChecker.ShowFirstError()
+                End If
             Case 3
-                CheckFormat(mapsChecker)
-                AttachChecker(mapsChecker)
-                mapsChecker.GridErrorChecker()
-                mapsChecker.ShowCheckResult()
-                mapsChecker.ShowFirstError()
+                If mapsChecker IsNot Nothing Then
+                    CheckFormat(mapsChecker)
+                    AttachChecker(mapsChecker)
+                    mapsChecker.GridErrorChecker()
+                    mapsChecker.ShowCheckResult()
+                    mapsChecker.ShowFirstError()
+                End If
             Case 4
-                CheckFormat(cuboidsChecker)
-                AttachChecker(cuboidsChecker)
-                cuboidsChecker.GridErrorChecker()
-                cuboidsChecker.ShowCheckResult()
-                cuboidsChecker.ShowFirstError()
-            ' Position 5 exists only when the shared-axes table does, and the checker is then not
-            ' Nothing.
+                If cuboidsChecker IsNot Nothing Then
+                    CheckFormat(cuboidsChecker)
+                    AttachChecker(cuboidsChecker)
+                    cuboidsChecker.GridErrorChecker()
+                    cuboidsChecker.ShowCheckResult()
+                    cuboidsChecker.ShowFirstError()
+                End If
+            ' A checker is Nothing when the device lacks its table; position 5 exists only when the
+            ' shared-axes table does.
             Case 5
                 If sharedAxesChecker IsNot Nothing Then
                     CheckFormat(sharedAxesChecker)
@@ -1100,10 +1104,10 @@ Partial Friend Class ExportForm
     Private Sub SalvaADB(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COMMAND_save.Click
         '' Salva i DataTable nel Data-Base
         channelsChecker.SymbolNames.EndEdit()
-        valuesChecker.SymbolNames.EndEdit()
-        curvesChecker.SymbolNames.EndEdit()
-        mapsChecker.SymbolNames.EndEdit()
-        cuboidsChecker.SymbolNames.EndEdit()
+        If valuesChecker IsNot Nothing Then valuesChecker.SymbolNames.EndEdit()
+        If curvesChecker IsNot Nothing Then curvesChecker.SymbolNames.EndEdit()
+        If mapsChecker IsNot Nothing Then mapsChecker.SymbolNames.EndEdit()
+        If cuboidsChecker IsNot Nothing Then cuboidsChecker.SymbolNames.EndEdit()
         If sharedAxesChecker IsNot Nothing Then sharedAxesChecker.SymbolNames.EndEdit()
 
         Validate()
@@ -1113,10 +1117,10 @@ Partial Friend Class ExportForm
         UpdateExportButtons()
         '' Ricarica il DataSet salvato
         channelsChecker.SymbolNames.Refresh()
-        valuesChecker.SymbolNames.Refresh()
-        curvesChecker.SymbolNames.Refresh()
-        mapsChecker.SymbolNames.Refresh()
-        cuboidsChecker.SymbolNames.Refresh()
+        If valuesChecker IsNot Nothing Then valuesChecker.SymbolNames.Refresh()
+        If curvesChecker IsNot Nothing Then curvesChecker.SymbolNames.Refresh()
+        If mapsChecker IsNot Nothing Then mapsChecker.SymbolNames.Refresh()
+        If cuboidsChecker IsNot Nothing Then cuboidsChecker.SymbolNames.Refresh()
         If sharedAxesChecker IsNot Nothing Then sharedAxesChecker.SymbolNames.Refresh()
 
     End Sub

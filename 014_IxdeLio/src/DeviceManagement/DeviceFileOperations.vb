@@ -343,7 +343,7 @@ Friend Module DeviceFileOperations
         ' The descriptor import and the save happen only when the first validation passes.
         If ris Then
             Using myDescrittore As New ECTDescriptor(SharedVars, device)
-                myDescrittore.ImportaDescrittore(device, basedevice, CommandLineOptions.AddDescriptorFile, False)
+                ri = myDescrittore.ImportaDescrittore(device, basedevice, CommandLineOptions.AddDescriptorFile, False)
                 Dim ris2 As Boolean = SimpleDatabaseValidation(SharedVars, device, basedevice, displayerror, devicetoreload, modifieddevice)
             End Using
 
@@ -366,9 +366,7 @@ Friend Module DeviceFileOperations
             End If
 
         End If
-        ' True is returned on every path, including when validation fails, so callers cannot use
-        ' it to detect failure.
-        ri = True
+        ' False when the validation fails (nothing imported) or the descriptor file can't be read.
         Return ri
 
     End Function

@@ -1182,7 +1182,8 @@ Tabella_ricerca_ricordo4:
             If StartupModule.ApplicationReady = True Then
                 If GroupsNavigator IsNot Nothing Then
                     If GroupsNavigator.BindingSource IsNot Nothing Then
-                        If GroupFreeObjectsList.SelectedCells.Count > 0 Then
+                        ' With no group there is no current group to move an object to.
+                        If GroupFreeObjectsList.SelectedCells.Count > 0 AndAlso GroupsNavigator.BindingSource.Current IsNot Nothing Then
                             ContextMenuStrip1.Items.Clear()
                             ' The free list also offers the current group directly, besides the
                             ' list of other groups.
