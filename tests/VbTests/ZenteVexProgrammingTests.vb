@@ -67,6 +67,22 @@ Public Class ZenteVexProgrammingTests
     End Sub
 
     ''' <summary>
+    ''' In silent mode an S-record area asked by a row past the device's rows of its calibration type (its one setup area,
+    ''' row 2 asked) gives no area: the call fails, as without a matching row.
+    ''' </summary>
+    <Fact>
+    Public Sub SilentSRecordAreaPastTheRowsGivesNone()
+        ZenteVexTests.OpenPage(Of ZenteVex.frmTrasTable)("programmenu", "FIRMWARE")
+        PriteVia.StartupModule.SilentMode = True
+        Try
+            Dim row As Integer, first As ULong, last As ULong, fill As Byte, cancelled As Boolean
+            Assert.False(DeviceProgramming.ProgrammingConstants.TryReadMemoryMap(DeviceProgramming.ProgrammingConstants.SessionTag, 3, 2, row, 256, first, last, fill, cancelled))
+        Finally
+            PriteVia.StartupModule.SilentMode = False
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file for the external programmer (the new kernel page's .HDR) ends in message 195: no such programmer here.
     ''' </summary>
     <Fact>

@@ -739,8 +739,8 @@ Module ProgrammingConstants
                 Dim SRECORDLISTElement As SRecordRange
                 Dim SrecIndex As Integer = 0
                 Dim ListValidCount As Integer = 0
-                ' Without matching rows or any of the three S-record columns, the call returns
-                ' False without showing a dialog.
+                ' Without matching rows, without a row in scope or without any of the three
+                ' S-record columns, the call returns False without showing a dialog.
                 If TEMP_MemoryMapDR.Length <> 0 And MemoryMapDT.Columns.Contains("SRecordStartAddress") And MemoryMapDT.Columns.Contains("SRecordMaxSize") And MemoryMapDT.Columns.Contains("SRecordFill") Then
                     For SrecIndex = 0 To TEMP_MemoryMapDR.Length - 1
                         ' StartRowIndex 0 or less takes every filtered row. Otherwise only that
@@ -781,7 +781,7 @@ Module ProgrammingConstants
                             End If
                         End If
                     Next
-                    If Not AddressError Then
+                    If Not AddressError And SRECORDLIST.Count > 0 Then
                         If SRECORDLIST.Count = 1 Or StartupModule.SilentMode Then
                             XIndex = SRECORDLIST(0).RecordId
                             StartAddress = SRECORDLIST(0).StartAddress
