@@ -238,6 +238,9 @@ Public Class ZenteVexTests
             test.Columns.Add(column)
         Next
         test.Rows.Add(1, 3, 12, 0, 40, 10, 41, 5, 42, 3, 43, 44, "ms", "ms", 1, 1)
+        ' The diagnosis reset's version table: three 48-byte items at 0xA000.
+        device.Tables.Add("TabDiagReset").Columns.AddRange({New DataColumn("XA_Address"), New DataColumn("ItemCount")})
+        device.Tables("TabDiagReset").Rows.Add("0xA000", 3)
         device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Device.DLIX"))
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Devices.xml"))
@@ -518,6 +521,39 @@ Public Class ZenteVexTests
             ' The static table's start, read here, read again by the next test.
             PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR("ENGINE").StaticTableStartAddress.Initialize()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The diagnosis reset page (Reset diagnostica), answered Yes, clears the device's three version items; the last two
+    ''' never read back cleared (the ECU keeps writing them), so after their retries the closing message names items 1 and 2.
+    ''' </summary>
+    <Fact>
+    Public Sub DiagnosisResetNamesTheItemThatStaysUncleared()
+        CreateDevice()
+        EcuStaticTable({})
+        ' The programmer started, then the page turned on, as the profile's ResetDiag Enabled does.
+        OpenPage(Of Control)("programmenu", Nothing)
+        PriteVia.StartupModule.ResetDiagEnabled = 1
+        Dim page As ZenteVex.frmResetDiagnostica = OpenPage(Of ZenteVex.frmResetDiagnostica)("resetdiagnosticdatamenu", Nothing)
+        Dim messages As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    EcuMemory(&HA000 + 48, 1, {&HFF})
+                                    EcuMemory(&HA000 + 2 * 48, 1, {&HFF})
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        Dim text As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                        If text IsNot Nothing Then messages.Add(CStr(text.GetValue(f)).Trim()) : f.DialogResult = DialogResult.Yes
+                                    Next
+                                End Sub
+        answer.Start()
+        Try
+            page.CMD1.PerformClick()
+        Finally
+            answer.Dispose()
+            PriteVia.StartupModule.ResetDiagEnabled = 0
+        End Try
+        Assert.Equal(2, messages.Count)
+        Assert.EndsWith(" 1, 2", messages(1))
     End Sub
 
     ''' <summary>

@@ -331,7 +331,7 @@ Public Class frmResetDiagnostica
             End If
         End If
         ' If the device configuration could not be read, ItemSize stays 0. The loop below then
-        ' does not run and only the empty progress form is shown.
+        ' queries nothing and only the empty progress form is shown.
         Call ds.Dispose()
         BarForm1 = New CalneZa.BarForm("")
         BarForm1.Show()
@@ -348,12 +348,11 @@ Public Class frmResetDiagnostica
         ' Slot 0 is never filled, so the list of recorded indexes starts at 1 and UBound > 0 means
         ' at least one was recorded.
         ReDim SliceIdx(0)
-        For count = 0 To (ItemSize - 1)
+        For count = 0 To ItemSize
             ' Retry rule: if the item before failed its check, count is stepped back so that item
             ' is queried again. After four such repeats (five failed queries in all), k reaches 5,
-            ' the loop moves on and records the current count in SliceIdx. That recorded value is
-            ' the index after the failing item. If the last item fails, the loop ends without a
-            ' retry and nothing is recorded.
+            ' the loop moves on and records the failing item, count - 1, in SliceIdx. The pass
+            ' after the last item only retries or records it, then ends the loop.
             If add_numero_non_ancora_raggiunto Then
                 k += 1
                 If k < 5 Then
@@ -361,7 +360,7 @@ Public Class frmResetDiagnostica
                 Else
                     k = 0
                     ReDim Preserve SliceIdx(UBound(SliceIdx) + 1)
-                    SliceIdx(UBound(SliceIdx)) = count
+                    SliceIdx(UBound(SliceIdx)) = count - 1
                 End If
             Else
                 ' A passing item clears the retry counter, so each failing item gets its own five
@@ -369,6 +368,7 @@ Public Class frmResetDiagnostica
                 k = 0
                 'Verifica che numero sia arrivato da tutte le schede possibili
             End If
+            If count = ItemSize Then Exit For
             'Chiede versioni
             MyData = startAddress.ReadOnlyAddressValue + 48 * count
             Call PriteVia.StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, MyData, 0, 1, PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
