@@ -474,8 +474,8 @@ Inizio:
          ' VERIFICO ORA CHE IL NOME DEL FILE D'INIZIALIZZAZIONE NON SIA TROPPO LUNGO
          Dim descrittore As New OggettoDescrittoreClass
          descrittore = GetTypeFiftyObject(tIndex)
-         ' Any path that does not reach SALVA falls to GoTo Inizio and reopens the dialog. This
-         ' includes an empty base name, and a descriptor with a limit of 0 or less.
+         ' Any path that does not reach SALVA falls to GoTo Inizio and reopens the dialog, as an
+         ' empty base name does. A descriptor with a limit of 0 or less sets no limit.
          If descrittore Is Nothing Then
             If Len(fileBaseName) > 0 Then
                GoTo SALVA
@@ -517,6 +517,8 @@ Inizio:
                      GoTo SALVA
                   End If
                End If
+            ElseIf Len(fileBaseName) > 0 Then
+               GoTo SALVA
             End If
          End If
       End If

@@ -786,9 +786,9 @@ Partial Module CalibrationTools
 
                                                     Dim newResolved As MelriZaCommonModule.NameValuePair
                                                     ' This entry is stored for the lookup above. Key is
-                                                    ' the upper-cased DbMisBase, Value is the chosen
-                                                    ' path and Description is the missing base.
-                                                    newResolved.Key = UCase(ctrl.DbMisBase_get())
+                                                    ' the upper-cased missing complete path, Value is the
+                                                    ' chosen path and Description is the missing base.
+                                                    newResolved.Key = UCase(ctrl.DbMisCompleto_get())
                                                     newResolved.Value = UCase(selectedDevicePath)
                                                     newResolved.Description = missingDeviceBase
                                                     resolvedAliases.Add(newResolved)
