@@ -165,7 +165,7 @@ Module MainMenuStartup
 
         ' No USER folder, as on a fresh installation, or no *.USR subfolder means no profile
         ' exists yet.
-        If Not Directory.Exists(EvneZa.GET_Directory_Data_ECT("") & "\USER\") OrElse System.IO.Directory.GetDirectories(EvneZa.GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
+        If Not System.IO.Directory.Exists(EvneZa.GET_Directory_Data_ECT("") & "\USER\") OrElse System.IO.Directory.GetDirectories(EvneZa.GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
 
             MessageModule.SendDebugMessage(1, "no profile")
 
